@@ -1,0 +1,50 @@
+Partial Class EffectEditor
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents InnerConeAngleToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OutterConeAngleToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LightDiffuseColorToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LightAmbientColorToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LightSpecularColorToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CameraWorldPositionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MaterialAmbientColorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DiffuseColorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SpecularColorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EmmisiveColorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SpecularPowerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TransformationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents WorldMatrixToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewMatrixToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProjectionMatrixToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents WorldViewMatrixToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents WorldViewProjectionMatrixToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SelectAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PositionNormalTangentBinormalTextureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LightStructureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LightStructureToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LightStructureToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AmbientToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TextureFunction2DToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TextureFunction3DToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TechniquePassToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TechniqueToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EmptyPassToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TimeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AbsoluteTimeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ElapsedTimeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VariableToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FloatToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FloatSliderWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FloatNumericUpDownWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Float3VectorWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Float3ColorWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Float4VectorWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Float4ColorWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BoolToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IntegerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IntegerSliderWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IntegerNumericUpDownWidgetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NimbusGeneratedFunctionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NoiseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TilableNoiseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class

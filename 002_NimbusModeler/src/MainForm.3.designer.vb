@@ -1,0 +1,54 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents FontSelector1 As NimbusModeler.FontSelector
+    Friend WithEvents SelectionTreeImageList As System.Windows.Forms.ImageList
+    Friend WithEvents CameraMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents SetAsCurrentViewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RestoreCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RestoreCameraLensToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllCamerasMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents AddCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RestoreToDefaultToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllLightsMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents LightMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents TurnOffToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DefaultToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AddLightToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllGeometryMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents LoadGeometryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GroupAllGeometriesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewStatisticsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GeometryMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ViewModeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GouraudSolidStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GouraudWireFrameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FlatSolidShadingToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GeometryNormalsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ComputeNormalsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NegateNormalsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NormalizeNormalsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeGeometryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FaceToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditGeometryVerticesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeVertexCachToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeAttributeSortToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeCompactToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeStripeReorderToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditViewFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SmoothFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SimplifyFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SubdivideFromEdgeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CullModeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CullFrontFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CullBackFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DissableToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeVerticesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents WeldVerticesToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveUnusedVerticesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ApplToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TrackBallCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FirstPersonCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,55 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TopCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LeftCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RightCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FrontCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BackCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BottomCameraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ValidateGeometryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditVerticesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MaterialMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditVerticesMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents RemoveSelectedVerticesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditFacesMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents AddVertexToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveSelectedFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExtrudeSelectedFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents WeightToolToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditViewFaceNormalsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetFocusToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProgressNotificationBar As System.Windows.Forms.ProgressBar
+    Friend WithEvents ProgressNotificationLable As System.Windows.Forms.Label
+    Friend WithEvents ExportToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AddMaterialToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditModeLabel As System.Windows.Forms.Label
+    Friend WithEvents EditGeometryUVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditViewUVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GenerateSphericUVMapToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SphericalWrapToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BoxWrapToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DropToFlorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RightPanel As System.Windows.Forms.Panel
+    Friend WithEvents SpriteMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents LoadTextureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveSpriteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AnimatedSpritesMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents RemoveAnimatedSpriteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ParticleEngineMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents PreviewSceneToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SelectedObjectTree As System.Windows.Forms.TreeView
+    Friend WithEvents SelectedObjectProperty As System.Windows.Forms.PropertyGrid
+    Friend WithEvents SceneMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents SceneInformationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LoadSceneToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveSceneToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class

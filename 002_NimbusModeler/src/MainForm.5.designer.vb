@@ -1,0 +1,21 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents NewSceneToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MainFormToolTipProvider As ToolTip
+    Friend WithEvents RemoveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ConeMappingToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+
+End Class

@@ -1,0 +1,55 @@
+Partial Public Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents AllAnimationMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents LoadAnimationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ReverseFaceOrderToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ScaleAndCenterGeometryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CenterGeometryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PointsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TerrainMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents SetTextureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetDetailTextureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetAsActiveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizeTerrainToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VertexCatchToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CompactToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CleanBackFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SubsetOptionsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteSubsetToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditViewFacesToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MaterialMenuToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TextureMenuToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteMaterialToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TransparencyFromMaterialToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TransparencyFromTextureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CopyToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PasteToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CopyToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PasteToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SmoothSubdivideToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SimplifyToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SimplifyVerticesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SplitSubsetsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SkyContextMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents SetAsActiveToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents InactivateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PreviewToolStripMenuItem4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NimbusHelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents OpenStripButton4 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SaveStripButton2 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents CopyStripButton2 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PasteStripButton2 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents CloneStripButton2 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SelectionButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TranslateButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RotateButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ScaleButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CaptureScreenshotToolStrip As System.Windows.Forms.ToolStripButton
+End Class

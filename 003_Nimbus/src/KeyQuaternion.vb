@@ -1,0 +1,20 @@
+Public Structure KeyQuaternion
+    Dim Time As Single
+    Dim Value As Quaternion
+    ''' <summary>
+    ''' Mirrors KeyVector for rotations. Both widening conversions copy time and value, so either
+    ''' key type can be passed where the other is expected.
+    ''' </summary>
+    Public Shared Widening Operator CType(ByVal KeyVector As KeyQuaternion) As Microsoft.DirectX.Direct3D.KeyQuaternion
+        Dim Return_ As New Microsoft.DirectX.Direct3D.KeyQuaternion
+        Return_.Time = KeyVector.Time
+        Return_.Value = CType(KeyVector.Value, Microsoft.DirectX.Quaternion)
+        Return Return_
+    End Operator
+    Public Shared Widening Operator CType(ByVal KeyVector As Microsoft.DirectX.Direct3D.KeyQuaternion) As KeyQuaternion
+        Dim Return_ As New KeyQuaternion
+        Return_.Time = KeyVector.Time
+        Return_.Value = CType(KeyVector.Value, Quaternion)
+        Return Return_
+    End Operator
+End Structure

@@ -1,0 +1,858 @@
+Imports System.IO
+Imports Microsoft.DirectX
+Imports Microsoft.DirectX.Direct3D
+
+#Region "History"
+'8/11/2007
+'I have removed the SceneManagement member and it's functionality. Not realizing that I could get
+'the same functionality with my new List(Of T) methods. The List(Of T) methods give the same
+'saving functionality and removes the requirement to iterate through the vast "Select Case"
+'of data types for specific encapsulated class member data. I simply have to worry about
+'adding any new classes to the iteration statement.
+#End Region
+Partial Public Class NimbusScene
+    Implements IDisposable
+
+#Region "Scripting"
+    'Allows dynamic lists to hold data.
+    'Add any classes you wish to be saved. The list
+    'should be inherited by the class (Geometry) on
+    'death/decontruct destroy the list in NimbusScene 
+    'ReDim the list in Scene
+    ''CopyingScene.vb will be the reference point for
+    'data that you will save. If the data is not included
+    'make sure to comment, notate where the data is stored.
+    'once the data is stored in the sceneData than type in 
+    'SceneInfo where the Data can be accessed from. Edit
+    'this information in the About screen because otherwise
+    'users will not know how to access.
+#End Region
+    'Uses Variable New instead of Redim to loose unused variables
+#Region "System"
+    'Engine
+#End Region
+
+#Region "Renderer"
+    'Effects
+#End Region
+
+#Region "Shaders"
+
+#End Region
+
+#Region "Particle System"
+    'Lets not forget camping fires and prtoal
+    '<---- Remember to see if the spritemanger accepts
+    'actoral addition of the properties and if they are stored
+    '<---- See Spritemanger and handle its data in this sub
+#End Region
+
+    'Cameras With there different interfaces and positions
+
+#Region "Scene Information"
+    'Info Class
+
+    'System should be placed into a data structure
+#End Region
+
+#Region "Save Scene"
+#Region "History"
+    'Warped
+    '/taken But Update from the old scene class
+#End Region
+    Public Sub SaveScene(ByVal FileName As String)
+        Dim Zip As System.IO.Compression.GZipStream = Nothing
+        Try
+            Dim LoopCount As Integer
+            ' These lists are cleared at the start and again at the end, so every save starts with
+            ' empty texture bookkeeping.
+            TextureAccessList.Clear()
+            TextureCreatedData.Clear()
+
+            'First Count Amount of Objects that have to be saved
+            NumObj = AnimatedSprites.Count
+            NumObj += Animations.Count
+
+            NumObj += BillBoards.Count
+            NumObj += Cameras.Count
+            NumObj += Effects.Count
+            NumObj += FogList.Count
+            NumObj += Geometries.Count
+            NumObj += Lights.Count
+            NumObj += ParticleSystems.Count
+            NumObj += SkyLists.Count
+            NumObj += Sprites.Count
+            NumObj += TerrainList.Count
+            NumObj += ExtraTextures.Count
+
+            'Create the file
+            File = New FileStream(FileName, FileMode.Create)
+            ' leaveOpen is True, so closing the gzip stream does not close the file. The gzip
+            ' trailer can then be written into a file that is still open, and the file is closed
+            ' separately afterwards.
+            Zip = New System.IO.Compression.GZipStream(CType(File, System.IO.Stream), IO.Compression.CompressionMode.Compress, True)
+            'Create streamwriter to hold the file information, when all info is stored use flush and write to create the file properly
+            StreamWriter = New BinaryWriter(Zip)
+
+            ' A 4-byte Single leads the file. A reader must consume it before the Integer object
+            ' count, camera index and terrain index that follow.
+            StreamWriter.Write(CType(1, Single))
+
+            'Write the number of objects to save.
+            StreamWriter.Write(NumObj)
+
+            'Write the Current Camera
+            StreamWriter.Write(CurrentCamera)
+
+            'Write the current terrain
+            StreamWriter.Write(CurrentTerrain1)
+            ' BinaryWriter.Flush only pushes bytes into the gzip stream. It does not end the
+            ' compressed data. That happens only when Zip is closed in the Finally block.
+            StreamWriter.Flush()
+
+            'Scene Render States
+            StreamWriter.Write(CType(200, Short))
+
+            'Save Environment Map
+            If EnvironmentMap Is Nothing Then
+                StreamWriter.Write(False)
+            Else
+                StreamWriter.Write(True)
+                ' A True flag is written before the cube texture, so the reader knows whether the
+                ' environment map data follows.
+                WriteCubeTexture(EnvironmentMap)
+            End If
+
+            'Write Out Global Render State
+            WriteGlobalRenderState()
+            StreamWriter.Flush()
+
+            WriteCamera()
+            StreamWriter.Flush()
+            WriteLight()
+            StreamWriter.Flush()
+            WriteExtraEffects()
+            StreamWriter.Flush()
+
+            'System
+            WriteSprite()
+            StreamWriter.Flush()
+            WriteAnimatedSprites()
+            StreamWriter.Flush()
+            WriteParticles()
+            StreamWriter.Flush()
+            WriteFog()
+            StreamWriter.Flush()
+            WriteBillboards()
+            StreamWriter.Flush()
+            WriteSkyDomes()
+            StreamWriter.Flush()
+            WriteTerrains()
+            StreamWriter.Flush()
+            WriteGeometry()
+            StreamWriter.Flush()
+            WriteAnimations()
+            StreamWriter.Flush()
+
+            WriteExtraTextures()
+            StreamWriter.Flush()
+
+            ' This Short marks the end of the scene data. Nothing else is written after it.
+            StreamWriter.Write(CType(10000, Short))
+            StreamWriter.Flush()
+
+            TextureAccessList.Clear()
+
+            For LoopCount = 0 To Me.TextureCreatedData.Count - 1
+                Me.TextureCreatedData(LoopCount) = Nothing
+            Next
+            Me.TextureCreatedData.Clear()
+            MyInfo.Size = Me.File.Length.ToString()
+            Zip.Flush()
+        Catch ex As Exception
+            ' The error, with its stack trace, is only shown in a message box and not rethrown. A
+            ' caller of SaveScene cannot tell that the save failed.
+            MsgBox(ex.ToString())
+        Finally
+            ' Order matters here. Closing Zip first finishes the gzip data and writes its trailer
+            ' into File. If File were closed first, the trailer would be lost and the archive
+            ' would be truncated. The later StreamWriter.Close and Zip.Dispose act on an already
+            ' closed stream.
+            If Zip IsNot Nothing Then
+                Zip.Close()
+            End If
+            If Me.StreamWriter IsNot Nothing Then
+                Me.StreamWriter.Close()
+            End If
+            If Me.File IsNot Nothing Then
+                Me.File.Close()
+            End If
+            If Zip IsNot Nothing Then
+                Zip.Dispose()
+            End If
+
+            If Me.File IsNot Nothing Then
+                Me.File.Dispose()
+            End If
+        End Try
+    End Sub
+
+#Region "Renderer"
+    ''' <summary>
+    ''' This writes tag 201 followed by exactly 22 values in fixed order. The loader reads them back
+    ''' by position, so adding, removing or reordering a line changes the file format.
+    ''' </summary>
+    Private Sub WriteGlobalRenderState()
+        StreamWriter.Write(CType(201, Short))
+
+        ' Enum values are narrowed to one byte. A value outside 0 to 255 makes the conversion
+        ' throw OverflowException and aborts the save.
+        StreamWriter.Write(CType(GlobalRenderState.AmbientMaterialSource, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.DiffuseMaterialSource, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.EmissiveMaterialSource, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.SpecularMaterialSource, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.AlphaBlendEnable, Boolean))
+        StreamWriter.Write(CType(GlobalRenderState.AlphaFunction, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.AlphaTestEnable, Boolean))
+        ' The colour is packed into one 32-bit ARGB Integer. For example, opaque white is stored
+        ' as -1 (all bits set).
+        StreamWriter.Write(CType(GlobalRenderState.BlendFactor.ToArgb, Integer))
+        StreamWriter.Write(CType(GlobalRenderState.BlendOperation, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.ColorVertex, Boolean))
+        StreamWriter.Write(CType(GlobalRenderState.DestinationBlend, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.Lighting, Boolean))
+        StreamWriter.Write(CType(GlobalRenderState.PatchEdgeStyle, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.SourceBlend, Byte))
+        StreamWriter.Write(CType(GlobalRenderState.SpecularEnable, Boolean))
+        StreamWriter.Write(CType(GlobalRenderState.TweenFactor, Single))
+        ' Unlike the other enums, VertexBlend is stored as a full 4-byte Integer.
+        StreamWriter.Write(CType(GlobalRenderState.VertexBlend, Integer))
+        StreamWriter.Write(CType(GlobalRenderState.ZEnable, Boolean))
+        StreamWriter.Write(CType(GlobalRenderState.PointSize, Single))
+        StreamWriter.Write(CType(GlobalRenderState.DepthBias, Single))
+        StreamWriter.Write(CType(GlobalRenderState.SlopeScaleDepthBias, Single))
+        StreamWriter.Write(CType(GlobalRenderState.MaxTessellationLevel, Single))
+        StreamWriter.Write(CType(GlobalRenderState.MinTessellationLevel, Single))
+
+    End Sub
+
+    Private Sub WriteCamera()
+        If Cameras Is Nothing Then Exit Sub
+        StreamWriter.Write(CType(1001, Short))
+        Dim LoopCount As Integer
+        ' The camera count is a Short, while fog, sky, sprite and animated sprite counts are
+        ' Integers. The reader must use the same widths: 2 bytes here, 4 bytes there. More than
+        ' 32767 cameras makes CType throw OverflowException, which ends the save.
+        StreamWriter.Write(CType(Cameras.Count, Short))
+        For LoopCount = 0 To Cameras.Count - 1
+            'ok here is the setup
+            'first write the HEADER.
+            'second write the Frustrum
+            'third write Orientation
+            'fourth write Restriction
+            'last ... Write if Animation is Animated STOP 
+
+            'Like for like will be during the load session easyer to load and
+            'allow for continous code.
+            StreamWriter.Write(CType(Cameras(LoopCount).CameraType, Short))
+
+            StreamWriter.Write(CType(Cameras(LoopCount).Position.X, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).Position.Y, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).Position.Z, Single))
+
+            StreamWriter.Write(CType(Cameras(LoopCount).Target.X, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).Target.Y, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).Target.Z, Single))
+
+            StreamWriter.Write(CType(Cameras(LoopCount).Up.X, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).Up.Y, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).Up.Z, Single))
+
+            Dim aux1 As Vector3
+            Dim aux As Vector3
+
+            ' Vector3 is a structure, so aux1 and aux are copies. Normalize changes only the copy,
+            ' not the camera's view. For example, (3, 0, 4) is stored as (0.6, 0, 0.8).
+            aux1 = Cameras(LoopCount).CameraView.Right
+            aux1.Normalize()
+            aux = Cameras(LoopCount).CameraView.Forward
+            aux.Normalize()
+            StreamWriter.Write(CType(aux1.X, Single))
+            StreamWriter.Write(CType(aux1.Y, Single))
+            StreamWriter.Write(CType(aux1.Z, Single))
+
+            StreamWriter.Write(CType(aux.X, Single))
+            StreamWriter.Write(CType(aux.Y, Single))
+            StreamWriter.Write(CType(aux.Z, Single))
+
+            StreamWriter.Write(CType(Cameras(LoopCount).AspectRatio, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).FarView, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).FieldOfView, Single))
+            StreamWriter.Write(CType(Cameras(LoopCount).NearView, Single))
+
+            'If the cam is TrackBall Write Radians.
+            If Cameras(LoopCount).CameraType = CameraType.TrackBall Then
+                With CType(Cameras(LoopCount), TrackBallCamera)
+                    StreamWriter.Write(CType(.vRadians, Single))
+                    StreamWriter.Write(CType(.hRadians, Single))
+                    StreamWriter.Write(CType(.TrackBallRadius, Single))
+                End With
+            ElseIf Cameras(LoopCount).CameraType = CameraType.ConstrainedCamera Then
+                With CType(Cameras(LoopCount), ConstrainedCamera)
+                    StreamWriter.Write(CType(.GetZoomValue, Single))
+
+                    StreamWriter.Write(CType(.Restriction.RestrictionTemplate, Integer))
+                    StreamWriter.Write(CType(.Restriction.RestrictX.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictX.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictY.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictY.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictZ.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictZ.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictTX.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictTX.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictTY.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictTY.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictTZ.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictTZ.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeX, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeY, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeZ, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeTX, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeTY, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeTZ, Single))
+                    StreamWriter.Write(CType(.Restriction.MaxChangeZoom, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictZoom.Min, Single))
+                    StreamWriter.Write(CType(.Restriction.RestrictZoom.Max, Single))
+                    StreamWriter.Write(CType(.Restriction.RotationRestrictions, Byte))
+                End With
+            End If
+
+            'Write Aninimation Informatin
+            StreamWriter.Write(CType(Cameras(LoopCount).Animated, Boolean))
+            ' This flag is separate from Animated. It tells the reader whether a bone hierarchy
+            ' and animation controller follow. The Animated value alone does not decide that.
+            StreamWriter.Write(CType(Cameras(LoopCount).Animation IsNot Nothing, Boolean))
+            If Not Cameras(LoopCount).Animation Is Nothing Then
+                Me.WriteAnimationFrameLayerHierarchy(Me.Camera(LoopCount).Animation.ChildBone)
+                Me.WriteAnimationController(Me.Camera(LoopCount).Animation.AnimationMixer)
+            End If
+        Next
+
+    End Sub
+
+    ''' <summary>
+    ''' This writes tag 5000 and an Integer count. Each fog then gets tag 5001, its name, and a
+    ''' fixed run of Single, Boolean, Integer, three Singles, two Integers and a Boolean.
+    ''' </summary>
+    Private Sub WriteFog()
+        If FogList Is Nothing Then Exit Sub
+        StreamWriter.Write(CType(5000, Short))
+        StreamWriter.Write(CType(FogList.Count, Integer))
+        Dim aux As Integer
+        For aux = 0 To FogList.Count - 1
+            StreamWriter.Write(CType(5001, Short))
+            ' An empty name is saved as "Fog", so an empty name never reaches the file and does
+            ' not come back on load.
+            StreamWriter.Write(CStr(IIf(FogList(aux).Name = "", "Fog", FogList(aux).Name)))
+            StreamWriter.Write(CType(FogList(aux).Dencity, Single))
+            StreamWriter.Write(CType(FogList(aux).Enabled, Boolean))
+            StreamWriter.Write(CType(FogList(aux).Color.ToArgb, Integer))
+            StreamWriter.Write(CType(FogList(aux).FogStart, Single))
+            StreamWriter.Write(CType(FogList(aux).FogEnd, Single))
+            StreamWriter.Write(CType(FogList(aux).FogMode, Integer))
+            StreamWriter.Write(CType(FogList(aux).FogType, Integer))
+            StreamWriter.Write(CType(FogList(aux).UseRangeFog, Boolean))
+        Next
+
+    End Sub
+
+    ''' <summary>
+    ''' This writes tag 5100, the Integer count and the CurrentSky index. Then each dome gets tag
+    ''' 5101 and its fields. The blue-sky parameters are written for every dome, whatever its
+    ''' technique.
+    ''' </summary>
+    Private Sub WriteSkyDomes()
+        If Me.SkyLists Is Nothing Then Exit Sub
+        StreamWriter.Write(CType(5100, Short))
+        StreamWriter.Write(CType(Me.SkyLists.Count, Integer))
+        StreamWriter.Write(CType(Me.CurrentSky, Integer))
+        Dim LoopCount As Integer
+        For LoopCount = 0 To SkyLists.Count - 1
+            StreamWriter.Write(CType(5101, Short))
+            ' An empty name becomes "Sky Dome " plus its index, for example "Sky Dome 2" for the
+            ' third dome.
+            StreamWriter.Write(CStr(IIf(Me.SkyLists(LoopCount).Name = "", "Sky Dome " + LoopCount.ToString, Me.SkyLists(LoopCount).Name)))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Enabled, Boolean))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).X, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Y, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Z, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).RX, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).RY, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).RZ, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).SX, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).SY, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).SZ, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Technique, Integer))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudColor.ToArgb, Integer))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudDensity, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudFormSpeed, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudScale, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudShade.ToArgb, Integer))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudSpeed, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.Scale, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyBias, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyColor.ToArgb, Integer))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunColor.ToArgb, Integer))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunPosition, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunSharpness, Single))
+            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.TimeVelocity, Single))
+
+            ' Only the None technique writes a tag 300 texture record and a texture stage. SkyBox
+            ' writes a cube texture and an effect, DynamicSphericalClouds writes only an effect,
+            ' and any other technique writes nothing more.
+            If SkyLists(LoopCount).Technique = SkyDome.SkyTechnique.None Then
+                If Me.SkyLists(LoopCount).Texture IsNot Nothing Then
+                    If SaveReferenceOnly1 = True Then
+                        'Texture
+                        StreamWriter.Write(CType(300, Short))
+                        ' The sky form of the 300 record holds two Booleans and an Integer before
+                        ' the path. The sprite form holds one Boolean then the path. A reader must
+                        ' use the matching form for each section.
+                        If Me.SkyLists(LoopCount).TexturePath <> "" Then
+                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(CType(False, Boolean))
+                            StreamWriter.Write(CType(-1, Integer))
+                            StreamWriter.Write(CType(Me.SkyLists(LoopCount).TexturePath, String))
+
+                        Else
+                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(CType(False, Boolean))
+                            StreamWriter.Write(CType(-1, Integer))
+                            ' With no path, the two-character string '' is stored rather than an
+                            ' empty string.
+                            StreamWriter.Write("''")
+                        End If
+
+                        If Me.SkyLists(LoopCount).Texture.TextureStage IsNot Nothing Then
+                            WriteTextureStage(Me.SkyLists(LoopCount).Texture.TextureStage)
+                        Else
+                            ' This default stage is built only for writing. It is not stored back
+                            ' on the sky texture.
+                            WriteTextureStage(New TextureStage(Me.SkyLists(LoopCount).Texture.Stage))
+                        End If
+                    Else
+                        If Me.SkyLists(LoopCount).Texture.Created = True Then
+                            WriteTexture(Me.SkyLists(LoopCount).Texture, False)
+                            StreamWriter.Flush()
+                            WriteTextureStage(Me.SkyLists(LoopCount).Texture.TextureStage)
+                        Else
+                            StreamWriter.Write(CType(300, Short))
+                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(CType(False, Boolean))
+                            StreamWriter.Write(CType(-1, Integer))
+                            If Me.SkyLists(LoopCount).TexturePath <> "" Then
+                                StreamWriter.Write(Me.SkyLists(LoopCount).TexturePath)
+                            Else
+                                StreamWriter.Write("''")
+                            End If
+                            WriteTextureStage(Me.SkyLists(LoopCount).Texture.TextureStage)
+                        End If
+                    End If
+                Else
+                    StreamWriter.Write(CType(300, Short))
+                    StreamWriter.Write(CType(True, Boolean))
+                    StreamWriter.Write(CType(False, Boolean))
+                    StreamWriter.Write(CType(-1, Integer))
+                    If Me.SkyLists(LoopCount).TexturePath <> "" Then
+                        StreamWriter.Write(Me.SkyLists(LoopCount).TexturePath)
+                    Else
+                        StreamWriter.Write("''")
+                    End If
+                    ' With no texture loaded, a stage 0 default is written, so the record keeps
+                    ' the same shape as when a texture exists.
+                    Dim auxstage As New TextureStage(CShort(0))
+                    WriteTextureStage(auxstage)
+                End If
+            ElseIf SkyLists(LoopCount).Technique = Nimbus.SkyDome.SkyTechnique.SkyBox Then
+                Me.WriteCubeTexture(Me.SkyLists(LoopCount).SkyBoxTexture) 'Write Out The Cube Texture.
+                Me.WriteEffect(Me.SkyLists(LoopCount).SkyEffectShader) 'Write Out The Effect Shader Used.
+
+            ElseIf SkyLists(LoopCount).Technique = Nimbus.SkyDome.SkyTechnique.DynamicSphericalClouds Then
+                Me.WriteEffect(Me.SkyLists(LoopCount).SkyEffectShader) 'Write Out The Effect Shader Used.
+            End If
+        Next
+
+    End Sub
+
+    ''' <summary>
+    ''' This writes tag 1002 and a Short count. Each light record has a fixed size: LightType Byte,
+    ''' Enabled Boolean, three ARGB Integers and 13 Singles, which is 1 + 1 + 12 + 52 = 66 bytes.
+    ''' </summary>
+    Private Sub WriteLight()
+
+        If Me.Lights Is Nothing Then Exit Sub
+        StreamWriter.Write(CType(1002, Short))
+        StreamWriter.Write(CType(Me.Lights.Count, Short))
+        Dim LoopCount As Integer
+        For LoopCount = 0 To Me.Lights.Count - 1
+            StreamWriter.Write(CType(Me.Lights(LoopCount).LightType, Byte))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Enabled, Boolean))
+            '4-12-2007 Bug Fix UnKnown Coded Stupid me I forgot to change the text on a
+            'loop from Camera to Lights. Now the data can be saved correctly. Problem was that
+            'there is no way for the lights to load because when it pulls data from the string
+            'array in the next load it cant find a match so while the camera is loading
+            'at the light part of the data set it tries to find the light it finds
+            'the next hiearchy information trys to convert it into the code readable
+            'and fails to find a match throwing a exception error. Needs a break
+            'point between different data structures that can be read easyer.
+            'I did that.
+            StreamWriter.Write(CType(Me.Lights(LoopCount).AmbientColor.ToArgb, Integer))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).DiffuseColor.ToArgb, Integer))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).SpecularColor.ToArgb, Integer))
+
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.X, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.Y, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.Z, Single))
+
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Position.X, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Position.Y, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Position.Z, Single))
+
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Range, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).FallOff, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).InnerConeAngle, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).OuterConeAngle, Single))
+
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Attenuation0, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Attenuation1, Single))
+            StreamWriter.Write(CType(Me.Lights(LoopCount).Attenuation2, Single))
+        Next
+
+    End Sub
+#End Region
+
+#Region "System"
+    ''' <summary>
+    ''' This writes tag 3000 and an Integer count. Each sprite gets tag 3001, its name, nine
+    ''' Singles, an ARGB Integer, two Booleans, an Integer of flags, and then a texture record with
+    ''' its stage.
+    ''' </summary>
+    Private Sub WriteSprite()
+        If Me.Sprites Is Nothing Then Exit Sub
+
+        StreamWriter.Write(CType(3000, Short))
+        StreamWriter.Write(CType(Me.Sprites.Count, Integer))
+        Dim LoopCount As Integer
+        For LoopCount = 0 To Me.Sprites.Count - 1
+            StreamWriter.Write(CType(3001, Short)) 'Header
+
+            ' An empty name becomes "Sprite " plus its index, for example "Sprite 0".
+            StreamWriter.Write(CType(IIf(Me.Sprites(LoopCount).Name <> "", Me.Sprites(LoopCount).Name, "Sprite " + LoopCount.ToString), String)) 'Name
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).X, Single)) 'Location X
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).Y, Single)) 'Location Y
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).Z, Single)) 'Location Z
+
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).xrot, Single)) 'Rotation X
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).yrot, Single)) 'Rotation Y
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).zrot, Single)) 'Rotation z
+
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).Width, Single)) 'Width
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).Height, Single)) 'Height
+
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).TransparentColor.ToArgb, Integer)) 'Transparent Color
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).LowRess, Boolean)) 'LowRess Flag
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).Visible1, Boolean)) 'Visible Flag
+            StreamWriter.Write(CType(Me.Sprites(LoopCount).SpriteFlags1, Integer)) 'Flags
+
+            If Me.Sprites(LoopCount).Texture IsNot Nothing Then
+
+                If Me.SaveReferenceOnly1 = True Then
+                    'Texture
+                    StreamWriter.Write(CType(300, Short))
+                    If Me.Sprites(LoopCount).FilePath <> "" Then
+                        StreamWriter.Write(CType(True, Boolean))
+                        StreamWriter.Write(CType(Me.Sprites(LoopCount).FilePath, String))
+                    Else
+                        StreamWriter.Write(CType(True, Boolean))
+                        StreamWriter.Write("''")
+                    End If
+                    If Me.Sprites(LoopCount).Texture.TextureStage Is Nothing Then
+                        ' Saving assigns a default stage 0 to a texture that had none. The sprite
+                        ' in the scene is changed as a side effect of saving.
+                        Me.Sprites(LoopCount).Texture.TextureStage = New TextureStage(CShort(0))
+                    End If
+
+                    WriteTextureStage(Me.Sprites(LoopCount).Texture.TextureStage)
+
+                Else
+                    If Me.Sprites(LoopCount).Texture.Created = True Then
+                        WriteTexture(Me.Sprites(LoopCount).Texture, False)
+                    Else
+                        StreamWriter.Write(CType(300, Short))
+                        StreamWriter.Write(CType(True, Boolean))
+                        If Me.Sprites(LoopCount).FilePath <> "" Then
+                            StreamWriter.Write(CType(Me.Sprites(LoopCount).FilePath, String))
+                        Else
+                            StreamWriter.Write("''")
+                        End If
+                    End If
+
+                    If Me.Sprites(LoopCount).Texture.TextureStage Is Nothing Then
+                        Me.Sprites(LoopCount).Texture.TextureStage = New TextureStage(CShort(0))
+                    End If
+                    WriteTextureStage(Me.Sprites(LoopCount).Texture.TextureStage)
+                End If
+            Else
+                StreamWriter.Write(CType(300, Short))
+                StreamWriter.Write(CType(True, Boolean))
+                If Me.Sprites(LoopCount).FilePath <> "" Then
+                    StreamWriter.Write(CType(Me.Sprites(LoopCount).FilePath, String))
+                Else
+                    StreamWriter.Write("''")
+                End If
+                Dim auxstage As New TextureStage(CShort(0))
+                WriteTextureStage(auxstage)
+            End If
+
+
+        Next
+    End Sub
+
+
+    ''' <summary>
+    ''' This writes tag 3010, an Integer count, and a record per animated sprite with tag 3011. Each
+    ''' record ends with a per-frame texture list.
+    ''' </summary>
+    Private Sub WriteAnimatedSprites()
+        StreamWriter.Write(CType(3010, Short))
+        StreamWriter.Write(CType(Me.AnimatedSprites.Count, Integer))
+        Dim LoopCount As Integer
+        Dim LoopCount2 As Integer
+
+        For LoopCount = 0 To Me.AnimatedSprites.Count - 1
+
+            StreamWriter.Write(CType(3011, Short))
+            StreamWriter.Write(CType(IIf(Me.AnimatedSprites(LoopCount).Name <> "", Me.AnimatedSprites(LoopCount).Name, "Animated Sprite " + LoopCount.ToString), String))
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).xloc, Single)) 'Location X
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).yloc, Single)) 'Location Y
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).zloc, Single)) 'Location Z
+
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).xrot, Single)) 'Rotation X
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).yrot, Single)) 'Rotation Y
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).zloc, Single)) 'Rotation z
+
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Width1, Single)) 'Width
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Height1, Single)) 'Height
+
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).TransparentColor1.ToArgb, Integer)) 'Transparent Color
+
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).SpriteFlags1, Integer)) 'Flags
+            ' FrameRate is written without a conversion, so its stored width follows its declared
+            ' type. The reader must match that type.
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).FrameRate) 'FrameRate
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FrameCounter, Integer)) 'FrameCounter
+
+
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).LowRess, Boolean)) 'LowRess Flag
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Paused, Boolean)) 'Paused
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Visible1, Boolean)) 'Visible Flag
+
+            ' The frame count comes from _texture. FilePath1 is indexed with the same position, so
+            ' it must hold at least as many entries as _texture.
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount)._texture.Count, Integer)) 'Texture List
+
+            For LoopCount2 = 0 To Me.AnimatedSprites(LoopCount)._texture.Count - 1
+                If Me.AnimatedSprites(LoopCount)._texture(LoopCount2) IsNot Nothing Then
+
+                    If Me.SaveReferenceOnly1 = True Then
+                        'Texture
+                        StreamWriter.Write(CType(300, Short))
+                        If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
+                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2), String))
+                        Else
+                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write("''")
+                        End If
+
+                        ' Path-only mode reads and fills TextureStage1, while the other mode uses
+                        ' TextureStage.
+                        If Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage1 Is Nothing Then
+                            Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage1 = New TextureStage(CShort(0))
+                        End If
+
+                        WriteTextureStage(Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage1)
+                    Else
+                        If Me.AnimatedSprites(LoopCount)._texture(LoopCount2).Created = True Then
+                            WriteTexture(Me.AnimatedSprites(LoopCount)._texture(LoopCount2), False)
+                        Else
+                            StreamWriter.Write(CType(300, Short))
+                            StreamWriter.Write(CType(True, Boolean))
+                            If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
+                                StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2), String))
+                            Else
+                                StreamWriter.Write("''")
+                            End If
+                        End If
+                        If Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage Is Nothing Then
+                            Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage = New TextureStage(CShort(0))
+                        End If
+                        WriteTextureStage(Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage)
+                    End If
+                Else
+                    StreamWriter.Write(CType(300, Short))
+                    StreamWriter.Write(CType(True, Boolean))
+                    If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
+                        StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2), String))
+                    Else
+                        StreamWriter.Write("''")
+                    End If
+                    Dim auxstage As New TextureStage(CShort(0))
+                    WriteTextureStage(auxstage)
+                End If
+            Next
+        Next
+    End Sub
+
+
+    ''' <summary>
+    ''' This writes tag 2000 and a Short count. Each geometry gets tag 2001, then Enabled, name,
+    ''' position, rotation, scale, three constant fields, indices, attributes, vertices and
+    ''' materials, and is closed by tag 2010.
+    ''' </summary>
+    Private Sub WriteGeometry()
+        If Me.Geometries Is Nothing Then Exit Sub
+        'Write Geometry Header
+        StreamWriter.Write(CType(2000, Short))
+        StreamWriter.Write(CType(Me.Geometries.Count, Short))
+
+        Dim LoopCount As Integer
+        Dim LoopCount2 As Integer
+
+        For LoopCount = 0 To Me.Geometries.Count - 1
+
+            StreamWriter.Write(CType(2001, Short))
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Enabled, Boolean))
+
+            If Me.Geometries(LoopCount).Name <> "" Then
+                StreamWriter.Write(CType(Me.Geometries(LoopCount).Name, String))
+            Else
+                ' An empty name is stored as the placeholder '' rather than an empty string.
+                StreamWriter.Write("''")
+            End If
+
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Position.X, Single))
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Position.Y, Single))
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Position.Z, Single))
+
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Rotation.X, Single))
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Rotation.Y, Single))
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Rotation.Z, Single))
+
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Scale.X, Single))
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Scale.Y, Single))
+
+            StreamWriter.Write(CType(Me.Geometries(LoopCount).Scale.Z, Single))
+
+            ' These are constants, but the reader must still consume them: an Integer, a Boolean
+            ' and an Integer, 9 bytes in all.
+            StreamWriter.Write(CType(0, Integer))
+            StreamWriter.Write(CType(False, Boolean))
+            StreamWriter.Write(CType(0, Integer))
+            WriteGeometryIndices32(LoopCount)
+            WriteAttributes(LoopCount)
+            WriteGeometryVertices(LoopCount)
+
+            ' No material count is written here. With zero materials nothing is written, and tag
+            ' 2010 marks where the geometry record ends.
+            For LoopCount2 = 0 To Me.Geometries(LoopCount).NumberOfMaterials - 1
+                Me.WriteMaterial(LoopCount, LoopCount2)
+            Next
+            StreamWriter.Write(CType(2010, Short))
+            StreamWriter.Flush()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Every index is written as a 4-byte Integer after a Boolean and an Integer count. For
+    ''' example, 12 triangles give 36 indices, stored as 4 + 144 bytes.
+    ''' </summary>
+    Private Sub WriteGeometryIndices32(ByVal GeometryID As Integer)
+        StreamWriter.Write(CType(2002, Short)) 'Header
+        StreamWriter.Write(CType(True, Boolean)) 'TrueMeshData
+        Dim indicess() As Integer = Nothing
+        ' GetIndices fills the array by reference. If it is left as Nothing, reading Length throws
+        ' and the whole save goes to the Catch block.
+        Me.Geometries(GeometryID).GetIndices(indicess)
+        StreamWriter.Write(CType(indicess.Length, Integer))
+        Dim LoopCount As Integer
+        For LoopCount = 0 To indicess.Length - 1
+
+            StreamWriter.Write(CType(indicess(LoopCount), Integer))
+            StreamWriter.Flush()
+        Next
+        StreamWriter.Flush()
+
+    End Sub
+
+    ''' <summary>
+    ''' This writes tag 2003 followed by an Integer count and one Integer per attribute entry.
+    ''' </summary>
+    Private Sub WriteAttributes(ByVal GeometryID As Integer)
+        StreamWriter.Write(CType(2003, Short)) 'Header
+        Dim attribts() As Integer = Nothing
+        Me.Geometries(GeometryID).GetAttributeBuffer(attribts)
+        Dim LoopCount As Integer
+
+        If Not attribts Is Nothing Then
+            StreamWriter.Write(CType(attribts.Length, Integer))
+            For LoopCount = 0 To attribts.Length - 1
+
+                StreamWriter.Write(CType(attribts(LoopCount), Integer))
+                StreamWriter.Flush()
+            Next
+        Else
+            ' CType(Nothing, Integer) is 0, so a missing attribute buffer is saved as an empty
+            ' list.
+            StreamWriter.Write(CType(Nothing, Integer))
+        End If
+
+        StreamWriter.Flush()
+    End Sub
+
+    ''' <summary>
+    ''' Each vertex is 8 Singles: position, normal, then Tu and Tv, which is 32 bytes. For example,
+    ''' 100 vertices take 4 + 3200 bytes.
+    ''' </summary>
+    Private Sub WriteGeometryVertices(ByVal GeometryID As Integer)
+        StreamWriter.Write(CType(2005, Short)) 'Header
+        Dim vertices() As FVFPositionNormalTextured = Nothing 'Vertex Coords Normals, Texture
+
+        Me.Geometries(GeometryID).GetVertices(vertices)
+
+        Dim LoopCount As Integer
+
+        ' When GetVertices returns Nothing, only tag 2005 is written, with no count after it.
+        If Not vertices Is Nothing Then
+            StreamWriter.Write(CType(vertices.Length, Integer))
+
+            For LoopCount = 0 To vertices.Length - 1
+                StreamWriter.Write(CType(vertices(LoopCount).Position.X, Single))
+                StreamWriter.Write(CType(vertices(LoopCount).Position.Y, Single))
+                StreamWriter.Write(CType(vertices(LoopCount).Position.Z, Single))
+
+                StreamWriter.Write(CType(vertices(LoopCount).Normal.X, Single))
+                StreamWriter.Write(CType(vertices(LoopCount).Normal.Y, Single))
+                StreamWriter.Write(CType(vertices(LoopCount).Normal.Z, Single))
+
+                StreamWriter.Write(CType(vertices(LoopCount).Tu, Single))
+                StreamWriter.Write(CType(vertices(LoopCount).Tv, Single))
+                StreamWriter.Flush()
+            Next
+        End If
+
+    End Sub
+
+#End Region
+#End Region
+End Class
