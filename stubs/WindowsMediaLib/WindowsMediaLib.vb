@@ -1,0 +1,3 @@
+' Stand-in for WindowsMediaLib (a Windows Media encoder): see README.md.
+Namespace WindowsMediaLib
+End Namespace
