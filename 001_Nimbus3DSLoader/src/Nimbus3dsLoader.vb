@@ -45,6 +45,8 @@ Public Class Nimbus3dsLoader
     Friend Materials() As Nimbus.Material
     Friend NumMat As Integer
     Friend m_CurrentObject As String
+    ' Where the vertices of the object being read start in MeshVertices_PNT
+    Friend ObjectVertexStart As Integer
 
     ' This holds the data we need to read into
     Friend gBuffer(50000) As Byte
@@ -160,9 +162,8 @@ Public Class Nimbus3dsLoader
                         ProcessNextObjectChunk(g_Chunk)
                         '(MSG) Keyframe Chunk
                     Case EditKeyFrame
-                        ' This reads past the keyframe version chunk
-                        SkipBytes(g_Chunk.length - g_Chunk.bytesRead)
-                        g_Chunk.bytesRead += g_Chunk.length - g_Chunk.bytesRead
+                        ' The keyframe chunks: frames, object names, pivots and tracks
+                        ProcessNextKeyFrameChunk(g_Chunk)
 
                     Case Else
                         SkipBytes(g_Chunk.length - g_Chunk.bytesRead)
@@ -276,8 +277,9 @@ Public Class Nimbus3dsLoader
             If i < tModel.positionFrames Then
                 pPreviousChunk.bytesRead += 2
                 currFrame = File.ReadInt16
-                File.ReadInt16()
-                pPreviousChunk.bytesRead += 2
+                ' The high half of the frame number and the key's flags
+                File.ReadInt32()
+                pPreviousChunk.bytesRead += 4
                 pPreviousChunk.bytesRead += 12
                 tempvert = New Vector3(File.ReadSingle, File.ReadSingle, File.ReadSingle)
                 'Also, Reverse Z-Axis
@@ -328,8 +330,8 @@ Public Class Nimbus3dsLoader
             pPreviousChunk.bytesRead += 2
             currFrame = File.ReadInt16()
             rotationKeyFrameNums.Add(currFrame)
-            File.ReadInt64()
-            pPreviousChunk.bytesRead += 8
+            File.ReadInt32()
+            pPreviousChunk.bytesRead += 4
             pPreviousChunk.bytesRead += 4
             angle = File.ReadSingle()
             rotationKeyframeAngles.Add(angle)
@@ -385,8 +387,8 @@ Public Class Nimbus3dsLoader
             If i < tModel.scaleFrames Then
                 pPreviousChunk.bytesRead += 2
                 currFrame = File.ReadInt16
-                pPreviousChunk.bytesRead += 8
-                File.ReadInt64()
+                pPreviousChunk.bytesRead += 4
+                File.ReadInt32()
                 pPreviousChunk.bytesRead += 12
                 tempvert = New Vector3(File.ReadSingle, File.ReadSingle, File.ReadSingle)
                 tempf = tempvert.Y
@@ -553,10 +555,10 @@ Public Class Nimbus3dsLoader
             ' Move the file pointers to the begining of the face data
             If tModel.Indices Is Nothing Then
                 ReDim tModel.Faces(shortData - 1)
-                ReDim tModel.Indices((shortData * 3))
+                ReDim tModel.Indices((shortData * 3) - 1)
             Else
                 ReDim Preserve tModel.Faces(tModel.NumberOfFaces + shortData - 1)
-                ReDim Preserve tModel.Indices((tModel.Faces.Length * 3))
+                ReDim Preserve tModel.Indices((tModel.Faces.Length * 3) - 1)
             End If
             index = (tModel.Faces.Length * 3) - (shortData * 3)
 
@@ -569,13 +571,16 @@ Public Class Nimbus3dsLoader
                     shortData1 = File.ReadUInt16
                     'Only add the Face if it is the first 3 unsigned shorts.  
                     If Integrati < 4 Then
-                        ' Read in the first vertex index for the current face
-                        tModel.Indices(index) = shortData1
+                        ' Read in the first vertex index for the current face; it counts from this object's first vertex
+                        tModel.Indices(index) = shortData1 + ObjectVertexStart
                         index += 1
                     End If
                 Next
 
             Next
+            ' The faces are followed by their own sub-chunks, which are read past
+            pPreviousChunk.bytesRead += shortData * 8
+            SkipBytes(pPreviousChunk.length - pPreviousChunk.bytesRead)
             pPreviousChunk.bytesRead += (pPreviousChunk.length - pPreviousChunk.bytesRead)
         Catch ex As Exception
             MsgBox(" Exception captured at ReadVertexIndices Method: " + Name + ControlChars.NewLine + ex.ToString)
@@ -646,6 +651,7 @@ Public Class Nimbus3dsLoader
             Dim pX, pY, pZ As Single
             If tModel.MeshVertices_PNT IsNot Nothing Then ReDim Preserve tModel.MeshVertices_PNT(tModel.Numberofvertices + readverts - 1) Else ReDim tModel.MeshVertices_PNT(readverts - 1)
             offset = tModel.Numberofvertices - readverts
+            ObjectVertexStart = offset
             numVerts = tModel.Numberofvertices - 1
             For i = offset To numVerts
                 pX = File.ReadSingle

@@ -73,13 +73,13 @@ Public Class EffectParameterEditor
             ' text, and a resource annotation with ID below 5 sets the Label5 text. The 3D and
             ' cube branches below repeat this loop, so change all three together.
             For i = 0 To param.NumberOfAnnotations - 1
-                If (param.Annotation(i).AnnotationType = AnnotationType.AnnotationTypeConstant) Then
+                If (param.Annotation(i).AnnotationType = AnnotationType.UIAnnotations) Then
                     If (param.Annotation(i).AnnotationID = 0) Then
                         If (Not param.Annotation(i).Value Is Nothing) AndAlso (param.Annotation(i).Value <> "") Then
                             Label1.Text = CType(param.Annotation(i).Value, String)
                         End If
                     End If
-                ElseIf param.Annotation(i).AnnotationType = AnnotationType.AnnotationTypeResource Then
+                ElseIf param.Annotation(i).AnnotationType = AnnotationType.LoadTextureResource Then
                     If param.Annotation(i).AnnotationID < 5 Then
                         If (Not param.Annotation(i).Value Is Nothing) Then
                             Label5.Text = "Resource: " & CType(param.Annotation(i).Value, String)
@@ -90,13 +90,13 @@ Public Class EffectParameterEditor
         ElseIf param.ParameterType = EffectParameterType.Texture3D Then
             texturecreated = True
             For i = 0 To param.NumberOfAnnotations - 1
-                If (param.Annotation(i).AnnotationType = AnnotationType.AnnotationTypeConstant) Then
+                If (param.Annotation(i).AnnotationType = AnnotationType.UIAnnotations) Then
                     If (param.Annotation(i).AnnotationID = 0) Then
                         If (Not param.Annotation(i).Value Is Nothing) AndAlso (param.Annotation(i).Value <> "") Then
                             Label1.Text = CType(param.Annotation(i).Value, String)
                         End If
                     End If
-                ElseIf param.Annotation(i).AnnotationType = AnnotationType.AnnotationTypeResource Then
+                ElseIf param.Annotation(i).AnnotationType = AnnotationType.LoadTextureResource Then
                     If param.Annotation(i).AnnotationID < 5 Then
                         If (Not param.Annotation(i).Value Is Nothing) Then
                             Label5.Text = "Resource: " & CType(param.Annotation(i).Value, String)
@@ -107,13 +107,13 @@ Public Class EffectParameterEditor
         ElseIf param.ParameterType = EffectParameterType.TextureCube Then
             texturecreated = True
             For i = 0 To param.NumberOfAnnotations - 1
-                If (param.Annotation(i).AnnotationType = AnnotationType.AnnotationTypeConstant) Then
+                If (param.Annotation(i).AnnotationType = AnnotationType.UIAnnotations) Then
                     If (param.Annotation(i).AnnotationID = 0) Then
                         If (Not param.Annotation(i).Value Is Nothing) AndAlso (param.Annotation(i).Value <> "") Then
                             Label1.Text = CType(param.Annotation(i).Value, String)
                         End If
                     End If
-                ElseIf param.Annotation(i).AnnotationType = AnnotationType.AnnotationTypeResource Then
+                ElseIf param.Annotation(i).AnnotationType = AnnotationType.LoadTextureResource Then
                     If param.Annotation(i).AnnotationID < 5 Then
                         If (Not param.Annotation(i).Value Is Nothing) Then
                             Label5.Text = "Resource: " & CType(param.Annotation(i).Value, String)
@@ -135,7 +135,7 @@ Public Class EffectParameterEditor
             Dim anno As Annotation
             For i = 0 To param.NumberOfAnnotations - 1
                 anno = param.Annotation(i)
-                If anno.AnnotationType = AnnotationType.AnnotationTypeConstant AndAlso anno.AnnotationID = 0 AndAlso _
+                If anno.AnnotationType = AnnotationType.UIAnnotations AndAlso anno.AnnotationID = 0 AndAlso _
                         Not (anno.Value Is Nothing) AndAlso anno.Value <> "" Then
                     Label1.Text = CType(anno.Value, String)
                 End If
@@ -147,8 +147,8 @@ Public Class EffectParameterEditor
                 ' Constant annotation IDs drive the editor. ID 0 is the label, ID 1 picks the
                 ' editor kind, and IDs 2, 3 and 4 give the start, end and increment. If an ID
                 ' repeats, the last one wins.
-                If Not anno.AnnotationType = AnnotationType.AnnotationTypeNone Then
-                    If anno.AnnotationType = AnnotationType.AnnotationTypeConstant Then
+                If Not anno.AnnotationType = AnnotationType.None Then
+                    If anno.AnnotationType = AnnotationType.UIAnnotations Then
                         If anno.AnnotationID = 0 Then
                             If Not (anno.Value Is Nothing) Then
                                 If anno.Value <> "" Then
@@ -156,13 +156,13 @@ Public Class EffectParameterEditor
                                 End If
                             End If
                         ElseIf anno.AnnotationID = 1 Then
-                            If anno.AnnotationValueType = AnnotationValueType.AnnotationValueTypePrimitive Then
+                            If anno.AnnotationValueType = AnnotationValueType.UINimbusStandardValues Then
                                 If anno.AnnotationValueID = 0 Then
                                     vector = True
                                 ElseIf anno.AnnotationValueID = 1 Then
                                     unboundedNumeric = True
                                 End If
-                            ElseIf anno.AnnotationValueType = AnnotationValueType.AnnotationValueTypeScalar Then
+                            ElseIf anno.AnnotationValueType = AnnotationValueType.UIStandardValues Then
                                 If anno.AnnotationValueID = 1 Then
                                     bounded = True
                                 ElseIf anno.AnnotationValueID = 2 Then

@@ -317,6 +317,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub RadianToDegreeConverterToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadianToDegreeConverterToolStripMenuItem.Click
+        If degreetoradtool Is Nothing OrElse degreetoradtool.IsDisposed Then degreetoradtool = New DegreeTool
         degreetoradtool.Show()
     End Sub
 

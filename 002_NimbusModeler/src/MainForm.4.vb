@@ -8,7 +8,7 @@ Imports Microsoft.DirectX.Direct3D
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private WithEvents Enviroment As EnviromentProperties
+    Private WithEvents Enviroment As New EnviromentProperties
 
     ''' <summary>
     ''' Attaches the grid and tree handlers at run time; only BeforeLabelEdit and AfterLabelEdit on
@@ -137,7 +137,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub OptionsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptionsToolStripMenuItem.Click
-        Dim opt As New OptionsForm
+        Dim opt As New VideoOptions
         Dim result As DialogResult = opt.ShowDialog
 
         ' OK keeps the dialog's edits. Any other result reloads the stored settings, so the values

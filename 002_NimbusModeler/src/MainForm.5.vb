@@ -100,32 +100,32 @@ Partial Public Class MainForm
             Select Case NT.NodeType
                 Case ObjectTreeNodeType.AnimatedSprite
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimatedSprite
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimatedSprite
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Me.AnimatedSpritesMenuStrip
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.AnimatedSprite(e.Node.Index)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.AnimatedSprite(e.Node.Index)
                 Case ObjectTreeNodeType.Billboard
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Billboard
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Billboard
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Nothing
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Billboard(Me.Globals.NimbusScene.SelectedObject)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Billboard(Globals.NimbusScene.SelectedObject)
                 Case ObjectTreeNodeType.Bone
                     ' In weight editing mode, picking a bone does not leave the mode. It only
                     ' changes which bone's weights are shown, so structural menu items are
                     ' disabled instead of being set.
-                    If Me.Globals.EditMode <> EditingMode.EditAnimationWeights Then
+                    If Globals.EditMode <> EditingMode.EditAnimationWeights Then
 
                         ExitEditMode(EditingMode.SelectObject)
                         ' No container is selected while a bone is.
-                        Me.Globals.SelectedContainer = -1
-                        Me.Globals.selectedBoneName = e.Node.Name
+                        Globals.SelectedContainer = -1
+                        Globals.selectedBoneName = e.Node.Name
 
 
                         Dim Root As TreeNode = e.Node.Parent
                         Dim Selected As TreeNode = e.Node
 
-                        Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone
+                        Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone
 
                         Me.SelectedObjectTree.ContextMenuStrip = Me.BoneMenuStrip
 
@@ -136,36 +136,36 @@ Partial Public Class MainForm
 
                         If ONT1.NodeType = ObjectTreeNodeType.Animation Then
 
-                            Me.Globals.NimbusScene.SelectedObject = ONT1.NodeIndex
+                            Globals.NimbusScene.SelectedObject = ONT1.NodeIndex
 
                             ' The controller is reset only when it has no animation or its
                             ' animation's Name differs. Layers are told apart by Name alone,
                             ' so two layers with the same name do not switch the controller.
                             If AnimationController.anim Is Nothing Then
 
-                                AnimationController.SetAnimation(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject))
+                                AnimationController.SetAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject))
 
                             Else
 
-                                If AnimationController.anim.Name <> Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Name Then
+                                If AnimationController.anim.Name <> Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Name Then
 
-                                    AnimationController.SetAnimation(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject))
+                                    AnimationController.SetAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject))
 
                                 End If
 
                             End If
 
-                            Me.SelectedObjectProperty.SelectedObject = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone
+                            Me.SelectedObjectProperty.SelectedObject = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone
 
 
                             Root = Nothing
                             Selected = Nothing
 
-                            Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
+                            Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
                             ' A bone can hold at most one mesh container. Add Geometry is
                             ' offered only when it has none, and Create Skinned Mesh only when
                             ' it has one.
-                            If CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.MeshContainer Is Nothing Then
+                            If CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.MeshContainer Is Nothing Then
                                 Me.AddGeometryToolStripMenuItem.Enabled = True
 
                                 Me.CreateSkinnedMeshToolStripMenuItem.Enabled = False
@@ -176,11 +176,11 @@ Partial Public Class MainForm
                                 Me.CreateSkinnedMeshToolStripMenuItem.Enabled = True
 
                             End If
-                            Me.EnabledToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
+                            Me.EnabledToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
 
 
                             ' Bones registered with the layer cannot be removed from here.
-                            If AnimationLayerRoot.IsBoneRegistered(e.Node.Text, CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot)) = True Then
+                            If AnimationLayerRoot.IsBoneRegistered(e.Node.Text, CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot)) = True Then
                                 Me.RemoveToolStripMenuItem3.Enabled = False
                             Else
                                 Me.RemoveToolStripMenuItem3.Enabled = True
@@ -210,24 +210,24 @@ Partial Public Class MainForm
                         End While
 
 
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Index
+                        Globals.NimbusScene.SelectedObject = Selected.Index
 
 
                         If AnimationController.anim Is Nothing Then
 
-                            AnimationController.SetAnimation(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject))
+                            AnimationController.SetAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject))
 
                         Else
 
-                            If AnimationController.anim.Name <> Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Name Then
+                            If AnimationController.anim.Name <> Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Name Then
 
-                                AnimationController.SetAnimation(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject))
+                                AnimationController.SetAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject))
 
                             End If
 
                         End If
 
-                        If AnimationLayerRoot.IsBoneRegistered(e.Node.Text, CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot)) = True Then
+                        If AnimationLayerRoot.IsBoneRegistered(e.Node.Text, CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot)) = True Then
                             Me.RemoveToolStripMenuItem3.Enabled = False
                         Else
                             Me.RemoveToolStripMenuItem3.Enabled = True
@@ -236,11 +236,11 @@ Partial Public Class MainForm
 
                         ' The bone is looked up by node Name. Bone node names must equal the
                         ' bone names that Find searches for.
-                        If Me.Globals.selectedBoneName <> "" Then
+                        If Globals.selectedBoneName <> "" Then
 
-                            Me.SelectedObjectProperty.SelectedObject = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(Me.Globals.selectedBoneName)
+                            Me.SelectedObjectProperty.SelectedObject = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(Globals.selectedBoneName)
 
-                            If CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(Me.Globals.selectedBoneName).MeshContainer Is Nothing Then
+                            If CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(Globals.selectedBoneName).MeshContainer Is Nothing Then
                                 Me.AddGeometryToolStripMenuItem.Enabled = True
                                 Me.CreateSkinnedMeshToolStripMenuItem.Enabled = False
 
@@ -249,10 +249,10 @@ Partial Public Class MainForm
                                 Me.CreateSkinnedMeshToolStripMenuItem.Enabled = True
                             End If
                         End If
-                        Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
+                        Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
                         Root = Nothing
                         Selected = Nothing
-                        Me.EnabledToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
+                        Me.EnabledToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
                         Me.SelectedObjectNameString.Text = e.Node.Text
 
                     Else
@@ -264,8 +264,8 @@ Partial Public Class MainForm
 
                         ' The weight-mode branch clears the container and sets the type, but
                         ' leaves the edit mode unchanged.
-                        Me.Globals.SelectedContainer = -1
-                        Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone
+                        Globals.SelectedContainer = -1
+                        Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone
                         Me.SelectedObjectTree.ContextMenuStrip = Me.BoneMenuStrip
                         Me.AddGeometryToolStripMenuItem.Enabled = False
                         Me.CreateSkinnedMeshToolStripMenuItem.Enabled = False
@@ -273,8 +273,8 @@ Partial Public Class MainForm
                         Dim ONT1 As ObjectNodeType = Selected.Parent.Tag
 
                         If Selected.Parent.Parent Is Nothing = True Then
-                            Me.Globals.NimbusScene.SelectedObject = Selected.Index
-                            Me.SelectedObjectProperty.SelectedObject = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone
+                            Globals.NimbusScene.SelectedObject = Selected.Index
+                            Me.SelectedObjectProperty.SelectedObject = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone
 
                             Root = Nothing
                             Selected = Nothing
@@ -298,10 +298,10 @@ Partial Public Class MainForm
                             Root = Root.Parent
                         End While
 E:
-                        Me.Globals.selectedBoneName = e.Node.Name
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Index
+                        Globals.selectedBoneName = e.Node.Name
+                        Globals.NimbusScene.SelectedObject = Selected.Index
 
-                        Dim Root0 As AnimationLayerRoot = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject)
+                        Dim Root0 As AnimationLayerRoot = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject)
                         If Root0.BindingPose = True Then
                             Me.GotoBindingPoseToolStripMenuItem.Checked = True
                         Else
@@ -313,10 +313,10 @@ E:
                         ' This recolours every skinned container's point mesh for the selected
                         ' bone. A vertex gets a colour lerped from black to white by its
                         ' weight for that bone, and black if the bone does not touch it.
-                        If Me.Globals.NimbusScene.SelectedObject > -1 And Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone Then
+                        If Globals.NimbusScene.SelectedObject > -1 And Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone Then
                             Dim Container As GeometryContainerLayer
-                            For s As Integer = 0 To Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).NumberOfContainers - 1
-                                Container = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(s)
+                            For s As Integer = 0 To Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).NumberOfContainers - 1
+                                Container = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(s)
                                 If Container.SkinInformation Is Nothing = False Then
 
                                     ' VertexWeightModifyMeches is indexed by the same s as the
@@ -329,7 +329,7 @@ E:
                                     Next
 
                                     For i As Integer = 0 To Container.SkinInformation.NumberBones - 1
-                                        If Container.SkinInformation.GetBoneName(i) = Me.Globals.selectedBoneName Then
+                                        If Container.SkinInformation.GetBoneName(i) = Globals.selectedBoneName Then
 
                                             Me.VertexWeightModifyMeches(s).Selected = True
 
@@ -429,16 +429,16 @@ E:
                 ' without marking Modified or repainting.
                 Case ObjectTreeNodeType.Animation
 
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer
-                    If e.Node.Index >= Me.Globals.NimbusScene.AnimationLayerCount Then
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer
+                    If e.Node.Index >= Globals.NimbusScene.AnimationLayerCount Then
                         ExitEditMode(EditingMode.SelectObject)
                         Exit Sub
                     End If
 
                     If AnimationController.anim Is Nothing Then
 
-                        AnimationController.SetAnimation(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject))
+                        AnimationController.SetAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject))
 
                     Else
                         ' The name is compared only for an animation that is live and named. A
@@ -446,9 +446,9 @@ E:
                         If AnimationController.anim.Disposed = False Then
 
                             If AnimationController.anim.Name Is Nothing = False Then
-                                If AnimationController.anim.Name <> Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Name Then
+                                If AnimationController.anim.Name <> Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Name Then
 
-                                    AnimationController.SetAnimation(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject))
+                                    AnimationController.SetAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject))
 
                                 End If
 
@@ -457,46 +457,46 @@ E:
 
                     End If
                     ' Any previous bone selection is dropped when the whole layer is picked.
-                    Me.Globals.selectedBoneName = ""
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject)
+                    Globals.selectedBoneName = ""
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject)
                     Me.SelectedObjectTree.ContextMenuStrip = Me.BoneMenuStrip
 
 
-                    Me.Globals.SelectedContainer = -1
-                    Me.Globals.selectedBoneName = ""
+                    Globals.SelectedContainer = -1
+                    Globals.selectedBoneName = ""
 
                     Me.AddGeometryToolStripMenuItem.Enabled = False
                     Me.RemoveToolStripMenuItem3.Enabled = True
                     Me.SelectedObjectNameString.Text = e.Node.Text
 
-                    Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
-                    Me.EnabledToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
+                    Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
+                    Me.EnabledToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
 
                     CorePaint()
 
                 ' SelectedObject is set to -1 as a marker. If it is still -1 after the
                 ' top-level check, the ancestor walk supplies the layer index.
                 Case ObjectTreeNodeType.BoneGeometry
-                    Me.Globals.NimbusScene.SelectedObject = -1
-                    Me.Globals.SelectedContainer = -1
-                    Me.Globals.selectedBoneName = ""
+                    Globals.NimbusScene.SelectedObject = -1
+                    Globals.SelectedContainer = -1
+                    Globals.selectedBoneName = ""
 
 
                     Dim Root As TreeNode = e.Node.Parent
                     Dim Selected As TreeNode = e.Node
                     Dim ONT1 As ObjectNodeType = Selected.Parent.Tag
 
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationGeometry
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationGeometry
                     Me.SelectedObjectTree.ContextMenuStrip = Me.BoneMenuStrip
                     Me.AddGeometryToolStripMenuItem.Enabled = False
                     ' When the geometry node's parent is a top-level node, that parent is the
                     ' Animation node, and its Index is the layer index.
                     If Selected.Parent.Parent Is Nothing = True Then
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Parent.Index
-                        Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
-                        Me.EnabledToolStripMenuItem.Checked = CType(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
+                        Globals.NimbusScene.SelectedObject = Selected.Parent.Index
+                        Me.GotoBindingPoseToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose
+                        Me.EnabledToolStripMenuItem.Checked = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).Enabled
                     End If
-                    If Me.Globals.NimbusScene.SelectedObject = -1 Then
+                    If Globals.NimbusScene.SelectedObject = -1 Then
 
                         While Not Root Is Nothing
 
@@ -511,26 +511,26 @@ E:
                             Root = Root.Parent
                         End While
 
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Index
+                        Globals.NimbusScene.SelectedObject = Selected.Index
                     End If
 
 
-                    Dim Root0 As AnimationEditor = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject)
+                    Dim Root0 As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject)
 
                     ' This loop has no Exit For, so when container names repeat, the last
                     ' match wins. The material and effect cases below stop at the first match.
                     For i As Integer = 0 To Root0.NumberOfContainers - 1
 
                         If Root0.Container(i).Name = e.Node.Name Then
-                            Me.Globals.SelectedContainer = i
+                            Globals.SelectedContainer = i
                         End If
                     Next
 
                     ' When no container matches, the property grid keeps whatever it showed
                     ' before.
-                    If Me.Globals.SelectedContainer >= 0 Then
+                    If Globals.SelectedContainer >= 0 Then
 
-                        Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer)
+                        Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer)
 
                     Else
                         MsgBox("Container " + e.Node.Name + " Not Found, this could be an bug in Nimbus Standard Edition.")
@@ -541,8 +541,8 @@ E:
                 Case ObjectTreeNodeType.BoneGeometryMaterial
 
 
-                    Me.Globals.NimbusScene.SelectedObject = -1
-                    Me.Globals.SelectedContainer = -1
+                    Globals.NimbusScene.SelectedObject = -1
+                    Globals.SelectedContainer = -1
                     Me.SelectedMaterialIndex = -1
 
                     ' Unlike the BoneGeometry case, the walk starts at the clicked node
@@ -552,14 +552,14 @@ E:
 
                     Dim ONT1 As ObjectNodeType = Selected.Parent.Tag
 
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationMaterial
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationMaterial
 
                     Me.SubsetOptionsToolStripMenuItem.Enabled = False
 
                     Me.SelectedObjectTree.ContextMenuStrip = Me.MaterialMenuStrip
 
 
-                    If Me.Globals.NimbusScene.SelectedObject = -1 Then
+                    If Globals.NimbusScene.SelectedObject = -1 Then
 
                         While Not Root Is Nothing
 
@@ -571,10 +571,10 @@ E:
                             Root = Root.Parent
                         End While
 
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Index
+                        Globals.NimbusScene.SelectedObject = Selected.Index
                     End If
 
-                    Dim Root0 As AnimationEditor = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject)
+                    Dim Root0 As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject)
 
                     For i As Integer = 0 To Root0.NumberOfContainers - 1
 
@@ -582,15 +582,15 @@ E:
                         ' this node's Name. Tree node names must equal the container and
                         ' material names.
                         If Root0.Container(i).Name = e.Node.Parent.Name Then
-                            Me.Globals.SelectedContainer = i
+                            Globals.SelectedContainer = i
                             Exit For
                         End If
                     Next
 
-                    If Me.Globals.SelectedContainer >= 0 Then
+                    If Globals.SelectedContainer >= 0 Then
 
 
-                        Dim Container As GeometryContainerLayer = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer)
+                        Dim Container As GeometryContainerLayer = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer)
 
                         For i As Integer = 0 To Container.NumberOfMaterials - 1
 
@@ -608,14 +608,14 @@ E:
 
                             Me.SelectedObjectTree.ContextMenuStrip = Me.MaterialMenuStrip
                             Me.MaterialEditor1.Visible = True
-                            Me.MaterialEditor1.SetMaterial(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), Me.Globals.SelectedContainer, Me.SelectedMaterialIndex)
+                            Me.MaterialEditor1.SetMaterial(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), Globals.SelectedContainer, Me.SelectedMaterialIndex)
                             e.Node.ToolTipText = "Material Index: " + e.Node.Index.ToString
 
                             Me.MaterialEditor1.Invalidate()
                             Me.SelectedObjectProperty.SelectedObject = Nothing
                         End If
                         ' The name box shows the container's name, not the material's.
-                        Me.SelectedObjectNameString.Text = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer).Name
+                        Me.SelectedObjectNameString.Text = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer).Name
                     Else
                         MsgBox("Container " + e.Node.Name + " Not Found, this could be an bug in Nimbus Standard Edition.")
 
@@ -623,8 +623,8 @@ E:
 
                 Case ObjectTreeNodeType.BoneGeometryMaterialEffect
 
-                    Me.Globals.NimbusScene.SelectedObject = -1
-                    Me.Globals.SelectedContainer = -1
+                    Globals.NimbusScene.SelectedObject = -1
+                    Globals.SelectedContainer = -1
                     Me.SelectedMaterialIndex = -1
 
 
@@ -633,14 +633,14 @@ E:
 
                     Dim ONT1 As ObjectNodeType = Selected.Parent.Tag
 
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationEffect
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationEffect
 
                     Me.SubsetOptionsToolStripMenuItem.Enabled = False
 
                     Me.SelectedObjectTree.ContextMenuStrip = Me.MaterialMenuStrip
 
 
-                    If Me.Globals.NimbusScene.SelectedObject = -1 Then
+                    If Globals.NimbusScene.SelectedObject = -1 Then
 
                         While Not Root Is Nothing
 
@@ -652,25 +652,25 @@ E:
                             Root = Root.Parent
                         End While
 
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Index
+                        Globals.NimbusScene.SelectedObject = Selected.Index
                     End If
 
-                    Dim Root0 As AnimationEditor = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject)
+                    Dim Root0 As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject)
 
                     For i As Integer = 0 To Root0.NumberOfContainers - 1
 
                         ' For an effect node, the container is the grandparent and the
                         ' material is the parent.
                         If Root0.Container(i).Name = e.Node.Parent.Parent.Name Then
-                            Me.Globals.SelectedContainer = i
+                            Globals.SelectedContainer = i
                             Exit For
                         End If
                     Next
 
-                    If Me.Globals.SelectedContainer >= 0 Then
+                    If Globals.SelectedContainer >= 0 Then
 
 
-                        Dim Container As GeometryContainerLayer = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer)
+                        Dim Container As GeometryContainerLayer = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer)
 
                         For i As Integer = 0 To Container.NumberOfMaterials - 1
 
@@ -688,14 +688,14 @@ E:
 
                             Me.SelectedObjectTree.ContextMenuStrip = Me.MaterialMenuStrip
                             Me.MaterialEditor1.Visible = True
-                            Me.MaterialEditor1.SetMaterial(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject), Me.Globals.SelectedContainer, Me.SelectedMaterialIndex)
+                            Me.MaterialEditor1.SetMaterial(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), Globals.SelectedContainer, Me.SelectedMaterialIndex)
                             e.Node.ToolTipText = "Material Index: " + e.Node.Index.ToString
 
                             Me.MaterialEditor1.Invalidate()
                             Me.SelectedObjectProperty.SelectedObject = Nothing
                         End If
 
-                        Me.SelectedObjectNameString.Text = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer).Name
+                        Me.SelectedObjectNameString.Text = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer).Name
 
                     Else
                         MsgBox("Container " + e.Node.Name + " Not Found, this could be an bug in Nimbus Standard Edition.")
@@ -703,8 +703,8 @@ E:
 
                 Case ObjectTreeNodeType.BoneGeometryMaterialEffectParameter
 
-                    Me.Globals.NimbusScene.SelectedObject = -1
-                    Me.Globals.SelectedContainer = -1
+                    Globals.NimbusScene.SelectedObject = -1
+                    Globals.SelectedContainer = -1
                     Me.SelectedMaterialIndex = -1
 
                     Dim Root As TreeNode = e.Node
@@ -712,14 +712,14 @@ E:
 
                     Dim ONT1 As ObjectNodeType = Selected.Parent.Tag
 
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationEffect
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationEffect
 
                     Me.SubsetOptionsToolStripMenuItem.Enabled = False
 
                     Me.SelectedObjectTree.ContextMenuStrip = Me.MaterialMenuStrip
 
 
-                    If Me.Globals.NimbusScene.SelectedObject = -1 Then
+                    If Globals.NimbusScene.SelectedObject = -1 Then
 
                         While Not Root Is Nothing
 
@@ -731,10 +731,10 @@ E:
                             Root = Root.Parent
                         End While
 
-                        Me.Globals.NimbusScene.SelectedObject = Selected.Index
+                        Globals.NimbusScene.SelectedObject = Selected.Index
                     End If
 
-                    Dim Root0 As AnimationEditor = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject)
+                    Dim Root0 As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject)
 
                     For i As Integer = 0 To Root0.NumberOfContainers - 1
 
@@ -742,15 +742,15 @@ E:
                         ' material two. The parameter is taken by node Index, so child order
                         ' must match Effect.Parameters order.
                         If Root0.Container(i).Name = e.Node.Parent.Parent.Parent.Name Then
-                            Me.Globals.SelectedContainer = i
+                            Globals.SelectedContainer = i
                             Exit For
                         End If
                     Next
 
-                    If Me.Globals.SelectedContainer >= 0 Then
+                    If Globals.SelectedContainer >= 0 Then
 
 
-                        Dim Container As GeometryContainerLayer = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer)
+                        Dim Container As GeometryContainerLayer = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer)
 
                         For i As Integer = 0 To Container.NumberOfMaterials - 1
 
@@ -775,22 +775,22 @@ E:
 
 
                             Me.EffectParameterEditor1.Visible = True
-                            Me.EffectParameterEditor1.SetParameter(Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer).Material(Me.SelectedMaterialIndex).Effect.Parameters(e.Node.Index))
+                            Me.EffectParameterEditor1.SetParameter(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer).Material(Me.SelectedMaterialIndex).Effect.Parameters(e.Node.Index))
 
                         End If
-                        Me.SelectedObjectNameString.Text = Me.Globals.NimbusScene.AnimationLayer(Me.Globals.NimbusScene.SelectedObject).Container(Me.Globals.SelectedContainer).Name
+                        Me.SelectedObjectNameString.Text = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject).Container(Globals.SelectedContainer).Name
                     End If
 
                 Case ObjectTreeNodeType.Camera
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Camera(e.Node.Index)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Camera(e.Node.Index)
                     Me.SelectedObjectTree.ContextMenuStrip = Me.CameraMenuStrip
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Camera
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Camera
                     ' Only a camera that has an Animation is put on the controller. Otherwise
                     ' the previous animation stays.
-                    If Me.Globals.NimbusScene.Camera(Me.Globals.NimbusScene.SelectedObject).Animation Is Nothing = False Then
-                        AnimationController.SetAnimation(Me.Globals.NimbusScene.Camera(Me.Globals.NimbusScene.SelectedObject).Animation)
+                    If Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedObject).Animation Is Nothing = False Then
+                        AnimationController.SetAnimation(Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedObject).Animation)
                     End If
 
                 Case ObjectTreeNodeType.effectParameter
@@ -799,57 +799,57 @@ E:
                     Me.SelectedObjectTree.ContextMenuStrip = Me.HLSLMenustrip
                     ' The parameter's parent node is the effect, and its Index is the effect's
                     ' index in Effect.
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Parent.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.effect
+                    Globals.NimbusScene.SelectedObject = e.Node.Parent.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.effect
                     Me.selectedparameter = e.Node.Index
 
 
                     Me.EffectParameterEditor1.Visible = True
-                    Me.EffectParameterEditor1.SetParameter(Me.Globals.NimbusScene.Effect(Me.Globals.NimbusScene.SelectedObject).Parameters(Me.selectedparameter))
+                    Me.EffectParameterEditor1.SetParameter(Globals.NimbusScene.Effect(Globals.NimbusScene.SelectedObject).Parameters(Me.selectedparameter))
 
                 Case ObjectTreeNodeType.Effects
                     ExitEditMode(EditingMode.SelectObject)
                     Me.SelectedObjectTree.ContextMenuStrip = Me.HLSLMenustrip
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.effect
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Effect(e.Node.Index)
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.effect
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Effect(e.Node.Index)
 
 
                 Case ObjectTreeNodeType.Fog
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Fog
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Fog
                     Me.SelectedObjectTree.ContextMenuStrip = Nothing
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Fog(Me.Globals.NimbusScene.SelectedObject)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Fog(Globals.NimbusScene.SelectedObject)
 
                 Case ObjectTreeNodeType.Light
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Light(e.Node.Index)
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Light(e.Node.Index)
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Me.LightMenuStrip
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Light
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Light
                 Case ObjectTreeNodeType.ParticleSystem
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.ParticleSystem
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.ParticleSystem
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Me.ParticleEngineMenuStrip
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.ParticleSystem(e.Node.Index)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.ParticleSystem(e.Node.Index)
                     ' This aims the selected camera at the particle system. The CType requires
                     ' the selected camera to be a TrackBallCamera; any other camera type
                     ' throws here.
-                    Me.Globals.NimbusScene.Camera(Me.Globals.NimbusScene.SelectedCamera).Target = Me.Globals.NimbusScene.ParticleSystem(Me.Globals.NimbusScene.SelectedObject).Position
-                    CType(Me.Globals.NimbusScene.Camera(Me.Globals.NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = 10.0F
+                    Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).Target = Globals.NimbusScene.ParticleSystem(Globals.NimbusScene.SelectedObject).Position
+                    CType(Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = 10.0F
                     Me.SelectedObjectNameString.Text = e.Node.Text
                 Case ObjectTreeNodeType.Sky
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.SkyDome
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.SkyDome
                     Me.SelectedObjectTree.ContextMenuStrip = Me.SkyContextMenuStrip
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.SkyDome(Me.Globals.NimbusScene.SelectedObject)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject)
 
                     ' Only the current sky can be deactivated, and only the others can be made
                     ' active.
-                    If Me.Globals.NimbusScene.SelectedObject = Me.Globals.NimbusScene.CurrentSky Then
+                    If Globals.NimbusScene.SelectedObject = Globals.NimbusScene.CurrentSky Then
                         Me.InactivateToolStripMenuItem.Enabled = True
                         Me.SetAsActiveToolStripMenuItem1.Enabled = False
                     Else
@@ -858,7 +858,7 @@ E:
                     End If
 
                     ' Texture editing is offered only for the gradient-with-texture technique.
-                    If Me.Globals.NimbusScene.SkyDome(Me.Globals.NimbusScene.SelectedObject).Technique = SkyDome.SkyTechnique.VerticalGradientSkyWithTexture Then
+                    If Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Technique = SkyDome.SkyTechnique.VerticalGradientSkyWithTexture Then
                         Me.EditSkyTextureToolStripMenuItem.Visible = True
                     Else
                         Me.EditSkyTextureToolStripMenuItem.Visible = False
@@ -867,10 +867,10 @@ E:
                     Me.SelectedObjectNameString.Text = e.Node.Text
                 Case ObjectTreeNodeType.Sprite
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Sprite
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Sprite
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Me.SpriteMenuStrip
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Sprite(e.Node.Index)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Sprite(e.Node.Index)
                 Case ObjectTreeNodeType.StaticGeometry
 
 
@@ -878,25 +878,25 @@ E:
 
                     ' In add-geometry mode, clicking a static geometry hands its index to
                     ' CreateAnimationLayer instead of selecting it.
-                    If Me.Globals.EditMode <> EditingMode.EditAnimation_AddGeometry Then
+                    If Globals.EditMode <> EditingMode.EditAnimation_AddGeometry Then
 
 
                         ExitEditMode(EditingMode.SelectObject)
-                        Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Geometry(e.Node.Index)
+                        Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Geometry(e.Node.Index)
 
                         Me.SelectedObjectTree.ContextMenuStrip = Me.GeometryMenuStrip
-                        e.Node.ToolTipText = "Geometry Stats: " + Me.Globals.NimbusScene.Geometry(e.Node.Index).SubsetCount.ToString + " Subsets" + vbNewLine + Me.Globals.NimbusScene.Geometry(e.Node.Index).NumberOfVertices.ToString + " Vertices and " + Me.Globals.NimbusScene.Geometry(e.Node.Index).NumberOfFaces.ToString + " Poligons."
-                        Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                        Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
+                        e.Node.ToolTipText = "Geometry Stats: " + Globals.NimbusScene.Geometry(e.Node.Index).SubsetCount.ToString + " Subsets" + vbNewLine + Globals.NimbusScene.Geometry(e.Node.Index).NumberOfVertices.ToString + " Vertices and " + Globals.NimbusScene.Geometry(e.Node.Index).NumberOfFaces.ToString + " Poligons."
+                        Globals.NimbusScene.SelectedObject = e.Node.Index
+                        Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
                         ' Splitting needs at least two subsets.
-                        If Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).SubsetCount > 1 Then
+                        If Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).SubsetCount > 1 Then
                             Me.SplitSubsetsToolStripMenuItem.Enabled = True
                         Else
                             Me.SplitSubsetsToolStripMenuItem.Enabled = False
                         End If
 
                         ' CurrentTerrain is -1 when there is no terrain to plant on.
-                        If Me.Globals.NimbusScene.CurrentTerrain > -1 Then
+                        If Globals.NimbusScene.CurrentTerrain > -1 Then
                             Me.PlantOnToTerrainToolStripMenuItem.Enabled = True
                         Else
                             Me.PlantOnToTerrainToolStripMenuItem.Enabled = False
@@ -911,12 +911,12 @@ E:
                         ' the distance from the camera to that target. For example, a camera
                         ' at (0,0,10), centre (0,0,1) and position (0,0,2) give target (0,0,3)
                         ' and radius 7.
-                        Select Case Me.Globals.NimbusScene.Camera(Me.Globals.NimbusScene.SelectedCamera).CameraType
+                        Select Case Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).CameraType
                             Case Nimbus.CameraType.TrackBallCamera
 
-                                With CType(Me.Globals.NimbusScene.Camera(Me.Globals.NimbusScene.SelectedCamera), TrackBallCamera)
+                                With CType(Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera), TrackBallCamera)
 
-                                    .Target = Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).BoundingSphere.Center + Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).Position
+                                    .Target = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).BoundingSphere.Center + Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Position
                                     .TrackBallRadius = MathAide.Distance(.Position, .Target)
 
                                     .Update()
@@ -932,20 +932,20 @@ E:
                 Case ObjectTreeNodeType.StaticGeometryEffect
                     IsGeometryEffectSelected = True
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
                     ' For an effect node, the parent is the material and the grandparent is
                     ' the geometry.
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Parent.Parent.Index
+                    Globals.NimbusScene.SelectedObject = e.Node.Parent.Parent.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Me.HLSLMenustrip
 
                     Me.SelectedMaterialIndex = e.Node.Parent.Index
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).Material(Me.SelectedMaterialIndex).Effect
-                    Me.SelectedObjectNameString.Text = Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).Name
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Material(Me.SelectedMaterialIndex).Effect
+                    Me.SelectedObjectNameString.Text = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Name
                 Case ObjectTreeNodeType.StaticGeometryEffectParameter
                     IsGeometryEffectSelected = True
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Parent.Parent.Parent.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
+                    Globals.NimbusScene.SelectedObject = e.Node.Parent.Parent.Parent.Index
                     Me.SelectedObjectTree.ContextMenuStrip = Nothing
 
                     Me.SelectedMaterialIndex = e.Node.Parent.Parent.Index
@@ -953,35 +953,35 @@ E:
                     If Me.EffectParameterEditor1.Visible = False Then
                         Me.EffectParameterEditor1.Visible = True
                     End If
-                    Me.EffectParameterEditor1.SetParameter(Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).Material(Me.SelectedMaterialIndex).Effect.Parameters(e.Node.Index))
-                    Me.SelectedObjectNameString.Text = Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).Name
+                    Me.EffectParameterEditor1.SetParameter(Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Material(Me.SelectedMaterialIndex).Effect.Parameters(e.Node.Index))
+                    Me.SelectedObjectNameString.Text = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Name
                 Case ObjectTreeNodeType.StaticGeometryMaterial
                     IsGeometryEffectSelected = False
                     ' The type is set to Material and then to Geometry. It ends as Geometry,
                     ' with SelectedMaterialIndex naming the subset. The grid is cleared
                     ' afterwards, so the material editor is what shows.
                     ExitEditMode(EditingMode.EditMaterial)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Material
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Geometry(e.Node.Parent.Index).Material(e.Node.Index)
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Parent.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Material
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Geometry(e.Node.Parent.Index).Material(e.Node.Index)
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry
+                    Globals.NimbusScene.SelectedObject = e.Node.Parent.Index
                     Me.SubsetOptionsToolStripMenuItem.Enabled = True
                     Me.SelectedObjectTree.ContextMenuStrip = Me.MaterialMenuStrip
                     Me.MaterialEditor1.Visible = True
-                    Me.MaterialEditor1.SetMaterial(Me.Globals.NimbusScene.Geometry(e.Node.Parent.Index), e.Node.Index)
+                    Me.MaterialEditor1.SetMaterial(Globals.NimbusScene.Geometry(e.Node.Parent.Index), e.Node.Index)
                     Me.SelectedMaterialIndex = e.Node.Index
                     e.Node.ToolTipText = "Material Index: " + e.Node.Index.ToString
                     Me.MaterialEditor1.Invalidate()
                     Me.SelectedObjectProperty.SelectedObject = Nothing
-                    Me.SelectedObjectNameString.Text = Me.Globals.NimbusScene.Geometry(Me.Globals.NimbusScene.SelectedObject).Name
+                    Me.SelectedObjectNameString.Text = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Name
                 Case ObjectTreeNodeType.Terrain
                     ExitEditMode(EditingMode.SelectObject)
-                    Me.Globals.NimbusScene.SelectedObject = e.Node.Index
-                    Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Terrain
+                    Globals.NimbusScene.SelectedObject = e.Node.Index
+                    Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Terrain
                     Me.SelectedObjectTree.ContextMenuStrip = Me.TerrainMenuStrip
 
                     ' Read-only terrains disable every terrain editing item.
-                    If Me.Globals.NimbusScene.Terrain(Me.Globals.NimbusScene.SelectedObject).IsReadonly = True Then
+                    If Globals.NimbusScene.Terrain(Globals.NimbusScene.SelectedObject).IsReadonly = True Then
                         Me.OptimizeTerrainToolStripMenuItem.Enabled = False
                         Me.SToolStripMenuItem.Enabled = False
                         Me.CompactToolStripMenuItem.Enabled = False
@@ -994,7 +994,7 @@ E:
                         Me.VertexCatchToolStripMenuItem.Enabled = True
                         Me.ScoolpTerrainToolStripMenuItem.Enabled = True
                     End If
-                    Me.SelectedObjectProperty.SelectedObject = Me.Globals.NimbusScene.Terrain(Me.Globals.NimbusScene.SelectedObject)
+                    Me.SelectedObjectProperty.SelectedObject = Globals.NimbusScene.Terrain(Globals.NimbusScene.SelectedObject)
                     Me.SelectedObjectNameString.Text = e.Node.Text
 
                 ' Undefined nodes change nothing here but still run the shared steps below.
@@ -1020,9 +1020,9 @@ E:
         Modified = True
 
         ' The bone name survives only in weight editing mode or while a bone is selected.
-        If Not Me.Globals.EditMode = EditingMode.EditAnimationWeights Then
-            If Not Me.Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone Then
-                Me.Globals.selectedBoneName = ""
+        If Not Globals.EditMode = EditingMode.EditAnimationWeights Then
+            If Not Globals.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Bone Then
+                Globals.selectedBoneName = ""
             End If
         End If
         ' Editors that clear the grid, such as material and effect parameter, also hide it.

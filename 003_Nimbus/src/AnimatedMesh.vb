@@ -126,7 +126,7 @@ Public Class AnimatedMesh
             MeshGotTransform = True
         End Set
     End Property
-    <Category("Transformation")> Public Property RX() As Single Implements IWorldObject.RX
+    <Category("Transformation")> Public Property RX() As Single
         Get
             Return xyzRot.X
         End Get
@@ -135,7 +135,7 @@ Public Class AnimatedMesh
             MeshGotTransform = True
         End Set
     End Property
-    <Category("Transformation")> Public Property RY() As Single Implements IWorldObject.RY
+    <Category("Transformation")> Public Property RY() As Single
         Get
             Return xyzRot.Y
         End Get
@@ -144,7 +144,7 @@ Public Class AnimatedMesh
             MeshGotTransform = True
         End Set
     End Property
-    <Category("Transformation")> Public Property RZ() As Single Implements IWorldObject.RZ
+    <Category("Transformation")> Public Property RZ() As Single
         Get
             Return xyzRot.Z
         End Get
@@ -222,7 +222,7 @@ Public Class AnimatedMesh
     End Property
     Private ContainerList() As GeometryContainerLayer
     <Browsable(False)> _
-    Default Public Property Material(ByVal Index As Integer) As Material Implements IRenderable.Material
+    Default Public Property Material(ByVal Index As Integer) As Material
         Get
             'Als de containers 1 lang is, dan hebben we slechts een container
             If Index = 0 Then
@@ -255,7 +255,7 @@ Public Class AnimatedMesh
     End Property
 
     <Browsable(False)> _
-    Default Public Property Material(ByVal ContainerID As Integer, ByVal MaterialID As Integer) As Material Implements IRenderable.Material
+    Default Public Property Material(ByVal ContainerID As Integer, ByVal MaterialID As Integer) As Material
         Get
             ' A negative id or a container id past the end gives Nothing instead of an exception.
             If ContainerID < 0 Or MaterialID < 0 Then Return Nothing
@@ -448,6 +448,18 @@ Public Class AnimatedMesh
         End If
         Me.Created1 = True
     End Sub
+    ''' <summary>
+    ''' The frame hierarchy and animation as the text of an .x file, as Create(Stream) reads it.
+    ''' </summary>
+    Friend Function SaveToBytes() As Byte()
+        Dim file As String = System.IO.Path.GetTempFileName()
+        Try
+            Mesh.SaveHierarchyToFile(file, XFileFormat.Text, rootframe, controller, Nothing)
+            Return System.IO.File.ReadAllBytes(file)
+        Finally
+            System.IO.File.Delete(file)
+        End Try
+    End Function
     Public Sub Create(ByVal Stream As System.IO.Stream)
         ' A new allocation is always made here, so the unnamed-frame counter starts again. Unlike
         ' the file overload, a stream without an AnimationController is not rejected.
@@ -496,7 +508,7 @@ Public Class AnimatedMesh
         Me.Created1 = True
     End Sub
 
-    Public Sub Reload() Implements IResource.Reload
+    Public Sub Reload()
         ' Create reloads only when alloc is Nothing; after that the model is put back at the
         ' origin.
         Create()
@@ -522,7 +534,7 @@ Public Class AnimatedMesh
     Public Sub UnregisterBone(ByVal Bone As AnimationFrameLayer)
         controller.UnregisterAnimationOutput(Bone)
     End Sub
-    Public Function MouseIntersectsGeometry(ByVal MousePos As Nimbus.Vector3, ByVal core As Core) As Boolean Implements IRenderable.MouseIntersectsGeometry
+    Public Function MouseIntersectsGeometry(ByVal MousePos As Nimbus.Vector3, ByVal core As Core) As Boolean
         Dim vp As Viewport = StrongInternals.CoreReference.Direct3DDevice.Viewport
         Dim prMat, ViMat As Microsoft.DirectX.Matrix
         prMat = core.Projection
@@ -575,7 +587,7 @@ Public Class AnimatedMesh
         rootframe.World = TmpMatrix
         Return TmpMatrix
     End Function
-    Public Sub CalculateTransformation()
+    Public Sub CalculateTransformation() Implements IWorldObject.CalculateTransformation
         ' Rotation is done about BoundingSphere.centerback: translate by its negative, rotate,
         ' translate back. Scaling, translation and the outer rotation then follow in that order,
         ' with row vectors, so Multiply(A, B) applies A first. With no rotation, scale 2 and
@@ -648,7 +660,7 @@ Public Class AnimatedMesh
         Return TimeElapsed
     End Function
 
-    Public Sub Render(ByVal elapsedTime As Double, ByVal Opaque As Boolean, ByVal Transparent As Boolean, Optional ByVal UseMaterials As Boolean = True) Implements IRenderable.Render
+    Public Sub Render(ByVal elapsedTime As Double, ByVal Opaque As Boolean, ByVal Transparent As Boolean, Optional ByVal UseMaterials As Boolean = True)
 
         ' The order matters. The root World is rebuilt first, then the animation is advanced and
         ' frame matrices are propagated from it, and only then is the hierarchy drawn.
@@ -827,7 +839,7 @@ Public Class AnimatedMesh
         If Not Frame.FrameFirstChild Is Nothing Then RecursiveUnRegisterFrames(Frame.FrameFirstChild, Registat)
     End Sub
 
-    Public Sub Free()
+    Public Sub Free() Implements IResource.Free
         ' Any failure while releasing the controller is ignored, so rootframe and alloc are always
         ' cleared below. A later Create then loads the file again.
         Try
@@ -1143,7 +1155,7 @@ Public Class AnimatedMesh
             Adjacent = meshData.Mesh.ConvertPointRepsToAdjacency(New Integer() {})
             NewMesh.SetAdjacency(Adjacent)
 
-            Dim textures(0 To materials.Length - 1) As Texture
+            Dim textures(0 To materials.Length - 1) As Direct3D.Texture
             Dim text2 As Integer
             ' A texture is looked up first under TexturesPath1, then by the name as given, then
             ' next to the model file. The last path uses linear filtering, the first two point

@@ -129,6 +129,14 @@ Public Class AnimationFrameLayer
         End If
 
     End Sub
+    ''' <summary>
+    ''' The key lists of all channels, by channel index.
+    ''' </summary>
+    Friend ReadOnly Property Channels() As List(Of List(Of ScaleRotatePosition))
+        Get
+            Return Channels1
+        End Get
+    End Property
     'Get a channel.
     Default Public ReadOnly Property Channel(ByVal Index As Integer) As List(Of ScaleRotatePosition)
         Get

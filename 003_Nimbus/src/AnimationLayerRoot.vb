@@ -611,6 +611,19 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
         End If
     End Sub
 
+    ''' <summary>
+    ''' Rebuilds the mixer's animation set of every channel the bones hold, as RefreshAnimation does
+    ''' for one channel.
+    ''' </summary>
+    Public Sub Refresh()
+        If ChildBone Is Nothing Then Exit Sub
+        Dim names() As String = Nothing
+        RecursiveGetNumberOfBoneChannels(ChildBone, names)
+        If names Is Nothing Then Exit Sub
+        For Each name As String In names
+            RefreshAnimation(name)
+        Next
+    End Sub
     Public Sub RefreshAnimation(ByVal ChannelName As String)
         'must provide the channel name trought refreshChannel Prop
         Dim array() As String = Nothing

@@ -10,7 +10,7 @@ Public Structure Annotation
 
     Friend n As String
     Friend val As Object
-    Friend valtype As Direct3D.EffectParameterType
+    Friend valtype As EffectParameterType
     Friend AnotationId As Integer
     Friend AnnotType As AnnotationType
     Friend AnnotValueType As AnnotationValueType
@@ -106,7 +106,7 @@ Public Structure Annotation
     ''' parameter type of this annotation
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property ValueType() As Microsoft.DirectX.Direct3D.EffectParameterType
+    Public ReadOnly Property ValueType() As EffectParameterType
         Get
             Return valtype
         End Get

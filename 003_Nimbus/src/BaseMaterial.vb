@@ -71,10 +71,10 @@ Public Structure BaseMaterial
     '''     Converts the BaseMaterial to the Microsoft.DirectX.Direct3D.Material
     ''' </summary>
     ''' <param name="Source">The Base Material to convert.</param>
-    Public Shared Narrowing Operator CType(ByVal Source As BaseMaterial) As Material
+    Public Shared Widening Operator CType(ByVal Source As BaseMaterial) As Direct3D.Material
         ' Sets both the Color properties and the ColorValue properties of the Direct3D material
         ' from the same source colors.
-        Return New Material With {.Ambient = Source.AmbientColor, .Diffuse = Source.DiffuseColor, .Specular = Source.SpecularColor, _
+        Return New Direct3D.Material With {.Ambient = Source.AmbientColor, .Diffuse = Source.DiffuseColor, .Specular = Source.SpecularColor, _
          .Emissive = Source.EmissiveColor, .SpecularSharpness = Source.SpecularSharpness, .AmbientColor = ColorValue.FromColor(Source.AmbientColor), _
           .DiffuseColor = ColorValue.FromColor(Source.DiffuseColor), .EmissiveColor = ColorValue.FromColor(Source.EmissiveColor), .SpecularColor = ColorValue.FromColor(Source.SpecularColor)}
     End Operator
@@ -82,7 +82,7 @@ Public Structure BaseMaterial
     '''     Converts a Microsoft.DirectX.Direct3D.Material to BaseMaterial
     ''' </summary>
     ''' <param name="Source">The material to convert.</param>
-    Public Shared Narrowing Operator CType(ByVal Source As Material) As BaseMaterial
+    Public Shared Narrowing Operator CType(ByVal Source As Direct3D.Material) As BaseMaterial
         ' Reads only the Color properties of the Direct3D material.
         Return New BaseMaterial With {.AmbientColor = Source.Ambient, .DiffuseColor = Source.Diffuse, .SpecularColor = Source.Specular, _
          .EmissiveColor = Source.Emissive, .SpecularSharpness = Source.SpecularSharpness}
@@ -94,10 +94,10 @@ Public Structure BaseMaterial
     Public Function ToDirect3DMaterial() As Microsoft.DirectX.Direct3D.Material
         ' Unlike the CType conversion, this sets only the Color properties and leaves the
         ' ColorValue properties unset.
-        Return New Material With {.Ambient = AmbientColor, .Diffuse = DiffuseColor, .Specular = SpecularColor, _
+        Return New Direct3D.Material With {.Ambient = AmbientColor, .Diffuse = DiffuseColor, .Specular = SpecularColor, _
          .Emissive = EmissiveColor, .SpecularSharpness = SpecularSharpness}
     End Function
-    Public Shared Function From3DMaterial(ByVal Material As Material) As BaseMaterial
+    Public Shared Function From3DMaterial(ByVal Material As Direct3D.Material) As BaseMaterial
         Return New BaseMaterial With {.AmbientColor = Material.Ambient, .DiffuseColor = Material.Diffuse, .SpecularColor = Material.Specular, _
          .EmissiveColor = Material.Emissive, .SpecularSharpness = Material.SpecularSharpness}
 

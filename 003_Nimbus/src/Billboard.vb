@@ -30,7 +30,7 @@ Public Class Billboard
     Friend Alignment1 As BillboardAlignment
     Private name1 As String
     <CLSCompliantAttribute(False)> _
-     Public Property BoundingSphere() As BoundingSphere
+     Public Property BoundingSphere() As BoundingSphere Implements IWorldObject.BoundingSphere
         Get
             Return boundingsphere1
         End Get
@@ -71,7 +71,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property Position() As Nimbus.Vector3
+    Public Property Position() As Nimbus.Vector3 Implements IWorldObject.Position
         Get
             ' Converts between the library's vector type and the DirectX one for storage.
             Return CType(Position1, Nimbus.Vector3)
@@ -130,7 +130,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation")> _
-    Public Property SX() As Single
+    Public Property SX() As Single Implements IWorldObject.SX
         Get
             Return Size1.Width
         End Get
@@ -140,7 +140,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation")> _
-    Public Property SY() As Single
+    Public Property SY() As Single Implements IWorldObject.SY
         Get
             Return Size1.Height
         End Get
@@ -150,7 +150,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Property World() As Matrix Implements IWorldObject.WorldMatrix
+    Public Property World() As Matrix Implements IWorldObject.World
         Get
             Return LocalWorld
         End Get
@@ -159,7 +159,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation"), System.ComponentModel.DisplayName("Position X")> _
-    Public Property X() As Single
+    Public Property X() As Single Implements IWorldObject.X
         Get
             Return Position1.X
         End Get
@@ -169,7 +169,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation"), System.ComponentModel.DisplayName("Position Y")> _
-    Public Property Y() As Single
+    Public Property Y() As Single Implements IWorldObject.Y
         Get
             Return Position1.Y
         End Get
@@ -179,7 +179,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation"), System.ComponentModel.DisplayName("Position Z")> _
-    Public Property Z() As Single
+    Public Property Z() As Single Implements IWorldObject.Z
         Get
             Return Position1.Z
         End Get
@@ -195,7 +195,7 @@ Public Class Billboard
         End Get
     End Property
     <System.ComponentModel.Category("Behavior")> _
-    Public Property Enabled() As Boolean
+    Public Property Enabled() As Boolean Implements IResource.Enabled
         Get
             Return Enabled1
         End Get
@@ -319,14 +319,14 @@ Public Class Billboard
     ''' <summary>
     ''' Rebuilds buffers, bounds and render state from the current Vertx and texture.
     ''' </summary>
-    Public Sub Reload() Implements Nimbus.IResource.Reload
+    Public Sub Reload()
         Create()
     End Sub
     ''' <summary>
     ''' Vertx, Indices and Pos3 are arrays, so the clone shares them with this billboard. The camera
     ''' reference is shared as well.
     ''' </summary>
-    Public Function Clone() As Billboard Implements Nimbus.IResource.Clone
+    Public Function Clone() As Billboard
         Dim ReturnBillboard As New Billboard
         ReturnBillboard.Alignment1 = Me.Alignment1
         ReturnBillboard.BillboardCamera = Me.BillboardCamera
@@ -395,7 +395,7 @@ Public Class Billboard
             Return GotTransformed
         End Get
     End Property
-    Public Sub CalculateTransformation() Implements Nimbus.ITransformable.CalculateTransformation
+    Public Sub CalculateTransformation() Implements IWorldObject.CalculateTransformation
         If Not IsNothing(BillboardCamera) Then
             ' Rotation1 is added to the camera's look direction, so a rotation offset tilts the
             ' direction the quad turns toward. Example: camera at (0,0,-10) looking at the origin
@@ -459,7 +459,7 @@ Public Class Billboard
     ''' This repeats CalculateTransformation line for line, so a change to one must be made in the
     ''' other.
     ''' </summary>
-    Public Sub Update() Implements Nimbus.ITransformable.Update
+    Public Sub Update() Implements IWorldObject.Update
         If Not IsNothing(BillboardCamera) Then
             Dim ProjectedVector As Microsoft.DirectX.Vector3 = Rotation1 + Microsoft.DirectX.Vector3.Subtract(CType(BillboardCamera.Target1, Microsoft.DirectX.Vector3), CType(BillboardCamera.Position1, Microsoft.DirectX.Vector3))
             LocalWorld = Matrix.Identity
@@ -529,7 +529,7 @@ Public Class Billboard
 #Region " Disposing "
     Dim disposedValue As Boolean = False        ' To detect redundant calls
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property Disposed() As Boolean Implements Nimbus.IDisposable.Disposed
+    Public ReadOnly Property Disposed() As Boolean Implements IResource.Disposed
         Get
             Return disposedValue
         End Get
@@ -537,7 +537,7 @@ Public Class Billboard
 
 
     ' This code added by Visual Basic to correctly implement the disposable pattern.
-    Public Sub Dispose() Implements Nimbus.IDisposable.Dispose
+    Public Sub Dispose() Implements IResource.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub

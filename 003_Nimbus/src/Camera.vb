@@ -240,6 +240,44 @@ Partial Public Class Camera
     End Property
 
     ''' <summary>
+    ''' A camera of the class it is made as: TrackBallCamera and FirstPersonCamera report their own
+    ''' type. It starts enabled, with the default view and lens.
+    ''' </summary>
+    Public Sub New()
+        Me.New(CameraType.BaseCamera)
+        If TypeOf Me Is TrackBallCamera Then Type1 = CameraType.TrackBall
+        If TypeOf Me Is FirstPersonCamera Then Type1 = CameraType.FirstPerson
+    End Sub
+    Public Sub New(ByVal Type As CameraType)
+        Type1 = Type
+        Enab = True
+        RestoreCamera()
+    End Sub
+    ''' <summary>
+    ''' Puts the camera back to its default view and lens.
+    ''' </summary>
+    Public Overridable Sub Restore()
+        RestoreCamera()
+    End Sub
+    ''' <summary>
+    ''' The default view is the core's first one: from (0, 0, 10) to the origin with Y up. The
+    ''' default lens is SetDefaultProjectionMatrix's, with an aspect ratio of 1 while there is no
+    ''' core. Both are applied by the next Update.
+    ''' </summary>
+    Protected Sub RestoreCamera()
+        Position1 = New Vector3(0, 0, 10)
+        Target1 = New Vector3(0, 0, 0)
+        Up1 = New Vector3(0, 1, 0)
+        FOV = CSng(Math.PI / 4.0F)
+        AR = 1.0F
+        MinDist = 1.0F
+        MaxDist = 5000.0F
+        SetDefaultProjectionMatrix()
+        Transformed = True
+        LensNeedsUpdate = True
+    End Sub
+
+    ''' <summary>
     ''' Rebuilds the projection at once and pushes it to the core. StrongInternals.CoreReference
     ''' must already be set.
     ''' </summary>

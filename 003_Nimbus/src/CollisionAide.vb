@@ -713,8 +713,8 @@ NextCheck:
             ByVal View As Matrix, ByVal Projection As Matrix) As Boolean
         Dim V2 As Vector2
         Dim Val As Microsoft.DirectX.Vector3 = Microsoft.DirectX.Vector3.Project(Vector, CoreViewPort, Projection, View, VectorWorld)
-        V2.X() = Val.X ' convert from c#DX vector to VB.NET DX vector
-        V2.Y() = Val.Y ' convert from c#DX vector to VB.NET DX vector
+        V2.X = Val.X ' convert from c#DX vector to VB.NET DX vector
+        V2.Y = Val.Y ' convert from c#DX vector to VB.NET DX vector
         ' Unit is the projected point's distance from (0, 0) of the screen coordinates minus the
         ' centre's distance from (0, 0). For example, with the centre at (30, 40), which has
         ' length 50, and a radius of 5, any point 45 to 55 pixels from (0, 0) passes. A negative

@@ -673,6 +673,18 @@ Partial Public NotInheritable Class Core
     Friend original_Back_Buffer As Surface
     Friend Original_DepthBuffer As Surface
     ''' <summary>
+    ''' Makes a core for Control, to be created with CoreType when Initialize runs. The new core is
+    ''' the one the engine's objects reach through StrongInternals.CoreReference.
+    ''' </summary>
+    Public Sub New(ByVal Control As Control, ByVal CoreType As CoreCreationType)
+        Me.Control = Control
+        Me.CoreType = CoreType
+        LightCol = New List(Of Light)
+        DateTime = New DateTime
+        RenderManager = New RenderStateManager
+        StrongInternals.CoreReference = Me
+    End Sub
+    ''' <summary>
     ''' Creates the Direct3D device on Control and builds the core's resources. The device itself is
     ''' created by the InitializeDevice handler, which must assign the ByRef Device argument. Throws
     ''' CoreInitializationException when no device results. Raises OnCreate the first time and
@@ -1647,7 +1659,7 @@ Partial Public NotInheritable Class Core
             Dim DeviceSupportsBump As Boolean
             ' Before Initialize there is no device, so the hardware device on adapter 0 is queried
             ' instead of the selected driver.
-            With Microsoft.DirectX.Direct3D.Manager.GetDeviceCaps(0, DeviceType.Hardware)
+            With Microsoft.DirectX.Direct3D.Manager.GetDeviceCaps(0, Direct3D.DeviceType.Hardware)
                 DeviceSupportsBump = .TextureOperationCaps.SupportsBumpEnvironmentMap
             End With
             Return DeviceSupportsBump
@@ -3561,6 +3573,24 @@ Partial Public NotInheritable Class Core
 #Region " IDisposable Support "
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
+    End Sub
+    ''' <summary>
+    ''' Runs once: frees what BuildInternalResources made, the render state manager and the
+    ''' device, and stops being the core that StrongInternals.CoreReference names.
+    ''' </summary>
+    Private Sub Dispose(ByVal disposing As Boolean)
+        If disposedValue Then Exit Sub
+        If disposing Then
+            FreeDeviceResources()
+            If RenderManager IsNot Nothing Then RenderManager.Dispose()
+            If DeviceVar IsNot Nothing Then
+                If Not DeviceVar.Disposed Then DeviceVar.Dispose()
+                DeviceVar = Nothing
+            End If
+        End If
+        Created = False
+        disposedValue = True
+        If StrongInternals.CoreReference Is Me Then StrongInternals.CoreReference = Nothing
     End Sub
 #End Region
     ''' <summary>

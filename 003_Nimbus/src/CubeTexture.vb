@@ -48,7 +48,7 @@ Partial Public Class CubeTexture
         End Get
     End Property
 
-    Public Property TextureHandle() As TextureHandle
+    Public Property TextureHandle() As TextureHandle Implements ITextureResource.TextureHandle
         Get
             Return hndl
         End Get
@@ -239,6 +239,38 @@ Partial Public Class CubeTexture
         Create()
     End Sub
 
+    Public Sub New()
+    End Sub
+    ''' <summary>
+    ''' A cube texture that Create loads from FilePath with these settings and no colour key.
+    ''' </summary>
+    Public Sub New(ByVal FilePath As String, Optional ByVal Size As Integer = 0, Optional ByVal MipLevels As Integer = 0, Optional ByVal Usage As Usage = Microsoft.DirectX.Direct3D.Usage.None, Optional ByVal Format As Format = Microsoft.DirectX.Direct3D.Format.Unknown, Optional ByVal Pool As Pool = Microsoft.DirectX.Direct3D.Pool.Managed, Optional ByVal Filter As Filter = Microsoft.DirectX.Direct3D.Filter.Linear)
+        FilePathCopy = FilePath
+        SizeCopy = Size
+        MipLevelsCopy = MipLevels
+        FilterCopy = Filter
+        DESC.Usage = Usage
+        DESC.Format = Format
+        DESC.Pool = Pool
+    End Sub
+    ''' <summary>
+    ''' As above, with TransparentColor as the colour key and every level of mipmaps.
+    ''' </summary>
+    Public Sub New(ByVal FilePath As String, ByVal Size As Integer, ByVal TransparentColor As Color, ByVal Usage As Usage, ByVal Pool As Pool, ByVal Format As Format, ByVal Filter As Filter)
+        Me.New(FilePath, Size, 0, Usage, Format, Pool, Filter)
+        TransparentColorCopy = TransparentColor.ToArgb
+    End Sub
+    ''' <summary>
+    ''' An empty cube texture of Size pixels a face, made on the core's device at once; its faces
+    ''' are filled with SetSurface.
+    ''' </summary>
+    Public Sub New(ByVal Format As Format, ByVal Size As Integer, ByVal Usage As Usage, ByVal Pool As Pool)
+        Me.New(Nothing, Size, 1, Usage, Format, Pool, Microsoft.DirectX.Direct3D.Filter.None)
+        Texture1 = New Microsoft.DirectX.Direct3D.CubeTexture(StrongInternals.CoreReference.Direct3DDevice, Size, 1, Usage, Format, Pool)
+        DESC = Texture1.GetLevelDescription(0)
+        Created1 = True
+    End Sub
+
     Public Shared Function FromFile(ByVal FilePath As String) As CubeTexture
         Dim RTexture As New CubeTexture(FilePath)
         RTexture.Create()
@@ -323,6 +355,12 @@ Partial Public Class CubeTexture
         GC.SuppressFinalize(Me)
     End Sub
 
+    ''' <summary>Frees the resource once.</summary>
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        If Not disposedValue AndAlso disposing Then Free()
+        disposedValue = True
+    End Sub
+
     Private Property IResource_Enabled() As Boolean Implements IResource.Enabled
         Get
 
@@ -334,7 +372,7 @@ Partial Public Class CubeTexture
 
     Public Event Loading As IResource.LoadingEventHandler Implements IResource.Loading
 
-    Public Property Name() As String
+    Public Property Name() As String Implements ITextureResource.Name
         Get
             Return Me.name1
         End Get

@@ -17,6 +17,17 @@ Partial Friend Class DeviceType
     Private VertexProcessingCapabilities0 As VertexProcessingCapabilities
     Friend SelectedDisplay0 As DisplayFormat
     Friend SelectedVertexProcessingType0 As VertexProcessing
+    ''' <summary>
+    ''' The vertex processing the device is created with.
+    ''' </summary>
+    Friend Property SelectedVertexProcessingType() As VertexProcessing
+        Get
+            Return SelectedVertexProcessingType0
+        End Get
+        Set(ByVal value As VertexProcessing)
+            SelectedVertexProcessingType0 = value
+        End Set
+    End Property
     Friend MiscellaneousCapabilities1 As MiscellaneousCapabilities
     Friend TextureCapabilities1 As GeneralTextureCapabilities
     Friend PrimitiveCapabilities1 As PrimitiveCapabilities
@@ -24,6 +35,49 @@ Partial Friend Class DeviceType
     ''' The pixel and vertex shader objects are created fresh on each call. The other capability
     ''' members are written one field at a time into whatever they already hold.
     ''' </summary>
+    ''' <summary>
+    ''' What one device category of adapter Adapter supports: its capabilities, and for every display
+    ''' format of the adapter's modes (the desktop's first) the sizes and rates of those modes, the
+    ''' back buffer formats the device takes on it and the depth formats that fit, only those with
+    ''' a stencil when CreateStencill. Selections are left to DriverCollection.
+    ''' </summary>
+    Friend Sub New(ByVal Adapter As Integer, ByVal Category As DeviceCategory, ByVal CreateStencill As Boolean)
+        Type2 = Category
+        If Category = DeviceCategory.Hardware Then Type1 = Direct3D.DeviceType.Hardware Else Type1 = Direct3D.DeviceType.Reference
+        FillCapabilities(Manager.GetDeviceCaps(Adapter, Type1))
+        Dim depths() As DepthFormat
+        If CreateStencill Then
+            depths = New DepthFormat() {DepthFormat.D24S8, DepthFormat.D24X4S4, DepthFormat.D15S1}
+        Else
+            depths = New DepthFormat() {DepthFormat.D24X8, DepthFormat.D16, DepthFormat.D32, DepthFormat.D24S8}
+        End If
+        SupportedDisplayFormat = New List(Of DisplayFormat)
+        Dim desktop As Format = Manager.Adapters(Adapter).CurrentDisplayMode.Format
+        SupportedDisplayFormat.Add(New DisplayFormat(desktop))
+        For Each mode As DisplayMode In Manager.Adapters(Adapter).SupportedDisplayModes
+            Dim found As DisplayFormat = Nothing
+            For Each f As DisplayFormat In SupportedDisplayFormat
+                If f.Format = mode.Format Then found = f
+            Next
+            If found Is Nothing Then
+                found = New DisplayFormat(mode.Format)
+                SupportedDisplayFormat.Add(found)
+            End If
+            found.Width.Add(mode.Width)
+            found.Height.Add(mode.Height)
+            found.RefreshRate.Add(mode.RefreshRate)
+        Next
+        For Each f As DisplayFormat In SupportedDisplayFormat
+            For Each bb As Format In New Format() {f.Format, Format.A8R8G8B8, Format.X8R8G8B8, Format.R5G6B5}
+                If Not f.SupportedBackBuffFormats.Contains(bb) AndAlso Manager.CheckDeviceType(Adapter, Type1, f.Format, bb, True) Then f.SupportedBackBuffFormats.Add(bb)
+            Next
+            For Each d As DepthFormat In depths
+                If Manager.CheckDeviceFormat(Adapter, Type1, f.Format, Usage.DepthStencil, ResourceType.Surface, d) AndAlso _
+                   f.SupportedBackBuffFormats.Count > 0 AndAlso Manager.CheckDepthStencilMatch(Adapter, Type1, f.Format, f.SupportedBackBuffFormats(0), d) Then f.SupportedDepthFormats.Add(d)
+            Next
+        Next
+        SelectedDisplay0 = SupportedDisplayFormat(0)
+    End Sub
     Friend Sub FillCapabilities(ByVal Caps As Caps)
 
         PixelShaderCapabilities0 = New PixelShaderCapabilities

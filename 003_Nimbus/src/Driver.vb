@@ -28,7 +28,7 @@ Friend Class Driver
     ''' Linear search that skips empty slots. It returns Nothing when no filled slot has the
     ''' requested category.
     ''' </summary>
-    Default Public ReadOnly Property DeviceType(ByVal Type As DeviceCategory) As DeviceType
+    Default Public ReadOnly Property Item(ByVal Type As DeviceCategory) As DeviceType
         Get
             If DeviceTypeVar Is Nothing Then Return Nothing
             Dim i As Integer

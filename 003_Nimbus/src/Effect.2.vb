@@ -503,9 +503,6 @@ there:
         ' Microsoft.DirectX.Matrix overload passes its array straight through.
         FX.SetValue(Param, Matrix.CTypeArray(Parameter))
     End Sub
-    Public Sub SetEffectParameter(ByVal ParamName As String, ByVal Parameter() As Matrix)
-        FX.SetValue(Microsoft.DirectX.Direct3D.EffectHandle.FromString(ParamName), Matrix.CTypeArray(Parameter))
-    End Sub
     Public Sub SetParameterFromHandle(ByVal Param As Microsoft.DirectX.Direct3D.EffectHandle, ByVal Parameter As Integer)
         FX.SetValue(Param, Parameter)
     End Sub

@@ -206,7 +206,7 @@ Partial Public Class Effect
                                 If CurrentSetTargetCommand.RenderTarget IsNot Nothing Then
                                     ' Level 0 is the texture's top mip level, so rendering goes to
                                     ' the full-size surface.
-                                    StrongInternals.CoreReference.DeviceVar.SetRenderTarget(0, CurrentSetTargetCommand.RenderTarget.GetSurfaceLevel(0))
+                                    StrongInternals.CoreReference.DeviceVar.SetRenderTarget(0, CurrentSetTargetCommand.RenderTarget.GetSurfaceLavel(0))
                                 End If
                             End If
                         Else
@@ -217,7 +217,7 @@ Partial Public Class Effect
                                 End If
                             Else
                                 If CurrentSetTargetCommand.RenderTarget IsNot Nothing Then
-                                    StrongInternals.CoreReference.DeviceVar.SetRenderTarget(CurrentSetTargetCommand.TargetIndex, CurrentSetTargetCommand.RenderTarget.GetSurfaceLevel(0))
+                                    StrongInternals.CoreReference.DeviceVar.SetRenderTarget(CurrentSetTargetCommand.TargetIndex, CurrentSetTargetCommand.RenderTarget.GetSurfaceLavel(0))
                                 End If
                             End If
                         End If
@@ -235,7 +235,7 @@ Partial Public Class Effect
                         Else
                             If CurrentSetTargetCommand.RenderTarget IsNot Nothing Then
                                 replacesDepth = True
-                                StrongInternals.CoreReference.DeviceVar.DepthStencilSurface = CurrentSetTargetCommand.RenderTarget.GetSurfaceLevel(0)
+                                StrongInternals.CoreReference.DeviceVar.DepthStencilSurface = CurrentSetTargetCommand.RenderTarget.GetSurfaceLavel(0)
                             Else
                                 replacesDepth = False
                             End If

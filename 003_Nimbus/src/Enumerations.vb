@@ -104,4 +104,148 @@ Public Enum GradientDirection
     Up_Bottom = 2
     Bottom_Up = 3
 End Enum
+''' <summary>
+''' What Effect.BeginPass returns: Rendered when the caller draws the pass, Skiped when the pass
+''' script already drew the buffer and only EndPass is left.
+''' </summary>
+Public Enum EffectPassResult
+    Skiped = -2
+    Rendered = -1
+End Enum
+
+''' <summary>
+''' The stage a geometry reports through its Loading event while it is being created.
+''' </summary>
+Public Enum LoadingEventArgs
+    Creating = 0
+    CreatingBoundingSphere = 1
+    CreatingBoundingBox = 2
+End Enum
+
+''' <summary>
+''' How an effect parameter's matrix is sent: as it is, inverted, transposed, or both.
+''' </summary>
+Public Enum MatrixMethods
+    None = 0
+    Invert = 1
+    Transpose = 2
+    InvertTranspose = 3
+End Enum
+
+Public Enum MeshType
+    Mesh = 0
+    PatchMesh = 1
+    ProgressiveMesh = 2
+End Enum
+
+''' <summary>
+''' When a UIRender paints: on every invalidation, in a real-time loop, or only when its owner
+''' paints it.
+''' </summary>
+Public Enum PaintMode
+    OnWMPaint = 0
+    RealTime_30_FPS = 1
+    RealTime_60_FPS = 2
+    Selective = 3
+    NimbusPaintMode = 4
+End Enum
+
+''' <summary>
+''' The scene object an effect parameter is bound to by its semantic.
+''' </summary>
+Public Enum ParameterObjectType
+    None = 0
+    Camera = 1
+    DLight = 2
+    PLight = 3
+    SLight = 4
+    Material = 5
+    Ambient = 6
+End Enum
+
+''' <summary>
+''' The group of a semantic, as NimbusEffectSemantics.ValidateSemantic returns it.
+''' </summary>
+Public Enum ParameterSemanticType
+    None = 0
+    Transformation = 1
+    Time = 2
+    Texture = 3
+    [Object] = 4
+    [Global] = 5
+    Include = 6
+End Enum
+
+Public Enum ProceduralTextureSize
+    Size256x256 = 256
+End Enum
+
+Public Enum RestrictRotation
+    None = 0
+End Enum
+
+''' <summary>
+''' The fill and shade modes Core.ShadingMode sets on the device.
+''' </summary>
+Public Enum ShadingMode
+    [Default] = 0
+    FlatPoint = 1
+    FlatSolid = 2
+    FlatWireFrame = 3
+    SmoothPoint = 4
+    SmoothWireFrame = 5
+End Enum
+
+Public Enum TerrainType
+    HeightMap = 0
+End Enum
+
+''' <summary>
+''' The kind of texture a TextureHandle stands for. Noresource is the value of a handle that was
+''' never given a texture; Texture, VolumeTexture and TextureCube are the modeler's names.
+''' </summary>
+Public Enum TextureType
+    Noresource = 0
+    Texture2D = 1
+    Texture3D = 2
+    CubeTexture = 3
+    Disposed = 4
+    NotATexture = 5
+    Texture = Texture2D
+    VolumeTexture = Texture3D
+    TextureCube = CubeTexture
+End Enum
+
+''' <summary>
+''' The generators of TextureGenerator.GenerateTexture and GenerateVolume.
+''' </summary>
+Public Enum TextureGeneratorAttributes
+    SolidColor = 0
+    Spot = 1
+    Noise = 2
+    Turbulence = 3
+    TilableNoise = 4
+    TilableTurbulence = 5
+End Enum
+
+''' <summary>
+''' Where Material.SetTransparencySource takes the alpha from. UseAmbientColor and
+''' UseDiffuseMapAlpha are the modeler's names for Material and Texture.
+''' </summary>
+Public Enum TransparencySource
+    Material = 0
+    Texture = 1
+    Vertices = 2
+    UseAmbientColor = Material
+    UseDiffuseMapAlpha = Texture
+End Enum
+
+''' <summary>
+''' The texture coordinates a Wrap render state wraps (D3DWRAPCOORD values).
+''' </summary>
+<Flags()> _
+Public Enum WrapCoordinates
+    Disabled = 0
+    U = 1
+End Enum
 #End Region

@@ -6,6 +6,10 @@ Partial Public Structure Quaternion
 #Region "FPL"
     Private Quat As Microsoft.DirectX.Quaternion
 
+    Public Sub New(ByVal X As Single, ByVal Y As Single, ByVal Z As Single, ByVal W As Single)
+        Quat = New Microsoft.DirectX.Quaternion(X, Y, Z, W)
+    End Sub
+
 #Region "Properties"
     ''' <summary>
     ''' The three angle setters call each other's getters, so changing the formula in one getter

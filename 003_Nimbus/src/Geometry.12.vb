@@ -182,7 +182,7 @@ Partial Public Class Geometry
         UpdateRenderingMesh()
     End Sub
 
-    Public Sub Update()
+    Public Sub Update() Implements IWorldObject.Update
         Dim tempmat, tempmat2 As Matrix
         ' Translating by -centre, rotating and translating back rotates the mesh about its
         ' bounding-sphere centre rather than the origin.

@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports Microsoft.DirectX
 Imports WindowsMediaLib
 Partial Public Class Geometry
-    Inherits IWorldObject
+    Implements IWorldObject
 #Region "Variables"
 
 #End Region

@@ -12,7 +12,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
 #End Region
 
 #Region "MeshGen Functions"
-    Public Overloads Sub Create(ByVal Vertex1 As Vector3, ByVal Vertex2 As Vector3, ByVal Vertex3 As Vector3, ByVal Color As Color)
+    Public Sub Create(ByVal Vertex1 As Vector3, ByVal Vertex2 As Vector3, ByVal Vertex3 As Vector3, ByVal Color As Color)
         Dim TriVertices(2) As CustomVertex.PositionNormalTextured
         With TriVertices(0)
             .Position = Vertex1
@@ -109,7 +109,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
             ' make ambient color slightly lighter
             .AmbientColor = System.Drawing.Color.FromArgb(R, G, B)
         End With
-        Mat1(0).Material = ChildMaterial
+        Mat1(0).BaseMaterial = ChildMaterial
         ' Alpha blending is switched off only for a fully opaque diffuse colour. Otherwise the
         ' existing render state of the material is left as it was.
         If ChildMaterial.DiffuseColor.A = 255 Then
@@ -184,7 +184,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
         UpdateRenderingMesh()
         Created1 = True
     End Sub
-    Public Overloads Sub Create(ByVal Torus As Torus)
+    Public Sub Create(ByVal Torus As Torus)
         If Not objMesh Is Nothing Then
             If Not objMesh.Disposed Then
                 objMesh.Dispose()
@@ -225,7 +225,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
             ' make ambient color slightly lighter
             .AmbientColor = System.Drawing.Color.FromArgb(R, G, B)
         End With
-        Mat1(0).Material = ChildMaterial
+        Mat1(0).BaseMaterial = ChildMaterial
         If ChildMaterial.DiffuseColor.A = 255 Then
             Mat1(0).RenderState1.AlphaBlendEnable = False
         End If
@@ -304,7 +304,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
         UpdateRenderingMesh()
         Created1 = True
     End Sub
-    Public Overloads Sub Create(ByVal Sphere As Sphere)
+    Public Sub Create(ByVal Sphere As Sphere)
 
         If Not objMesh Is Nothing Then
             If Not objMesh.Disposed Then
@@ -435,7 +435,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
             ' make ambient color slightly lighter
             .AmbientColor = System.Drawing.Color.FromArgb(R, G, B)
         End With
-        Mat1(0).Material = ChildMaterial
+        Mat1(0).BaseMaterial = ChildMaterial
         If ChildMaterial.DiffuseColor.A = 255 Then
             Mat1(0).RenderState1.AlphaBlendEnable = False
         End If

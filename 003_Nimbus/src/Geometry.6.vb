@@ -88,7 +88,7 @@ Partial Public Class Geometry
 
 
 #Region "CalculateTransformation : computes a transformation matrix for the geometry"
-    Public Sub CalculateTransformation()
+    Public Sub CalculateTransformation() Implements IWorldObject.CalculateTransformation
         'This routine performs a transform in Local Space
         Dim locmatrix, rotmatrix As Microsoft.DirectX.Matrix
         ' Steps apply left to right: move the sphere center to the origin, rotate by xyzRot (yaw

@@ -76,7 +76,7 @@ Partial Public Class Geometry
             ' ReDim then drops that duplicate. Example: A,B,C,D minus 1 becomes A,C,D,D, then
             ' A,C,D.
             For i = MaterialID To Me.NumberOfMaterials - 2
-                Me.Materials(i) = Me.Materials(i + 1)
+                Me.Mat1(i) = Me.Mat1(i + 1)
             Next i
 
             Dim Mats() As Material = Me.GetMaterials
@@ -98,7 +98,7 @@ Partial Public Class Geometry
             End If
 
             For k = 0 To Me.NumberOfMaterials - 2
-                Me.Materials(k) = Me.Materials(k + 1)
+                Me.Mat1(k) = Me.Mat1(k + 1)
             Next k
 
             Dim Mats() As Material = Me.GetMaterials

@@ -589,7 +589,7 @@ Partial Public Class Geometry : Implements IWorldObject
     ''' <summary>
     ''' Finalize and discards any Disposable component that the geometry has been holding with an shared or detached reference.
     ''' </summary>
-    Public Sub Free()
+    Public Sub Free() Implements IResource.Free
         ' No need to Check if we have a valid device, Because ATI linux Driver Crashes Here
         If objMesh Is Nothing = False Then
             If objMesh.Disposed = False Then
@@ -679,7 +679,7 @@ Partial Public Class Geometry : Implements IWorldObject
     End Sub
     ''' <param name="Vertices">Copies the Vertices of the Geometry as an Array
     ''' of F</param>
-    Public Sub GetVertices(ByRef Vertices() As FVFPositionNormalTextured)
+    Public Overloads Sub GetVertices(ByRef Vertices() As FVFPositionNormalTextured)
         ' Only Float3 Position and Normal with usage index 0 and Float2 TextureCoordinate with
         ' usage index 0 are read, in declaration order. Other elements are not skipped in
         ' place, only as trailing bytes. Elements that are read must therefore come before any

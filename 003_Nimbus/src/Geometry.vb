@@ -5,7 +5,7 @@ Imports System.Drawing
 Imports System.Threading
 
 Partial Public Class Geometry
-    Implements IWorldObject
+    Implements IWorldObject, IGeometry
 
     Private Created1 As Boolean
     Private Visible1 As Boolean
@@ -61,7 +61,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Outer Width")> _
-    Public Property Width() As Decimal Implements IWorldObject.Width
+    Public Property Width() As Decimal
         Get
             Dim Length As Decimal
 
@@ -95,7 +95,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Outer Height")> _
-    Public Property Height() As Decimal Implements IWorldObject.Height
+    Public Property Height() As Decimal
         Get
             Dim Length As Decimal
 
@@ -126,7 +126,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Outer Depth")> _
-    Public Property Depth() As Decimal Implements IWorldObject.Depth
+    Public Property Depth() As Decimal
         Get
             Dim Length As Decimal
 
@@ -170,7 +170,7 @@ Partial Public Class Geometry
 
 
     <Browsable(False)> _
-    ReadOnly Property Disposed() As Boolean
+    ReadOnly Property Disposed() As Boolean Implements IResource.Disposed
         Get
             Return disposedvalue
         End Get
@@ -218,7 +218,7 @@ Partial Public Class Geometry
 
 
     <Browsable(False)> _
-    ReadOnly Property Transformed() As Boolean
+    ReadOnly Property Transformed() As Boolean Implements IWorldObject.Transformed
         Get
             ' Every position, rotation, outer rotation, scale and size setter raises this flag.
             ' Assigning World directly does not.
@@ -300,7 +300,7 @@ Partial Public Class Geometry
     End Property
 
     <Browsable(False)> _
-    Public Property Position() As Vector3
+    Public Property Position() As Vector3 Implements IWorldObject.Position
         Get
             Return xyzloc
         End Get
@@ -380,7 +380,7 @@ Partial Public Class Geometry
     End Property
 
 
-    Property SX() As Single
+    Property SX() As Single Implements IWorldObject.SX
         Get
             Return xyzScale1.X
         End Get
@@ -392,7 +392,7 @@ Partial Public Class Geometry
         End Set
     End Property
 
-    Property SY() As Single
+    Property SY() As Single Implements IWorldObject.SY
         Get
             Return xyzScale1.Y
         End Get
@@ -407,7 +407,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Scale Z")> _
-    Public Property SZ() As Single
+    Public Property SZ() As Single Implements IWorldObject.SZ
         Get
             Return xyzScale1.Z
         End Get
@@ -422,7 +422,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Outer Rotation X")> _
-    Public Property ORX() As Single
+    Public Property ORX() As Single Implements IWorldObject.ORX
         Get
             Return outerrot.X
         End Get
@@ -434,7 +434,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Outer Rotation Y")> _
-    Public Property ORY() As Single
+    Public Property ORY() As Single Implements IWorldObject.ORY
         Get
             Return outerrot.Y
         End Get
@@ -446,7 +446,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Outer Rotation Z")> _
-    Public Property ORZ() As Single
+    Public Property ORZ() As Single Implements IWorldObject.ORZ
         Get
             Return outerrot.Z
         End Get
@@ -457,7 +457,7 @@ Partial Public Class Geometry
     End Property
 
     <Browsable(False)> _
-    Public Property OuterRotation() As Vector3
+    Public Property OuterRotation() As Vector3 Implements IWorldObject.OuterRotation
         Get
             Return outerrot
         End Get
@@ -481,7 +481,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Position X")> _
-    Public Property X() As Single
+    Public Property X() As Single Implements IWorldObject.X
         Get
             Return xyzloc.X
         End Get
@@ -495,7 +495,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Position Y")> _
-    Public Property Y() As Single
+    Public Property Y() As Single Implements IWorldObject.Y
         Get
             Return xyzloc.Y
         End Get
@@ -509,7 +509,7 @@ Partial Public Class Geometry
 
     <Category("Transformation")> _
     <DisplayName("Position Z")> _
-    Public Property Z() As Single
+    Public Property Z() As Single Implements IWorldObject.Z
         Get
             Return xyzloc.Z
         End Get
@@ -636,7 +636,7 @@ Partial Public Class Geometry
     End Property
 
     <Category("Behavior")> _
-    Public Property Enabled() As Boolean
+    Public Property Enabled() As Boolean Implements IResource.Enabled
         Get
             Return Visible1
         End Get
@@ -736,7 +736,7 @@ Partial Public Class Geometry
         End Get
     End Property
 
-    Public Overloads Sub Create(ByVal Polygon As Polygon)
+    Public Sub Create(ByVal Polygon As Polygon)
 
         'if a reference exists, dispose it
         If objMesh Is Nothing = False Then
@@ -923,7 +923,7 @@ Partial Public Class Geometry
         Created1 = True
 
     End Sub
-    Public Overloads Sub Create(ByVal Text As TextMesh)
+    Public Sub Create(ByVal Text As TextMesh)
 
 
         ' The empty-text check runs before the current mesh is disposed, so a rejected call leaves

@@ -31,6 +31,12 @@ Public Class GeometryContainerLayer
     Friend Frames() As AnimationFrameLayer
     Friend Enabled1 As Boolean = True
     Friend Blend As Direct3D.VertexBlend = Direct3D.VertexBlend.Disable
+    ''' <summary>
+    ''' Blend values compared with Blend. Alpha256 is Direct3D's 256, the zero-weights blend.
+    ''' </summary>
+    Public Enum GeometryBlendModes
+        Alpha256 = 256
+    End Enum
     Friend AnimFrameName As String = ""
     Friend AnimFrameLink As AnimationFrameLayer
     Dim NextCont As Direct3D.MeshContainer

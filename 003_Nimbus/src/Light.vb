@@ -188,7 +188,7 @@ Public Class Light
         Set(ByVal Value As LightType)
             Me.Type = Value
             ' If attenuationValue of point light is zero, change it to one so it is visible.
-            If Me.LightType = Nimbus.LightType.Point AndAlso Me.Attenuation0var = 0.0F AndAlso Me.Attenuation1var = 0.0F AndAlso Me.Attenuation2var = 0.0F Then
+            If Me.LightType = Direct3D.LightType.Point AndAlso Me.Attenuation0var = 0.0F AndAlso Me.Attenuation1var = 0.0F AndAlso Me.Attenuation2var = 0.0F Then
                 Me.Attenuation1var = 1.0!
             End If
             ' Update pushes the change to the core only when this light is registered, meaning
@@ -581,7 +581,7 @@ Public Class Light
         NormalLight.Ambient = Type.Ambient
         ' Directional lights get no attenuation or range copied, and those members keep their
         ' Direct3D.Light values.
-        If Type.LightType <> Nimbus.LightType.Directional Then
+        If Type.LightType <> Direct3D.LightType.Directional Then
             NormalLight.Attenuation0 = Type.Attenuation0var
             NormalLight.Attenuation1 = Type.Attenuation1var
             NormalLight.Attenuation2 = Type.Attenuation2var
@@ -686,7 +686,7 @@ Public Class Light
     Public Sub DrawLightRepresentation(Optional ByVal Lighted As Boolean = True)
         If Created1 Then
 
-            If Me.Type = Nimbus.LightType.Point Then
+            If Me.Type = Direct3D.LightType.Point Then
                 Dim material = New Microsoft.DirectX.Direct3D.Material()
                 ' The diffuse color is black and the color is carried by the emissive term, so the
                 ' marker shows a flat light color whatever the scene lighting is. An unlit marker
@@ -704,7 +704,7 @@ Public Class Light
                 CoreReference.Direct3DDevice.SetTransform(Microsoft.DirectX.Direct3D.TransformType.World, matWorld)
                 ' A mesh built by Mesh.Sphere or Mesh.Cylinder has a single subset, numbered 0.
                 Me.sphereMesh.DrawSubset(0)
-            ElseIf Me.Type = Nimbus.LightType.Spot Then
+            ElseIf Me.Type = Direct3D.LightType.Spot Then
                 Dim material = New Microsoft.DirectX.Direct3D.Material()
                 material.Diffuse = Color.Black
                 If (Lighted) Then

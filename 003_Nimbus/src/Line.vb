@@ -16,7 +16,7 @@ Partial Public Class Line
     ''' removed and the new one added. From 2 to 4, the even vertex goes from base.X+1 to base.X+2
     ''' and the odd one from base.X-1 to base.X-2.
     ''' </summary>
-    Public Property Width() As Single Implements IWorldObject.Width
+    Public Property Width() As Single
         Get
             Return W
         End Get
@@ -48,6 +48,13 @@ Partial Public Class Line
     End Sub
     Public Sub Create() Implements IResource.Create
         Created1 = True
+    End Sub
+    ''' <summary>
+    ''' Undoes Create: the line is no longer drawn and its vertices are dropped.
+    ''' </summary>
+    Public Sub Free() Implements IResource.Free
+        Created1 = False
+        Points = Nothing
     End Sub
     ''' <summary>
     ''' Rebuilds Points with NumberOfVertices entries, only after Create. NumberOfVertices must be
@@ -117,7 +124,7 @@ Partial Public Class Line
     ''' move back, scale, translate by Position, then apply OuterRotation. Rotation therefore turns
     ''' the shape about its own centre, while OuterRotation turns it about the world origin.
     ''' </summary>
-    Public Sub CalculateTransformation()
+    Public Sub CalculateTransformation() Implements IWorldObject.CalculateTransformation
 
         Dim inner As DirectX.Matrix = DirectX.Matrix.Multiply(DirectX.Matrix.Translation(-BBSPHERE.centerback), DirectX.Matrix.RotationYawPitchRoll(rot.Y, rot.X, rot.Z))
         Dim outer As DirectX.Matrix = DirectX.Matrix.RotationYawPitchRoll(outterRot.Y, outterRot.X, outterRot.Z)
@@ -137,7 +144,7 @@ Partial Public Class Line
     ''' <summary>
     ''' Repeats CalculateTransformation step for step; keep the two in sync.
     ''' </summary>
-    Public Sub Update()
+    Public Sub Update() Implements IWorldObject.Update
         Dim inner As DirectX.Matrix = DirectX.Matrix.Multiply(DirectX.Matrix.Translation(-BBSPHERE.centerback), DirectX.Matrix.RotationYawPitchRoll(rot.Y, rot.X, rot.Z))
         Dim outer As DirectX.Matrix = DirectX.Matrix.RotationYawPitchRoll(outterRot.Y, outterRot.X, outterRot.Z)
         Mat = DirectX.Matrix.Multiply(inner, DirectX.Matrix.Translation(Me.BoundingSphere.centerback))
@@ -269,7 +276,7 @@ Partial Public Class Line
     End Property
     Public Event Loading As IResource.LoadingEventHandler Implements IResource.Loading
     Private Lname As String
-    Public Property Name() As String Implements IResource.Name
+    Public Property Name() As String Implements IWorldObject.Name
         Get
             Return Lname
         End Get
@@ -337,7 +344,7 @@ Partial Public Class Line
             trans = True
         End Set
     End Property
-    Public Property RX() As Single Implements IWorldObject.RX
+    Public Property RX() As Single
         Get
             Return rot.X
         End Get
@@ -346,7 +353,7 @@ Partial Public Class Line
             trans = True
         End Set
     End Property
-    Public Property RY() As Single Implements IWorldObject.RY
+    Public Property RY() As Single
         Get
             Return rot.Y
         End Get
@@ -355,7 +362,7 @@ Partial Public Class Line
             trans = True
         End Set
     End Property
-    Public Property RZ() As Single Implements IWorldObject.RZ
+    Public Property RZ() As Single
         Get
             Return rot.Z
         End Get

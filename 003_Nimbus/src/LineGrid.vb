@@ -90,6 +90,75 @@ Partial Public Class LineGrid
     End Property
 #End Region
 
+#Region "Create and Render"
+    Private Quad() As Direct3D.CustomVertex.PositionTextured
+
+    ''' <summary>
+    ''' A grid of NumberOfCells by NumberOfCells cells of CellSize on the X-Z plane, centred on the
+    ''' origin, grey and visible. Create builds it.
+    ''' </summary>
+    Public Sub New(ByVal NumberOfCells As Integer, ByVal CellSize As Single)
+        NumberOfCells1 = NumberOfCells
+        CellSize1 = CellSize
+        Size1 = CellSize / 0.025F
+        CELLSIZE2 = Size1 * 0.1F
+        WorldMatrix1 = DirectX.Matrix.Identity
+        VISIBLE1 = True
+        GridColor = Color.Gray
+    End Sub
+
+    ''' <summary>
+    ''' Builds a line along each cell edge in GridColor into GridVB and, for a textured grid, a
+    ''' plane under the lines with the Grid image tiled once a cell. Needs the core device.
+    ''' </summary>
+    Public Sub Create()
+        If GridVB IsNot Nothing AndAlso Not GridVB.Disposed Then GridVB.Dispose()
+        If GridTexture IsNot Nothing AndAlso Not GridTexture.Disposed Then GridTexture.Dispose()
+        Dim half As Single = NumberOfCells1 * CellSize1 / 2
+        ReDim Vertices1((NumberOfCells1 + 1) * 4 - 1)
+        For i As Integer = 0 To NumberOfCells1
+            Dim p As Single = -half + i * CellSize1
+            Vertices1(i * 4) = New Direct3D.CustomVertex.PositionColored(p, 0, -half, GridColor1)
+            Vertices1(i * 4 + 1) = New Direct3D.CustomVertex.PositionColored(p, 0, half, GridColor1)
+            Vertices1(i * 4 + 2) = New Direct3D.CustomVertex.PositionColored(-half, 0, p, GridColor1)
+            Vertices1(i * 4 + 3) = New Direct3D.CustomVertex.PositionColored(half, 0, p, GridColor1)
+        Next
+        GridVB = New Direct3D.VertexBuffer(GetType(Direct3D.CustomVertex.PositionColored), Vertices1.Length, StrongInternals.CoreReference.Direct3DDevice, Direct3D.Usage.WriteOnly, Direct3D.CustomVertex.PositionColored.Format, Direct3D.Pool.Managed)
+        GridVB.SetData(Vertices1, 0, Direct3D.LockFlags.None)
+        Quad = New Direct3D.CustomVertex.PositionTextured() { _
+            New Direct3D.CustomVertex.PositionTextured(-half, 0, -half, 0, NumberOfCells1), _
+            New Direct3D.CustomVertex.PositionTextured(-half, 0, half, 0, 0), _
+            New Direct3D.CustomVertex.PositionTextured(half, 0, -half, NumberOfCells1, NumberOfCells1), _
+            New Direct3D.CustomVertex.PositionTextured(half, 0, half, NumberOfCells1, 0)}
+        GridTexture = Texture.FromBitmapEx(My.Resources.Grid)
+        ColorChanged = False
+    End Sub
+
+    ''' <summary>
+    ''' Draws the grid unlit at its world matrix; a colour change since Create rebuilds it first.
+    ''' </summary>
+    Public Sub Render()
+        If Not VISIBLE1 OrElse GridVB Is Nothing Then Exit Sub
+        If ColorChanged Then Create()
+        With StrongInternals.CoreReference
+            Dim Lighting As Boolean = .RenderManager.Lighting
+            .RenderManager.Lighting = False
+            .World = WorldMatrix1
+            .DeviceVar.Material = mat
+            If HighDepth AndAlso GridTexture IsNot Nothing Then
+                .DeviceVar.SetTexture(0, GridTexture)
+                .DeviceVar.VertexFormat = Direct3D.CustomVertex.PositionTextured.Format
+                .DeviceVar.DrawUserPrimitives(Direct3D.PrimitiveType.TriangleStrip, 2, Quad)
+            End If
+            .DeviceVar.SetTexture(0, Nothing)
+            .DeviceVar.VertexFormat = Direct3D.CustomVertex.PositionColored.Format
+            .DeviceVar.SetStreamSource(0, GridVB, 0)
+            .DeviceVar.DrawPrimitives(Direct3D.PrimitiveType.LineList, 0, Vertices1.Length \ 2)
+            .RenderManager.Lighting = Lighting
+        End With
+    End Sub
+#End Region
+
 #Region "IDisposable Support"
     Private disposedValue As Boolean
     ''' <summary>

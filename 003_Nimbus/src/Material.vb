@@ -63,6 +63,13 @@ Public Class Material
         MaterialEffect = New Nimbus.Effect
     End Sub
     ''' <summary>
+    ''' As New(), named Name.
+    ''' </summary>
+    Public Sub New(ByVal Name As String)
+        Me.New()
+        MaterialNameVar = Name
+    End Sub
+    ''' <summary>
     ''' A texture is made only for a non-empty filename. A TextureException from Create is
     ''' swallowed, leaving an uncreated texture that ContainsTransparency ignores. This constructor
     ''' sets no effect.

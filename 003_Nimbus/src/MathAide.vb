@@ -91,10 +91,10 @@ Public Class MathAide
     Public Shared Function DegreeToRadian(ByVal Angle As Single) As Single
         ' An infinite angle is treated as 0. NaN passes through.
         If Single.IsInfinity(Angle) Then Angle = 0.0F
-        Return Geometry.DegreeToRadian(Angle)
+        Return Direct3D.Geometry.DegreeToRadian(Angle)
     End Function
     Public Shared Function RadianToDegree(ByVal Angle As Single) As Single
-        Return Geometry.RadianToDegree(Angle)
+        Return Direct3D.Geometry.RadianToDegree(Angle)
     End Function
     Public Shared Function Distance(ByVal Point1 As Vector3, ByVal Point2 As Vector3) As Single
         Dim delta As Vector3

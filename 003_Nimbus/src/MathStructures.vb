@@ -427,7 +427,7 @@ Public Structure Vector2
     ''' <param name="Source"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Narrowing Operator CType(ByVal Source As Vector2) As Microsoft.DirectX.Vector2
+    Public Shared Widening Operator CType(ByVal Source As Vector2) As Microsoft.DirectX.Vector2
 
         ' Declared Narrowing although no precision is lost, so code under Option Strict needs an
         ' explicit CType in both directions.
@@ -441,7 +441,7 @@ Public Structure Vector2
     ''' <param name="Source"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Narrowing Operator CType(ByVal Source As Microsoft.DirectX.Vector2) As Vector2
+    Public Shared Widening Operator CType(ByVal Source As Microsoft.DirectX.Vector2) As Vector2
         Return New Vector2(Source.X, Source.Y)
     End Operator
 

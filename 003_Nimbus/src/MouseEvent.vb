@@ -5,7 +5,7 @@ Option Explicit On
 ''' never reach another.
 ''' </summary>
 Public Structure MouseEvent
-    Friend Button1 As MouseButton
+    Friend Button1 As MouseButtons
     Friend Y1 As Integer
     Friend X1 As Integer
     Friend Delta1 As Integer
@@ -20,11 +20,11 @@ Public Structure MouseEvent
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property Button() As MouseButton
+    Public Property Button() As MouseButtons
         Get
             Return Button1
         End Get
-        Set(ByVal value As MouseButton)
+        Set(ByVal value As MouseButtons)
             Button1 = value
         End Set
     End Property

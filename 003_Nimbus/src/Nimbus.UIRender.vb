@@ -11,7 +11,7 @@ Public Class UIRender
     Public Event OnScreenSelected(ByRef Screens As SupportedScreens, ByRef MultisampleInfo As MultiSampleInfo)
     Public Event OnCreate()
     Public Event CoreLost()
-    Public Event OnCoreInitializeDevice(ByRef Device As Device, ByRef DriverID As Integer, ByRef DevType As DeviceType, ByRef HNDL As Control, ByRef CreationFlags As CreateFlags, ByRef PresentParams As PresentParameters)
+    Public Event OnCoreInitializeDevice(ByRef Device As Device, ByRef DriverID As Integer, ByRef DevType As Microsoft.DirectX.Direct3D.DeviceType, ByRef HNDL As Control, ByRef CreationFlags As CreateFlags, ByRef PresentParams As PresentParameters)
 #End Region
 
 
@@ -120,7 +120,7 @@ Public Class UIRender
     ''' The arguments are ByRef, so subscribers can change device creation settings before the core
     ''' uses them.
     ''' </summary>
-    Public Sub InitializeDevice(ByRef Device As Device, ByRef DriverID As Integer, ByRef DevType As DeviceType, ByRef HNDL As Control, ByRef CreationFlags As CreateFlags, ByRef PresentParams As PresentParameters)
+    Public Sub InitializeDevice(ByRef Device As Device, ByRef DriverID As Integer, ByRef DevType As Microsoft.DirectX.Direct3D.DeviceType, ByRef HNDL As Control, ByRef CreationFlags As CreateFlags, ByRef PresentParams As PresentParameters)
         RaiseEvent OnCoreInitializeDevice(Device, DriverID, DevType, HNDL, CreationFlags, PresentParams)
     End Sub
     Private Sub OnCoreLost()

@@ -388,9 +388,9 @@ Partial Public Class NimbusScene
 
     End Sub
 
-    Public Sub AddExtraTextures(ByVal ExtraTexture As Objects.Texture.Texture)
+    Public Sub AddExtraTextures(ByVal ExtraTexture As Texture)
         If Me.ExtraTextures Is Nothing Then
-            Me.ExtraTextures = New List(Of Objects.Texture.Texture)
+            Me.ExtraTextures = New List(Of Texture)
 
         End If
 

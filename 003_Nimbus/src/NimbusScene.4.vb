@@ -410,7 +410,7 @@ Partial Public Class NimbusScene
             ' Only the None technique writes a tag 300 texture record and a texture stage. SkyBox
             ' writes a cube texture and an effect, DynamicSphericalClouds writes only an effect,
             ' and any other technique writes nothing more.
-            If SkyLists(LoopCount).Technique = SkyDome.SkyTechnique.None Then
+            If SkyLists(LoopCount).Technique = Nimbus.SkyDome.SkyTechnique.None Then
                 If Me.SkyLists(LoopCount).Texture IsNot Nothing Then
                     If SaveReferenceOnly1 = True Then
                         'Texture
@@ -639,7 +639,7 @@ Partial Public Class NimbusScene
 
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).xrot, Single)) 'Rotation X
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).yrot, Single)) 'Rotation Y
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).zloc, Single)) 'Rotation z
+            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).zrot, Single)) 'Rotation z
 
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Width1, Single)) 'Width
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Height1, Single)) 'Height

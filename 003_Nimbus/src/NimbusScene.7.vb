@@ -147,7 +147,7 @@ Partial Public Class NimbusScene
                 ' Each technique has its own trailing block. None has a texture,
                 ' DynamicSphericalClouds has an effect, and SkyBox has a cube texture and then an
                 ' effect. Any other value reads nothing more.
-                If Technique = SkyDome.SkyTechnique.None Then
+                If Technique = Nimbus.SkyDome.SkyTechnique.None Then
                     Dim TextureType As Int16 = StreamReader.ReadInt16
                     shBytesRead += 2
                     Dim bIsFile As Boolean = StreamReader.ReadBoolean
@@ -189,9 +189,9 @@ Partial Public Class NimbusScene
 
                     NewSky.TexturePath = Texture1.FilePath
                     NewSky.Texture = Texture1
-                ElseIf Technique = SkyDome.SkyTechnique.DynamicSphericalClouds Then
+                ElseIf Technique = Nimbus.SkyDome.SkyTechnique.DynamicSphericalClouds Then
                     shBytesRead += ReadEffect(NewSky.SkyEffectShader)
-                ElseIf Technique = SkyDome.SkyTechnique.SkyBox Then
+                ElseIf Technique = Nimbus.SkyDome.SkyTechnique.SkyBox Then
                     shBytesRead += ReadCubeTexture(NewSky.SkyBoxTexture)
                     shBytesRead += ReadEffect(NewSky.SkyEffectShader)
                 End If

@@ -275,6 +275,7 @@ Partial Public Class NimbusScene
                     Width += 1
                 End If
             Next
+            MyInfo.NumberOfTextures = Width.ToString
             Return MyInfo
         End Get
     End Property

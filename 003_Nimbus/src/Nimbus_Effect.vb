@@ -48,7 +48,7 @@ Public Class Technique
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Default Public Property Pass(ByVal Index As Integer) As Pass
+    Default Public Property Item(ByVal Index As Integer) As Pass
         Get
             Return Passesdesc(Index)
         End Get

@@ -69,7 +69,7 @@ Public Class ParticleSystem
             bb = Nothing
             Dim b As Microsoft.DirectX.Vector3
             Dim a As Microsoft.DirectX.Vector3
-            Geometry.ComputeBoundingBox(Vertex, CustomVertex.PositionColored.Format, b, a)
+            Direct3D.Geometry.ComputeBoundingBox(Vertex, CustomVertex.PositionColored.Format, b, a)
             bb._Min = b
             bb._Max = a
             bb._MaxBack = bb._Max
@@ -215,7 +215,7 @@ Public Class ParticleSystem
         End Set
     End Property
     <Category("Transformation"), DisplayName("Scale Z")> _
-    Public Property SZ() As Single
+    Public Property SZ() As Single Implements IWorldObject.SZ
         Get
             Return Scale1.Z1
         End Get
@@ -274,7 +274,7 @@ Public Class ParticleSystem
         End Set
     End Property
     <Browsable(False)> _
-     Public Property ParentMatrix() As Matrix Implements IWorldObject.ParentMatrix
+     Public Property ParentMatrix() As Matrix
         Get
             Return ParentMatrix1
         End Get
@@ -469,12 +469,34 @@ Public Class ParticleSystem
 #End Region
 
 #Region "Create"
+    ''' <summary>
+    ''' An empty particle system of the predefined effect EffectType, drawn with the texture that
+    ''' Create loads from TextureFile (none when "") with TransparentColor as its colour key.
+    ''' </summary>
+    Public Sub New(ByVal TextureFile As String, ByVal TransparentColor As Integer, ByVal EffectType As CustomParticleEffect.CustomParticleType)
+        Vertices = New List(Of Particle)
+        Scale1 = New Vector3(1, 1, 1)
+        LocalWorld = Matrix.Identity
+        ParentMatrix1 = Matrix.Identity
+        Visible1 = True
+        TextureFile1 = TextureFile
+        ColorTransparent = TransparentColor
+        PredefinedEffect = EffectType
+    End Sub
+    ''' <summary>
+    ''' As above, drawn with Texture.
+    ''' </summary>
+    Public Sub New(ByVal Texture As Texture, ByVal EffectType As CustomParticleEffect.CustomParticleType)
+        Me.New("", 0, EffectType)
+        Texture1 = Texture
+    End Sub
+
 
     ''' <summary>
     ''' Requires an initialised CoreReference. Without one it only logs a warning and returns,
     ''' so Created stays False.
     ''' </summary>
-    Public Sub Create()
+    Public Sub Create() Implements IResource.Create
         If CoreReference IsNot Nothing Then
             ' The frame handler is attached before the texture is built. This is why a failed
             ' texture creation below must detach it again.

@@ -87,7 +87,7 @@ Partial Public Class Effect
                                         End If
                                     Else
                                         If com.RenderTarget IsNot Nothing Then
-                                            StrongInternals.CoreReference.DeviceVar.SetRenderTarget(0, com.RenderTarget.GetSurfaceLevel(0))
+                                            StrongInternals.CoreReference.DeviceVar.SetRenderTarget(0, com.RenderTarget.GetSurfaceLavel(0))
                                         End If
                                     End If
                                 Else
@@ -100,7 +100,7 @@ Partial Public Class Effect
                                         End If
                                     Else
                                         If com.RenderTarget IsNot Nothing Then
-                                            StrongInternals.CoreReference.DeviceVar.SetRenderTarget(com.TargetIndex, com.RenderTarget.GetSurfaceLevel(0))
+                                            StrongInternals.CoreReference.DeviceVar.SetRenderTarget(com.TargetIndex, com.RenderTarget.GetSurfaceLavel(0))
                                         End If
                                     End If
                                 End If
@@ -119,7 +119,7 @@ Partial Public Class Effect
                                 Else
                                     If com.RenderTarget IsNot Nothing Then
                                         Me.replacesDepth = True
-                                        StrongInternals.CoreReference.DeviceVar.DepthStencilSurface = com.RenderTarget.GetSurfaceLevel(0)
+                                        StrongInternals.CoreReference.DeviceVar.DepthStencilSurface = com.RenderTarget.GetSurfaceLavel(0)
                                         Parameters1(com.TargetParameterIndex).blocked = True
                                     Else
                                         Me.replacesDepth = False

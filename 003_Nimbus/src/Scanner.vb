@@ -233,11 +233,11 @@ Public Class Scanner
         ' flag is set in LoadHeightMapfromImage, so the height map must be loaded before the mesh
         ' is created with matching index width.
         If flag = MeshFlags.Use32Bit Then
-            objMesh = New Mesh(_totalNumberOfTriangles, _totalNumberOfVertices, MeshFlags.Use32Bit Or MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Texture1, Direct3DDevice)
+            objMesh = New Mesh(_totalNumberOfTriangles, _totalNumberOfVertices, MeshFlags.Use32Bit Or MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Texture1, StrongInternals.CoreReference.Direct3DDevice)
             objMesh.SetVertexBufferData(_vertices, LockFlags.None)
             objMesh.SetIndexBufferData(_indices, LockFlags.None)
         Else
-            objMesh = New Mesh(_totalNumberOfTriangles, _totalNumberOfVertices, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Texture1, Direct3DDevice)
+            objMesh = New Mesh(_totalNumberOfTriangles, _totalNumberOfVertices, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Texture1, StrongInternals.CoreReference.Direct3DDevice)
             objMesh.SetVertexBufferData(_vertices, LockFlags.None)
             objMesh.SetIndexBufferData(_indices16, LockFlags.None)
         End If
@@ -641,7 +641,7 @@ Public Class Scanner
         Dim Geometry1 As New Geometry
         Dim OptionsToCreate As MeshFlags = MeshFlags.SystemMemory
         If objMesh.Options.Use32Bit Then OptionsToCreate = OptionsToCreate Or MeshFlags.Use32Bit
-        Geometry1.objMesh = objMesh.Clone(OptionsToCreate, objMesh.Declaration, DeviceVar)
+        Geometry1.objMesh = objMesh.Clone(OptionsToCreate, objMesh.Declaration, StrongInternals.CoreReference.DeviceVar)
         Geometry1.BoundingBox = BoundingBox
         Geometry1.BoundingSphere = BoundingSphere
         With Geometry1

@@ -525,7 +525,7 @@ Public Class SkyDome
             SkyShader("noiseScale").ParameterValue = Me.BlueSkyTechniqueParam.p_noiseScale
             SkyShader("timescale").ParameterValue = Me.BlueSkyTechniqueParam.p_timescale
             SkyShader.CommitChanges()
-            Me.TextureStage = New TextureStage
+            Me.TextureStage = New TextureStage(0)
             Created1 = True
         ElseIf RenderTechnique = SkyTechnique.SkyBox Then
             ' Load Shader
@@ -609,7 +609,7 @@ Public Class SkyDome
             End If
             ' Both colour and alpha come straight from the texture, with no lighting or vertex
             ' colour mixed in.
-            Me.TextureStage = New TextureStage
+            Me.TextureStage = New TextureStage(0)
             Me.TextureStage.AlphaArgument1 = Direct3D.TextureArgument.Texture
             Me.TextureStage.AlphaOperation = Direct3D.TextureOperation.SelectArgument1
             Me.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
@@ -639,7 +639,7 @@ Public Class SkyDome
             ' Fog is switched off for the sky; afterwards it is restored from
             ' StrongInternals.FogEnabled, not from the value it had on entry.
             CoreReference.RenderManager.FogEnabled = False
-            SkyShader.SetEffectParameter("time", tmacum)
+            SkyShader.SetEffectParameter("time", CSng(tmacum))
             ' World is reset so a transform left by the previous draw does not move the dome.
             CoreReference.World = Matrix.Identity
             SkyShader.Begin(Direct3D.FX.None)

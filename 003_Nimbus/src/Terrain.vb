@@ -155,7 +155,7 @@ Partial Public Class Terrain
     End Property
 
     <System.ComponentModel.Browsable(False)> _
-    Public Property Position() As Vector3
+    Public Property Position() As Vector3 Implements ITransformable.Position
         Get
             Return xyzloc
         End Get
@@ -167,7 +167,7 @@ Partial Public Class Terrain
         End Set
     End Property
 
-    Public Property Rotation() As Vector3
+    Public Property Rotation() As Vector3 Implements ITransformable.Rotation
         Get
             Return xyzrot
         End Get
@@ -213,7 +213,7 @@ Partial Public Class Terrain
         End Set
     End Property
 
-    Public Property Scale() As Vector3
+    Public Property Scale() As Vector3 Implements ITransformable.Scale
         Get
             Return scale1
         End Get
@@ -245,7 +245,7 @@ Partial Public Class Terrain
 
     <System.ComponentModel.Category("Transformation")> _
     <System.ComponentModel.DisplayName("Scale Z")> _
-    Public Property SZ() As Single
+    Public Property SZ() As Single Implements ITransformable.SZ
         Get
             Return scale1.Z
         End Get
@@ -1715,6 +1715,79 @@ Partial Public Class Terrain
 #Region "Terrain Clips and Sector Searching"
 
     ''' <summary>
+    ''' Splits the terrain's X-Z extent into PlainPartisionCount by PlainPartisionCount clips (8 by 8
+    ''' while it is not set). Each clip holds the mesh vertices over its rectangle and their
+    ''' bounding box, and knows the clips beside it. GetSurfaceHeight searches them.
+    ''' </summary>
+    Private Sub CreateClips()
+        Clips = New TerrainClip() {}
+        If objMesh Is Nothing OrElse objMesh.Disposed Then Exit Sub
+        Dim n As Integer = PlainPartisionCount
+        If n < 1 Then n = 8
+        Dim verts() As TerrainVertices = DirectCast(objMesh.LockVertexBuffer(GetType(TerrainVertices), LockFlags.ReadOnly, objMesh.NumberVertices), TerrainVertices())
+        objMesh.UnlockVertexBuffer()
+        If verts Is Nothing OrElse verts.Length = 0 Then Exit Sub
+        Dim minX As Single = Single.MaxValue, minZ As Single = Single.MaxValue
+        Dim maxX As Single = Single.MinValue, maxZ As Single = Single.MinValue
+        For Each v As TerrainVertices In verts
+            minX = Min(minX, v.Position.X) : maxX = Max(maxX, v.Position.X)
+            minZ = Min(minZ, v.Position.Z) : maxZ = Max(maxZ, v.Position.Z)
+        Next
+        Dim stepX As Single = (maxX - minX) / n
+        Dim stepZ As Single = (maxZ - minZ) / n
+        Dim lists(n * n - 1) As List(Of Microsoft.DirectX.Vector3)
+        For i As Integer = 0 To lists.Length - 1
+            lists(i) = New List(Of Microsoft.DirectX.Vector3)
+        Next
+        For Each v As TerrainVertices In verts
+            Dim cx As Integer = 0, cz As Integer = 0
+            If stepX > 0 Then cx = CInt(Math.Min(n - 1, Math.Floor((v.Position.X - minX) / stepX)))
+            If stepZ > 0 Then cz = CInt(Math.Min(n - 1, Math.Floor((v.Position.Z - minZ) / stepZ)))
+            lists(cz * n + cx).Add(v.Position)
+        Next
+        ReDim Clips(n * n - 1)
+        For cz As Integer = 0 To n - 1
+            For cx As Integer = 0 To n - 1
+                Dim clip As New TerrainClip
+                clip.ClipRectangle = New Rectangle3D(minX + cx * stepX, minZ + cz * stepZ, minX + (cx + 1) * stepX, minZ + (cz + 1) * stepZ)
+                Dim points As List(Of Microsoft.DirectX.Vector3) = lists(cz * n + cx)
+                clip.NumberOfVertices1 = points.Count
+                If points.Count > 0 Then
+                    clip.Vertices = points.ToArray()
+                    Dim low As Microsoft.DirectX.Vector3 = points(0), high As Microsoft.DirectX.Vector3 = points(0)
+                    For Each p As Microsoft.DirectX.Vector3 In points
+                        low = Microsoft.DirectX.Vector3.Minimize(low, p)
+                        high = Microsoft.DirectX.Vector3.Maximize(high, p)
+                    Next
+                    clip.ClipBoundingBox1._Min = low : clip.ClipBoundingBox1._MinBack = low
+                    clip.ClipBoundingBox1._Max = high : clip.ClipBoundingBox1._MaxBack = high
+                End If
+                Clips(cz * n + cx) = clip
+            Next
+        Next
+        For cz As Integer = 0 To n - 1
+            For cx As Integer = 0 To n - 1
+                Dim clip As TerrainClip = Clips(cz * n + cx)
+                If cx > 0 Then clip.Left1 = Clips(cz * n + cx - 1)
+                If cx < n - 1 Then clip.Right1 = Clips(cz * n + cx + 1)
+                If cz > 0 Then clip.Back1 = Clips((cz - 1) * n + cx)
+                If cz < n - 1 Then clip.Front1 = Clips((cz + 1) * n + cx)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Builds the world matrix from the scale, the rotation about the terrain's own origin, the
+    ''' position, and last the outer rotation about the world origin.
+    ''' </summary>
+    Public Sub CalculateTransformation()
+        LocalWorld = Microsoft.DirectX.Matrix.Multiply(Microsoft.DirectX.Matrix.RotationYawPitchRoll(xyzrot.Y1, xyzrot.X1, xyzrot.Z1), Microsoft.DirectX.Matrix.Scaling(scale1.X1, scale1.Y1, scale1.Z1))
+        LocalWorld = Microsoft.DirectX.Matrix.Multiply(LocalWorld, Microsoft.DirectX.Matrix.Translation(xyzloc.X1, xyzloc.Y1, xyzloc.Z1))
+        LocalWorld = Microsoft.DirectX.Matrix.Multiply(LocalWorld, Microsoft.DirectX.Matrix.RotationYawPitchRoll(OuterRot.Y1, OuterRot.X1, OuterRot.Z1))
+        meshgottransform = False
+    End Sub
+
+    ''' <summary>
     ''' Gets the height at the specified point
     ''' </summary>
     ''' <param name="XPos">The X coordinate to get the surface height of</param>
@@ -2346,7 +2419,7 @@ Partial Public Class Terrain
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Transformed() As Boolean
+    Public ReadOnly Property Transformed() As Boolean Implements ITransformable.Transformed
         Get
             Return meshgottransform
         End Get
@@ -2566,7 +2639,7 @@ Partial Public Class Terrain
 #Region "Terrain Rotation"
 
     Private OuterRot As New Nimbus.Vector3
-    Public Property ORX() As Single
+    Public Property ORX() As Single Implements ITransformable.ORX
         Get
             Return OuterRot.X1
         End Get
@@ -2575,7 +2648,7 @@ Partial Public Class Terrain
             meshgottransform = True
         End Set
     End Property
-    Public Property ORY() As Single
+    Public Property ORY() As Single Implements ITransformable.ORY
         Get
             Return OuterRot.Y1
         End Get
@@ -2584,7 +2657,7 @@ Partial Public Class Terrain
             meshgottransform = True
         End Set
     End Property
-    Public Property ORZ() As Single
+    Public Property ORZ() As Single Implements ITransformable.ORZ
         Get
             Return OuterRot.Z1
         End Get
@@ -2599,7 +2672,7 @@ Partial Public Class Terrain
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property OuterRotation() As Vector3
+    Public Property OuterRotation() As Vector3 Implements ITransformable.OuterRotation
         Get
             Return OuterRot
         End Get

@@ -44,6 +44,8 @@ Public Interface ITextureResource
     Property Usage() As Usage
     Property Pool() As Pool
     Property Filter() As Filter
+    Property TextureHandle() As TextureHandle
+    Property Name() As String
 #End Region
 
 #Region "Methods"

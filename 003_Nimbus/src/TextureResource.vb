@@ -43,7 +43,7 @@ Partial Public Class Texture
     ''' The unique Texture Resource Handle of this Texture. If you wish to 
     ''' set this use the Nimbus Core CreateNewTexture() function.
     ''' </summary>
-    Public Property TextureHandle() As TextureHandle
+    Public Property TextureHandle() As TextureHandle Implements ITextureResource.TextureHandle
         Get
             Return hndl
         End Get
@@ -1967,6 +1967,20 @@ Partial Public Class Texture
         GC.SuppressFinalize(Me)
     End Sub
 
+    ''' <summary>
+    ''' Frees the device texture and closes the DDS snapshot, once.
+    ''' </summary>
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        If Not disposedValue AndAlso disposing Then
+            Free()
+            If backUp IsNot Nothing Then
+                backUp.Close()
+                backUp = Nothing
+            End If
+        End If
+        disposedValue = True
+    End Sub
+
     Private Property Enabled() As Boolean Implements IResource.Enabled
         Get
             Return False
@@ -1980,7 +1994,7 @@ Partial Public Class Texture
     ''' Can be set only from within the assembly; Create fills it from the file name when it is
     ''' empty.
     ''' </summary>
-    Public Property Name() As String
+    Public Property Name() As String Implements ITextureResource.Name
         Get
             Return name1
         End Get

@@ -58,7 +58,7 @@ Public Class TransformedScreenQuad
 
     ' The render target matches the back buffer in format and size and has one level.
     ' Usage.RenderTarget requires Pool.Default, whose resources are lost on a device reset.
-    Texture = Nimbus.Texture.InitializeEmptyTexture(StrongInternals.CoreReference.Direct3DDevice.PresentationParameters.BackBufferFormat, StrongInternals.CoreReference.BackBufferWidth, StrongInternals.CoreReference.BackBufferHeight, 1, Usage.RenderTarget, Pool.Default, ("Unknamed"))
+    Texture = Nimbus.Texture.InitializeEmptyTexture(StrongInternals.CoreReference.Direct3DDevice.PresentationParameters.BackBufferFormat, StrongInternals.CoreReference.BackBufferWidth, StrongInternals.CoreReference.BackBufferHeight, 1, Direct3D.Usage.RenderTarget, Direct3D.Pool.Default, ("Unknamed"))
     ' Linear filtering matters once the corners are moved or scaled away from a 1:1 pixel
     ' mapping.
     Texture.TextureStage.MinFilter = TextureFilter.Linear

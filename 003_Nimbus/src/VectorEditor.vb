@@ -16,14 +16,14 @@ Public Class VectorEditor
     ''' The LinkDemand checks only the immediate caller for full trust, at the time the call is
     ''' linked.
     ''' </summary>
-    <Security.Permissions.PermissionSet(Security.Permissions.SecurityAction.LinkDemand, Name:="FullTrust")> _
+    <System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.LinkDemand, Name:="FullTrust")> _
     Public Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle
         ' DropDown makes the grid show an arrow button and call EditValue, which relies on
         ' DropDownControl.
         Return UITypeEditorEditStyle.DropDown
     End Function
 
-    <Security.Permissions.PermissionSet(Security.Permissions.SecurityAction.LinkDemand, Name:="FullTrust")> _
+    <System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.LinkDemand, Name:="FullTrust")> _
     Public Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
         Dim service As IWindowsFormsEditorService = CType(provider.GetService(GetType(IWindowsFormsEditorService)), IWindowsFormsEditorService)
         If Not service Is Nothing Then

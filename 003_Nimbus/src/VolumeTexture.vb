@@ -45,7 +45,7 @@ Partial Public Class VolumeTexture
             Return desc
         End Get
     End Property
-    Public Property TextureHandle() As TextureHandle
+    Public Property TextureHandle() As TextureHandle Implements ITextureResource.TextureHandle
         Get
             Return hndl
         End Get
@@ -210,6 +210,55 @@ Partial Public Class VolumeTexture
     End Function
 
 #Region "Constructor"
+    Public Sub New()
+    End Sub
+    ''' <summary>
+    ''' A volume texture that Create loads from FilePath whole, registered under Name.
+    ''' </summary>
+    Public Sub New(ByVal FilePath As String, ByVal Name As String)
+        Me.New(FilePath, 0, 0, 0, 0, Direct3D.Usage.None, Direct3D.Format.Unknown, Direct3D.Pool.Managed, Direct3D.Filter.Linear, Name)
+    End Sub
+    ''' <summary>
+    ''' A volume texture that Create loads from FilePath with these settings, TransparentColor as
+    ''' its colour key.
+    ''' </summary>
+    Public Sub New(ByVal FilePath As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Depth As Integer, ByVal TransparentColor As Drawing.Color, ByVal Usage As Usage, ByVal Pool As Pool, ByVal Format As Format, ByVal Filter As Filter, ByVal Name As String)
+        Me.New(FilePath, Width, Height, Depth, 0, Usage, Format, Pool, Filter, Name)
+        TransparentColorCopy = TransparentColor.ToArgb
+    End Sub
+    ''' <summary>
+    ''' A volume texture that Create loads from FilePath with these settings and no colour key.
+    ''' </summary>
+    Public Sub New(ByVal FilePath As String, ByVal Width As Integer, ByVal Height As Integer, ByVal Depth As Integer, ByVal MipLevels As Integer, ByVal Usage As Usage, ByVal Format As Format, ByVal Pool As Pool, ByVal Filter As Filter, ByVal Name As String)
+        FilePathCopy = FilePath
+        WidthCopy = Width
+        HeightCopy = Height
+        DepthCopy = Depth
+        MipLevelsCopy = MipLevels
+        UsageCopy = Usage
+        FormatCopy = Format
+        PoolCopy = Pool
+        FilterCopy = Filter
+        name1 = Name
+    End Sub
+    ''' <summary>
+    ''' An empty volume texture made on the core's device at once and registered under Name; the
+    ''' caller fills it and sets it created.
+    ''' </summary>
+    Public Sub New(ByVal Width As Integer, ByVal Height As Integer, ByVal Depth As Integer, ByVal MipLevels As Integer, ByVal Usage As Usage, ByVal Format As Format, ByVal Pool As Pool, ByVal Name As String)
+        Me.New(Nothing, Width, Height, Depth, MipLevels, Usage, Format, Pool, Direct3D.Filter.None, Name)
+        Texture1 = New Direct3D.VolumeTexture(StrongInternals.CoreReference.Direct3DDevice, Width, Height, Depth, MipLevels, Usage, Format, Pool)
+        desc = Texture1.GetLevelDescription(0)
+        If ResourceManager.IsRegistered(Me) = False Then StrongInternals.CoreReference.ResourceManager1.RegisterTexture(Me, name1)
+    End Sub
+    ''' <summary>
+    ''' A volume texture made as the empty one above and filled by the texture shader.
+    ''' </summary>
+    Public Sub New(ByVal Shader As Direct3D.TextureShader, ByVal Width As Integer, ByVal Height As Integer, ByVal Depth As Integer, ByVal MipLevels As Integer, ByVal Usage As Usage, ByVal Format As Format, ByVal Pool As Pool, ByVal Name As String)
+        Me.New(Width, Height, Depth, MipLevels, Usage, Format, Pool, Name)
+        Direct3D.TextureLoader.FillTexture(Texture1, Shader)
+        Created1 = True
+    End Sub
     ''' <summary>
     ''' Creates and loads at once with an empty name, so errors surface from Create.
     ''' </summary>
@@ -354,7 +403,7 @@ Partial Public Class VolumeTexture
         End Set
     End Property
     Public Event Loading As IResource.LoadingEventHandler Implements IResource.Loading
-    Public Property Name() As String
+    Public Property Name() As String Implements ITextureResource.Name
         Get
             Return name1
         End Get
@@ -403,7 +452,7 @@ Partial Public Class VolumeTexture
     ''' </summary>
     Public Function GetSurface(ByVal Level As Integer) As Texture
         Dim VolumeDesc As VolumeDescription = Texture1.GetLevelDescription(0)
-        Dim VolumeRect As New Box
+        Dim VolumeRect As New Direct3D.Box
         VolumeRect.Left = 0
         VolumeRect.Right = VolumeDesc.Width
         VolumeRect.Bottom = VolumeDesc.Height
@@ -418,7 +467,7 @@ Partial Public Class VolumeTexture
         Dim SrcS As GraphicsStream = Nothing
         Dim D3D As Direct3D.VolumeTexture = Nothing
         Try
-            Dim SrcV As Box
+            Dim SrcV As Direct3D.Box
             SrcV.Back = 0 + 1
             SrcV.Front = 0
             SrcV.Bottom = VolumeDesc.Height
@@ -461,7 +510,7 @@ Partial Public Class VolumeTexture
                 SrcS.Dispose()
                 SrcS = Nothing
                 L = New LockedBox
-                VolumeRect = New Box
+                VolumeRect = New Direct3D.Box
             Catch ex As Exception
             End Try
         End Try

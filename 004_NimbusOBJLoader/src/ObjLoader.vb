@@ -236,7 +236,8 @@ Public Class ObjLoader
                                 Dim Temp() As String = Split(Line, " ")
                                 'Add our face data into our list which holds all face data
                                 FaceData.AddRange(Temp)
-
+                                ' These corners have no texture index, so TINDEX keeps pace with REFERENCE.
+                                For ii As Integer = 0 To Temp.Length - 1 : TINDEX.Add(-1) : Next
                             End If
 
                             'Ok, there is a problem here that I have encountered.

@@ -565,6 +565,15 @@ Public Class Text 'November 4 2004
     ''' </summary>
     Friend Visible1 As Boolean
 
+    ''' <summary>
+    ''' Text in Font and ForeColor at Position; Create builds its Direct3D font.
+    ''' </summary>
+    Public Sub New(ByVal Font As Font, ByVal Position As Vector2, ByVal ForeColor As Color)
+        MyFont = Font
+        Position1 = Position
+        ForeColor1 = ForeColor
+    End Sub
+
     <System.ComponentModel.Category("Layout")> Public Property ForeColor() As Color
         Get
             Return ForeColor1

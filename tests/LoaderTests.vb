@@ -1,0 +1,117 @@
+Imports System.IO
+Imports Microsoft.DirectX.Direct3D
+Imports Xunit
+Imports Nimbus
+Imports NimbusOBJLoader
+Imports Nimbus3DSLoader
+
+''' <summary>
+''' The modeler's Import Geometry (MainForm.25.vb): a file through its loader into Geometry.Create.
+''' </summary>
+Public Class LoaderTests
+
+    Private Shared Function FirstVertex(ByVal Geom As Geometry, ByVal Index As Integer) As Microsoft.DirectX.Vector3
+        Dim Vertices() As CustomVertex.PositionNormalTextured = Nothing
+        Geom.GetVertices(Vertices)
+        Return Vertices(Index).Position
+    End Function
+
+    <Fact>
+    Public Sub ObjWithQuadTriangleAndMtlBecomesGeometry()
+        StartCore()
+        Dim Folder As String = ScratchFolder()
+        ' A textured quad in material Red, then a triangle without texture indices in material Blue.
+        File.WriteAllText(Path.Combine(Folder, "shape.obj"), String.Join(vbLf, "mtllib shape.mtl",
+            "v 0 0 0", "v 1 0 0", "v 1 2 3", "v 0 1 0", "vt 0 0", "vt 1 0", "vt 1 1", "vt 0 1",
+            "usemtl Red", "f 1/1 2/2 3/3 4/4", "v 2 0 0", "usemtl Blue", "f 2 5 3", ""))
+        File.WriteAllText(Path.Combine(Folder, "shape.mtl"), String.Join(vbLf, "newmtl Red", "Kd 1 0 0", "map_Kd red.bmp",
+            "newmtl Blue", "Ns 10", "Kd 0 0 1", ""))
+        Dim Loader As New ObjLoader
+        Dim Geom As New Geometry
+        Dim Shown As List(Of String) = CloseMessageBoxes(Sub()
+                                                             Assert.True(Loader.ImportObj(Path.Combine(Folder, "shape.obj")))
+                                                             Geom.Create(Loader.Model, False)
+                                                         End Sub)
+        Assert.Empty(Shown)
+        Assert.Equal(5, Geom.NumberOfVertices)
+        Assert.Equal(3, Geom.NumberOfFaces)
+        Assert.Equal(2, Geom.NumberOfMaterials)
+        Assert.Equal(New Microsoft.DirectX.Vector3(1, 2, 3), FirstVertex(Geom, 2))
+        Assert.Equal("Red", Geom.Material(0).MaterialName)
+        Assert.Equal(255, CInt(Geom.Material(0).BaseMaterial.DiffuseColor.R))
+        Assert.Equal(255, CInt(Geom.Material(1).BaseMaterial.DiffuseColor.B))
+        Assert.EndsWith("red.bmp", Geom.Material(0).TexturePath)
+    End Sub
+
+    <Fact>
+    Public Sub ObjEmptyNameIsRefusedAndMissingFileThrows()
+        Dim Loader As New ObjLoader
+        Assert.False(Loader.ImportObj(""))
+        Assert.Throws(Of FileNotFoundException)(Function() Loader.ImportObj(Path.Combine(ScratchFolder(), "none.obj")))
+    End Sub
+
+    ''' <summary>
+    ''' One 3DS chunk: its id, its length and its body, each part written as its type.
+    ''' </summary>
+    Private Shared Function Chunk(ByVal Id As Integer, ByVal ParamArray Body() As Object) As Byte()
+        Dim Data As New MemoryStream
+        Dim Writer As New BinaryWriter(Data)
+        For Each Part As Object In Body
+            If TypeOf Part Is String Then
+                Writer.Write(Text.Encoding.ASCII.GetBytes(CStr(Part) & Chr(0)))
+            Else
+                Writer.Write(Part)
+            End If
+        Next
+        Dim Result As New MemoryStream
+        Dim Head As New BinaryWriter(Result)
+        Head.Write(CUShort(Id))
+        Head.Write(CUInt(Data.Length + 6))
+        Head.Write(Data.ToArray())
+        Return Result.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ThreeDSWithMaterialAndKeyframesBecomesGeometry()
+        StartCore()
+        Dim FileName As String = Path.Combine(ScratchFolder(), "quad.3ds")
+        Dim MaterialChunk = Chunk(&HAFFF, Chunk(&HA000, "Red"), Chunk(&HA020, Chunk(&H11, CByte(255), CByte(0), CByte(0))),
+                             Chunk(&HA200, Chunk(&HA300, "red.bmp")))
+        Dim MeshChunk = Chunk(&H4100,
+            Chunk(&H4110, 4S, 0F, 0F, 0F, 1F, 0F, 0F, 1F, 2F, 3F, 0F, 1F, 0F),
+            Chunk(&H4140, 4S, 0F, 0F, 1F, 0F, 1F, 1F, 0F, 1F),
+            Chunk(&H4160, 1F, 0F, 0F, 0F, 1F, 0F, 0F, 0F, 1F, 0F, 0F, 0F),
+            Chunk(&H4120, 2S, 0S, 1S, 2S, 0S, 0S, 2S, 3S, 0S, Chunk(&H4130, "Red", 2S, 0S, 1S)))
+        ' Keyframes: frames 0 to 2, and the object's node with its pivot and one position key.
+        Dim Keys = Chunk(&HB000, Chunk(&HB00A, 5S, "", 2I), Chunk(&HB008, 0I, 2I),
+            Chunk(&HB002, Chunk(&HB010, "Quad", 0S, 0S, -1S), Chunk(&HB013, 0F, 0F, 0F),
+                Chunk(&HB020, 0S, 0I, 0I, 1I, 0I, 0S, 0F, 0F, 0F)))
+        File.WriteAllBytes(FileName, Chunk(&H4D4D, Chunk(&H2, 3I),
+            Chunk(&H3D3D, Chunk(&H3D3E, 3I), MaterialChunk, Chunk(&H4000, "Quad", MeshChunk)), Keys))
+
+        Dim Loader As New Nimbus3dsLoader
+        Dim Geom As New Geometry(FileName)
+        Dim Shown As List(Of String) = CloseMessageBoxes(Sub()
+                                                             Loader.Import3DS(FileName)
+                                                             Geom.Create(Loader.Model, True)
+                                                         End Sub)
+        Assert.Empty(Shown)
+        Assert.Equal(2, Loader.Model.PositionList.Count)
+        Assert.Equal(4, Geom.NumberOfVertices)
+        Assert.Equal(2, Geom.NumberOfFaces)
+        Assert.Equal(1, Geom.NumberOfMaterials)
+        ' The right-handed file turns (x, y, z) into (x, z, -y).
+        Assert.Equal(New Microsoft.DirectX.Vector3(1, 3, -2), FirstVertex(Geom, 2))
+        Assert.Equal(255, CInt(Geom.Material(0).BaseMaterial.DiffuseColor.R))
+        Assert.EndsWith("red.bmp", Geom.Material(0).TexturePath)
+    End Sub
+
+    <Fact>
+    Public Sub ThreeDSMissingFileIsReportedAndLoadsNothing()
+        Dim Loader As New Nimbus3dsLoader
+        Dim Shown As List(Of String) = CloseMessageBoxes(Sub() Loader.Import3DS(Path.Combine(ScratchFolder(), "none.3ds")))
+        Assert.Single(Shown)
+        Assert.Contains("Import3DS", Shown(0))
+        Assert.Null(Loader.Model.MeshVertices_PNT)
+    End Sub
+End Class
