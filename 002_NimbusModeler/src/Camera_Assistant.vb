@@ -41,18 +41,20 @@ Public Class Camera_Assistant
         Dim Cam As Nimbus.Camera = NimbusScene.Camera(NimbusScene.SelectedCamera)
         If Cam Is Nothing Then Exit Sub
 
-        Dim Offset As Microsoft.DirectX.Vector3 = Cam.Position - Cam.Target
-        Dim Distance As Single = Offset.Length()
+        Dim P = Cam.Position
+        Dim T = Cam.Target
+        Dim OX As Double = P.X - T.X, OY As Double = P.Y - T.Y, OZ As Double = P.Z - T.Z
+        Dim Distance As Double = Math.Sqrt(OX * OX + OY * OY + OZ * OZ)
         If Distance <= 0 Then Exit Sub
-        Dim Heading As Double = Math.Atan2(Offset.X, Offset.Z) + Yaw
-        Dim Elevation As Double = Math.Asin(Math.Max(-1.0, Math.Min(1.0, Offset.Y / Distance))) + Pitch
+        Dim Heading As Double = Math.Atan2(OX, OZ) + Yaw
+        Dim Elevation As Double = Math.Asin(Math.Max(-1.0, Math.Min(1.0, OY / Distance))) + Pitch
         Elevation = Math.Max(-1.5, Math.Min(1.5, Elevation))
         Distance *= Zoom
 
-        Cam.Position = Cam.Target + New Microsoft.DirectX.Vector3( _
-            CSng(Distance * Math.Cos(Elevation) * Math.Sin(Heading)), _
-            CSng(Distance * Math.Sin(Elevation)), _
-            CSng(Distance * Math.Cos(Elevation) * Math.Cos(Heading)))
+        Cam.Position = New Nimbus.Vector3( _
+            CSng(T.X + Distance * Math.Cos(Elevation) * Math.Sin(Heading)), _
+            CSng(T.Y + Distance * Math.Sin(Elevation)), _
+            CSng(T.Z + Distance * Math.Cos(Elevation) * Math.Cos(Heading)))
         Cam.Update()
         RaiseEvent CameraChanged()
     End Sub

@@ -86,10 +86,13 @@ Public Class ColorControl
         lbl.Text = Value.ToString
     End Sub
 
-    Public ReadOnly Property Color() As Color
+    Public Property Color() As Color
         Get
             Return myColorWheel.Color
         End Get
+        Set(ByVal value As Color)
+            SetColor(value)
+        End Set
     End Property
 
     Private Sub myColorWheel_ColorChanged(ByVal sender As Object, ByVal e As ColorChangedEventArgs) Handles myColorWheel.ColorChanged
@@ -102,7 +105,8 @@ Public Class ColorControl
     ''' The last change source decides which Draw overload repaints the wheel. Both MouseMove and
     ''' None redraw from selectedPoint.
     ''' </summary>
-    Private Sub ColorControl_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub ColorControl_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+        EnsureColorWheel()
 
         Select Case changeType
             Case ChangeStyle.HSV
@@ -174,7 +178,7 @@ Public Class ColorControl
     ''' <summary>
     ''' Leaves a 2-pixel margin inside the parent.
     ''' </summary>
-    Private Sub ColorControl_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ColorControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Me.Parent IsNot Nothing Then
             Me.Width = Me.Parent.Width - 2
         End If

@@ -42,12 +42,12 @@ Partial Public Class MainForm
 #Region "Initialisation"
 
         ' Declares the new material.
-        Dim neomaterials As New List(Of Material)
+        Dim neomaterials As New List(Of Nimbus.Material)
         ' This counts the child nodes of the geometry in the tree, which are its material nodes
         ' before this call. With three of them the new material is named "Material 3".
         Dim FaceCount As Integer = SelectedObjectTree.Nodes("Geometries").
             Nodes(NimbusScene.SelectedObject).Nodes.Count
-        Dim errtexture As New Material("Material " & FaceCount.ToString)
+        Dim errtexture As New Nimbus.Material("Material " & FaceCount.ToString)
         Dim errbasematerial As New BaseMaterial
         ' The existing materials are copied first, so the new one is always last and every
         ' existing attribute value still points at the same material.
@@ -155,7 +155,7 @@ Partial Public Class MainForm
                     ' A material without an effect gets a new one with EffectEnabled set to False.
                     ' This gives the tree a node while the material is marked as not using an
                     ' effect.
-                    .Material(material).Effect = New Effect
+                    .Material(material).Effect = New Nimbus.Effect
                     .Material(material).EffectEnabled = False
                     If .Material(material).Effect.Name = "" Then
                         .Material(material).Effect.Name = "Effect"
@@ -643,7 +643,7 @@ Partial Public Class MainForm
         End If
         ' The subset is copied out before it is deleted from the geometry. The subdivided copy is
         ' then joined back in its place.
-        Dim tmpsubset As Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
+        Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.TessellateNPatches(2, True)
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, True, True)
@@ -667,7 +667,7 @@ Partial Public Class MainForm
         End If
         ' The geometry's subsets are split before the selected one is copied out and simplified.
         NimbusScene.Geometry(NimbusScene.SelectedObject).SplitGeometrySubsets()
-        Dim tmpsubset As Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
+        Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.SimplifyFaces(MeshFlags.SimplifyFace)
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, True, True)
@@ -694,7 +694,7 @@ Partial Public Class MainForm
         ' Same split, copy, simplify and rejoin order as face simplification, but simplifying
         ' vertices.
         NimbusScene.Geometry(NimbusScene.SelectedObject).SplitGeometrySubsets()
-        Dim tmpsubset As Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
+        Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.SimplifyVertices()
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, True, True)

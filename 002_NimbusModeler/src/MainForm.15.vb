@@ -141,9 +141,9 @@ Partial Public Class MainForm
 
         ' The vertex is moved to the origin, rotated, then moved back, so it turns about
         ' SelectedFacesCenter and not the world origin. Yaw is R.Y, pitch is R.X and roll is R.Z.
-        Dim matRotate As Matrix = Matrix.RotationYawPitchRoll(R.Y, R.X, R.Z)
-        Dim matTranslate As Matrix = Matrix.Translation(SelectedFacesCenter)
-        Dim matTranslateToOrigin As Matrix = Matrix.Translation(-SelectedFacesCenter)
+        Dim matRotate As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.RotationYawPitchRoll(R.Y, R.X, R.Z)
+        Dim matTranslate As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.Translation(SelectedFacesCenter)
+        Dim matTranslateToOrigin As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.Translation(-SelectedFacesCenter)
         For n As Integer = 0 To VertexIndex.Count - 1
           Dim v As CustomVertex.PositionColored = verts(n)
           v.Position = Microsoft.DirectX.Vector3.TransformCoordinate(v.Position, matTranslateToOrigin)
@@ -201,7 +201,7 @@ Partial Public Class MainForm
           ScaleValues += 1.0F
           Modified = True
         End If
-        Dim matScale As Matrix = Matrix.Scaling(ScaleValues.X, ScaleValues.Y, ScaleValues.Z)
+        Dim matScale As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.Scaling(ScaleValues.X, ScaleValues.Y, ScaleValues.Z)
         For n As Integer = 0 To VertexIndex.Count - 1
           Dim v As CustomVertex.PositionColored = verts(n)
           With NimbusScene.Camera(NimbusScene.SelectedCamera)

@@ -13,11 +13,11 @@ Partial Public Class MainForm
         ' not ready.
         MousePos.Text = String.Concat("{X: ", e.X.ToString(), " | Y: ", e.Y.ToString(), "}")
 
-        If Core Is Nothing Then
+        If UIRender.Core Is Nothing Then
             Exit Sub
         End If
 
-        If Not Core.Initialized Then
+        If Not UIRender.Core.Initialized Then
             Exit Sub
         End If
 
@@ -28,15 +28,15 @@ Partial Public Class MainForm
         ' Maps the viewport position into back-buffer pixels by the fractions basex and basey,
         ' rounding the result back to Integer. With basey 0.25 and a smaller viewport, y 100
         ' becomes 125.
-        If Viewer.ClientRectangle.Height < Core.BackBufferHeight Then
+        If Viewer.ClientRectangle.Height < UIRender.Core.BackBufferHeight Then
             y = y + (basey * y)
-        ElseIf Viewer.ClientRectangle.Height > Core.BackBufferHeight Then
+        ElseIf Viewer.ClientRectangle.Height > UIRender.Core.BackBufferHeight Then
             y = y - (basey * y)
         End If
 
-        If Viewer.ClientRectangle.Width < Core.BackBufferWidth Then
+        If Viewer.ClientRectangle.Width < UIRender.Core.BackBufferWidth Then
             x = x + (basex * x)
-        ElseIf Viewer.ClientRectangle.Width > Core.BackBufferWidth Then
+        ElseIf Viewer.ClientRectangle.Width > UIRender.Core.BackBufferWidth Then
             x = x - (basex * x)
         End If
 
@@ -293,7 +293,7 @@ Partial Public Class MainForm
                 pointVertices = DirectCast(VertexWeightModifyMeches(meshIndex).MeshPointRep.LockVertexBuffer(GetType(FVFPositionColored), Microsoft.DirectX.Direct3D.LockFlags.None, VertexWeightModifyMeches(meshIndex).MeshPointRep.NumberVertices), FVFPositionColored())
                 weightSlot = -1
 
-                If CollisionAide.RectangleContainsVertices(pointVertices, RectangleAssistant.WeightToolRectangle, Core, Matrix.Identity, Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).CameraView, Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).CameraLens, selectedVertices) Then
+                If CollisionAide.RectangleContainsVertices(pointVertices, RectangleAssistant.WeightToolRectangle, UIRender.Core, Matrix.Identity, Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).CameraView, Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).CameraLens, selectedVertices) Then
                     changed = True
                     stream = VertexWeightModifyMeches(meshIndex).MeshRep.LockVertexBuffer(Microsoft.DirectX.Direct3D.LockFlags.ReadOnly)
                     bytesPerVertex = VertexWeightModifyMeches(meshIndex).MeshRep.NumberBytesPerVertex

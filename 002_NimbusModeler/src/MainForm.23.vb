@@ -207,7 +207,7 @@ Partial Public Class MainForm
         ElseIf CreationType = NimbusModeler.CreationType.Box Then
 
             'We first create the shape definition (this containes the geometry needed to create one final shape)
-            Dim ShapeDefinition As Box
+            Dim ShapeDefinition As Nimbus.Box
             ShapeDefinition = CreateBoxControl.Box
             ShapeDefinition.Color = ColorPicker.Color
 
@@ -272,7 +272,7 @@ Partial Public Class MainForm
                 ' coordinate across the seam by the shorter way. Where U runs from near 1 back to
                 ' 0 around a round shape, the texture then does not stretch back across the whole
                 ' image. Flat shapes leave this unset.
-                NewGeometry.Material(i).RenderState.Wrap0 = WrapCoordinates.U
+                NewGeometry.Material(i).RenderState.Wrap0 = Nimbus.WrapCoordinates.U
             Next
 
             'We add the geometry to the scene
@@ -313,7 +313,7 @@ Partial Public Class MainForm
                 NewGeometry.Material(i).UseMaterialRenderState = True
                 ' Set for the same reason as for the cone: the cylinder's U coordinate wraps
                 ' around its side.
-                NewGeometry.Material(i).RenderState.Wrap0 = WrapCoordinates.U
+                NewGeometry.Material(i).RenderState.Wrap0 = Nimbus.WrapCoordinates.U
             Next
 
             'We add the geometry to the scene
@@ -352,7 +352,7 @@ Partial Public Class MainForm
                 NewGeometry.Material(i).UseMaterialRenderState = True
                 ' Set for the same reason as for the cone: the torus's U coordinate wraps around
                 ' its ring.
-                NewGeometry.Material(i).RenderState.Wrap0 = WrapCoordinates.U
+                NewGeometry.Material(i).RenderState.Wrap0 = Nimbus.WrapCoordinates.U
             Next
 
             'We add the geometry to the scene
@@ -393,7 +393,7 @@ Partial Public Class MainForm
                 NewGeometry.Material(i).UseMaterialRenderState = True
                 ' Set for the same reason as for the cone: the sphere's U coordinate wraps around
                 ' it.
-                NewGeometry.Material(i).RenderState.Wrap0 = WrapCoordinates.U
+                NewGeometry.Material(i).RenderState.Wrap0 = Nimbus.WrapCoordinates.U
             Next
 
             'We add the geometry to the scene
@@ -607,8 +607,8 @@ Partial Public Class MainForm
                 ' SourceAlpha, One and RevSubtract give destination minus source times alpha, so
                 ' this fire darkens what lies behind it. A background channel of 0.8 under a
                 ' particle channel of 0.5 at alpha 0.6 becomes 0.8 - 0.3 = 0.5.
-                ShapeDefinition.SourceBlend = Blend.SourceAlpha
-                ShapeDefinition.DestinationBlend = Blend.One
+                ShapeDefinition.SourceBlend = Microsoft.DirectX.Direct3D.Blend.SourceAlpha
+                ShapeDefinition.DestinationBlend = Microsoft.DirectX.Direct3D.Blend.One
                 ShapeDefinition.BlendOperation = BlendOperation.RevSubtract
                 If ShapeDefinition.TextureFilePath <> "" Then
                     Try
@@ -644,8 +644,8 @@ Partial Public Class MainForm
                 ' One, One and Add sum the particle and background colours, so overlapping
                 ' particles brighten until they clamp at full intensity. A channel of 0.6 over 0.7
                 ' gives 1.0, not 1.3.
-                ShapeDefinition.SourceBlend = Blend.One
-                ShapeDefinition.DestinationBlend = Blend.One
+                ShapeDefinition.SourceBlend = Microsoft.DirectX.Direct3D.Blend.One
+                ShapeDefinition.DestinationBlend = Microsoft.DirectX.Direct3D.Blend.One
                 ShapeDefinition.BlendOperation = BlendOperation.Add
                 Dim CreateParticleTextureMessage As DialogResult = UIMessageBox.MessageBox("Particle Effect", "If you like to autogenerate a spot texture for this effect, select Auto? " & vbCrLf & "You can also load a texture from file if you select Load button", MessageType.Exclamation, "Auto", "Load")
                 If CreateParticleTextureMessage = DialogResult.OK Then
@@ -693,8 +693,8 @@ Partial Public Class MainForm
                 ShapeDefinition.NumberOfParticles = 500
                 ' Additive, as for the exhaust, so each overlapping dust particle adds its full
                 ' colour.
-                ShapeDefinition.SourceBlend = Blend.One
-                ShapeDefinition.DestinationBlend = Blend.One
+                ShapeDefinition.SourceBlend = Microsoft.DirectX.Direct3D.Blend.One
+                ShapeDefinition.DestinationBlend = Microsoft.DirectX.Direct3D.Blend.One
                 ShapeDefinition.BlendOperation = BlendOperation.Add
                 If ShapeDefinition.TextureFilePath <> "" Then
                     Try

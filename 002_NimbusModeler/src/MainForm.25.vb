@@ -3,6 +3,7 @@ Imports Nimbus.NimbusScene
 Imports NimbusModeler.TimerClass
 Imports NimbusModeler.ModelingFunctions
 Imports NimbusModeler.Prefabs
+Imports NimbusModeler.Assistant
 Imports System.Threading
 Imports System.Threading.Thread
 Imports [lib] = Nimbus
@@ -80,7 +81,7 @@ Partial Public Class MainForm
                             'Si la escena actual tiene una cámara seleccionada verifique si necesita ajuste
                             If NimbusScene.SelectedCamera >= 0 Then
                                 Dim FrustumFarValue As Single
-                                FrustumFarValue = NimbusScene.cameras(NimbusScene.SelectedCamera).FarView
+                                FrustumFarValue = NimbusScene.Camera(NimbusScene.SelectedCamera).FarView
                                 ' The fit is offered only when the bounding radius exceeds the far
                                 ' plane. A radius equal to FarView leaves the camera alone. For
                                 ' example, a radius of 1500 against a FarView of 1000 asks the
@@ -90,8 +91,8 @@ Partial Public Class MainForm
                                     Dim Result As DialogResult
                                     Result = UIMessageBox.MessageBox("Nimbus File Loader", "This Geometry is bigger than the current View setting and you " + vbCrLf + "will not be able to se this Object Properly. Will you like to resize the Scene?", MessageType.Exclamation, "", "")
                                     If Result = Windows.Forms.DialogResult.Yes Then
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).ApplyLensChanges()
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).ApplyLensChanges()
 
                                         Dim BoundinSphereCenter As Vector3
                                         Dim BoundinSphereMin As Vector3
@@ -100,17 +101,17 @@ Partial Public Class MainForm
                                         ' minimum. This path instead takes the sphere center plus
                                         ' the radius.
                                         BoundinSphereMin = NimbusScene.AnimationLayer(NimbusScene.AnimationLayerCount - 1).BoundingSphere.Center + NimbusScene.AnimationLayer(NimbusScene.AnimationLayerCount - 1).BoundingSphere.Radius
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Position = BoundinSphereMin
-                                        If NimbusScene.cameras(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Position = BoundinSphereMin
+                                        If NimbusScene.Camera(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
                                             ' The trackball radius is the distance from the target
                                             ' to the new position. For example, a center of
                                             ' (0,0,0) and a position of (-3,-4,0) give a radius of
                                             ' 5.
-                                            CType(NimbusScene.cameras(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
+                                            CType(NimbusScene.Camera(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
                                         End If
 
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Update()
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Update()
                                     End If
                                 End If
                             End If
@@ -172,26 +173,26 @@ Partial Public Class MainForm
                                 'Si la escena actual tiene una cámara seleccionada verifique si necesita ajuste
                                 If NimbusScene.SelectedCamera >= 0 Then
                                     Dim FrustumFarValue As Single
-                                    FrustumFarValue = NimbusScene.cameras(NimbusScene.SelectedCamera).FarView
+                                    FrustumFarValue = NimbusScene.Camera(NimbusScene.SelectedCamera).FarView
                                     If GeometryBoundinSphereSize > FrustumFarValue Then
 
                                         Dim Result As DialogResult
                                         Result = UIMessageBox.MessageBox("Nimbus File Loader", "This Geometry is bigger than the current View setting and you " + vbCrLf + "will not be able to se this Object Properly. Will you like to resize the Scene?", MessageType.Exclamation, "", "")
                                         If Result = Windows.Forms.DialogResult.Yes Then
-                                            NimbusScene.cameras(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
-                                            NimbusScene.cameras(NimbusScene.SelectedCamera).ApplyLensChanges()
+                                            NimbusScene.Camera(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
+                                            NimbusScene.Camera(NimbusScene.SelectedCamera).ApplyLensChanges()
 
                                             Dim BoundinSphereCenter As Vector3
                                             Dim BoundinSphereMin As Vector3
                                             BoundinSphereCenter = NimbusScene.Geometry(NimbusScene.GeometryCount - 1).BoundingSphere.Center
                                             BoundinSphereMin = NimbusScene.Geometry(NimbusScene.GeometryCount - 1).BoundingBox.Min
-                                            NimbusScene.cameras(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
-                                            NimbusScene.cameras(NimbusScene.SelectedCamera).Position = BoundinSphereMin
-                                            If NimbusScene.cameras(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
-                                                CType(NimbusScene.cameras(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
+                                            NimbusScene.Camera(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
+                                            NimbusScene.Camera(NimbusScene.SelectedCamera).Position = BoundinSphereMin
+                                            If NimbusScene.Camera(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
+                                                CType(NimbusScene.Camera(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
                                             End If
 
-                                            NimbusScene.cameras(NimbusScene.SelectedCamera).Update()
+                                            NimbusScene.Camera(NimbusScene.SelectedCamera).Update()
                                         End If
                                     End If
                                 End If
@@ -324,26 +325,26 @@ Partial Public Class MainForm
                             'Si la escena actual tiene una cámara seleccionada verifique si necesita ajuste
                             If NimbusScene.SelectedCamera >= 0 Then
                                 Dim FrustumFarValue As Single
-                                FrustumFarValue = NimbusScene.cameras(NimbusScene.SelectedCamera).FarView
+                                FrustumFarValue = NimbusScene.Camera(NimbusScene.SelectedCamera).FarView
                                 If GeometryBoundinSphereSize > FrustumFarValue Then
 
                                     Dim Result As DialogResult
                                     Result = UIMessageBox.MessageBox("Nimbus File Loader", "This Geometry is bigger than the current View setting and you " + vbCrLf + "will not be able to se this Object Properly. Will you like to resize the Scene?", MessageType.Exclamation, "", "")
                                     If Result = Windows.Forms.DialogResult.Yes Then
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).ApplyLensChanges()
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).ApplyLensChanges()
 
                                         Dim BoundinSphereCenter As Vector3
                                         Dim BoundinSphereMin As Vector3
                                         BoundinSphereCenter = NimbusScene.Geometry(NimbusScene.GeometryCount - 1).BoundingSphere.Center
                                         BoundinSphereMin = NimbusScene.Geometry(NimbusScene.GeometryCount - 1).BoundingBox.Min
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Position = BoundinSphereMin
-                                        If NimbusScene.cameras(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
-                                            CType(NimbusScene.cameras(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Position = BoundinSphereMin
+                                        If NimbusScene.Camera(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
+                                            CType(NimbusScene.Camera(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
                                         End If
 
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Update()
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Update()
                                     End If
                                 End If
                             End If
@@ -379,26 +380,26 @@ Partial Public Class MainForm
                             'Si la escena actual tiene una cámara seleccionada verifique si necesita ajuste
                             If NimbusScene.SelectedCamera >= 0 Then
                                 Dim FrustumFarValue As Single
-                                FrustumFarValue = NimbusScene.cameras(NimbusScene.SelectedCamera).FarView
+                                FrustumFarValue = NimbusScene.Camera(NimbusScene.SelectedCamera).FarView
                                 If GeometryBoundinSphereSize > FrustumFarValue Then
 
                                     Dim Result As DialogResult
                                     Result = UIMessageBox.MessageBox("Nimbus File Loader", "This Geometry is bigger than the current View setting and you " + vbCrLf + "will not be able to se this Object Properly. Will you like to resize the Scene?", MessageType.Exclamation, "", "")
                                     If Result = Windows.Forms.DialogResult.Yes Then
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).ApplyLensChanges()
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).FarView = GeometryBoundinSphereSize * 2
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).ApplyLensChanges()
 
                                         Dim BoundinSphereCenter As Vector3
                                         Dim BoundinSphereMin As Vector3
                                         BoundinSphereCenter = NimbusScene.Geometry(NimbusScene.GeometryCount - 1).BoundingSphere.Center
                                         BoundinSphereMin = NimbusScene.Geometry(NimbusScene.GeometryCount - 1).BoundingBox.Min
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Position = BoundinSphereMin
-                                        If NimbusScene.cameras(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
-                                            CType(NimbusScene.cameras(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Target = BoundinSphereCenter
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Position = BoundinSphereMin
+                                        If NimbusScene.Camera(NimbusScene.SelectedCamera).CameraType = CameraType.TrackBallCamera Then
+                                            CType(NimbusScene.Camera(NimbusScene.SelectedCamera), TrackBallCamera).TrackBallRadius = (BoundinSphereCenter - BoundinSphereMin).Length
                                         End If
 
-                                        NimbusScene.cameras(NimbusScene.SelectedCamera).Update()
+                                        NimbusScene.Camera(NimbusScene.SelectedCamera).Update()
                                     End If
                                 End If
                             End If

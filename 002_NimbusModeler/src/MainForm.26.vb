@@ -14,10 +14,10 @@ Partial Public Class MainForm
     Private Sub BuildTranslationAssistant()
 
         'store the current cull mode
-        Dim current_cull As Microsoft.DirectX.Direct3D.Cull = Core.CullMode
+        Dim current_cull As Microsoft.DirectX.Direct3D.Cull = UIRender.Core.CullMode
 
         'temporarily turn off culling
-        Core.CullMode = Microsoft.DirectX.Direct3D.Cull.None
+        UIRender.Core.CullMode = Microsoft.DirectX.Direct3D.Cull.None
 
 #Region " Generate Rotation Meshes "
 
@@ -441,7 +441,7 @@ Partial Public Class MainForm
 #End Region '// Generate Translate Meshes
 
         'reset to the original cull mode 
-        Core.CullMode = current_cull
+        UIRender.Core.CullMode = current_cull
 
     End Sub
 

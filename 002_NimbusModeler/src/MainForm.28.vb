@@ -28,7 +28,7 @@ Partial Public Class MainForm
         ' The texture and world transform are reset before the scene draws, so state left by
         ' earlier draws does not leak into it.
         UIRender.Core.Texture = Nothing
-        UIRender.Core.World = Matrix.Identity
+        UIRender.Core.World = Microsoft.DirectX.Matrix.Identity
 
         ' The regular frame always renders at time 0. ElapsedTime is not passed on.
         NimbusScene.Render(0)

@@ -115,7 +115,7 @@ Partial Public Class MainForm
         Application.DoEvents()
         ' The progress handler is attached only for a selected geometry. Any other selection
         ' leaves edit mode without subdividing.
-        If (Me.NimbusScene.SelectedObject >= 0 And Me.NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry) Then
+        If (NimbusScene.SelectedObject >= 0 And NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry) Then
             AddHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf Me.GeometryOperationProgressNotification
         Else
             Me.ExitEditMode(EditingMode.SelectObject)

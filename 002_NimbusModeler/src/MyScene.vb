@@ -25,6 +25,17 @@ Public Class MyScene
     ''' </summary>
     Dim Loadng As Boolean
 
+    ''' <summary>
+    ''' MainForm's scene on the engine's Core: the preview mesh list starts empty and nothing is
+    ''' selected.
+    ''' </summary>
+    Public Sub New(ByVal CoreDevice As Core)
+        MyBase.New(CoreDevice)
+        NoMaterialGeo = New List(Of Microsoft.DirectX.Direct3D.Mesh)
+        SelectedObject = -1
+        SelectedObjectType = -1
+    End Sub
+
 #Region "Variables"
     ''' <summary>
     ''' SelectedObject is an index into the list named by SelectedObjectType. -1 in both fields

@@ -115,7 +115,7 @@ Public Class Preview
         Dim SaveShadingMode As ShadingMode = Globals.NimbusScene.Core.ShadingMode
         Dim SaveCullMode As Cull = Globals.NimbusScene.Core.CullMode
 
-        Globals.NimbusScene.LineGrid.Enabled = False
+        Globals.NimbusScene.LineGrid(0).Enabled = False
 
         camera.AspectRatio = Me.ClientRectangle.Width / Me.ClientRectangle.Height
         camera.FieldOfView = MathAide.DegreeToRadian(45)
@@ -144,7 +144,7 @@ Public Class Preview
             Globals.NimbusScene.Core.RenderOnDemand(Me, TimeElapsed)
             Application.DoEvents()
         End While
-        Globals.NimbusScene.LineGrid.Enabled = True
+        Globals.NimbusScene.LineGrid(0).Enabled = True
         ' The handler must be removed before returning, or the core keeps calling this form's
         ' Render after the preview ends.
         RemoveHandler Globals.NimbusScene.Core.Render, AddressOf Render

@@ -69,7 +69,7 @@ Public Class SelectedObjectInfo
         Sprite.TransparentColor = Color
         Sprite.Create()
 
-        FontText = New Nimbus.Nimbus2D.Text(Font)
+        FontText = New Nimbus.Nimbus2D.Text(Font, New Nimbus.Vector2, ForeColor)
         FontText.Create()
 
         Border = New ScreenSpaceLine

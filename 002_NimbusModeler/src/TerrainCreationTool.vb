@@ -231,7 +231,7 @@ Public Class TerrainCreationTool
         Try
             ' The worker runs at lowest thread priority. Finally stops it on every exit, including
             ' Exit Sub and exceptions.
-            Message.StartWorker("Generating Terrain...", System.Threading.ThreadPriority.Lowest)
+            Assistant.StartWorker("Generating Terrain...", System.Threading.ThreadPriority.Lowest)
             If FractailOptions.Checked = True Then
                 tr = New Terrain("", 0)
                 ' TileU and TileV hold whole numbers from 1 to 1000. Here the Decimal converts
@@ -254,7 +254,7 @@ Public Class TerrainCreationTool
                 RaiseEvent Done(True)
             Else
                 If terrainHeightMap Is Nothing And terrainTexture Is Nothing Then
-                    Message.StopWorker()
+                    Assistant.StopWorker()
 
                     Close()
                     RaiseEvent Done(False)
@@ -292,7 +292,7 @@ Public Class TerrainCreationTool
             tr.Dispose()
             tr = Nothing
         Finally
-            Message.StopWorker()
+            Assistant.StopWorker()
             ' Every Generate click ends here, on success or failure: all slots, the height map and
             ' tr are dropped, so the next use starts empty. The textures are released by reference
             ' only, not disposed, because the same objects were handed to the terrain.

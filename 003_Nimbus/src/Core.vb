@@ -682,6 +682,7 @@ Partial Public NotInheritable Class Core
         LightCol = New List(Of Light)
         DateTime = New DateTime
         RenderManager = New RenderStateManager
+        DeviceCreationParametersVar = New Direct3D.PresentParameters
         StrongInternals.CoreReference = Me
     End Sub
     ''' <summary>

@@ -109,13 +109,15 @@ End Class
 ''' </summary>
 ''' <remarks></remarks>
 Friend Class Native
-    <DllImport("kernel32", EntryPoint:="QueryPerformanceFrequency"), _
-    SuppressUnmanagedCodeSecurity()> _
+    ' kernel32's high-resolution counter can't be loaded here; Stopwatch reads that counter on
+    ' Windows and the system's monotonic clock elsewhere, with the same frequency and count.
     Public Shared Function QueryPerformanceFrequency(ByRef PerformanceFrequency As Long) As Boolean
+        PerformanceFrequency = Stopwatch.Frequency
+        Return True
     End Function
-    <DllImport("kernel32", EntryPoint:="QueryPerformanceCounter"), _
-    SuppressUnmanagedCodeSecurity()> _
     Friend Shared Function QueryPerformanceCounter(ByRef PerformanceCount As Long) As Boolean
+        PerformanceCount = Stopwatch.GetTimestamp()
+        Return True
     End Function
 
     ''' <summary>

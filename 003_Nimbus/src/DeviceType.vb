@@ -44,6 +44,7 @@ Partial Friend Class DeviceType
     Friend Sub New(ByVal Adapter As Integer, ByVal Category As DeviceCategory, ByVal CreateStencill As Boolean)
         Type2 = Category
         If Category = DeviceCategory.Hardware Then Type1 = Direct3D.DeviceType.Hardware Else Type1 = Direct3D.DeviceType.Reference
+        TextureCapabilities1 = New GeneralTextureCapabilities(Adapter)
         FillCapabilities(Manager.GetDeviceCaps(Adapter, Type1))
         Dim depths() As DepthFormat
         If CreateStencill Then

@@ -30,37 +30,37 @@ Partial Public Class Effect
                     End If
 
                 Case Direct3D.ParameterClass.Scalar
-                    If Desc1.Type() = Direct3D.ParameterType.Bool Then
+                    If Desc1.Type() = Direct3D.ParameterType.[Boolean] Then
                         ' Scalar arrays are skipped and leave valtype Void. The same holds at 44
                         ' and 48.
                         If Desc1.Elements > 1 Then Exit Sub
                         Anot.Value = FX.GetValueBoolean(hndl)
                         Anot.valtype = EffectParameterType.Boolean
-                    ElseIf Desc1.Type() = Direct3D.ParameterType.Single Then
+                    ElseIf Desc1.Type() = Direct3D.ParameterType.Float Then
                         If Desc1.Elements > 1 Then Exit Sub
                         Anot.Value = FX.GetValueFloat(hndl)
                         Anot.valtype = EffectParameterType.Single
-                    ElseIf Desc1.Type() = Direct3D.ParameterType.Int Then
+                    ElseIf Desc1.Type() = Direct3D.ParameterType.[Integer] Then
                         If Desc1.Elements > 1 Then Exit Sub
                         Anot.Value = FX.GetValueInteger(hndl)
                         Anot.valtype = EffectParameterType.Integer
                     End If
                 Case Direct3D.ParameterClass.Vector
-                    If Desc1.Type() = Direct3D.ParameterType.Int Then
+                    If Desc1.Type() = Direct3D.ParameterType.[Integer] Then
                         ' Only single-row vectors are read, and Columns gives the count. A float4
                         ' annotation yields 4 floats, while a matrix (Rows > 1) is left Void.
                         If Desc1.Columns() > 0 And Desc1.Rows() = 1 Then
                             Anot.Value = FX.GetValueIntegerArray(hndl, Desc1.Columns())
                             Anot.valtype = EffectParameterType.ArrayInt
                         End If
-                    ElseIf Desc1.Type() = Direct3D.ParameterType.Single Then
+                    ElseIf Desc1.Type() = Direct3D.ParameterType.Float Then
                         If Desc1.Columns() > 0 And Desc1.Rows() = 1 Then
                             Anot.Value = FX.GetValueFloatArray(hndl, Desc1.Columns())
                             Anot.valtype = EffectParameterType.ArraySingle
 
                         End If
 
-                    ElseIf Desc1.Type() = Direct3D.ParameterType.Bool Then
+                    ElseIf Desc1.Type() = Direct3D.ParameterType.[Boolean] Then
                         If Desc1.Columns() > 0 And Desc1.Rows() = 1 Then
                             Anot.Value = FX.GetValueBooleanArray(hndl, Desc1.Columns())
                             Anot.valtype = EffectParameterType.ArraySingle

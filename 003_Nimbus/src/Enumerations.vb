@@ -31,6 +31,18 @@ Public Enum CameraType
     TrackBall = 2
     Chase = 3
     ConstrainedCamera = 4
+    ' The modeler's names for the types above, and for cameras that take no input, which no
+    ' engine camera is.
+    Custom = BaseCamera
+    FirstPersonCamera = FirstPerson
+    TrackBallCamera = TrackBall
+    Constrained = ConstrainedCamera
+    CustomConstrained = ConstrainedCamera
+    TopDown = ConstrainedCamera
+    None = -1
+    [Static] = 5
+    StaticCamera = [Static]
+    RunTimeCamera = 6
 End Enum
 
 ''' <summary>
@@ -103,6 +115,11 @@ Public Enum GradientDirection
     Right_Left = 1
     Up_Bottom = 2
     Bottom_Up = 3
+    ' The modeler's names: Horizontal and Down for the first and third, and a gradient from the
+    ' centre out.
+    Horizontal = Left_Right
+    Down = Up_Bottom
+    CenterToOuter = 4
 End Enum
 ''' <summary>
 ''' What Effect.BeginPass returns: Rendered when the caller draws the pass, Skiped when the pass
@@ -194,6 +211,21 @@ Public Enum ShadingMode
     FlatWireFrame = 3
     SmoothPoint = 4
     SmoothWireFrame = 5
+    ''' <summary>
+    ''' Leaves the device's fill and shade modes as they are.
+    ''' </summary>
+    NoUserShading = 6
+    ' The modeler's names for the modes above.
+    Gouraud = [Default]
+    GouraudSolid = [Default]
+    GourandShadedSolid = [Default]
+    Solid = [Default]
+    Flat = FlatSolid
+    FlatShadedSolid = FlatSolid
+    WireFrame = SmoothWireFrame
+    GouraudWireFrame = SmoothWireFrame
+    Point = SmoothPoint
+    Points = SmoothPoint
 End Enum
 
 Public Enum TerrainType
@@ -226,6 +258,13 @@ Public Enum TextureGeneratorAttributes
     Turbulence = 3
     TilableNoise = 4
     TilableTurbulence = 5
+    ' The modeler's names for the generators above.
+    Solid = SolidColor
+    EdgesAll = SolidColor
+    EncludeSinAndPerlin = Spot
+    None = Noise
+    Tileable = TilableNoise
+    HighResturbulence = TilableTurbulence
 End Enum
 
 ''' <summary>

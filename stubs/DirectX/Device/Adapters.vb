@@ -14,12 +14,6 @@ Namespace Microsoft.DirectX.Direct3D
                 Return "Direct3D 9 stand-in adapter"
             End Get
         End Property
-
-        Public ReadOnly Property DriverName As String
-            Get
-                Return "stand-in.dll"
-            End Get
-        End Property
     End Class
 
     Partial Public Class AdapterInformation
@@ -85,13 +79,6 @@ Namespace Microsoft.DirectX.Direct3D
         Public ReadOnly Property Count As Integer
             Get
                 Return modes.Count
-            End Get
-        End Property
-
-        ''' <summary>The modes of one display format.</summary>
-        Default Public ReadOnly Property Item(ByVal format As Format) As DisplayModeCollection
-            Get
-                Return New DisplayModeCollection(modes.FindAll(Function(m) m.Format = format))
             End Get
         End Property
 

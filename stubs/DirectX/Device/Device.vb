@@ -18,7 +18,6 @@ Namespace Microsoft.DirectX.Direct3D
         Private ReadOnly adapterOrdinal As Integer
         Private ReadOnly deviceTypeValue As DeviceType
         Private ReadOnly windowHandle As IntPtr
-        Private ReadOnly behaviorFlags As CreateFlags
         Private presentParams As PresentParameters
         Private ReadOnly renderStateManager As RenderStateManager
         Private ReadOnly textureStates As TextureStateManagerCollection
@@ -42,10 +41,6 @@ Namespace Microsoft.DirectX.Direct3D
         Public Event DeviceResizing As CancelEventHandler
         Public Event Disposing As EventHandler
 
-        Public Sub New(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal renderWindow As Control, ByVal behaviorFlags As CreateFlags, ByVal ParamArray presentationParameters As PresentParameters())
-            Me.New(adapter, deviceType, renderWindow.Handle, behaviorFlags, presentationParameters)
-        End Sub
-
         Public Sub New(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal renderWindowHandle As IntPtr, ByVal behaviorFlags As CreateFlags, ByVal ParamArray presentationParameters As PresentParameters())
             If presentationParameters Is Nothing OrElse presentationParameters.Length = 0 OrElse presentationParameters(0) Is Nothing Then
                 Throw New InvalidCallException()
@@ -54,7 +49,6 @@ Namespace Microsoft.DirectX.Direct3D
             adapterOrdinal = adapter
             deviceTypeValue = deviceType
             windowHandle = renderWindowHandle
-            Me.behaviorFlags = behaviorFlags
             renderStateManager = New RenderStateManager(Me)
             textureStates = New TextureStateManagerCollection(Me)
             samplerStates = New SamplerStateManagerCollection(Me)
@@ -279,24 +273,12 @@ Namespace Microsoft.DirectX.Direct3D
             TextureStageValues(stage, state) = value
         End Sub
 
-        Public Sub SetTextureStageState(ByVal stage As Integer, ByVal state As TextureStageStates, ByVal value As Boolean)
-            TextureStageValues(stage, state) = If(value, 1, 0)
-        End Sub
-
         Public Sub SetTextureStageState(ByVal stage As Integer, ByVal state As TextureStageStates, ByVal value As Single)
             TextureStageValues(stage, state) = BitConverter.ToInt32(BitConverter.GetBytes(value), 0)
         End Sub
 
         Public Sub SetSamplerState(ByVal sampler As Integer, ByVal state As SamplerStageStates, ByVal value As Integer)
             SamplerValues(sampler, state) = value
-        End Sub
-
-        Public Sub SetSamplerState(ByVal sampler As Integer, ByVal state As SamplerStageStates, ByVal value As Boolean)
-            SamplerValues(sampler, state) = If(value, 1, 0)
-        End Sub
-
-        Public Sub SetSamplerState(ByVal sampler As Integer, ByVal state As SamplerStageStates, ByVal value As Single)
-            SamplerValues(sampler, state) = BitConverter.ToInt32(BitConverter.GetBytes(value), 0)
         End Sub
 
         Public Sub SetTransform(ByVal state As TransformType, ByVal matrix As Matrix)
@@ -374,10 +356,6 @@ Namespace Microsoft.DirectX.Direct3D
         ''' <summary>Always cooperative: result is 0 (success) and the call returns True.</summary>
         Public Function CheckCooperativeLevel(ByRef result As Integer) As Boolean
             result = ResultCode.Success
-            Return True
-        End Function
-
-        Public Function CheckCooperativeLevel() As Boolean
             Return True
         End Function
 

@@ -357,13 +357,9 @@ Namespace Microsoft.DirectX.Direct3D
     End Enum
 
     <Flags()> Public Enum WrapCoordinates
-        Disabled = 0 ' no wrapping, as the engine names it
         Zero = 1
-        U = 1
         One = 2
-        V = 2
         Two = 4
-        W = 4
         Three = 8
     End Enum
 

@@ -6,23 +6,17 @@ Namespace Microsoft.DirectX.Direct3D
 
         Friend Store As BufferStore
         Private indexType As Type
-        Private usageValue As Usage
-        Private poolValue As Pool
 
         Public Sub New(ByVal typeIndexType As Type, ByVal numberIndices As Integer, ByVal device As Device, ByVal usage As Usage, ByVal pool As Pool)
             MyBase.New(device)
             indexType = If(StructBytes.SizeOfType(typeIndexType) = 4, GetType(Integer), GetType(Short))
             Store = New BufferStore(numberIndices * StructBytes.SizeOfType(indexType))
-            usageValue = usage
-            poolValue = pool
         End Sub
 
         Public Sub New(ByVal device As Device, ByVal sizeOfBufferInBytes As Integer, ByVal usage As Usage, ByVal pool As Pool, ByVal sixteenBitIndices As Boolean)
             MyBase.New(device)
             indexType = If(sixteenBitIndices, GetType(Short), GetType(Integer))
             Store = New BufferStore(sizeOfBufferInBytes)
-            usageValue = usage
-            poolValue = pool
         End Sub
 
         ''' <summary>The index bytes (for the other stand-in types).</summary>
@@ -39,17 +33,6 @@ Namespace Microsoft.DirectX.Direct3D
         Friend ReadOnly Property IsSixteenBit As Boolean
             Get
                 Return indexType Is GetType(Short)
-            End Get
-        End Property
-
-        Public ReadOnly Property Description As IndexBufferDescription
-            Get
-                Dim d As New IndexBufferDescription
-                d.Format = If(IsSixteenBit, Format.Index16, Format.Index32)
-                d.Usage = usageValue
-                d.Pool = poolValue
-                d.Size = Store.Data.Length
-                Return d
             End Get
         End Property
 
@@ -72,14 +55,6 @@ Namespace Microsoft.DirectX.Direct3D
         Public Sub SetData(ByVal data As Object, ByVal lockAtOffset As Integer, ByVal flags As LockFlags)
             Store.SetData(data, lockAtOffset)
         End Sub
-
     End Class
-
-    Partial Public Structure IndexBufferDescription
-        Public Format As Format
-        Public Usage As Usage
-        Public Pool As Pool
-        Public Size As Integer
-    End Structure
 
 End Namespace

@@ -42,18 +42,13 @@ Namespace Microsoft.DirectX.Direct3D
             Return ok
         End Function
 
-        Public Shared Function CheckDeviceType(ByVal adapter As Integer, ByVal checkType As DeviceType, ByVal displayFormat As Format, ByVal backBufferFormat As Format, ByVal windowed As Boolean) As Boolean
-            Dim result As Integer
-            Return CheckDeviceType(adapter, checkType, displayFormat, backBufferFormat, windowed, result)
-        End Function
-
         ''' <summary>True for a display format of the adapter with a back buffer of the same colour bits (alpha may be added).</summary>
-        Public Shared Function CheckDeviceType(ByVal adapter As Integer, ByVal checkType As DeviceType, ByVal displayFormat As Format, ByVal backBufferFormat As Format, ByVal windowed As Boolean, ByRef result As Integer) As Boolean
+        Public Shared Function CheckDeviceType(ByVal adapter As Integer, ByVal checkType As DeviceType, ByVal displayFormat As Format, ByVal backBufferFormat As Format, ByVal windowed As Boolean) As Boolean
             Dim ok As Boolean = IsAdapter(adapter, checkType) AndAlso Array.IndexOf(DisplayFormats, displayFormat) >= 0
             If ok AndAlso backBufferFormat <> displayFormat Then
                 ok = (displayFormat = Format.X8R8G8B8 AndAlso backBufferFormat = Format.A8R8G8B8) OrElse (windowed AndAlso backBufferFormat = Format.Unknown)
             End If
-            Return Answer(ok, result)
+            Return ok
         End Function
 
         Public Shared Function CheckDeviceFormat(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal adapterFormat As Format, ByVal usage As Usage, ByVal resourceType As ResourceType, ByVal checkFormat As Format) As Boolean
@@ -87,16 +82,11 @@ Namespace Microsoft.DirectX.Direct3D
             Return Answer(ok, result)
         End Function
 
-        Public Shared Function CheckDepthStencilMatch(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal adapterFormat As Format, ByVal renderTargetFormat As Format, ByVal depthStencilFormat As DepthFormat) As Boolean
-            Dim result As Integer
-            Return CheckDepthStencilMatch(adapter, deviceType, adapterFormat, renderTargetFormat, depthStencilFormat, result)
-        End Function
-
         ''' <summary>Every depth format of the adapter works with every render-target format.</summary>
-        Public Shared Function CheckDepthStencilMatch(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal adapterFormat As Format, ByVal renderTargetFormat As Format, ByVal depthStencilFormat As DepthFormat, ByRef result As Integer) As Boolean
-            Return Answer(IsAdapter(adapter, deviceType) AndAlso Array.IndexOf(DisplayFormats, adapterFormat) >= 0 _
+        Public Shared Function CheckDepthStencilMatch(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal adapterFormat As Format, ByVal renderTargetFormat As Format, ByVal depthStencilFormat As DepthFormat) As Boolean
+            Return (IsAdapter(adapter, deviceType) AndAlso Array.IndexOf(DisplayFormats, adapterFormat) >= 0 _
                 AndAlso Array.IndexOf(RenderTargetFormats, renderTargetFormat) >= 0 _
-                AndAlso Array.IndexOf(DepthFormats, CType(depthStencilFormat, Format)) >= 0, result)
+                AndAlso Array.IndexOf(DepthFormats, CType(depthStencilFormat, Format)) >= 0)
         End Function
 
         ''' <summary>2, 4 and 8 samples (one quality level each) and non-maskable (four levels), on the colour
@@ -115,11 +105,6 @@ Namespace Microsoft.DirectX.Direct3D
             End Select
             If Not ok Then qualityLevels = 0
             Return Answer(ok, result)
-        End Function
-
-        Public Shared Function CheckDeviceMultiSampleType(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal surfaceFormat As Format, ByVal windowed As Boolean, ByVal multiSampleType As MultiSampleType) As Boolean
-            Dim result, quality As Integer
-            Return CheckDeviceMultiSampleType(adapter, deviceType, surfaceFormat, windowed, multiSampleType, result, quality)
         End Function
 
     End Class

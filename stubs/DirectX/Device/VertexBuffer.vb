@@ -5,26 +5,15 @@ Namespace Microsoft.DirectX.Direct3D
         Inherits Resource
 
         Friend Store As BufferStore
-        Private vertexType As Type
-        Private usageValue As Usage
-        Private formatValue As VertexFormats
-        Private poolValue As Pool
 
         Public Sub New(ByVal typeVertexType As Type, ByVal numVerts As Integer, ByVal device As Device, ByVal usage As Usage, ByVal vertexFormat As VertexFormats, ByVal pool As Pool)
             MyBase.New(device)
-            vertexType = typeVertexType
             Store = New BufferStore(numVerts * StructBytes.SizeOfType(typeVertexType))
-            usageValue = usage
-            formatValue = vertexFormat
-            poolValue = pool
         End Sub
 
         Public Sub New(ByVal device As Device, ByVal sizeOfBufferInBytes As Integer, ByVal usage As Usage, ByVal vertexFormat As VertexFormats, ByVal pool As Pool)
             MyBase.New(device)
             Store = New BufferStore(sizeOfBufferInBytes)
-            usageValue = usage
-            formatValue = vertexFormat
-            poolValue = pool
         End Sub
 
         ''' <summary>The vertex bytes (for the other stand-in types).</summary>
@@ -37,24 +26,8 @@ Namespace Microsoft.DirectX.Direct3D
             End Set
         End Property
 
-        Public ReadOnly Property Description As VertexBufferDescription
-            Get
-                Dim d As New VertexBufferDescription
-                d.Format = Format.VertexData
-                d.Usage = usageValue
-                d.Pool = poolValue
-                d.Size = Store.Data.Length
-                d.VertexFormat = formatValue
-                Return d
-            End Get
-        End Property
-
         Public Function Lock(ByVal offsetToLock As Integer, ByVal sizeToLock As Integer, ByVal flags As LockFlags) As GraphicsStream
             Return Store.LockStream(offsetToLock, sizeToLock, flags)
-        End Function
-
-        Public Function Lock(ByVal offsetToLock As Integer, ByVal flags As LockFlags) As Array
-            Return Store.LockArray(offsetToLock, If(vertexType, GetType(Byte)), flags, Nothing)
         End Function
 
         Public Function Lock(ByVal offsetToLock As Integer, ByVal typeVertex As Type, ByVal flags As LockFlags, ByVal ParamArray ranks As Integer()) As Array
@@ -68,15 +41,6 @@ Namespace Microsoft.DirectX.Direct3D
         Public Sub SetData(ByVal data As Object, ByVal lockAtOffset As Integer, ByVal flags As LockFlags)
             Store.SetData(data, lockAtOffset)
         End Sub
-
     End Class
-
-    Partial Public Structure VertexBufferDescription
-        Public Format As Format
-        Public Usage As Usage
-        Public Pool As Pool
-        Public Size As Integer
-        Public VertexFormat As VertexFormats
-    End Structure
 
 End Namespace

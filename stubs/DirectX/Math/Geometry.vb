@@ -63,10 +63,11 @@ Namespace Microsoft.DirectX.Direct3D
             Return Positions(data, numVertices, stride)
         End Function
 
+        ' One vertex per array element, stride bytes apart, as D3DX is handed the array's length and the format's size.
         Private Shared Function Positions(ByVal points As Array, ByVal stride As Integer) As Vector3()
             Dim data(points.Length * StructBytes.SizeOfType(points.GetType().GetElementType()) - 1) As Byte
             StructBytes.CopyFromArray(points, data, 0)
-            Return Positions(data, data.Length \ Math.Max(1, stride), stride)
+            Return Positions(data, points.Length, stride)
         End Function
 
         ' D3DXComputeBoundingBox: the smallest and largest coordinates of the positions.

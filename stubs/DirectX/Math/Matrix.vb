@@ -1,5 +1,5 @@
 ' Stand-in for Managed DirectX 9: Microsoft.DirectX.Matrix, computing what D3DX documents (row vectors, v * M;
-' the LH and RH forms as named). Instance methods such as Translate or Scale replace the matrix, as D3DX's out parameter does.
+' left-handed view and projection). Instance methods such as Translate or Scale replace the matrix, as D3DX's out parameter does.
 Namespace Microsoft.DirectX
 
     <Serializable()> Partial Public Structure Matrix
@@ -73,13 +73,24 @@ Namespace Microsoft.DirectX
             M41 = m.M41 : M42 = m.M42 : M43 = m.M43 : M44 = m.M44
         End Sub
 
-        Public Shared Operator *(ByVal left As Matrix, ByVal right As Matrix) As Matrix
-            Dim r As New Matrix()
-            For i As Integer = 0 To 3
-                For j As Integer = 0 To 3
-                    r.Item(i, j) = left.Item(i, 0) * right.Item(0, j) + left.Item(i, 1) * right.Item(1, j) + left.Item(i, 2) * right.Item(2, j) + left.Item(i, 3) * right.Item(3, j)
-                Next
-            Next
+        Public Shared Operator *(ByVal a As Matrix, ByVal b As Matrix) As Matrix
+            Dim r As Matrix
+            r.M11 = a.M11 * b.M11 + a.M12 * b.M21 + a.M13 * b.M31 + a.M14 * b.M41
+            r.M12 = a.M11 * b.M12 + a.M12 * b.M22 + a.M13 * b.M32 + a.M14 * b.M42
+            r.M13 = a.M11 * b.M13 + a.M12 * b.M23 + a.M13 * b.M33 + a.M14 * b.M43
+            r.M14 = a.M11 * b.M14 + a.M12 * b.M24 + a.M13 * b.M34 + a.M14 * b.M44
+            r.M21 = a.M21 * b.M11 + a.M22 * b.M21 + a.M23 * b.M31 + a.M24 * b.M41
+            r.M22 = a.M21 * b.M12 + a.M22 * b.M22 + a.M23 * b.M32 + a.M24 * b.M42
+            r.M23 = a.M21 * b.M13 + a.M22 * b.M23 + a.M23 * b.M33 + a.M24 * b.M43
+            r.M24 = a.M21 * b.M14 + a.M22 * b.M24 + a.M23 * b.M34 + a.M24 * b.M44
+            r.M31 = a.M31 * b.M11 + a.M32 * b.M21 + a.M33 * b.M31 + a.M34 * b.M41
+            r.M32 = a.M31 * b.M12 + a.M32 * b.M22 + a.M33 * b.M32 + a.M34 * b.M42
+            r.M33 = a.M31 * b.M13 + a.M32 * b.M23 + a.M33 * b.M33 + a.M34 * b.M43
+            r.M34 = a.M31 * b.M14 + a.M32 * b.M24 + a.M33 * b.M34 + a.M34 * b.M44
+            r.M41 = a.M41 * b.M11 + a.M42 * b.M21 + a.M43 * b.M31 + a.M44 * b.M41
+            r.M42 = a.M41 * b.M12 + a.M42 * b.M22 + a.M43 * b.M32 + a.M44 * b.M42
+            r.M43 = a.M41 * b.M13 + a.M42 * b.M23 + a.M43 * b.M33 + a.M44 * b.M43
+            r.M44 = a.M41 * b.M14 + a.M42 * b.M24 + a.M43 * b.M34 + a.M44 * b.M44
             Return r
         End Operator
 

@@ -36,6 +36,11 @@ Namespace Microsoft.DirectX
             Return right * left
         End Operator
 
+        ' Each component divided by the scalar (the modeler divides terrain positions this way).
+        Public Shared Operator /(ByVal left As Vector3, ByVal right As Single) As Vector3
+            Return New Vector3(left.X / right, left.Y / right, left.Z / right)
+        End Operator
+
         Public Shared Operator =(ByVal left As Vector3, ByVal right As Vector3) As Boolean
             Return left.X = right.X AndAlso left.Y = right.Y AndAlso left.Z = right.Z
         End Operator

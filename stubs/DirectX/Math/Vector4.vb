@@ -1,4 +1,4 @@
-' Stand-in for Managed DirectX 9: Microsoft.DirectX.Vector4, computing what D3DX documents (row vectors, v * M).
+' Stand-in for Managed DirectX 9: Microsoft.DirectX.Vector4, computing what D3DX documents.
 Namespace Microsoft.DirectX
 
     <Serializable()> Partial Public Structure Vector4
