@@ -3,7 +3,6 @@ Imports Microsoft.DirectX.Direct3D
 Imports Xunit
 Imports Nimbus
 Imports NimbusOBJLoader
-Imports Nimbus3DSLoader
 
 ''' <summary>
 ''' The modeler's Import Geometry (MainForm.25.vb): a file through its loader into Geometry.Create.
@@ -89,8 +88,8 @@ Public Class LoaderTests
         File.WriteAllBytes(FileName, Chunk(&H4D4D, Chunk(&H2, 3I),
             Chunk(&H3D3D, Chunk(&H3D3E, 3I), MaterialChunk, Chunk(&H4000, "Quad", MeshChunk)), Keys))
 
-        Dim Loader As New Nimbus3dsLoader
-        Dim Geom As New Geometry(FileName)
+        Dim Loader As New Nimbus3DSLoader.Nimbus3dsLoader
+        Dim Geom As New Geometry
         Dim Shown As List(Of String) = CloseMessageBoxes(Sub()
                                                              Loader.Import3DS(FileName)
                                                              Geom.Create(Loader.Model, True)
@@ -108,7 +107,7 @@ Public Class LoaderTests
 
     <Fact>
     Public Sub ThreeDSMissingFileIsReportedAndLoadsNothing()
-        Dim Loader As New Nimbus3dsLoader
+        Dim Loader As New Nimbus3DSLoader.Nimbus3dsLoader
         Dim Shown As List(Of String) = CloseMessageBoxes(Sub() Loader.Import3DS(Path.Combine(ScratchFolder(), "none.3ds")))
         Assert.Single(Shown)
         Assert.Contains("Import3DS", Shown(0))

@@ -42,7 +42,7 @@ Partial Public Class Changes
                         Case ChangeType.Scaling : .Vector = G.Scale
                     End Select
                 Case NB.Animation
-                    Dim A As AnimationLayerRoot = Scene.AnimationLayer(.ObjectIndex)
+                    Dim A = Scene.AnimationLayer(.ObjectIndex)
                     Select Case .ChangeType
                         Case ChangeType.MeshContainer : .Container = A.Container(.MeshContainerIndex).Clone
                         Case ChangeType.MaterialColor : .Material = A.Container(.MeshContainerIndex).Material(.MaterialIndex).BaseMaterial

@@ -282,7 +282,7 @@ Partial Public Class MainForm
                                 ' six neighbour entries weigh 1/16 each and the vertex itself
                                 ' weighs 10/16, so the weights sum to 1 (6/16 + 10/16).
                                 If vIndices.Count - 1 = 6 Then
-                                    Dim actualpos As New Nimbus.Vector3
+                                    Dim actualpos As New Microsoft.DirectX.Vector3
                                     For k = 1 To vIndices.Count - 1
                                         ' Neighbour positions are read from verticesdata while
                                         ' this loop is still writing it. A neighbour that came
@@ -296,7 +296,7 @@ Partial Public Class MainForm
                                     actualpos += (verticesdata(indices(vIndices(0))).Position / 16) * 10
                                     verticesdata(indicesofpoint(i)).Position = actualpos
                                 ElseIf vIndices.Count - 1 > 6 Then
-                                    Dim actualpos As New Nimbus.Vector3
+                                    Dim actualpos As New Microsoft.DirectX.Vector3
                                     For k = 1 To vIndices.Count - 1
                                         actualpos += verticesdata(indices(vIndices(k))).Position / (8 * (vIndices.Count - 1)) * 3
                                     Next
@@ -377,14 +377,14 @@ Partial Public Class MainForm
                                     End If
                                 Loop
                                 If vIndices.Count - 1 = 6 Then
-                                    Dim actualpos As New Nimbus.Vector3
+                                    Dim actualpos As New Microsoft.DirectX.Vector3
                                     For k = 1 To vIndices.Count - 1
                                         actualpos += verticesdata(indices(vIndices(k))).Position / 16
                                     Next
                                     actualpos += (verticesdata(indices(vIndices(0))).Position / 16) * 10
                                     verticesdata(indicesofpoint(i)).Position = actualpos
                                 ElseIf vIndices.Count - 1 > 6 Then
-                                    Dim actualpos As New Nimbus.Vector3
+                                    Dim actualpos As New Microsoft.DirectX.Vector3
                                     For k = 1 To vIndices.Count - 1
                                         actualpos += verticesdata(CInt(indices(vIndices(k)))).Position / (8 * (vIndices.Count - 1)) * 3
                                     Next
@@ -454,14 +454,14 @@ Partial Public Class MainForm
                                 End If
                             Loop
                             If vIndices.Count - 1 = 6 Then
-                                Dim actualpos As New Nimbus.Vector3
+                                Dim actualpos As New Microsoft.DirectX.Vector3
                                 For k = 1 To vIndices.Count - 1
                                     actualpos += verticesdata(indices(vIndices(k))).Position / 16
                                 Next
                                 actualpos += (verticesdata(indices(vIndices(0))).Position / 16) * 10
                                 verticesdata(indicesofpoint(i)).Position = actualpos
                             ElseIf vIndices.Count - 1 > 6 Then
-                                Dim actualpos As New Nimbus.Vector3
+                                Dim actualpos As New Microsoft.DirectX.Vector3
                                 For k = 1 To vIndices.Count - 1
                                     actualpos += verticesdata(indices(vIndices(k))).Position / (8 * (vIndices.Count - 1)) * 3
                                 Next
@@ -527,14 +527,14 @@ Partial Public Class MainForm
                                 End If
                             Loop
                             If vIndices.Count - 1 = 6 Then
-                                Dim actualpos As New Nimbus.Vector3
+                                Dim actualpos As New Microsoft.DirectX.Vector3
                                 For k = 1 To vIndices.Count - 1
                                     actualpos += verticesdata(indices(vIndices(k))).Position / 16
                                 Next
                                 actualpos += (verticesdata(indices(vIndices(0))).Position / 16) * 10
                                 verticesdata(indicesofpoint(i)).Position = actualpos
                             ElseIf vIndices.Count - 1 > 6 Then
-                                Dim actualpos As New Nimbus.Vector3
+                                Dim actualpos As New Microsoft.DirectX.Vector3
                                 For k = 1 To vIndices.Count - 1
                                     actualpos += verticesdata(indices(vIndices(k))).Position / (8 * (vIndices.Count - 1)) * 3
                                 Next

@@ -143,6 +143,23 @@ Partial Public Class Geometry
 #End Region
 
     ''' <summary>
+    ''' Moves the vertices so the centre of the bounding box is the model's origin; the position,
+    ''' rotation and scale stay as they are.
+    ''' </summary>
+    Public Sub CenterGeoemtry()
+        Dim myVB() As FVFPositionNormal = Nothing
+        GetVertices(myVB)
+        Dim Center As Vector3 = (BoundingBox1.Min + BoundingBox1.Max) * 0.5F
+        For i As Integer = 0 To myVB.Length - 1
+            myVB(i).Position = myVB(i).Position - Center
+        Next
+        SetVertices(myVB)
+        ComputeBoundingBox()
+        ComputeBoundingSphere()
+        UpdateRenderingMesh()
+    End Sub
+
+    ''' <summary>
     ''' Created1 gates the shared ComputeBoundingBox.
     ''' </summary>
     Public Sub SetCreated(ByVal [value] As Boolean)

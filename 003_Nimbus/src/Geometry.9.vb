@@ -347,6 +347,62 @@ Partial Public Class Geometry : Implements IWorldObject
         End Try
     End Sub
     ''' <summary>
+    ''' Writes the geometry to the .x file FileName in Format: its mesh's positions, normals and
+    ''' texture coordinates, with World applied when ApplyTransformations, and one material per
+    ''' subset. A material's texture is
+    ''' named by its file name alone when RelativePath, else by TexturePath and its file name when
+    ''' TexturePath is given, else by its full path; a texture loaded from no file is written
+    ''' beside the .x file first, as DDS when CompressedTextures, else as PNG. A material's effect
+    ''' file is named likewise under EffectPath.
+    ''' </summary>
+    Public Sub Save(ByVal FileName As String, ByVal Format As XFileFormat, ByVal ApplyTransformations As Boolean, ByVal RelativePath As Boolean, ByVal CompressedTextures As Boolean, ByVal TexturePath As String, ByVal EffectPath As String)
+        Dim SaveMesh As Mesh = objMesh.Clone(objMesh.Options.Value, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, StrongInternals.CoreReference.Direct3DDevice)
+        If ApplyTransformations Then
+            If meshgottransform Then CalculateTransformation()
+            Dim Verts() As FVFPositionNormalTextured = DirectCast(SaveMesh.LockVertexBuffer(GetType(FVFPositionNormalTextured), LockFlags.None, SaveMesh.NumberVertices), FVFPositionNormalTextured())
+            For i As Integer = 0 To Verts.Length - 1
+                Verts(i).Position = Vector3.TransformCoordinate(Verts(i).Position, LocalWorld)
+                Verts(i).Normal = Vector3.TransformNormal(Verts(i).Normal, LocalWorld)
+                Verts(i).Normal.Normalize()
+            Next
+            SaveMesh.UnlockVertexBuffer()
+            SaveMesh.SetVertexBufferData(Verts, LockFlags.None)
+        End If
+        Dim Folder As String = IO.Path.GetDirectoryName(FileName)
+        Dim Count As Integer = Math.Max(NumberOfMaterials, 1)
+        Dim Materials(Count - 1) As ExtendedMaterial
+        Dim Effects(Count - 1) As EffectInstance
+        For i As Integer = 0 To Count - 1
+            If i >= NumberOfMaterials OrElse Mat1(i) Is Nothing Then
+                Materials(i).Material3D = New Material().BaseMaterial
+                Continue For
+            End If
+            Materials(i).Material3D = Mat1(i).BaseMaterial
+            Dim Tex As Texture = Mat1(i).Texture
+            Dim TextureFile As String = Mat1(i).TexturePath
+            If (TextureFile Is Nothing OrElse TextureFile = "") AndAlso Tex IsNot Nothing AndAlso Tex.Created Then
+                TextureFile = IO.Path.Combine(Folder, Name & "_" & i.ToString & If(CompressedTextures, ".dds", ".png"))
+                Tex.Save(TextureFile, If(CompressedTextures, ImageFileFormat.Dds, ImageFileFormat.Png), CompressedTextures)
+            End If
+            Materials(i).TextureFilename = XFilePath(TextureFile, RelativePath, TexturePath)
+            If Mat1(i).Effect IsNot Nothing Then Effects(i).EffectFilename = XFilePath(Mat1(i).Effect.FileName, RelativePath, EffectPath)
+        Next
+        Dim Adjacency() As Integer = SaveMesh.ConvertPointRepsToAdjacency(New Integer() {})
+        SaveMesh.Save(FileName, Adjacency, Materials, Effects, Format)
+        SaveMesh.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' How Save names a texture or effect file in the .x file.
+    ''' </summary>
+    Private Shared Function XFilePath(ByVal File As String, ByVal RelativePath As Boolean, ByVal Folder As String) As String
+        If File Is Nothing OrElse File = "" Then Return ""
+        If RelativePath Then Return IO.Path.GetFileName(File)
+        If Folder IsNot Nothing AndAlso Folder <> "" Then Return Folder & IO.Path.GetFileName(File)
+        Return File
+    End Function
+
+    ''' <summary>
     ''' This function creates a new object of type Mesh and regenerates the old object in
     ''' an optimized mode. Clean also removes duplicate faces in the mesh that share 
     ''' identical vertices with other faces.

@@ -57,6 +57,17 @@ Partial Public Class Geometry
     Friend WriteOnlyMesh As Microsoft.DirectX.Direct3D.Mesh
 
 
+    ''' <summary>
+    ''' A geometry with no mesh yet, enabled, at unit scale and with an identity world matrix. Its
+    ''' meshes are restructured to positions, normals and one set of texture coordinates.
+    ''' </summary>
+    Public Sub New()
+        xyzScale1 = New Vector3(1, 1, 1)
+        LocalWorld = Microsoft.DirectX.Matrix.Identity
+        Visible1 = True
+        RestructuredVertexFormat = VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1
+    End Sub
+
     'Implement functions, properties and events from IWorldObject
 
     <Category("Transformation")> _

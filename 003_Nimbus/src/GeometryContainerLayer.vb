@@ -376,6 +376,22 @@ Public Class GeometryContainerLayer
         End If
         MyBase.SetMaterials(mat)
     End Sub
+    ''' <summary>
+    ''' Makes this container hold a copy of Geometry's mesh, its adjacency, its materials and its
+    ''' name.
+    ''' </summary>
+    Public Sub SetGeometry(ByVal Geometry As Geometry)
+        Dim Data As New MeshData
+        Data.Mesh = Geometry.D3DMesh.Clone(Geometry.D3DMesh.Options.Value, Geometry.D3DMesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
+        MeshData = Data
+        SetAdjacency(Geometry.GetAdjacency())
+        Dim Mats(Geometry.NumberOfMaterials - 1) As Material
+        For i As Integer = 0 To Mats.Length - 1
+            Mats(i) = Geometry.Material(i)
+        Next
+        SetMaterials(Mats)
+        Name = Geometry.Name
+    End Sub
     Public Overloads Sub SetMaterials(ByVal mat() As Material)
         If mat3 IsNot Nothing Then mat3 = Nothing
         ReDim mat3(mat.Length - 1)

@@ -183,10 +183,16 @@ Public Structure Matrix
             Return MatrixAide.RotationVector(Me)
         End Get
     End Property
-    Public ReadOnly Property ScaleComponents() As Vector3
+    ''' <summary>
+    ''' The scale of each axis; setting it writes the diagonal, as MatrixAide.Scale does.
+    ''' </summary>
+    Public Property ScaleComponents() As Vector3
         Get
             Return MatrixAide.Scale(Me)
         End Get
+        Set(ByVal value As Vector3)
+            M11 = value.X1 : M22 = value.Y1 : M33 = value.Z1
+        End Set
     End Property
     Public ReadOnly Property Forward() As Vector3
         Get

@@ -53,6 +53,8 @@ Namespace Microsoft.DirectX.Direct3D
             vertexDecl = MeshLayout.Ended(decl)
             fvf = format
             stride = MeshLayout.VertexSize(vertexDecl)
+            ' A layout without any vertex component (an FVF of 0, say) makes no mesh.
+            If stride = 0 Then Throw New InvalidCallException()
             ownerDevice = device
             Dim usage As Usage = If((options And MeshFlags.WriteOnly) <> 0, Usage.WriteOnly, Usage.None)
             Dim pool As Pool = If((options And MeshFlags.Managed) <> 0, Pool.Managed, If((options And MeshFlags.SystemMemory) <> 0, Pool.SystemMemory, Pool.Default))

@@ -48,6 +48,7 @@ Namespace Microsoft.DirectX.Direct3D
             End If
             Dim sums(positions.Length - 1) As Vector3
             For f As Integer = 0 To indices.Length \ 3 - 1
+                If Not MeshOps.FaceInRange(indices, f, positions.Length) Then Continue For
                 Dim a As Integer = indices(f * 3), b As Integer = indices(f * 3 + 1), c As Integer = indices(f * 3 + 2)
                 Dim n As Vector3 = Vector3.Cross(positions(b) - positions(a), positions(c) - positions(a))
                 If n.LengthSq() = 0 Then Continue For
@@ -110,6 +111,7 @@ Namespace Microsoft.DirectX.Direct3D
             Dim indices As Integer() = ReadIndices()
             For f As Integer = 0 To indices.Length \ 3 - 1
                 If attributeId >= 0 AndAlso faceAttributes(f) <> attributeId Then Continue For
+                If Not MeshOps.FaceInRange(indices, f, positions.Length) Then Continue For
                 Dim hit As IntersectInformation
                 If MeshOps.RayTriangle(rayPos, rayDir, positions(indices(f * 3)), positions(indices(f * 3 + 1)), positions(indices(f * 3 + 2)), hit) Then
                     hit.FaceIndex = f
@@ -219,6 +221,15 @@ Namespace Microsoft.DirectX.Direct3D
             Return target
         End Function
 
+        ''' <summary>True when the three indices of face f name vertices that exist (faces that do not are skipped).</summary>
+        Friend Function FaceInRange(ByVal indices As Integer(), ByVal f As Integer, ByVal vertexCount As Integer) As Boolean
+            For k As Integer = 0 To 2
+                Dim i As Integer = indices(f * 3 + k)
+                If i < 0 OrElse i >= vertexCount Then Return False
+            Next
+            Return True
+        End Function
+
         ''' <summary>The angle at corner p between the edges to q and r.</summary>
         Friend Function Angle(ByVal p As Vector3, ByVal q As Vector3, ByVal r As Vector3) As Single
             Dim u As Vector3 = q - p, w As Vector3 = r - p
@@ -289,6 +300,7 @@ Namespace Microsoft.DirectX.Direct3D
                 adjacency(i) = -1
             Next
             For f As Integer = 0 To indices.Length \ 3 - 1
+                If Not FaceInRange(indices, f, reps.Length) Then Continue For
                 For e As Integer = 0 To 2
                     Dim a As Integer = reps(indices(f * 3 + e)), b As Integer = reps(indices(f * 3 + (e + 1) Mod 3))
                     If a = b Then Continue For

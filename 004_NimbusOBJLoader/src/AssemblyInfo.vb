@@ -1,1 +1,0 @@
-<Assembly: System.Reflection.AssemblyTitle("NimbusOBJLoader")>
