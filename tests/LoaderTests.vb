@@ -9,7 +9,7 @@ Imports NimbusOBJLoader
 ''' </summary>
 Public Class LoaderTests
 
-    Private Shared Function FirstVertex(ByVal Geom As Geometry, ByVal Index As Integer) As Microsoft.DirectX.Vector3
+    Private Shared Function VertexAt(ByVal Geom As Geometry, ByVal Index As Integer) As Microsoft.DirectX.Vector3
         Dim Vertices() As CustomVertex.PositionNormalTextured = Nothing
         Geom.GetVertices(Vertices)
         Return Vertices(Index).Position
@@ -35,11 +35,24 @@ Public Class LoaderTests
         Assert.Equal(5, Geom.NumberOfVertices)
         Assert.Equal(3, Geom.NumberOfFaces)
         Assert.Equal(2, Geom.NumberOfMaterials)
-        Assert.Equal(New Microsoft.DirectX.Vector3(1, 2, 3), FirstVertex(Geom, 2))
+        Assert.Equal(New Microsoft.DirectX.Vector3(1, 2, 3), VertexAt(Geom, 2))
         Assert.Equal("Red", Geom.Material(0).MaterialName)
         Assert.Equal(255, CInt(Geom.Material(0).BaseMaterial.DiffuseColor.R))
         Assert.Equal(255, CInt(Geom.Material(1).BaseMaterial.DiffuseColor.B))
         Assert.EndsWith("red.bmp", Geom.Material(0).TexturePath)
+    End Sub
+
+    <Fact>
+    Public Sub ObjMaterialFileOutsideItsFolderIsNotRead()
+        Dim Folder As String = ScratchFolder()
+        Directory.CreateDirectory(Path.Combine(Folder, "model"))
+        File.WriteAllText(Path.Combine(Folder, "outside.mtl"), "newmtl Red" & vbLf & "Kd 1 0 0" & vbLf)
+        File.WriteAllText(Path.Combine(Folder, "model", "shape.obj"), String.Join(vbLf, "mtllib parts/../../outside.mtl",
+            "v 0 0 0", "v 1 0 0", "v 1 1 0", "usemtl Red", "f 1 2 3", ""))
+        Dim Loader As New ObjLoader
+        Assert.Empty(CloseMessageBoxes(Sub() Loader.ImportObj(Path.Combine(Folder, "model", "shape.obj"))))
+        Assert.Equal("Red", Loader.Model.Materials(0).MaterialName)
+        Assert.Equal(0, Loader.Model.Materials(0).BaseMaterial.DiffuseColor.ToArgb())
     End Sub
 
     <Fact>
@@ -81,10 +94,12 @@ Public Class LoaderTests
             Chunk(&H4140, 4S, 0F, 0F, 1F, 0F, 1F, 1F, 0F, 1F),
             Chunk(&H4160, 1F, 0F, 0F, 0F, 1F, 0F, 0F, 0F, 1F, 0F, 0F, 0F),
             Chunk(&H4120, 2S, 0S, 1S, 2S, 0S, 0S, 2S, 3S, 0S, Chunk(&H4130, "Red", 2S, 0S, 1S)))
-        ' Keyframes: frames 0 to 2, and the object's node with its pivot and one position key.
+        ' Keyframes: frames 0 to 2, and the object's node with its pivot and one position, rotation and scale key.
         Dim Keys = Chunk(&HB000, Chunk(&HB00A, 5S, "", 2I), Chunk(&HB008, 0I, 2I),
             Chunk(&HB002, Chunk(&HB010, "Quad", 0S, 0S, -1S), Chunk(&HB013, 0F, 0F, 0F),
-                Chunk(&HB020, 0S, 0I, 0I, 1I, 0I, 0S, 0F, 0F, 0F)))
+                Chunk(&HB020, 0S, 0I, 0I, 1I, 0I, 0S, 0F, 0F, 0F),
+                Chunk(&HB021, 0S, 0I, 0I, 1I, 0I, 0S, 0F, 0F, 0F, 1F),
+                Chunk(&HB022, 0S, 0I, 0I, 1I, 0I, 0S, 1F, 1F, 1F)))
         File.WriteAllBytes(FileName, Chunk(&H4D4D, Chunk(&H2, 3I),
             Chunk(&H3D3D, Chunk(&H3D3E, 3I), MaterialChunk, Chunk(&H4000, "Quad", MeshChunk)), Keys))
 
@@ -96,11 +111,12 @@ Public Class LoaderTests
                                                          End Sub)
         Assert.Empty(Shown)
         Assert.Equal(2, Loader.Model.PositionList.Count)
+        Assert.Equal(2, Loader.Model.Scale.Count)
         Assert.Equal(4, Geom.NumberOfVertices)
         Assert.Equal(2, Geom.NumberOfFaces)
         Assert.Equal(1, Geom.NumberOfMaterials)
         ' The right-handed file turns (x, y, z) into (x, z, -y).
-        Assert.Equal(New Microsoft.DirectX.Vector3(1, 3, -2), FirstVertex(Geom, 2))
+        Assert.Equal(New Microsoft.DirectX.Vector3(1, 3, -2), VertexAt(Geom, 2))
         Assert.Equal(255, CInt(Geom.Material(0).BaseMaterial.DiffuseColor.R))
         Assert.EndsWith("red.bmp", Geom.Material(0).TexturePath)
     End Sub

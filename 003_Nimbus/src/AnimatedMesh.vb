@@ -65,6 +65,23 @@ Public Class AnimatedMesh
     Friend Created1, Enabled1, Animate1 As Boolean
     Friend TimeElapsed As Double
     Friend xyzLoc, xyzRot, OuterRot, xyzScale1 As Microsoft.DirectX.Vector3
+
+    ''' <summary>
+    ''' An animated mesh at unit scale, enabled; Create loads it.
+    ''' </summary>
+    Public Sub New()
+        xyzScale1 = New Microsoft.DirectX.Vector3(1, 1, 1)
+        Enabled = True
+    End Sub
+    ''' <summary>
+    ''' As New(), to be loaded by Create from the .x file FileName, its textures looked up under
+    ''' TexturesPath first.
+    ''' </summary>
+    Public Sub New(ByVal FileName As String, ByVal TexturesPath As String)
+        Me.New()
+        FileName1 = FileName
+        TexturesPath1 = TexturesPath
+    End Sub
     Friend MeshGotTransform As Boolean
     Friend BoundingSphere1 As BoundingSphere
     <Browsable(False)> Public Property BoundingSphere() As BoundingSphere Implements IWorldObject.BoundingSphere

@@ -850,6 +850,13 @@ Public Class AnimationEditor
             Next
         End If
     End Sub
+    ''' <summary>
+    ''' Applies Transformation to every container from ChildBone down, as
+    ''' RecursiveTransformVertices does.
+    ''' </summary>
+    Public Sub TransformVertices(ByVal Transformation As Matrix)
+        RecursiveTransformVertices(ChildBone, Transformation)
+    End Sub
     'Compute Normals
     Public Sub ComputeNormals()
         ' Starts from ChildBone; for each frame only its first MeshContainer is processed.

@@ -46,6 +46,8 @@ Public Class Billboard
         X = 1
         Y = 2
         XYZ = 4
+        ' The modeler's name for facing the camera on every axis.
+        Face_Camera = XYZ
     End Enum
 #Region " Properties "
     <CLSCompliantAttribute(False)> _

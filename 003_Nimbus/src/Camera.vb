@@ -261,8 +261,8 @@ Partial Public Class Camera
     End Sub
     ''' <summary>
     ''' The default view is the core's first one: from (0, 0, 10) to the origin with Y up. The
-    ''' default lens is SetDefaultProjectionMatrix's, with an aspect ratio of 1 while there is no
-    ''' core. Both are applied by the next Update.
+    ''' default lens is SetDefaultProjectionMatrix's, with an aspect ratio of 1 while no core is
+    ''' created. Both are applied by the next Update.
     ''' </summary>
     Protected Sub RestoreCamera()
         Position1 = New Vector3(0, 0, 10)
@@ -272,7 +272,7 @@ Partial Public Class Camera
         AR = 1.0F
         MinDist = 1.0F
         MaxDist = 5000.0F
-        SetDefaultProjectionMatrix()
+        If StrongInternals.CoreReference IsNot Nothing AndAlso StrongInternals.CoreReference.Created Then SetDefaultProjectionMatrix()
         Transformed = True
         LensNeedsUpdate = True
     End Sub

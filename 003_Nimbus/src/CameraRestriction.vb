@@ -10,10 +10,13 @@ Public Structure CameraRestriction
     ''' The tag this restriction is based of.
     ''' </summary>
     <ComponentModel.Category("Behavior")> _
-    Public ReadOnly Property RestrictionTemplate() As CameraTag
+    Public Property RestrictionTemplate() As CameraTag
         Get
             Return tag
         End Get
+        Set(ByVal value As CameraTag)
+            tag = value
+        End Set
     End Property
     ''' <summary>
     ''' Per-axis ranges for the camera position; the T-prefixed ranges below apply to the T axes in

@@ -68,6 +68,17 @@ Public Enum EffectParameterType
     Surface = 28
     D3DMatrix = 29
     D3DMatrixArray = 30
+    ' The modeler's names, after the HLSL types.
+    Bool = [Boolean]
+    Float1 = [Single]
+    Float3 = Vector3
+    Float1x3 = D3DVECTOR3
+    Float4 = Vector4
+    Float3x3 = Matrix4x4
+    DirectXVector3 = D3DVECTOR3
+    DirectXVector4 = D3DVECTOR4
+    RenderTarget = D3DTEXTURE
+    TextureLoader = D3DVOLUMENTEXTURE
     ''' <summary>
     ''' Void is 0, the value of an unassigned field.
     ''' </summary>

@@ -23,6 +23,23 @@ Public Enum CameraTag
     BackCamera = 4
     TopCamera = 5
     BottomCamera = 6
+    ''' <summary>
+    ''' A camera that moves only in the plane it looks at, as the UV editor's.
+    ''' </summary>
+    Limit2DMovement = 7
+    ' The modeler's names: each view by its side, and by the plane its camera moves in.
+    Top = TopCamera
+    Bottom = BottomCamera
+    Left = LeftCamera
+    Right = RightCamera
+    Front = FrontCamera
+    Back = BackCamera
+    X_Z = TopCamera
+    Z_X = BottomCamera
+    Y_Z = LeftCamera
+    Z_Y = RightCamera
+    X_Y = FrontCamera
+    Y_X = BackCamera
 End Enum
 
 Public Enum CameraType
@@ -55,6 +72,16 @@ Public Enum CartesianCoordinateAxis
     Y = 2
     Z = 4
     XYZ = 16
+    ' The modeler's names for the axes above; free movement is on all three.
+    XAxis = X
+    YAxis = Y
+    ZAxis = Z
+    XYZAxis = XYZ
+    TransformX = X
+    TransformY = Y
+    TransformZ = Z
+    TransformFree = XYZ
+    Free = XYZ
 End Enum
 
 ''' <summary>
@@ -230,19 +257,21 @@ End Enum
 
 Public Enum TerrainType
     HeightMap = 0
+    Fractal = 1
 End Enum
 
 ''' <summary>
-''' The kind of texture a TextureHandle stands for. Noresource is the value of a handle that was
-''' never given a texture; Texture, VolumeTexture and TextureCube are the modeler's names.
+''' The kind of texture a TextureHandle stands for. A handle that was never registered, or whose
+''' texture was unloaded, is Disposed (Noresource); Texture, VolumeTexture and TextureCube are the
+''' modeler's names.
 ''' </summary>
 Public Enum TextureType
-    Noresource = 0
+    Disposed = 0
     Texture2D = 1
     Texture3D = 2
     CubeTexture = 3
-    Disposed = 4
-    NotATexture = 5
+    NotATexture = 4
+    Noresource = Disposed
     Texture = Texture2D
     VolumeTexture = Texture3D
     TextureCube = CubeTexture

@@ -160,6 +160,26 @@ Partial Public Class Geometry
     End Sub
 
     ''' <summary>
+    ''' Centres the vertices as CenterGeoemtry does and scales them so the largest side of the
+    ''' bounding box is one unit long.
+    ''' </summary>
+    Public Sub ScaleToUnit()
+        CenterGeoemtry()
+        Dim Size As Vector3 = BoundingBox1.Max - BoundingBox1.Min
+        Dim Largest As Single = Math.Max(Size.X, Math.Max(Size.Y, Size.Z))
+        If Largest <= 0 Then Exit Sub
+        Dim myVB() As FVFPositionNormal = Nothing
+        GetVertices(myVB)
+        For i As Integer = 0 To myVB.Length - 1
+            myVB(i).Position = myVB(i).Position * (1.0F / Largest)
+        Next
+        SetVertices(myVB)
+        ComputeBoundingBox()
+        ComputeBoundingSphere()
+        UpdateRenderingMesh()
+    End Sub
+
+    ''' <summary>
     ''' Created1 gates the shared ComputeBoundingBox.
     ''' </summary>
     Public Sub SetCreated(ByVal [value] As Boolean)

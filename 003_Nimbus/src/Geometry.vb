@@ -67,6 +67,14 @@ Partial Public Class Geometry
         Visible1 = True
         RestructuredVertexFormat = VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1
     End Sub
+    ''' <summary>
+    ''' As New(), to be loaded by Create from the mesh file FileName.
+    ''' </summary>
+    Public Sub New(ByVal FileName As String)
+        Me.New()
+        FilePath = FileName
+        FileName1 = FileName
+    End Sub
 
     'Implement functions, properties and events from IWorldObject
 

@@ -161,6 +161,7 @@ Partial Public Class NimbusScene
                 ByteCountRead += ReadTextureStage(stage)
                 tex.TextureStage = stage
                 If texName <> "''" Then
+                    tex.FilePath = texName
                     Try
                         tex.Create()
                     Catch ex As TextureException
@@ -250,11 +251,13 @@ Partial Public Class NimbusScene
                     ' A linked layer with the "''" placeholder is not added, so the sprite can end
                     ' up with fewer layers than amount.
                     If TextureName <> "''" Then
+                        tex.FilePath = TextureName
                         Try
                             tex.Create()
                         Catch ex As TextureException
                         End Try
                         nsprite.AddTexture(tex)
+                        nsprite.Files.Add(TextureName)
                     End If
                 Else
                     ByteCountRead += ReadTexture(tex)

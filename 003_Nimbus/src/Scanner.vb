@@ -208,6 +208,17 @@ Public Class Scanner
     ''' <summary>
     ''' Creates the terrain object.
     ''' </summary>
+    ''' <summary>
+    ''' A scanner whose mesh Create builds from a height-map image, textured with the file
+    ''' TextureFileName, its heights scaled by ScaleHeight (0 leaves them unscaled).
+    ''' </summary>
+    Public Sub New(ByVal TextureFileName As String, ByVal ScaleHeight As Single)
+        Me.TextureFileName = TextureFileName
+        Me.ScaleHeight = ScaleHeight
+        Tile = New Vector2(1, 1)
+        Name1 = "Scanner"
+    End Sub
+
     Sub Create(ByVal HeighMap As String)
         ' Only the first call loads the terrain texture. Later calls keep it, release the previous
         ' mesh and arrays, and rebuild from the new height map.

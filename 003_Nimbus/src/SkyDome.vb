@@ -189,6 +189,10 @@ Public Class SkyDome
         None
         DynamicSphericalClouds
         SkyBox
+        ' The modeler's names: a textured dome is drawn with no technique.
+        BuildinBlueSkyDynamicClouds = DynamicSphericalClouds
+        Texture = None
+        TexturedDome = None
     End Enum
     Private TextureStage As TextureStage
     ''' <summary>

@@ -649,6 +649,76 @@ Partial Public Class Terrain
 #Region "Terrain Shell"
 
     ''' <summary>
+    ''' An empty terrain, visible at unit scale with its textures tiled once; Create builds it.
+    ''' </summary>
+    Public Sub New()
+        scale1 = New Vector3(1, 1, 1)
+        Tile = New Vector2(1, 1)
+        ReDim Detail(6)
+        ReDim DetailWeight(6)
+        For i As Integer = 0 To DetailWeight.Length - 1
+            DetailWeight(i) = 1.0F
+        Next
+        renderstate = New RenderState
+        Name1 = "Terrain"
+        level1 = 2
+        Visible1 = True
+    End Sub
+    ''' <summary>
+    ''' As New(), with the base texture Create loads from TextureFileName (none when "") and the
+    ''' height a height map's brightest pixel gives (0 counts as 1).
+    ''' </summary>
+    Public Sub New(ByVal TextureFileName As String, ByVal ScaleHeight As Single)
+        Me.New()
+        Me.TextureFileName = TextureFileName
+        Me.ScaleHeight = ScaleHeight
+    End Sub
+
+    ''' <summary>
+    ''' Builds the terrain procedurally: a midpoint-displacement fractal of 2^Level + 1 points a
+    ''' side, with the given Deviation and fractal Dimension, then normals, bounds, clips, texture
+    ''' weights, effect and rendering copy as Create(HeighMap) does.
+    ''' </summary>
+    Public Sub Create(ByVal Level As Integer, ByVal Deviation As Double, ByVal Dimension As Double)
+        Me.Level = Level
+        dev = Deviation
+        frc = Dimension
+        CreationType1 = Nimbus.TerrainType.Fractal
+        If Created1 Then
+            Created1 = False
+            objMesh.Dispose()
+            objMesh = Nothing
+        End If
+        If Texture1 IsNot Nothing AndAlso Not Texture1.Created Then Texture1.Create()
+        FractSetup(level1, dev, frc)
+        objMesh.SetVertexBufferData(_vertices, LockFlags.None)
+        objMesh.SetIndexBufferData(_indices, LockFlags.None)
+        Dim adjacency() As Integer = objMesh.ConvertPointRepsToAdjacency()
+        objMesh.ComputeNormals(adjacency)
+        ComputeBoundingBox()
+        ComputeBoundingSphere()
+        CreateClips()
+        _vertices = Nothing
+        _indices = Nothing
+        IsReadonly1 = False
+        Dim activeDetails As Integer = 1
+        For i As Integer = 0 To Detail.Length - 1
+            If Detail(i) Is Nothing OrElse Not Detail(i).Created Then Exit For
+            activeDetails += 1
+        Next
+        CalculateTextureWeights(activeDetails)
+        TerrainEffect = New Effect
+        Try
+            TerrainEffect.Create(My.Resources.Terrain, "", ShaderFlags.Debug)
+        Catch err As NimbusEffectWarningException
+        End Try
+        If TerrainEffect.Created Then TerrainEffect.SetActiveTequnique("TerrainDetail" & NActiveDetailedTextures.ToString)
+        UpdateRenderingMesh()
+        Created1 = True
+        meshgottransform = True
+    End Sub
+
+    ''' <summary>
     ''' Loads the height map of specified texture with the specified scale to the height of the terrain adding more details then simply using textures
     ''' </summary>
     ''' <param name="HeighMap">The height map to load in</param>
@@ -1719,7 +1789,7 @@ Partial Public Class Terrain
     ''' while it is not set). Each clip holds the mesh vertices over its rectangle and their
     ''' bounding box, and knows the clips beside it. GetSurfaceHeight searches them.
     ''' </summary>
-    Private Sub CreateClips()
+    Public Sub CreateClips()
         Clips = New TerrainClip() {}
         If objMesh Is Nothing OrElse objMesh.Disposed Then Exit Sub
         Dim n As Integer = PlainPartisionCount
@@ -2252,7 +2322,7 @@ Partial Public Class Terrain
 
         objMesh = New Mesh(tri \ 3, size * size, MeshFlags.Managed Or MeshFlags.Use32Bit, TerrainVertices.VertexElements, StrongInternals.CoreReference.DeviceVar)
 
-        ReDim _indices((objMesh.NumberFaces * 3))
+        ReDim _indices(objMesh.NumberFaces * 3 - 1)
         ReDim _vertices(objMesh.NumberVertices - 1)
         Dim centerx As Single = CSng(size / 2)
         Dim vect As Microsoft.DirectX.Vector3

@@ -285,7 +285,6 @@ Namespace Microsoft.DirectX.Direct3D
         SelectArg1 = 2
         SelectArgument1 = 2 ' the name the engine calls
         SelectArg2 = 3
-        SelectArgument2 = 3
         Modulate = 4
         Modulate2X = 5
         Modulate4X = 6
