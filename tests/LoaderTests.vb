@@ -31,7 +31,7 @@ Public Class LoaderTests
                                                              Assert.True(Loader.ImportObj(Path.Combine(Folder, "shape.obj")))
                                                              Geom.Create(Loader.Model, False)
                                                          End Sub)
-        Assert.Empty(Shown)
+        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
         Assert.Equal(5, Geom.NumberOfVertices)
         Assert.Equal(3, Geom.NumberOfFaces)
         Assert.Equal(2, Geom.NumberOfMaterials)
@@ -44,13 +44,15 @@ Public Class LoaderTests
 
     <Fact>
     Public Sub ObjMaterialFileOutsideItsFolderIsNotRead()
+        StartCore()
         Dim Folder As String = ScratchFolder()
         Directory.CreateDirectory(Path.Combine(Folder, "model"))
         File.WriteAllText(Path.Combine(Folder, "outside.mtl"), "newmtl Red" & vbLf & "Kd 1 0 0" & vbLf)
         File.WriteAllText(Path.Combine(Folder, "model", "shape.obj"), String.Join(vbLf, "mtllib parts/../../outside.mtl",
             "v 0 0 0", "v 1 0 0", "v 1 1 0", "usemtl Red", "f 1 2 3", ""))
         Dim Loader As New ObjLoader
-        Assert.Empty(CloseMessageBoxes(Sub() Loader.ImportObj(Path.Combine(Folder, "model", "shape.obj"))))
+        Dim Shown = CloseMessageBoxes(Sub() Loader.ImportObj(Path.Combine(Folder, "model", "shape.obj")))
+        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
         Assert.Equal("Red", Loader.Model.Materials(0).MaterialName)
         Assert.Equal(0, Loader.Model.Materials(0).BaseMaterial.DiffuseColor.ToArgb())
     End Sub
@@ -100,20 +102,23 @@ Public Class LoaderTests
                 Chunk(&HB020, 0S, 0I, 0I, 1I, 0I, 0S, 0F, 0F, 0F),
                 Chunk(&HB021, 0S, 0I, 0I, 1I, 0I, 0S, 0F, 0F, 0F, 1F),
                 Chunk(&HB022, 0S, 0I, 0I, 1I, 0I, 0S, 1F, 1F, 1F)))
+        ' A second object, whose face counts from its own first vertex.
+        Dim Triangle = Chunk(&H4000, "Tri", Chunk(&H4100, Chunk(&H4110, 3S, 5F, 0F, 0F, 6F, 0F, 0F, 5F, 1F, 0F), Chunk(&H4120, 1S, 0S, 1S, 2S, 0S)))
         File.WriteAllBytes(FileName, Chunk(&H4D4D, Chunk(&H2, 3I),
-            Chunk(&H3D3D, Chunk(&H3D3E, 3I), MaterialChunk, Chunk(&H4000, "Quad", MeshChunk)), Keys))
+            Chunk(&H3D3D, Chunk(&H3D3E, 3I), MaterialChunk, Chunk(&H4000, "Quad", MeshChunk), Triangle), Keys))
 
         Dim Loader As New Nimbus3DSLoader.Nimbus3dsLoader
-        Dim Geom As New Geometry
+        Dim Geom As New Geometry(FileName)
         Dim Shown As List(Of String) = CloseMessageBoxes(Sub()
                                                              Loader.Import3DS(FileName)
                                                              Geom.Create(Loader.Model, True)
                                                          End Sub)
-        Assert.Empty(Shown)
+        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
         Assert.Equal(2, Loader.Model.PositionList.Count)
         Assert.Equal(2, Loader.Model.Scale.Count)
-        Assert.Equal(4, Geom.NumberOfVertices)
-        Assert.Equal(2, Geom.NumberOfFaces)
+        Assert.Equal(7, Geom.NumberOfVertices)
+        Assert.Equal(3, Geom.NumberOfFaces)
+        Assert.Equal({4, 5, 6}, Loader.Model.Indices.Skip(6))
         Assert.Equal(1, Geom.NumberOfMaterials)
         ' The right-handed file turns (x, y, z) into (x, z, -y).
         Assert.Equal(New Microsoft.DirectX.Vector3(1, 3, -2), VertexAt(Geom, 2))

@@ -17,7 +17,7 @@ Partial Public Class MainForm
                 Dragging = False
 
                 ' Only point and spot lights are moved; any other light type keeps its position.
-                If NimbusScene.Light(NimbusScene.SelectedObject).LightType = LightType.PointLight Then
+                If NimbusScene.Light(NimbusScene.SelectedObject).LightType = Microsoft.DirectX.Direct3D.LightType.Point Then
                     ' The step grows with distance to the camera, so far lights still move visibly
                     ' on screen. At 100 units away, backupDis is 5, and a 10 pixel drag moves 10 *
                     ' 0.005 * 5 = 0.25 units.
@@ -52,7 +52,7 @@ Partial Public Class MainForm
                     End If
                     NimbusScene.Light(NimbusScene.SelectedObject).Position += backupPos
                     Modified = True
-                ElseIf NimbusScene.Light(NimbusScene.SelectedObject).LightType = LightType.SpotLight Then
+                ElseIf NimbusScene.Light(NimbusScene.SelectedObject).LightType = Microsoft.DirectX.Direct3D.LightType.Spot Then
                     Dim backupDis As Single = MathAide.Distance(NimbusScene.Light(NimbusScene.SelectedObject).Position, NimbusScene.Camera(NimbusScene.SelectedCamera).Position) * 0.05F
                     Dim backupPos As Vector3
                     If TransformType = CartesianCoordinateAxis.X Then
@@ -121,7 +121,7 @@ Partial Public Class MainForm
             Case MouseOperation.Scale
                 ' Scale changes spot cone angles and range, and point light range. Other light
                 ' types are left unchanged.
-                If NimbusScene.Light(NimbusScene.SelectedObject).LightType = LightType.SpotLight Then
+                If NimbusScene.Light(NimbusScene.SelectedObject).LightType = Microsoft.DirectX.Direct3D.LightType.Spot Then
                     Dragging = False
 
                     Dim backupPos As Vector3
@@ -153,7 +153,7 @@ Partial Public Class MainForm
                     End If
                     SelectedObjectProperty.Update()
                     Modified = True
-                ElseIf NimbusScene.Light(NimbusScene.SelectedObject).LightType = LightType.PointLight Then
+                ElseIf NimbusScene.Light(NimbusScene.SelectedObject).LightType = Microsoft.DirectX.Direct3D.LightType.Point Then
                     ' For point lights only Y and XYZ change anything, because range is their only
                     ' scalable value. In these two modes vertical drag acts on the range in
                     ' opposite directions.

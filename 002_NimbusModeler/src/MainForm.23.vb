@@ -244,7 +244,7 @@ Partial Public Class MainForm
         ElseIf CreationType = NimbusModeler.CreationType.Cone Then
 
             'We first create the shape definition (this containes the geometry needed to create one final shape)
-            Dim ShapeDefinition As Cone
+            Dim ShapeDefinition As Nimbus.Cylinder
             ShapeDefinition = CreateConeControl.Cone
             ShapeDefinition.Color = ColorPicker.Color
 

@@ -79,8 +79,8 @@ Partial Public Class MainForm
 
         Globals.MultisampleInfo = MultisampleInfo
 
-        ' ScreensSizes is a reference type, since it is compared with Is further down, so changing
-        ' NewSelectedScreen changes Screens.SelectedSize itself.
+        ' ScreensSizes is a structure, so NewSelectedScreen is a copy; it is written back below
+        ' when its size differs from the selected one.
         Dim NewSelectedScreen As Nimbus.SupportedScreens.ScreensSizes = Screens.SelectedSize
 
 
@@ -117,7 +117,7 @@ Partial Public Class MainForm
             End If
 
 
-            If Not NewSelectedScreen Is Screens.SelectedSize Then
+            If NewSelectedScreen.Width <> Screens.SelectedSize.Width OrElse NewSelectedScreen.Height <> Screens.SelectedSize.Height Then
 
 
                 Screens.SelectedSize = NewSelectedScreen
@@ -141,20 +141,19 @@ Partial Public Class MainForm
         End If
 
 
-        Globals.OriginalScreenSize = Screens.SupportedScreens.ToArray
+        Globals.OriginalScreenSize = Screens.AvailableScreenSizes.ToArray
 
         Globals.SupportedScreens.Clear()
-        ' A value of -1 means the selected size is not one of the listed instances.
+        ' A value of -1 means the selected size is not one of the listed sizes.
         Globals.SelectedScreenIndex = -1
 
 
-        For i As Integer = 0 To Screens.SupportedScreens.Count - 1
+        For i As Integer = 0 To Screens.AvailableScreenSizes.Count - 1
 
-            Globals.SupportedScreens.Add(Screens.SupportedScreens(i).ToString())
+            Globals.SupportedScreens.Add(Screens.AvailableScreenSizes(i).ToString())
 
-            ' This matches by instance, not by width and height, so a selected size built
-            ' elsewhere is never found in the list.
-            If Screens.SupportedScreens(i) Is Screens.SelectedSize Then
+            ' The selected size is found in the list by its width and height.
+            If Screens.AvailableScreenSizes(i).Width = Screens.SelectedSize.Width AndAlso Screens.AvailableScreenSizes(i).Height = Screens.SelectedSize.Height Then
 
                 Globals.SelectedScreenIndex = i
 
@@ -783,7 +782,7 @@ Partial Public Class MainForm
         NimbusScene.SelectedCamera = 0
 
         Dim NewLight As New Nimbus.Light
-        NewLight.LightType = Nimbus.LightType.Omni
+        NewLight.LightType = Microsoft.DirectX.Direct3D.LightType.Point
 
         NewLight.Position = New Nimbus.Vector3(0, 10, 5)
         NewLight.DiffuseColor = Drawing.Color.White

@@ -246,7 +246,7 @@ Partial Public Class MainForm
     Private Sub DefaultToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DefaultToolStripMenuItem.Click
         ' Only Directional and Point lights are reset. Any other light type is left unchanged.
         Select Case NimbusScene.Light(NimbusScene.SelectedObject).LightType
-            Case LightType.Directional
+            Case Microsoft.DirectX.Direct3D.LightType.Directional
                 NimbusScene.Light(NimbusScene.SelectedObject).Direction = New Vector3(0.0F, -10.0F, -5.0F)
                 NimbusScene.Light(NimbusScene.SelectedObject).DiffuseColor = Color.Gray
                 NimbusScene.Light(NimbusScene.SelectedObject).SpecularColor = Color.White
@@ -256,7 +256,7 @@ Partial Public Class MainForm
                 ' The representation is rebuilt after the new values are set and before Update.
                 NimbusScene.Light(NimbusScene.SelectedObject).CreateLightRepresentation()
                 NimbusScene.Light(NimbusScene.SelectedObject).Update()
-            Case LightType.Point
+            Case Microsoft.DirectX.Direct3D.LightType.Point
                 NimbusScene.Light(NimbusScene.SelectedObject).Position = New Vector3(0.0F, 10.0F, 5.0F)
                 NimbusScene.Light(NimbusScene.SelectedObject).DiffuseColor = Color.White
                 NimbusScene.Light(NimbusScene.SelectedObject).SpecularColor = Color.White

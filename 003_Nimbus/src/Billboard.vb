@@ -132,7 +132,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation")> _
-    Public Property SX() As Single Implements IWorldObject.SX
+    Public Property Width() As Single Implements IWorldObject.SX
         Get
             Return Size1.Width
         End Get
@@ -142,7 +142,7 @@ Public Class Billboard
         End Set
     End Property
     <System.ComponentModel.Category("Transformation")> _
-    Public Property SY() As Single Implements IWorldObject.SY
+    Public Property Height() As Single Implements IWorldObject.SY
         Get
             Return Size1.Height
         End Get

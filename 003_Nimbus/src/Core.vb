@@ -1870,7 +1870,7 @@ Partial Public NotInheritable Class Core
         Else
             DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1, 0)
             DeviceVar.BeginScene()
-            RaiseEvent Render(0)
+            RaiseEvent Render(ElapsedTime)
             DeviceVar.EndScene()
         End If
         Rendering = False

@@ -143,6 +143,12 @@ Public Class CustomParticleEffect
         WaveFlare
         Implosion
         Other = 1024
+        ' The modeler's names, by the tooltips of the creation panel's effect buttons.
+        Fire480 = FireEffect
+        Water_Fountain = SphericalExplosion
+        Fire = FireSmoke
+        Exhaust = WaveFlare
+        Dust = Implosion
     End Enum
     Public Shared Event OnEffect(ByVal EffectType As CustomParticleType)
 End Class

@@ -229,15 +229,16 @@ Public Enum RestrictRotation
 End Enum
 
 ''' <summary>
-''' The fill and shade modes Core.ShadingMode sets on the device.
+''' The fill and shade modes Core.ShadingMode sets on the device. The modeler saves the number
+''' in its settings and casts it back at start: 0 Gouraud, 1 wire frame, 2 points, 5 flat.
 ''' </summary>
 Public Enum ShadingMode
     [Default] = 0
-    FlatPoint = 1
-    FlatSolid = 2
+    SmoothWireFrame = 1
+    SmoothPoint = 2
     FlatWireFrame = 3
-    SmoothPoint = 4
-    SmoothWireFrame = 5
+    FlatPoint = 4
+    FlatSolid = 5
     ''' <summary>
     ''' Leaves the device's fill and shade modes as they are.
     ''' </summary>

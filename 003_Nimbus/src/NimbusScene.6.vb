@@ -138,9 +138,9 @@ Partial Public Class NimbusScene
             b.Rotation1 = New Vector3(StreamReader.ReadSingle, StreamReader.ReadSingle, StreamReader.ReadSingle)
             ByteCountRead += 12
 
-            b.SX = StreamReader.ReadSingle
+            b.Width = StreamReader.ReadSingle
             ByteCountRead += 4
-            b.SY = StreamReader.ReadSingle
+            b.Height = StreamReader.ReadSingle
             ByteCountRead += 4
             b.Enabled = StreamReader.ReadBoolean
             ByteCountRead += 1

@@ -36,6 +36,65 @@ Partial Public Class NimbusScene
         BoneGeometry
         BoneGeometryMaterial
         BoneMaterialEffect
+        ' Kinds the modeler names that nothing creates; their branches stay unreached.
+        RagDoll
+        SmartProp
+        SimpleCharacter
+        ComplexCharacter
+        Remote3DObject
+        RenderOptions
+        FacesSubdivision
+        PointsSubdivision
+        AnimationAttachments03
+        AnimationGeometryTexture
+        BoundingSphere
+        ParticleEmitter
+        Particle
+        Portal
+        LevelOfDetail
+        Skeleton
+        AnimBoneVertexWeightEditGeometry
+        MorphBone
+        Language
+        Lod
+        MorphGeometry
+        TerrainChunk
+        BaseModel
+        Model
+        MorphModel
+        AxisHelper
+        MetaParticleSystem
+        FrameSubLayer
+        RealtimeReflection
+        RenderingPass
+        SkeletalMesh
+        StaticMesh
+        ' The modeler's names for the kinds above: each equals the value its selection sets.
+        StaticGeometry = Geometry
+        Mesh = Geometry
+        SkyDome = Sky
+        Bones = Bone
+        Skin = Bone
+        SkinnedMesh = Bone
+        RootFrame = Bone
+        AnimationLayer = AnimationEditor
+        Animation = AnimationEditor
+        Animations = AnimationEditor
+        AnimationLayerBone = AnimationEditor
+        AnimationLayerContainer = AnimationEditor
+        AnimatedBone = AnimationEditor
+        AnimatedModel = AnimationEditor
+        AnimatedGeometry = AnimationEditor
+        Skinbone = AnimationEditor
+        SkeletalModel = AnimationEditor
+        XFile = AnimationEditor
+        AnimationGeometry = BoneGeometry
+        MeshContainer = BoneGeometry
+        AnimationMaterial = BoneGeometryMaterial
+        AnimatedGeometryContainer = BoneGeometryMaterial
+        DynamicGeometry = BoneGeometryMaterial
+        AnimationEffect = BoneMaterialEffect
+        ParticleEffect = ParticleSystem
     End Enum
 
     ''' <summary>

@@ -193,6 +193,7 @@ Public Class SkyDome
         BuildinBlueSkyDynamicClouds = DynamicSphericalClouds
         Texture = None
         TexturedDome = None
+        VerticalGradientSkyWithTexture = None
     End Enum
     Private TextureStage As TextureStage
     ''' <summary>
