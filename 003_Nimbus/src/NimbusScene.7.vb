@@ -69,7 +69,7 @@ Partial Public Class NimbusScene
         RenderingPass
         SkeletalMesh
         StaticMesh
-        ' The modeler's names for the kinds above: each equals the value its selection sets.
+        ' The modeler's names for kinds the engine holds: each equals the value its selection sets.
         StaticGeometry = Geometry
         Mesh = Geometry
         SkyDome = Sky
