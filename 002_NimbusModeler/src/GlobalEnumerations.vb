@@ -136,3 +136,11 @@ Public Enum CreationType
     Billboard
     Terrain
 End Enum
+''' <summary>
+''' The kind of core that My.Settings.CoreType names. Its values 0 to 6 are the engine's
+''' CoreCreationType, which MainForm hands to the viewer; RenderToSurface, the one kind MainForm
+''' tells apart, follows them.
+''' </summary>
+Public Enum SupportedCores
+    RenderToSurface = 7
+End Enum

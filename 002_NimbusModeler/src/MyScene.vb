@@ -26,14 +26,16 @@ Public Class MyScene
     Dim Loadng As Boolean
 
     ''' <summary>
-    ''' MainForm's scene on the engine's Core: the preview mesh list starts empty and nothing is
-    ''' selected.
+    ''' MainForm's scene on the engine's Core: the preview mesh list starts empty, nothing is
+    ''' selected, and time runs at 3000 ticks a second, which the track bar shows as its default
+    ''' 30 frames a second (a hundredth of the ticks).
     ''' </summary>
     Public Sub New(ByVal CoreDevice As Core)
         MyBase.New(CoreDevice)
         NoMaterialGeo = New List(Of Microsoft.DirectX.Direct3D.Mesh)
         SelectedObject = -1
         SelectedObjectType = -1
+        TicksPerSecond = 3000
     End Sub
 
 #Region "Variables"
