@@ -10,28 +10,13 @@ Imports Nimbus
 ''' and a watcher that closes the message boxes the code shows and keeps their text.
 ''' </summary>
 Friend Module TestHost
-    Private Host As Form
-    Private Viewer As UIRender
-
     ''' <summary>
-    ''' Starts the Core once, as MainForm.InitializeCore does: a UIRender on a form, its device made in
-    ''' OnCoreInitializeDevice (MainForm.13.vb).
+    ''' The engine's Core, as the modeler starts it (ModelerHost.StartModeler).
     ''' </summary>
     Public Function StartCore() As Core
-        If Viewer Is Nothing Then
-            Host = New Form With {.ClientSize = New Size(320, 240)}
-            Viewer = New UIRender With {.Dock = DockStyle.Fill}
-            Host.Controls.Add(Viewer)
-            Host.Show()
-            AddHandler Viewer.OnCoreInitializeDevice, AddressOf MakeDevice
-            Viewer.Initialize(CoreCreationType.CurrentDisplayMode, False, True)
-        End If
+        StartModeler()
         Return UIRender.Core
     End Function
-
-    Private Sub MakeDevice(ByRef Device As Device, ByRef DriverID As Integer, ByRef DevType As DeviceType, ByRef HNDL As Control, ByRef CreationFlags As CreateFlags, ByRef PresentParams As PresentParameters)
-        Device = New Device(DriverID, DevType, HNDL.Handle, CreationFlags, PresentParams)
-    End Sub
 
     Public Function ScratchFolder() As String
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "nimbus-tests-" & Guid.NewGuid().ToString("N"))
