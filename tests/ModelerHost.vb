@@ -11,7 +11,8 @@ Friend Module ModelerHost
 
     Public Function StartModeler() As MainForm
         If Main Is Nothing Then
-            Main = New MainForm()
+            ' The default instance (My.Forms.MainForm), which the modeler's panels address as MainForm.
+            Main = NimbusModeler.My.MyProject.Forms.MainForm
             Main.Show()
             Application.DoEvents()
         End If

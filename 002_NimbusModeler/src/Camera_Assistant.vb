@@ -40,6 +40,14 @@ Public Class Camera_Assistant
         If NimbusScene Is Nothing Then Exit Sub
         Dim Cam As Nimbus.Camera = NimbusScene.Camera(NimbusScene.SelectedCamera)
         If Cam Is Nothing Then Exit Sub
+        ' A trackball camera places itself from its radius and angles on Update.
+        If TypeOf Cam Is Nimbus.TrackBallCamera Then
+            CType(Cam, Nimbus.TrackBallCamera).TrackBallRadius *= Zoom
+            CType(Cam, Nimbus.TrackBallCamera).Rotate(Yaw, Pitch)
+            Cam.Update()
+            RaiseEvent CameraChanged()
+            Exit Sub
+        End If
 
         Dim P = Cam.Position
         Dim T = Cam.Target

@@ -466,7 +466,7 @@ Public Class Assistant
                 End Select
                 If TextureDialog.FileName <> "" Then
                     My.Settings.LastTextureFilePath = IO.Path.GetDirectoryName(TextureDialog.FileName)
-                    My.Settings.LastTextureFileTypeIndex = OpenXFileDialog.FilterIndex
+                    My.Settings.LastTextureFileTypeIndex = TextureDialog.FilterIndex
                     My.Settings.Save()
                 End If
             Else

@@ -97,7 +97,7 @@ Public Class CreateSkyTool
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Select Case ComboBox1.SelectedIndex
             Case 0
-                'Met Data - Updates the Property grid automatically.
+                'The grid edits its own boxed copy of the structure; Button2_Click reads it back from there.
                 PropertyGrid1.SelectedObject = skyparams
                 PropertyGrid1.Visible = True
             Case 1
@@ -116,7 +116,7 @@ Public Class CreateSkyTool
                 'Now we can create the sky.
 
                 Sky = New SkyDome
-                Sky.BlueSkyTechniqueParamters = skyparams
+                Sky.BlueSkyTechniqueParamters = CType(PropertyGrid1.SelectedObject, SkyDome.DynamicCloud)
                 Sky.Technique = SkyDome.SkyTechnique.BuildinBlueSkyDynamicClouds
 
                 'Try to create it.

@@ -57,6 +57,8 @@ Public Class DeformGeometry
                 CheckBox3.Checked = False
                 CheckBox4.Checked = False
                 NumericUpDown1.Value = 0.0
+                ' An angle already at zero raises no ValueChanged, so the flag is cleared here.
+                InternallySet = False
             End If
         Else
             ' Hiding the panel always ends the shared action.

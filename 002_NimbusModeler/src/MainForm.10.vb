@@ -41,7 +41,7 @@ Partial Public Class MainForm
                 End If
             End If
         End If
-        If NimbusScene.SelectedObjectType = NimbusScene.ObjectType.BoneGeometry Then
+        If NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationMaterial Then
             If NimbusScene.SelectedObject < 0 Then
                 Exit Sub
             End If
@@ -82,7 +82,7 @@ Partial Public Class MainForm
                 End If
                 MyScene.AddToObjectTree(SelectedObjectTree.Nodes("Geometries").Nodes(NimbusScene.SelectedObject).Nodes(SelectedMaterialIndex).Nodes(Effect), Name, ObjectTreeNodeType.StaticGeometryEffectParameter)
             Next
-        ElseIf NimbusScene.SelectedObjectType = NimbusScene.ObjectType.BoneGeometry AndAlso SelectedContainer >= 0 Then
+        ElseIf NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationMaterial AndAlso SelectedContainer >= 0 Then
 
             Dim Bone As TreeNode()
             Bone = SelectedObjectTree.Nodes("Bones").Nodes(NimbusScene.SelectedObject).Nodes.Find(CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject).Container(SelectedContainer), MeshContainer).Name, True)

@@ -505,13 +505,12 @@ Partial Public Class MainForm
                     ' object's X and Z. With Min.Y = 5 and terrain height 2, Y drops by 3.
                     NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= (NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y - terrainheight)
                 Else
-                    ' Without terrain, a box that reaches above zero is shifted by -Min.Y, so
-                    ' Min.Y = -1 raises Y by 1. A box entirely below zero adds its negative Max.Y,
-                    ' so Max.Y = -2 lowers Y by 2.
+                    ' Without terrain, the box is shifted by -Min.Y, so Min.Y = -1 raises Y by 1,
+                    ' whether or not it reaches above zero.
                     If NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.Y > 0 Then
                         NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                     Else
-                        NimbusScene.Geometry(NimbusScene.SelectedObject).Y += NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.Y
+                        NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                     End If
                 End If
                 Modified = True

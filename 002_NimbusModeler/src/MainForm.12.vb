@@ -142,7 +142,7 @@ Partial Public Class MainForm
             Globals.NimbusScene.AddAnimation(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), SelectedObjectTree)
             ' Adding an animation layer unchecks the binding-pose item.
             GotoBindingPoseToolStripMenuItem.Checked = False
-            RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Clone")
+            RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.AnimationLayerCount - 1, Nimbus.NimbusScene.ObjectType.Animation, -1, "", -1, "Clone")
         End If
     End Sub
 

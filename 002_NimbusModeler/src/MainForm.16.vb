@@ -387,7 +387,7 @@ Partial Public Class MainForm
         If e = Windows.Forms.MouseButtons.Left AndAlso ShiftDown = False Then
             If NimbusScene.SelectedObjectType = NimbusScene.ObjectType.Geometry Then
                 ModifyGeometryVerticesOnMouseMove(Difx, Dify, x, y, e)
-            ElseIf NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationAttachments03 Or NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationGeometry Or NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationGeometryTexture Then
+            ElseIf NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer Or NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationGeometry Or NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationGeometryTexture Then
                 ModifyAnimationVerticesOnMouseMove(Difx, Dify, x, y, e)
             End If
         End If

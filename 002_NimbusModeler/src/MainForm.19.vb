@@ -420,7 +420,7 @@ Partial Public Class MainForm
         If Globals.NimbusScene.SelectedObject = -1 Then
             If o = NimbusScene.ObjectType.Camera Then
                 SelectedObjectTree.ContextMenuStrip = AllCamerasMenuStrip
-                SelectedObjectTree.SelectedNode = SelectedObjectTree.Nodes("camera")
+                SelectedObjectTree.SelectedNode = SelectedObjectTree.Nodes("Cameras")
                 SelectedObjectProperty.SelectedObject = Nothing
             ElseIf o = NimbusScene.ObjectType.Bone Then
             ElseIf o = NimbusScene.ObjectType.BoundingSphere Then
@@ -430,11 +430,11 @@ Partial Public Class MainForm
             ElseIf o = NimbusScene.ObjectType.Particle Then
             ElseIf o = NimbusScene.ObjectType.Geometry Then
                 SelectedObjectTree.ContextMenuStrip = AllGeometryMenuStrip
-                SelectedObjectTree.SelectedNode = SelectedObjectTree.Nodes("Geometry")
+                SelectedObjectTree.SelectedNode = SelectedObjectTree.Nodes("Geometries")
                 SelectedObjectProperty.SelectedObject = Nothing
             ElseIf o = NimbusScene.ObjectType.Light Then
                 SelectedObjectTree.ContextMenuStrip = AllLightsMenuStrip
-                SelectedObjectTree.SelectedNode = SelectedObjectTree.Nodes("Light")
+                SelectedObjectTree.SelectedNode = SelectedObjectTree.Nodes("Lights")
                 SelectedObjectProperty.SelectedObject = Nothing
             ElseIf o = NimbusScene.ObjectType.Portal Then
             ElseIf o = NimbusScene.ObjectType.LevelOfDetail Then

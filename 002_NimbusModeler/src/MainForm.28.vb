@@ -334,7 +334,7 @@ Partial Public Class MainForm
 
 
         Globals.MainForm = Me
-
+        MainFormLoaded_ = True
 
     End Sub
 
@@ -856,6 +856,10 @@ Partial Public Class MainForm
                 PointsToolStripMenuItem.Checked = True
 
         End Select
+
+        ' The scene takes Disable All Materials from the settings.
+        DisableAllMaterialsToolStripMenuItem.Checked = My.Settings.DisableAllMaterials
+        NimbusScene.DrawRealTime = Not My.Settings.DisableAllMaterials
 
         Created1 = True
 

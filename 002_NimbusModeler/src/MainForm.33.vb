@@ -67,7 +67,7 @@ Partial Public Class MainForm
                                     ' When pulling, the vertical part is applied against the
                                     ' camera's forward vector. The push branches reverse both
                                     ' signs.
-                                    Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + -New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
+                                    Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + -New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace1.Z, MaxDisplacement))
                                 End If
                             Next
                         Else
@@ -119,7 +119,7 @@ Partial Public Class MainForm
                             For ix = 0 To IndicesOfOccult.Count - 1 Step 1
                                 Dim VertexIndex As Integer = IndicesOfOccult.Item(ix)
                                 Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Min(MDisplace0.X, MaxDisplacement), Min(MDisplace0.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
-                                Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + -New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
+                                Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + -New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace1.Z, MaxDisplacement))
                             Next
                         Else
                             If (SculptTool.x.Checked) Then
@@ -222,7 +222,7 @@ Partial Public Class MainForm
                                         Dim VertexIndex As Integer = IndicesOfOccult.Item(ix)
                                         If (Vector3.Dot(Vertices(VertexIndex).Normal, DirCam) < 0.0F) Then
                                             Vertices(VertexIndex).Position = Vertices(VertexIndex).Position - New Nimbus.Vector3(Min(MDisplace0.X, MaxDisplacement), Min(MDisplace0.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
-                                            Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
+                                            Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace1.Z, MaxDisplacement))
                                         End If
                                     Next
                                 Else
@@ -270,7 +270,7 @@ Partial Public Class MainForm
                                     For ix = 0 To IndicesOfOccult.Count - 1 Step 1
                                         Dim VertexIndex As Integer = IndicesOfOccult.Item(ix)
                                         Vertices(VertexIndex).Position = Vertices(VertexIndex).Position - New Nimbus.Vector3(Min(MDisplace0.X, MaxDisplacement), Min(MDisplace0.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
-                                        Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace0.Z, MaxDisplacement))
+                                        Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Min(MDisplace1.X, MaxDisplacement), Min(MDisplace1.Y, MaxDisplacement), Min(MDisplace1.Z, MaxDisplacement))
                                     Next
                                 Else
                                     If (SculptTool.x.Checked) Then

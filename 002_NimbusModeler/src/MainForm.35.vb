@@ -341,7 +341,7 @@ Partial Public Class MainForm
             UIMessageBox.MessageBox("Nimbus", "Please unselect Binding Pose from the animation menu to be able to animate this object.", MessageType.Information)
             Return
         End If
-        CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationLayerRoot).AddKeyAll(AnimationController.CurrentTimePosition)
+        CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationLayerRoot).AddKeyAll(AnimationController.CurrentTimePosition, Nimbus.AnimationLayerRoot.AddKeyOptions.Position)
         ' This handler always rebinds the controller. The others rebind only when it has no
         ' animation or one with a different Name.
         AnimationController.SetAnimation(NimbusScene.AnimationLayer(NimbusScene.SelectedObject))
@@ -437,9 +437,9 @@ Partial Public Class MainForm
 
         ' With no bone selected, the key goes onto all bones rather than being skipped.
         If (selectedBoneName = "") Then
-            CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationLayerRoot).AddKeyAll(AnimationController.CurrentTimePosition)
+            CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationLayerRoot).AddKeyAll(AnimationController.CurrentTimePosition, Nimbus.AnimationLayerRoot.AddKeyOptions.Position)
         Else
-            CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationLayerRoot).AddKey(selectedBoneName, AnimationController.CurrentTimePosition)
+            CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationLayerRoot).AddKey(selectedBoneName, AnimationController.CurrentTimePosition, Nimbus.AnimationLayerRoot.AddKeyOptions.Position)
         End If
 
 

@@ -33,7 +33,7 @@ Partial Public Class MainForm
                     Try
                         ' Compile errors are swallowed. The tree below is still rebuilt from
                         ' whatever parameters the effect holds afterwards.
-                        NimbusScene.Effect(NimbusScene.SelectedObject).Create(Effect, Flags, Direct3D.ShaderFlags.None)
+                        NimbusScene.Effect(NimbusScene.SelectedObject).Create(Effect, "", Flags)
                     Catch e As Exception
                     End Try
 
@@ -72,7 +72,7 @@ Partial Public Class MainForm
                         NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect.Dispose()
                     End If
                     NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect = New Effect()
-                    NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect.Create(Effect, Flags, Direct3D.ShaderFlags.None)
+                    NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect.Create(Effect, "", Flags)
 
                 Catch ex As Exception
 
@@ -111,7 +111,7 @@ Partial Public Class MainForm
                     Exit Sub
                 End If
                 Try
-                    NimbusScene.AnimationLayer(NimbusScene.SelectedObject).Material(SelectedContainer, SelectedMaterialIndex).Effect.Create(Effect, Flags, Direct3D.ShaderFlags.None)
+                    NimbusScene.AnimationLayer(NimbusScene.SelectedObject).Material(SelectedContainer, SelectedMaterialIndex).Effect.Create(Effect, "", Flags)
                 Catch ex As Exception
 
                 End Try

@@ -121,6 +121,7 @@ Partial Public Class MainForm
                         NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture = New Nimbus.CubeTexture(Format.A8R8G8B8, 256, Usage.AutoGenerateMipMap, Pool.Managed)
                         Editor.Texture = NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture
                         NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture = Editor.Texture
+                        Editor.ShowDialog()
 
                     Else
                         If NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture.Created Then
@@ -148,6 +149,7 @@ Partial Public Class MainForm
                         NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Nimbus.Texture.InitializeEmptyTexture(Format.A8R8G8B8, 256, 256, 0, Usage.AutoGenerateMipMap, Pool.Managed, "Unknamed")
                         Editor.Texture = NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture
                         NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Editor.Texture
+                        Editor.ShowDialog()
                     Else
                         If NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture.Created Then
                             Editor.Texture = NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture

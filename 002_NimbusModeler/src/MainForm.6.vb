@@ -481,6 +481,7 @@ Partial Public Class MainForm
             If FlatSolidShadingToolStripMenuItem.Checked Then
                 FlatSolidShadingToolStripMenuItem.Checked = False
             End If
+            PointsToolStripMenuItem.Checked = False
 
             My.Settings.ShadingMode = 0
         End If
@@ -514,10 +515,11 @@ Partial Public Class MainForm
                 End If
             End If
         Else
-            ' Checking this item clears the other two, so the three items act as one exclusive
-            ' choice.
+            ' Checking this item clears the others, Points included, so the items act as one
+            ' exclusive choice.
             UIRender.Core.ShadingMode = ShadingMode.GouraudWireFrame
             My.Settings.ShadingMode = 1
+            PointsToolStripMenuItem.Checked = False
 
             If GouraudSolidStripMenuItem.Checked Then
                 GouraudSolidStripMenuItem.Checked = False
@@ -557,6 +559,7 @@ Partial Public Class MainForm
         Else
             UIRender.Core.ShadingMode = ShadingMode.FlatShadedSolid
             My.Settings.ShadingMode = 5
+            PointsToolStripMenuItem.Checked = False
 
             If GouraudSolidStripMenuItem.Checked Then
                 GouraudSolidStripMenuItem.Checked = False

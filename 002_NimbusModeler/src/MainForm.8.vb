@@ -24,7 +24,7 @@ Partial Public Class MainForm
         If NimbusScene.SelectedObjectType <> NimbusScene.ObjectType.None AndAlso NimbusScene.SelectedObject >= 0 Then
             Dim result As DialogResult
             Select Case NimbusScene.SelectedObjectType
-                Case NimbusScene.ObjectType.Skin
+                Case NimbusScene.ObjectType.Skin, NimbusScene.ObjectType.AnimationGeometry
                     If SelectedContainer > -1 Then 'Is a Container Selected
                         result = UIMessageBox.MessageBox("Deleting Object", "Do you really which to delete this Item?", MessageType.Exclamation, "Delete", "Cancel")
                         If result = DialogResult.OK Then

@@ -223,7 +223,7 @@ Partial Public Class MainForm
                     EditVerticesToolStripMenuItem.Checked = False
                     RemoveSelectedVerticesToolStripMenuItem.Enabled = False
                     JoinVerticesToolStripMenuItem.Enabled = False
-                ElseIf (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimatedMesh) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.RagDoll) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.SmartProp) Then
+                ElseIf (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.RagDoll) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.SmartProp) Then
                     ' The animation is rebuilt first; the helper meshes used while editing are
                     ' disposed after it.
                     RebuildAnimation()
@@ -301,13 +301,13 @@ Partial Public Class MainForm
                     VertexWeightModifyMeches = Nothing
                 End If
                 EditVertexWeightsOptions1.Visible = False
-                If (NimbusScene.SelectedObject >= 0) And (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimatedMesh) Then
+                If (NimbusScene.SelectedObject >= 0) And (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer) Then
                     CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).Enabled = True
                 End If
                 EditAnimationWeightsMenuItem.Checked = False
                 CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).Enabled = True
             Case EditingMode.EditSculptGeometry
-                If (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimatedMesh) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.RagDoll) Then
+                If (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.RagDoll) Then
                     ' Sculpting animated meshes and rag dolls uses the same helper meshes,
                     ' released here the same way.
                     RebuildAnimation()

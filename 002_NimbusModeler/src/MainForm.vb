@@ -187,12 +187,11 @@ Partial Public Class MainForm
     Private TranslateZMesh As Nimbus.Geometry
     Private TranslateXYZMesh As Nimbus.Geometry
     ''' <summary>
-    ''' None of the lists from here through OriginalAttributes is created by its declaration. Each
-    ''' is Nothing until assigned with New, so code that can run before that point must create the
-    ''' list or test it for Nothing before calling Add, Count or Clear.
+    ''' The lists from here through OriginalAttributes are created by their declaration, as Open
+    ''' Scene, Split Subsets and the edit modes clear them; the arrays are Nothing until assigned.
     ''' </summary>
-    Friend EditFaces As List(Of Integer)
-    Friend SelectedFacesIndex As List(Of Integer)
+    Friend EditFaces As New List(Of Integer)
+    Friend SelectedFacesIndex As New List(Of Integer)
     Friend SelectedFaces() As Nimbus.FVFPositionColored
     Public ShowFaceNormals As Boolean
     ''' <summary>
@@ -207,21 +206,21 @@ Partial Public Class MainForm
     ''' </summary>
     Public SelectedFacesCenter As Microsoft.DirectX.Vector3
     Public AnimSelectedFacesCenterHelper As Microsoft.DirectX.Vector3
-    Public EditVertices As List(Of Nimbus.FVFPositionColored)
-    Friend SelectedVertices As List(Of Integer)
-    Friend NewVertices As List(Of Nimbus.FVFPositionColored)
+    Public EditVertices As New List(Of Nimbus.FVFPositionColored)
+    Friend SelectedVertices As New List(Of Integer)
+    Friend NewVertices As New List(Of Nimbus.FVFPositionColored)
     ''' <summary>
     ''' Integer holds values up to 2,147,483,647. Any vertex index a mesh can address fits here
     ''' without overflow.
     ''' </summary>
-    Friend indices As List(Of Integer)
+    Friend indices As New List(Of Integer)
     ''' <summary>
     ''' Short is signed, so it holds -32768 through 32767. Converting an Integer index such as 40000
     ''' with CShort is outside that range and raises OverflowException under Visual Basic's default
     ''' integer overflow checking. A 32767 index converts unchanged.
     ''' </summary>
-    Friend indices16 As List(Of Short)
-    Friend OriginalAttributes As List(Of Integer)
+    Friend indices16 As New List(Of Short)
+    Friend OriginalAttributes As New List(Of Integer)
     Public OrientationLine() As Nimbus.FVFPositionColored
     Public OrientationGeometry As Nimbus.Geometry
     Private ViewerHadFocus As Boolean

@@ -285,7 +285,7 @@ Public Class MaterialEditor
             If Not Geometry Is Nothing Then
                 Geometry.Material(matindex) = Editingmat
             ElseIf Not Geometry1 Is Nothing Then
-                Geometry1.Material(matindex) = Editingmat
+                Geometry1.Container(containerid1).Material(matindex) = Editingmat
             End If
             RaiseEvent MaterialModified(Editingmat)
             Me.Invalidate()
@@ -1048,7 +1048,7 @@ Public Class MaterialEditor
             If Not Geometry Is Nothing Then
                 Geometry.Material(matindex) = Editingmat
             ElseIf Not Geometry1 Is Nothing Then
-                Geometry1.Material(matindex) = Editingmat
+                Geometry1.Container(containerid1).Material(matindex) = Editingmat
             End If
 
             RaiseEvent MaterialModified(Editingmat)

@@ -179,8 +179,7 @@ Public Class MyScene
 
     ''' <summary>
     ''' Saving temporarily appends one AnimatedMesh per animation layer to the animation list,
-    ''' so the base serializer writes them. Afterwards it removes every animation at index
-    ''' AnimationLayerCount or above.
+    ''' so the base serializer writes them. Afterwards it removes those appended animations.
     ''' </summary>
     Public Overloads Sub SaveScene(ByVal FileName As String)
         Me.SceneFileName = FileName
@@ -200,8 +199,8 @@ Public Class MyScene
         ' Removal runs from the highest index downward so the indices still to be removed do
         ' not shift. For example, with 2 layers and 4 animations, indices 3 and then 2 are
         ' removed.
-        For i As Integer = Me.AnimationCount - 1 To Me.AnimationLayerCount Step -1
-            MyBase.RemoveObject(i, Nimbus.NimbusScene.ObjectType.Animation, False)
+        For i As Integer = Me.AnimationCount - 1 To Me.AnimationCount - Me.AnimationLayerCount Step -1
+            MyBase.RemoveObject(i, Nimbus.NimbusScene.ObjectType.AnimatedMesh, False)
         Next 'useful for when serializing animation layers that modify loaded animations
 
     End Sub
@@ -432,7 +431,7 @@ Public Class MyScene
         ' All animations at index AnimationLayerCount or above are removed, highest index
         ' first, so remaining indices stay valid during removal.
         For i As Integer = Me.AnimationCount - 1 To Me.AnimationLayerCount Step -1
-            MyBase.RemoveObject(i, Nimbus.NimbusScene.ObjectType.Animation, False)
+            MyBase.RemoveObject(i, Nimbus.NimbusScene.ObjectType.AnimatedMesh, False)
         Next 'useful for when serializing animation layers that modify loaded animations
 
         'add static geometries
@@ -715,7 +714,7 @@ Public Class MyScene
                 MyBase.RemoveObject(ObjectIndex, ObjectType, True)
 
             Case NimbusScene.ObjectType.Animation
-                ObjectTree.Nodes("Animations").Nodes.RemoveAt(ObjectIndex)
+                ObjectTree.Nodes("Bones").Nodes.RemoveAt(ObjectIndex)
 
                 Me.SelectedObject = -1
                 Me.SelectedObjectType = -1
@@ -1519,7 +1518,7 @@ Public Class MyScene
 
         For i As Integer = 0 To Me.ObjectIndexer.Count - 1
 
-            If Me.ObjectIndexer(i).ObjectType = NimbusScene.ObjectType.Bone Then
+            If Me.ObjectIndexer(i).ObjectType = NimbusScene.ObjectType.AnimationEditor Then
                 Dim srchBone As Nimbus.AnimationFrameLayer
                 srchBone = DirectCast(Me.AnimationLayer(Me.ObjectIndexer(i).Index), Nimbus.AnimationLayerRoot).ChildBone
 
@@ -1604,7 +1603,7 @@ Public Class MyScene
             Else
                 'deselect object altogether
                 Me.SelectedObject = -1
-                Me.SelectedObjectType = -1
+                Me.SelectedObjectType = NimbusScene.ObjectType.None
                 Exit Sub
             End If
         End If

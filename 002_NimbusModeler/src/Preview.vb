@@ -13,7 +13,7 @@ Public Class Preview
     Private closing1 As Boolean
     Friend helptext As String
     Private flips As Integer
-    Private camera As TrackBallCamera
+    Private camera As New TrackBallCamera
     Private previewSize1 As Size
     Private previewsize2 As Size
     Private pos As Point

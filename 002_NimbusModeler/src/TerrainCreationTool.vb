@@ -251,7 +251,6 @@ Public Class TerrainCreationTool
                 ' Decimal bits {1,0,0,65536} mean 1 at scale 1. Fractail starts at 0.2 and
                 ' DeviationOptions at 0.
                 tr.Create(LevelOfDetail.Value, DeviationOptions.Value, Fractail.Value)
-                RaiseEvent Done(True)
             Else
                 If terrainHeightMap Is Nothing And terrainTexture Is Nothing Then
                     Assistant.StopWorker()

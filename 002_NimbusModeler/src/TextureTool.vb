@@ -498,9 +498,11 @@ Public Class TextureTool
       ' The combo box handler is attached here rather than through Handles. Level changes made
       ' before the form loads therefore do not redraw.
       AddAppropiateHandlersFix()
-      ' Both cursor files are loaded from the application directory when the form loads.
-      pickCursor = New Cursor(VistaApi.GetCursor(My.Application.Info.DirectoryPath & "\PicCur.cur"))
-      replaceCursor = New Cursor(VistaApi.GetCursor(My.Application.Info.DirectoryPath & "\ReplaceCur.cur"))
+      ' Both cursor files are loaded from the application directory when the form loads, through
+      ' .NET (user32's LoadCursorFromFile is not on every machine); the default cursor stands in
+      ' for a file that can't be had.
+      pickCursor = If(IO.File.Exists(My.Application.Info.DirectoryPath & "\PicCur.cur"), New Cursor(My.Application.Info.DirectoryPath & "\PicCur.cur"), Cursors.Default)
+      replaceCursor = If(IO.File.Exists(My.Application.Info.DirectoryPath & "\ReplaceCur.cur"), New Cursor(My.Application.Info.DirectoryPath & "\ReplaceCur.cur"), Cursors.Default)
    End Sub
    Private Sub UndoToolStrip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UndoToolStrip.Click
    End Sub

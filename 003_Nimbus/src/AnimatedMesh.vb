@@ -346,6 +346,7 @@ Public Class AnimatedMesh
             GetContainers(rootframe, List)
             Dim cid As Integer
             Dim Res As Integer
+            If List Is Nothing Then Return 0
             For cid = 0 To List.Length - 1
                 Res += List(cid).NumberOfMaterials
             Next

@@ -228,7 +228,7 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
         End Get
         Set(ByVal Value As AnimationFrameLayer)
             'if not null removes transformation associaton with the controller and stablish one wite the new root frame
-            RecursiveUnRegisterFrames(Root, AnimationMixer)
+            If Root IsNot Nothing Then RecursiveUnRegisterFrames(Root, AnimationMixer)
             Root = Nothing
             Root = Value
             If Value IsNot Nothing Then
@@ -659,9 +659,9 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
                     End If
                 Next
 
-                RecursiveRegisterKeys(ChildBone, AnimationMixer, setIndex)
+                RecursiveRegisterKeys(Root, AnimationMixer, setIndex)
 
-                RecursiveRegisterFrameOutputs(ChildBone, AnimationMixer)
+                RecursiveRegisterFrameOutputs(Root, AnimationMixer)
             Else
                 RecursiveUnRegisterFrames(Root, AnimationMixer)
                 ' A new channel gets the default ticks per second and looping playback.
@@ -673,8 +673,8 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
                         Exit For
                     End If
                 Next
-                RecursiveRegisterKeys(ChildBone, AnimationMixer, setIndex)
-                RecursiveRegisterFrameOutputs(ChildBone, AnimationMixer)
+                RecursiveRegisterKeys(Root, AnimationMixer, setIndex)
+                RecursiveRegisterFrameOutputs(Root, AnimationMixer)
             End If
         Catch ex As Exception
         End Try

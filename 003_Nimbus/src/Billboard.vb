@@ -11,7 +11,9 @@ Public Class Billboard
     ''' Must match CustomVertex.PositionTextured, the vertex type held in Vertx.
     ''' </summary>
     Public Const Format As VertexFormats = VertexFormats.Position Or VertexFormats.Texture1
-    Friend Vertx() As CustomVertex.PositionTextured
+    ' The quad's four corners: a unit square about the origin, scaled by Width and Height in
+    ' CalculateTransformation.
+    Friend Vertx() As CustomVertex.PositionTextured = New CustomVertex.PositionTextured() {New CustomVertex.PositionTextured(-0.5F, -0.5F, 0, 0, 1), New CustomVertex.PositionTextured(-0.5F, 0.5F, 0, 0, 0), New CustomVertex.PositionTextured(0.5F, 0.5F, 0, 1, 0), New CustomVertex.PositionTextured(0.5F, -0.5F, 0, 1, 1)}
     Friend Pos3() As Microsoft.DirectX.Vector3
     Friend Position1 As Microsoft.DirectX.Vector3
     Friend Rotation1 As Microsoft.DirectX.Vector3

@@ -59,6 +59,7 @@ Partial Public Class Camera
             If p_animated = True Then
                 If p_camAnim Is Nothing = True Then
                     p_camAnim = New AnimationLayerRoot
+                    p_camAnim.ChildBone = New AnimationFrameLayer(True)
                     p_camAnim.CanDeleteBone = False
                     p_camAnim.CanAddChannel = False
                     p_camAnim.BindingPose = False
@@ -347,6 +348,7 @@ Partial Public Class Camera
     Public Sub AddKey(ByVal Time As Double)
         If p_camAnim Is Nothing = True Then
             p_camAnim = New AnimationLayerRoot
+            p_camAnim.ChildBone = New AnimationFrameLayer(True)
             p_camAnim.BindingPose = False
             p_camAnim.Root.TransformationMatrix = Microsoft.DirectX.Matrix.Translation(CType(Position1, Microsoft.DirectX.Vector3))
             p_camAnim.CanDeleteBone = False

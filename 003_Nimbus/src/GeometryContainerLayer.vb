@@ -377,17 +377,20 @@ Public Class GeometryContainerLayer
         MyBase.SetMaterials(mat)
     End Sub
     ''' <summary>
-    ''' Makes this container hold a copy of Geometry's mesh, its adjacency, its materials and its
-    ''' name.
+    ''' Makes this container hold a copy of Geometry's mesh (as its original mesh too), its
+    ''' adjacency, its materials and its name.
     ''' </summary>
     Public Sub SetGeometry(ByVal Geometry As Geometry)
+        SetMesh(Geometry.D3DMesh)
         Dim Data As New MeshData
         Data.Mesh = Geometry.D3DMesh.Clone(Geometry.D3DMesh.Options.Value, Geometry.D3DMesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
         MeshData = Data
         SetAdjacency(Geometry.GetAdjacency())
+        ' The materials come from a clone, so removing or disposing Geometry leaves them intact.
+        Dim Copy As Geometry = Geometry.Clone()
         Dim Mats(Geometry.NumberOfMaterials - 1) As Material
         For i As Integer = 0 To Mats.Length - 1
-            Mats(i) = Geometry.Material(i)
+            Mats(i) = Copy.Material(i)
         Next
         SetMaterials(Mats)
         Name = Geometry.Name

@@ -14,7 +14,7 @@ Public Class TrackBallCamera
     Friend Right As Vector3
     Friend Orbit1, OrbitH, OrbitV As Boolean
     Friend OrbitSpeed As Single
-    Private Timer As DateTime
+    Private Timer As New DateTime
 
 #End Region
 

@@ -1,0 +1,281 @@
+Imports Xunit
+Imports Nimbus
+Imports NimbusModeler
+
+''' <summary>
+''' Geometry editing from a geometry's context menus (issue 12) and its texture coordinates (issue 13):
+''' a box made by the creation panel's Box tool, selected in the scene tree, and the menu items clicked.
+''' </summary>
+Public Class GeometryEditJobTests
+    Private Main As MainForm = StartModeler()
+
+    ' The Box tool's panel shown (its Load sets a 1x1x1 box), a click in the viewer, then the new node selected.
+    Private Function NewBox() As Geometry
+        Main.CreationType = CreationType.Box
+        Main.CreateBoxControl.Visible = True
+        Main.AddNewObject(200, 200)
+        Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
+        Main.SelectedObjectTree.SelectedNode = Geometries
+        Main.SelectedObjectTree.SelectedNode = Geometries.Nodes(Geometries.Nodes.Count - 1)
+        Return Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
+    End Function
+
+    Private Function Vertices(ByVal G As Geometry) As FVFPositionNormalTextured()
+        Dim V() As FVFPositionNormalTextured = Nothing
+        G.GetVertices(V)
+        Return V
+    End Function
+
+    Private Function Indices(ByVal G As Geometry) As Integer()
+        Dim I() As Integer = Nothing
+        G.GetIndices(I)
+        Return I
+    End Function
+
+    Private Sub Click(ByVal Item As ToolStripMenuItem)
+        CloseMessageBoxes(Sub() Item.PerformClick())
+    End Sub
+
+    <Fact>
+    Public Sub NormalsAreNegatedNormalizedAndComputedAgain()
+        Dim G As Geometry = NewBox()
+        Dim Before As Microsoft.DirectX.Vector3 = Vertices(G)(0).Normal
+        Click(Main.NegateNormalsToolStripMenuItem)
+        Assert.Equal(-Before.Y, Vertices(G)(0).Normal.Y, 4)
+        Click(Main.NormalizeNormalsToolStripMenuItem)
+        Assert.Equal(1.0F, Vertices(G)(0).Normal.Length, 4)
+        Click(Main.ComputeNormalsToolStripMenuItem)
+        Assert.Equal(Before.Y, Vertices(G)(0).Normal.Y, 4)
+    End Sub
+
+    <Fact>
+    Public Sub WeldMergesVerticesAndApplyTransformationsBakesTheWorld()
+        Dim G As Geometry = NewBox()
+        Click(Main.WeldVerticesToolStripMenuItem1)
+        Assert.True(G.NumberOfVertices < 24)
+        Assert.Equal(12, G.NumberOfFaces)
+        G = NewBox()
+        G.Position = New Microsoft.DirectX.Vector3(1, 2, 3)
+        G.Update()
+        Dim Baked As Microsoft.DirectX.Vector3 = Microsoft.DirectX.Vector3.TransformCoordinate(Vertices(G)(0).Position, G.World)
+        Click(Main.ApplToolStripMenuItem)
+        Assert.Equal(Baked.Z, Vertices(G)(0).Position.Z, 3)
+        Assert.Equal(1.0F, Vertices(G)(0).Normal.Length, 3)
+    End Sub
+
+    <Fact>
+    Public Sub FaceItemsChangeTheFaces()
+        Dim G As Geometry = NewBox()
+        Click(Main.SimplifyFacesToolStripMenuItem)
+        Assert.True(G.NumberOfFaces < 12)
+        G = NewBox()
+        Click(Main.TessellateNPatchesToolStripMenuItem)
+        Assert.Equal(48, G.NumberOfFaces)
+        G = NewBox()
+        Click(Main.SubdivideX4ToolStripMenuItem)
+        Assert.Equal(192, G.NumberOfFaces)
+        G = NewBox()
+        Dim Before() As Integer = Indices(G)
+        Click(Main.ReverseFaceOrderToolStripMenuItem)
+        Assert.Equal(Before(0), Indices(G)(2))
+        G = NewBox()
+        Click(Main.SmoothFacesToolStripMenuItem)
+        Assert.True(G.NumberOfFaces >= 12)
+    End Sub
+
+    <Fact>
+    Public Sub OptimizeItemsLeaveAValidMesh()
+        Main.Modified = False
+        Main.NewSceneToolStripMenuItem.PerformClick()
+        Dim G As Geometry = NewBox()
+        Dim Other As Geometry = NewBox()
+        For Each Item As ToolStripMenuItem In {Main.OptimizeAttributeSortToolStripMenuItem, Main.OptimizeCompactToolStripMenuItem, Main.OptimizeStripeReorderToolStripMenuItem, Main.OptimizeVertexCachToolStripMenuItem, Main.ToolStripMenuItem1, Main.CleanBackFacesToolStripMenuItem, Main.ToolStripMenuItem2, Main.ToolStripMenuItem3, Main.ToolStripMenuItem4, Main.ToolStripMenuItem5, Main.ToolStripMenuItem6, Main.FixBowtiesToolStripMenuItem}
+            Main.Modified = False
+            Assert.Empty(CloseMessageBoxes(Sub() Item.PerformClick()))
+            Assert.True(Main.Modified, Item.Text)
+            Assert.Equal(12, G.NumberOfFaces)
+            Assert.Equal(12, Other.NumberOfFaces)
+        Next
+        Assert.True(String.IsNullOrEmpty(G.Validate()))
+        Assert.Empty(CloseMessageBoxes(Sub() Main.ValidateGeometryToolStripMenuItem.PerformClick()))
+        Assert.Contains("Geometry Statistics", CloseMessageBoxes(Sub() Main.ViewStatisticsToolStripMenuItem.PerformClick()))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertToAnimationMovesTheGeometryIntoALayer()
+        NewBox()
+        Dim Layers As Integer = Globals.NimbusScene.AnimationLayerCount
+        Dim Geometries As Integer = Globals.NimbusScene.GeometryCount
+        Click(Main.AddKeyToolStripMenuItem)
+        Assert.Equal(Layers + 1, Globals.NimbusScene.AnimationLayerCount)
+        Assert.Equal(Geometries - 1, Globals.NimbusScene.GeometryCount)
+    End Sub
+
+    ' What a drag rectangle in the viewer leaves in vertex mode (MainForm.21.vb): the vertices listed, the items enabled.
+    Private Sub SelectVertices(ByVal ParamArray Picked() As Integer)
+        Main.SelectedVertices.AddRange(Picked)
+        Main.JoinVerticesToolStripMenuItem.Enabled = True
+        Main.RemoveSelectedVerticesToolStripMenuItem.Enabled = True
+    End Sub
+
+    <Fact>
+    Public Sub EditVerticesJoinsWeldsAndRemovesTheSelection()
+        Dim G As Geometry = NewBox()
+        Click(Main.EditVerticesToolStripMenuItem)
+        Assert.True(Main.DataGridView1.Visible)
+        Assert.Equal(24, Main.EditVertices.Count)
+        Assert.False(G.Enabled)
+        SelectVertices(0, 1)
+        Click(Main.JoinVerticesToolStripMenuItem)
+        Assert.Equal(Vertices(G)(0).Position, Vertices(G)(1).Position)
+        Click(Main.WeldSelectionToolStripMenuItem)
+        Assert.DoesNotContain(1, Indices(G))
+        Assert.Empty(Main.SelectedVertices)
+        SelectVertices(3)
+        Click(Main.RemoveSelectedVerticesToolStripMenuItem)
+        Assert.True(G.NumberOfFaces < 12)
+        Click(Main.EditVerticesToolStripMenuItem)
+        Assert.True(G.Enabled)
+        Assert.False(Main.DataGridView1.Visible)
+    End Sub
+
+    ' What a drag rectangle in the viewer leaves in face mode (MainForm.20.vb): three corners and the face number each.
+    Private Sub SelectFaces(ByVal G As Geometry, ByVal ParamArray Picked() As Integer)
+        For Each Face As Integer In Picked
+            Main.EditFaces.AddRange(Indices(G).Skip(Face * 3).Take(3))
+            Main.SelectedFacesIndex.Add(Face)
+        Next
+        Main.AddVertexToolStripMenuItem.Enabled = True
+    End Sub
+
+    <Fact>
+    Public Sub EditFacesShowsNormalsAddsVerticesAndRemovesFaces()
+        Dim G As Geometry = NewBox()
+        Click(Main.EditViewFacesToolStripMenuItem)
+        Assert.Equal(EditingMode.EditGeometryFaces, Globals.EditMode)
+        Click(Main.EditViewFaceNormalsToolStripMenuItem)
+        Assert.True(Main.ShowFaceNormals)
+        Assert.Equal(24, Main.EditNormals.Length)
+        SelectFaces(G, 0, 1)
+        Click(Main.AddVertexToolStripMenuItem)
+        Assert.Equal(26, G.NumberOfVertices)
+        Assert.Equal(16, G.NumberOfFaces)
+        Main.SelectedFacesIndex.Clear()
+        Main.EditFaces.Clear()
+        SelectFaces(G, 2)
+        Click(Main.RemoveSelectedFacesToolStripMenuItem)
+        Assert.Equal(15, G.NumberOfFaces)
+        Click(Main.EditViewFacesToolStripMenuItem)
+        Assert.True(G.Enabled)
+    End Sub
+
+    ' The subset's material node under the geometry's node, selected as a click in the scene tree selects it.
+    Private Sub SelectSubset(ByVal Subset As Integer)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Geometries").Nodes(Globals.NimbusScene.SelectedObject).Nodes(Subset)
+    End Sub
+
+    ' Faces 0 and 1 of a new box given a material of their own: subset 0 shown with Edit/View Faces, two faces picked, Add Material.
+    Private Function TwoSubsetBox() As Geometry
+        Dim G As Geometry = NewBox()
+        Dim Node As TreeNode = Main.SelectedObjectTree.SelectedNode
+        SelectSubset(0)
+        Click(Main.EditViewFacesToolStripMenuItem1)
+        Assert.Equal(12, Main.SelectedFacesIndex.Count)
+        Main.SelectedFacesIndex.Clear()
+        Main.EditFaces.Clear()
+        SelectFaces(G, 0, 1)
+        Click(Main.AddMaterialToolStripMenuItem)
+        Assert.Equal(2, G.SubsetCount)
+        Main.SelectedObjectTree.SelectedNode = Node
+        Return G
+    End Function
+
+    <Fact>
+    Public Sub SubsetsAreSplitIntoGeometriesOrDeleted()
+        NewBox()
+        Assert.False(Main.SplitSubsetsToolStripMenuItem.Enabled)
+        TwoSubsetBox()
+        Assert.True(Main.SplitSubsetsToolStripMenuItem.Enabled)
+        Dim Count As Integer = Globals.NimbusScene.GeometryCount
+        Click(Main.SplitSubsetsToolStripMenuItem)
+        Assert.Equal(Count + 1, Globals.NimbusScene.GeometryCount)
+        Assert.Equal(-1, Globals.NimbusScene.SelectedObject)
+        Dim G As Geometry = TwoSubsetBox()
+        SelectSubset(1)
+        Click(Main.DeleteSubsetToolStripMenuItem)
+        Assert.Equal(10, G.NumberOfFaces)
+        Assert.Equal(1, G.SubsetCount)
+    End Sub
+
+    <Fact>
+    Public Sub WithNothingSelectedTheItemsLeaveTheSceneAlone()
+        Dim G As Geometry = NewBox()
+        Globals.NimbusScene.SelectedObject = -1
+        Dim Layers As Integer = Globals.NimbusScene.AnimationLayerCount
+        For Each Item As ToolStripMenuItem In {Main.AddKeyToolStripMenuItem, Main.SmoothFacesToolStripMenuItem, Main.WeldVerticesToolStripMenuItem1, Main.ConeMappingToolStripMenuItem}
+            Click(Item)
+        Next
+        Assert.Equal(Layers, Globals.NimbusScene.AnimationLayerCount)
+        Assert.Equal(24, G.NumberOfVertices)
+        Assert.Equal(EditingMode.SelectObject, Globals.EditMode)
+    End Sub
+
+    <Fact>
+    Public Sub SubsetMenuSimplifiesAndSubdividesTheSubset()
+        Dim G As Geometry = NewBox()
+        SelectSubset(0)
+        Click(Main.SmoothSubdivideToolStripMenuItem)
+        Assert.Equal(48, G.NumberOfFaces)
+        Click(Main.SimplifyToolStripMenuItem)
+        Assert.True(G.NumberOfFaces < 48)
+        G = NewBox()
+        SelectSubset(0)
+        Click(Main.SimplifyVerticesToolStripMenuItem)
+        Assert.True(G.NumberOfVertices < 24)
+    End Sub
+
+    Private Function UVs(ByVal G As Geometry) As String
+        Return String.Join(" ", Vertices(G).Select(Function(V) V.Tu.ToString("0.###") & "," & V.Tv.ToString("0.###")))
+    End Function
+
+    <Fact>
+    Public Sub PredefinedMapsRewriteTheTextureCoordinates()
+        Dim Made As New List(Of String)
+        For Each Item As ToolStripMenuItem In {Main.SphericalWrapToolStripMenuItem, Main.ConeMappingToolStripMenuItem, Main.SphereMapping2ToolStripMenuItem, Main.UVAttlasToolStripMenuItem}
+            Dim G As Geometry = NewBox()
+            Dim Before As String = UVs(G)
+            Click(Item)
+            Assert.NotEqual(Before, UVs(G))
+            Assert.All(Vertices(G), Sub(V) Assert.InRange(V.Tu, -0.001F, 1.001F))
+            Assert.DoesNotContain(UVs(G), Made)
+            Made.Add(UVs(G))
+        Next
+        Click(Main.ResetUVToolStripMenuItem)
+        Assert.All(Vertices(Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)), Sub(V) Assert.Equal(0.0F, V.Tu + V.Tv))
+    End Sub
+
+    <Fact>
+    Public Sub EditViewUVMovesAPointIntoTheGeometry()
+        Dim G As Geometry = NewBox()
+        Dim Before As FVFPositionNormalTextured = Vertices(G)(5)
+        Dim Editor As UVEditor = Nothing
+        Dim Watch As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   Editor = Application.OpenForms.OfType(Of UVEditor)().FirstOrDefault(Function(F) F.Visible)
+                                   If Editor Is Nothing Then Return
+                                   Watch.Stop()
+                                   ' What a drag of point 5 by (0.25, 0.125) leaves (UVEditor.RenderTarget_MouseMove).
+                                   Dim Field = GetType(UVEditor).GetField("Vertices1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                   Dim Points() As FVFPositionColored = Field.GetValue(Editor)
+                                   Points(5).Position += New Nimbus.Vector3(0.25F, 0.125F, 0)
+                                   Editor.Close()
+                               End Sub
+        Watch.Start()
+        Main.EditViewUVToolStripMenuItem.PerformClick()
+        Assert.NotNull(Editor)
+        Assert.Equal(2, Editor.ComboBox1.Items.Count)
+        Assert.Equal(Before.Tu + 0.25F, Vertices(G)(5).Tu, 4)
+        Assert.Equal(Before.Tv + 0.125F, Vertices(G)(5).Tv, 4)
+        Assert.Equal(Before.Tu, Vertices(G)(4).Tu, 4)
+    End Sub
+End Class

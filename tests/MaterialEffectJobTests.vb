@@ -1,0 +1,201 @@
+Imports System.IO
+Imports Xunit
+Imports Nimbus
+Imports NimbusModeler
+
+''' <summary>
+''' Issues 14 and 15: materials, textures, sprites and effects, run through MainForm's own handlers.
+''' </summary>
+Public Class MaterialEffectJobTests
+    Private Const EffectText As String =
+        "float Scale <string UIName=""Scale""; string UIWidget=""Slider""; float UIMin=0; float UIMax=10; float UIStep=0.5;> = 2.0;" & vbLf &
+        "float Bias <string UIWidget=""NumericUpDown""; float UIMin=-5; float UIMax=5;> = 1.0;" & vbLf &
+        "float4 Tint <string UIWidget=""Color"";> = {1, 0, 0, 1};" & vbLf &
+        "float4x4 WorldViewProj : WORLDVIEWPROJECTION;" & vbLf &
+        "float4 VS(float4 P : POSITION) : POSITION { return mul(P, WorldViewProj); }" & vbLf &
+        "float4 PS() : COLOR { return Tint * Scale + Bias; }" & vbLf &
+        "technique Plain { pass P0 { VertexShader = compile vs_2_0 VS(); PixelShader = compile ps_2_0 PS(); } }" & vbLf
+
+    ''' <summary>
+    ''' Runs Work; each modal window it opens is handed, in turn, to the next of Answers
+    ''' (a file dialog: FileDialogAnswer; a window that opens others from its answer uses Later). Returns the titles of the windows answered.
+    ''' </summary>
+    Private Shared Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
+        Dim Seen As New List(Of String), Busy As Boolean, Handled As New List(Of Form)
+        Dim Watch As New Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   If Busy Then Exit Sub
+                                   For Each Box As Form In Application.OpenForms
+                                       If Box.Modal AndAlso Box.Visible AndAlso Not Handled.Contains(Box) Then
+                                           Busy = True
+                                           Handled.Add(Box)
+                                           Seen.Add(Box.Text)
+                                           Try
+                                               If Seen.Count <= Answers.Length AndAlso Answers(Seen.Count - 1) IsNot Nothing Then Answers(Seen.Count - 1)(Box) Else Box.Close()
+                                           Finally
+                                               Busy = False
+                                           End Try
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        Watch.Start()
+        Try
+            Work()
+        Finally
+            Watch.Stop()
+            Watch.Dispose()
+        End Try
+        Return Seen
+    End Function
+
+    ''' <summary>
+    ''' Answers a file dialog with FileName.
+    ''' </summary>
+    Private Shared Function FileDialogAnswer(ByVal FileName As String) As Action(Of Form)
+        Return Sub(Box)
+                   Dim Name As ComboBox = FindControl(Of ComboBox)(Box, Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("(*."))
+                   Dim Ok As Button = FindControl(Of Button)(Box, Function(C) TypeOf C Is Button AndAlso (C.Text = "Open" OrElse C.Text = "&Open" OrElse C.Text = "Save" OrElse C.Text = "&Save"))
+                   IO.File.AppendAllText("/tmp/j6dlg.txt", (Name Is Nothing) & " " & (Ok Is Nothing) & vbLf)
+                   Name.Text = FileName
+                   Ok.PerformClick()
+               End Sub
+    End Function
+
+    Private Shared Function FindControl(Of T As Control)(ByVal Parent As Control, ByVal Fits As Func(Of Control, Boolean)) As T
+        For Each C As Control In Parent.Controls
+            If Fits(C) Then Return CType(C, T)
+            Dim Inner As T = FindControl(Of T)(C, Fits)
+            If Inner IsNot Nothing Then Return Inner
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Sub Click(ByVal Main As Object, ByVal Handler As String)
+        Main.GetType().GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Main, EventArgs.Empty})
+    End Sub
+
+    ' A box made by the creation panel's Box tool, its first material node selected in the tree.
+    Private Shared Function NewBoxMaterial(ByVal Main As MainForm) As Geometry
+        Main.CreationType = CreationType.Box
+        Main.AddNewObject(200, 200)
+        Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
+        Main.SelectedObjectTree.SelectedNode = Geometries.Nodes(Geometries.Nodes.Count - 1).Nodes(0)
+        Return Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
+    End Function
+
+    ''' <summary>
+    ''' Runs Work on Box once the answer that hands it over has returned, so the windows Work opens are answered too.
+    ''' </summary>
+    Private Shared Function Later(ByVal Work As Action(Of Form)) As Action(Of Form)
+        Return Sub(Box) Box.BeginInvoke(New MethodInvoker(Sub() Work(Box)))
+    End Function
+
+    Private Shared ReadOnly Confirm As Action(Of Form) = Sub(Box) CType(Box, MessageBoxForm).OK_Button.PerformClick()
+
+    Private Shared Function NewPng(ByVal Folder As String, ByVal Name As String) As String
+        Dim FileName As String = Path.Combine(Folder, Name)
+        Using Bmp As New Bitmap(8, 8)
+            Bmp.SetPixel(1, 1, Color.Red)
+            Bmp.Save(FileName, Imaging.ImageFormat.Png)
+        End Using
+        Return FileName
+    End Function
+
+    <Fact>
+    Public Sub MaterialEditorAmbientColourReachesTheGeometry()
+        Dim Main As MainForm = StartModeler()
+        Dim G As Geometry = NewBoxMaterial(Main)
+        Assert.True(Main.MaterialEditor1.Visible)
+        Dim Seen = Answering(Sub() Main.MaterialEditor1.AmbientButton.PerformClick(), Sub(Box)
+                                                                                         FindControl(Of ColorControl)(Box, Function(C) TypeOf C Is ColorControl).Color = Color.FromArgb(255, 10, 20, 30)
+                                                                                         Box.Close()
+                                                                                     End Sub)
+        Assert.Equal({"Ambient Color"}, Seen)
+        Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb, G.Material(0).BaseMaterial.AmbientColor.ToArgb)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialAndTextureCopiedOntoAnotherBox()
+        Dim Main As MainForm = StartModeler()
+        Dim Png As String = NewPng(ScratchFolder(), "a.png")
+        Dim G As Geometry = NewBoxMaterial(Main)
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), FileDialogAnswer(Png))
+        Assert.Equal(8, CType(G.Material(0).Texture, Nimbus.Texture).Description.Width)
+        Main.CopyToolStripMenuItem2.PerformClick()
+        Main.CopyToolStripMenuItem3.PerformClick()
+        Dim G2 As Geometry = NewBoxMaterial(Main)
+        Main.PasteToolStripMenuItem1.PerformClick()
+        Main.PasteToolStripMenuItem2.PerformClick()
+        Assert.Equal(G.Material(0).BaseMaterial.DiffuseColor.ToArgb, G2.Material(0).BaseMaterial.DiffuseColor.ToArgb)
+        Assert.Equal(8, CType(G2.Material(0).Texture, Nimbus.Texture).Description.Width)
+        Assert.Equal({"Material Information"}, Answering(Sub() Main.IsInUseToolStripMenuItem.PerformClick()))
+    End Sub
+
+    <Fact>
+    Public Sub SpritesCreatedFromTheCreationPanel()
+        Dim Main As MainForm = StartModeler()
+        Dim Folder As String = ScratchFolder()
+        NewPng(Folder, "a.png")
+        NewPng(Folder, "b.png")
+        Dim Sprites As Integer = Globals.NimbusScene.SpriteCount, Animated As Integer = Globals.NimbusScene.AnimatedSpriteCount
+        Main.CreationType = CreationType.Sprite
+        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer(Path.Combine(Folder, "a.png")))
+        Main.CreationType = CreationType.AnimatedSprite
+        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer("""a.png"" ""b.png"""))
+        Assert.Equal(Sprites + 1, Globals.NimbusScene.SpriteCount)
+        Assert.Equal(2, Globals.NimbusScene.AnimatedSprite(Globals.NimbusScene.AnimatedSpriteCount - 1).Files.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TextureToolGeneratesNoiseAndSavesAFileThatLoadsBack()
+        Dim Main As MainForm = StartModeler()
+        Dim Saved As String = Path.Combine(ScratchFolder(), "noise.png")
+        Dim G As Geometry = NewBoxMaterial(Main)
+        Dim Seen = Answering(Sub() Main.MaterialEditor1.EditTexture.PerformClick(),
+                             Later(Sub(Tool)
+                                       CType(Tool, TextureTool).Noise.PerformClick()
+                                       CType(Tool, TextureTool).Save.PerformClick()
+                                       Tool.Close()
+                                   End Sub),
+                             Sub(Box) FindControl(Of Button)(Box, Function(C) C.Text = "Generate").PerformClick(),
+                             FileDialogAnswer(Saved))
+        Assert.Equal({"Texture Tool", "Perlin Noise: Turbulence Generator", "Save Texture"}, Seen.Take(3))
+        Using Loaded As Image = Image.FromFile(Saved)
+            Assert.Equal(256, Loaded.Width)
+        End Using
+        Assert.Equal(256, CType(G.Material(0).Texture, Nimbus.Texture).Description.Width)
+    End Sub
+
+    <Fact>
+    Public Sub EffectLoadedEditedCompiledTunedAndDeleted()
+        Dim Main As MainForm = StartModeler()
+        Dim Fx As String = Path.Combine(ScratchFolder(), "plain.fx")
+        File.WriteAllText(Fx, EffectText)
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Answering(Sub() Main.LoadHLSLEffectFileToolStripMenuItem.PerformClick(), FileDialogAnswer(Fx))
+        Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
+        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
+        Assert.Equal(4, Node.Nodes.Count)
+        Main.SelectedObjectTree.SelectedNode = Node
+        Answering(Sub() Main.EditToolStripMenuItem1.PerformClick(), Sub(Box)
+                                                                       CType(Box, EffectEditor).EffectString = "float Gain = 3.0;" & vbLf & EffectText
+                                                                       CType(Box, EffectEditor).CompileToolStripButton.PerformClick()
+                                                                       Box.Close()
+                                                                   End Sub)
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects)
+        Assert.Equal(5, E.Parameters.Count)
+        Assert.Equal(5, Node.Nodes.Count)
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(2)
+        Assert.Equal("Bias", E.Parameters(2).Name)
+        Assert.True(Main.EffectParameterEditor1.NumericUpDown1.Visible)
+        Main.EffectParameterEditor1.NumericUpDown1.Value = 4
+        Assert.Equal(4.0!, CSng(E.Parameters(2).ParameterValue))
+        Main.SelectedObjectTree.SelectedNode = Node
+        Answering(Sub() Main.DeleteToolStripMenuItem3.PerformClick(), Sub(Box) Box.Close())
+        Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
+        Main.SelectedObjectTree.SelectedNode = Node
+        Answering(Sub() Main.DeleteToolStripMenuItem3.PerformClick(), Confirm)
+        Assert.Equal(Effects, Globals.NimbusScene.EffectCount)
+    End Sub
+End Class

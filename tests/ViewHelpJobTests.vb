@@ -1,0 +1,190 @@
+Imports System.Net
+Imports System.Threading
+Imports Microsoft.DirectX.Direct3D
+Imports Xunit
+Imports Nimbus
+Imports NimbusModeler
+
+''' <summary>
+''' Issue 18: cameras and their menu, Camera_Assistant and viewport navigation, the View menu's
+''' shading and cull modes, the Tools menu and the Help menu, each run through MainForm's items.
+''' </summary>
+Public Class ViewHelpJobTests
+
+    ' Raises one of the viewer's protected input events (OnMouseWheel, OnKeyDown...) as Windows would.
+    Private Shared Sub Raise(ByVal Target As Control, ByVal OnEvent As String, ByVal Args As EventArgs)
+        GetType(Control).GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {Args})
+    End Sub
+
+    ' Runs Work and answers OK to each of the modeler's own questions (UIMessageBox) that it asks.
+    Private Shared Sub AnswerOK(ByVal Work As Action)
+        Dim Watch As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler Watch.Tick, Sub()
+                                   For Each Box As MessageBoxForm In Application.OpenForms.OfType(Of MessageBoxForm)().ToList()
+                                       Box.OK_Button.PerformClick()
+                                   Next
+                               End Sub
+        Watch.Start()
+        Try
+            Work()
+        Finally
+            Watch.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CameraMenuActivatesSetsLensAndRemovesTheSelectedCamera()
+        Dim Main As MainForm = StartModeler()
+        Dim Scene = Globals.NimbusScene
+        Dim Before As Integer = Scene.CameraCount
+        Main.TopCameraToolStripMenuItem.PerformClick()
+        Main.TrackBallCameraToolStripMenuItem.PerformClick()
+
+        ' The new trackball chosen in the tree becomes the view; its lens is set and restored, its view restored.
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(Before + 1)
+        Assert.Equal(NimbusScene.ObjectType.Camera, Scene.SelectedObjectType)
+        Main.SetAsCurrentViewToolStripMenuItem.PerformClick()
+        Assert.Equal(Before + 1, Scene.SelectedCamera)
+        Dim Cam As TrackBallCamera = CType(Scene.Camera(Before + 1), TrackBallCamera)
+        Cam.FieldOfView = 1.0F
+        Main.UpdateLensChangesToolStripMenuItem.PerformClick()
+        Assert.Equal(1 / Math.Tan(0.5), UIRender.Core.Projection.M22, 3)
+        Main.RestoreCameraLensToolStripMenuItem.PerformClick()
+        Assert.Equal(1 / Math.Tan(Math.PI / 8), UIRender.Core.Projection.M22, 3)
+        Cam.Zoom(30)
+        Main.RestoreCameraToolStripMenuItem.PerformClick()
+        Assert.Equal(5.0F, Cam.TrackBallRadius)
+
+        ' Remove asks first: a cancelled question keeps the camera, Delete removes it and the view falls back.
+        CloseMessageBoxes(Sub() Main.DeleteCameraToolStripMenuItem.PerformClick())
+        Assert.Equal(Before + 2, Scene.CameraCount)
+        AnswerOK(Sub() Main.DeleteCameraToolStripMenuItem.PerformClick())
+        Assert.Equal(Before + 1, Scene.CameraCount)
+        Assert.Equal(Scene.CameraCount, Main.SelectedObjectTree.Nodes("Cameras").Nodes.Count)
+        Assert.Equal(Before, Scene.SelectedCamera)
+    End Sub
+
+    <Fact>
+    Public Sub CameraAssistantWheelAndSpaceDragMoveTheActiveCamera()
+        Dim Main As MainForm = StartModeler()
+        Dim Scene = Globals.NimbusScene
+        Scene.SelectedCamera = 0 ' the start scene's trackball
+        Dim Cam As TrackBallCamera = CType(Scene.Camera(0), TrackBallCamera)
+        Dim Distance = Function() (Cam.Position - Cam.Target).Length()
+
+        Dim Start As Single = Distance()
+        Main.Camera_Assistant1.Controls.OfType(Of Button)().First(Function(b) b.Text = "Zoom In").PerformClick()
+        Assert.Equal(Start * 0.8F, Distance(), 2)
+
+        Dim Radius As Single = Cam.TrackBallRadius
+        Raise(Main.Viewer, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 100, 100, 120))
+        Assert.NotEqual(Radius, Cam.TrackBallRadius)
+
+        Dim Before As Vector3 = Cam.Position
+        Raise(Main.Viewer, "OnKeyDown", New KeyEventArgs(Keys.Space))
+        Raise(Main.Viewer, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 100, 100, 0))
+        Raise(Main.Viewer, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 160, 120, 0))
+        Raise(Main.Viewer, "OnKeyUp", New KeyEventArgs(Keys.Space))
+        Assert.NotEqual(Before, Cam.Position)
+    End Sub
+
+    <Fact>
+    Public Sub ShadingAndCullModesAreSetOnTheDeviceAndKept()
+        Dim Main As MainForm = StartModeler()
+        Dim Device As Device = UIRender.Core.Direct3DDevice
+        Main.GouraudWireFrameToolStripMenuItem.PerformClick()
+        Assert.Equal(FillMode.WireFrame, Device.RenderState.FillMode)
+        Assert.Equal(ShadingMode.GouraudWireFrame, CType(NimbusModeler.My.Settings.ShadingMode, ShadingMode))
+        Main.PointsToolStripMenuItem.PerformClick()
+        Assert.Equal(FillMode.Point, Device.RenderState.FillMode)
+        Assert.Equal(ShadingMode.Points, CType(NimbusModeler.My.Settings.ShadingMode, ShadingMode))
+        Main.FlatSolidShadingToolStripMenuItem.PerformClick()
+        Assert.Equal(ShadeMode.Flat, Device.RenderState.ShadeMode)
+        Assert.Equal(FillMode.Solid, Device.RenderState.FillMode)
+        Assert.Equal(ShadingMode.Flat, CType(NimbusModeler.My.Settings.ShadingMode, ShadingMode))
+        Assert.False(Main.PointsToolStripMenuItem.Checked)
+        Main.GouraudSolidStripMenuItem.PerformClick()
+        Assert.Equal(ShadeMode.Gouraud, Device.RenderState.ShadeMode)
+
+        Main.CullBackFacesToolStripMenuItem.PerformClick()
+        Assert.Equal(Cull.CounterClockwise, Device.RenderState.CullMode)
+        Assert.Equal(Cull.CounterClockwise, CType(NimbusModeler.My.Settings.Cull, Cull))
+        Main.CullFrontFacesToolStripMenuItem.PerformClick()
+        Assert.Equal(Cull.Clockwise, Device.RenderState.CullMode)
+        Assert.False(Main.CullBackFacesToolStripMenuItem.Checked)
+        Main.DissableToolStripMenuItem.PerformClick()
+        Assert.Equal(Cull.None, Device.RenderState.CullMode)
+        Assert.Equal(Cull.None, CType(NimbusModeler.My.Settings.Cull, Cull))
+    End Sub
+
+    <Fact>
+    Public Sub ToolsAndHelpWindowsOpen()
+        Dim Main As MainForm = StartModeler()
+        Main.RadianToDegreeConverterToolStripMenuItem.PerformClick()
+        Dim Converter As Form = Application.OpenForms.OfType(Of DegreeTool)().Single()
+        Dim Boxes = Converter.Controls.OfType(Of TextBox)().ToList()
+        Boxes(0).Text = "180"
+        Assert.Equal(Math.PI, Double.Parse(Boxes(1).Text), 6)
+        Boxes(1).Text = "not a number"
+        Assert.Equal("180", Boxes(0).Text)
+        Converter.Close()
+
+        Main.AboutToolStripMenuItem.PerformClick()
+        Assert.True(NimbusModeler.My.MyProject.Forms.AboutBox1.Visible)
+        NimbusModeler.My.MyProject.Forms.AboutBox1.Close()
+
+        Dim Opened = CloseMessageBoxes(Sub()
+                                           Main.OptionsToolStripMenuItem.PerformClick()
+                                           Main.NimbusHelpToolStripMenuItem.PerformClick()
+                                       End Sub)
+        Assert.Equal(New String() {"Video Options", "Nimbus Help"}, Opened.ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' Check for Updates asks the update host (here, a server on this machine that the hosts entry
+    ''' points updates.example at) for ver.info and compares it with the ver.info beside the program.
+    ''' </summary>
+    <Fact>
+    Public Sub CheckForUpdatesComparesTheServersVersionWithTheLocalOne()
+        Dim Main As MainForm = StartModeler()
+        ' The local ver.info ships beside the program; the test runner loads the program from a shadow copy.
+        Dim Beside As String = NimbusModeler.My.MyProject.Application.Info.DirectoryPath & "/ver.info"
+        IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(MainForm).Assembly.CodeBase).LocalPath), "ver.info"), Beside, True)
+        Dim Remote As String = ""
+        Dim Asked As New List(Of String)
+        Dim Server As New HttpListener()
+        Server.Prefixes.Add("http://updates.example:80/nimbus/update/")
+        Server.Start()
+        Dim Serving As New Thread(Sub()
+                                      Try
+                                          While Server.IsListening
+                                              Dim Context = Server.GetContext()
+                                              SyncLock Asked : Asked.Add(Context.Request.Url.AbsolutePath) : End SyncLock
+                                              Dim Body = Text.Encoding.ASCII.GetBytes(Remote)
+                                              If Not Context.Request.Url.AbsolutePath.EndsWith("/ver.info") Then Context.Response.StatusCode = 404 : Body = New Byte() {}
+                                              Context.Response.OutputStream.Write(Body, 0, Body.Length)
+                                              Context.Response.Close()
+                                          End While
+                                      Catch ex As HttpListenerException
+                                      Catch ex As ObjectDisposedException
+                                      End Try
+                                  End Sub) With {.IsBackground = True}
+        Serving.Start()
+        Try
+            Remote = "Nimbus" & vbLf & "1" & vbLf & "0" & vbLf & "0" & vbLf
+            Dim Same = CloseMessageBoxes(Sub() Main.CheckForUpdatesToolStripMenuItem.PerformClick())
+            Assert.Equal(New String() {"Updates"}, Same.ToArray())
+
+            ' A newer build is offered; the question is answered No, so nothing is downloaded.
+            Remote = "Nimbus" & vbLf & "1" & vbLf & "0" & vbLf & "1" & vbLf
+            Dim Newer = CloseMessageBoxes(Sub() Main.CheckForUpdatesToolStripMenuItem.PerformClick())
+            Assert.Single(Newer)
+            Assert.StartsWith("There is a new Update available", Newer(0))
+            Assert.True(Main.Visible)
+        Finally
+            Server.Stop()
+            Server.Close()
+        End Try
+        Assert.Equal(New String() {"/nimbus/update/ver.info", "/nimbus/update/ver.info"}, Asked.ToArray())
+    End Sub
+End Class

@@ -1,0 +1,18 @@
+#!/usr/bin/env bash
+# Builds everything, then runs each test class in its own test host under Xvfb: the modeler keeps one
+# MainForm and one engine Core for a process, so each class starts from the modeler's start.
+set -uo pipefail
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all
+dotnet build Nimbus.sln "$@" || exit 1
+log=$(mktemp); failedclasses=0
+for file in tests/*Tests.vb; do
+  class=$(basename "$file" .vb)
+  xvfb-run -a dotnet test tests/Nimbus.Tests.vbproj --no-build "$@" --blame-hang-timeout 3m \
+    --filter "FullyQualifiedName~Nimbus.Tests.$class." 2>&1 | tee -a "$log" || { failedclasses=1; echo "FAILED: $class"; }
+done
+passed=$(grep -oE "Passed: +[0-9]+" "$log" | awk '{s += $2} END {print s + 0}')
+failed=$(grep -oE "Failed: +[0-9]+" "$log" | awk '{s += $2} END {print s + 0}')
+rm -f "$log"
+echo "$passed passed, $failed failed"
+[ "$failedclasses" -eq 0 ] && [ "$failed" -eq 0 ] && [ "$passed" -gt 0 ]
