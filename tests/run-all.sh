@@ -8,6 +8,8 @@ dotnet build Nimbus.sln "$@" || exit 1
 log=$(mktemp); failedclasses=0
 for file in tests/*Tests.vb; do
   class=$(basename "$file" .vb)
+  # Each class starts from the modeler's default settings, as on a new machine (My.Settings of the test host).
+  rm -rf "$HOME/.local/share/Mono development team/Nimbus.Tests_"*
   xvfb-run -a dotnet test tests/Nimbus.Tests.vbproj --no-build "$@" --blame-hang-timeout 3m \
     --filter "FullyQualifiedName~Nimbus.Tests.$class." 2>&1 | tee -a "$log" || { failedclasses=1; echo "FAILED: $class"; }
 done
