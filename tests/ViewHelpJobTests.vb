@@ -137,7 +137,7 @@ Public Class ViewHelpJobTests
                                            Main.OptionsToolStripMenuItem.PerformClick()
                                            Main.NimbusHelpToolStripMenuItem.PerformClick()
                                        End Sub)
-        Assert.Equal(New String() {"Video Options", "Nimbus Help"}, Opened.ToArray())
+        Assert.Equal(New String() {"Options", "Nimbus Help"}, Opened.ToArray())
     End Sub
 
     ''' <summary>

@@ -137,7 +137,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub OptionsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptionsToolStripMenuItem.Click
-        Dim opt As New VideoOptions
+        Dim opt As New OptionsForm
         Dim result As DialogResult = opt.ShowDialog
 
         ' OK keeps the dialog's edits. Any other result reloads the stored settings, so the values
