@@ -214,4 +214,29 @@ Public Class CreationJobTests
             Assert.Equal(Globals.NimbusScene.CameraCount, Nodes(Main, "Cameras").Count)
         Next
     End Sub
+
+    <Fact>
+    Public Sub ParticleToolAddsAFireWithAGeneratedSpotTexture()
+        Dim Main As MainForm = Modeler()
+        Dim Before As Integer = Globals.NimbusScene.ParticleSystemCount
+        Main.CreationPannel1.FireEffectToolStripButton.PerformClick()
+        ' Auto: the spot texture picker's Generate, then its two colour questions and dialogs, closed.
+        Dim Seen = Answering(Sub() Main.AddNewObject(300, 300), Press("OK_Button"), Press("Generate"))
+        Assert.Equal(6, Seen.Count)
+        Assert.Equal(Before + 1, Globals.NimbusScene.ParticleSystemCount)
+        Assert.True(Globals.NimbusScene.ParticleSystem(Before).Texture.Created)
+        Assert.Equal(Before + 1, Nodes(Main, "Effects", "Particle Effects").Count)
+    End Sub
+
+    <Fact>
+    Public Sub BillboardToolAddsABillboardWithTheChosenTexture()
+        Dim Main As MainForm = Modeler()
+        Dim Image As String = Picture()
+        Dim Before As Integer = Globals.NimbusScene.BillboardCount
+        Main.CreationPannel1.CreateBillboard.PerformClick()
+        Answering(Sub() Main.AddNewObject(300, 300), Pick(Image))
+        Assert.Equal(Before + 1, Globals.NimbusScene.BillboardCount)
+        Assert.Equal(Image, Globals.NimbusScene.Billboard(Before).TexturePath)
+        Assert.Equal(Before + 1, Nodes(Main, "Billboards").Count)
+    End Sub
 End Class

@@ -95,9 +95,15 @@ Public Class EditingJobTests
         Assert.Equal(Count, Globals.NimbusScene.GeometryCount)
         ' With a geometry selected the copy is joined into it.
         Dim Target As Geometry = SelectGeometry(Main, Count - 1)
-        Main.PasteToolStripMenuItem.PerformClick()
+        Dim Position As Vector3 = Target.Position
+        Main.PasteStripButton2.PerformClick()
         Assert.Equal(Count, Globals.NimbusScene.GeometryCount)
         Assert.Equal(2 * Vertices, Target.NumberOfVertices)
+        ' Undo puts the geometry back as it was before the join, transform included.
+        Main.UndoToolStripMenuItem.PerformClick()
+        Assert.Equal(Count, Main.SelectedObjectTree.Nodes("Geometries").Nodes.Count)
+        Assert.Equal(Vertices, Globals.NimbusScene.Geometry(Count - 1).NumberOfVertices)
+        Assert.Equal(Position, Globals.NimbusScene.Geometry(Count - 1).Position)
     End Sub
 
     <Fact>
@@ -216,19 +222,73 @@ Public Class EditingJobTests
     End Sub
 
     <Fact>
-    Public Sub ALayerIsClonedAndItsGeometryDetachedBackToAGeometry()
+    Public Sub ALayerIsClonedUndoneAndItsGeometryDetachedBackToAGeometry()
         Dim Main As MainForm = StartModeler()
         NewBox(Main)
         Main.AddKeyToolStripMenuItem.PerformClick()
         Dim Layers As Integer = Globals.NimbusScene.AnimationLayerCount
         Dim Count As Integer = Globals.NimbusScene.GeometryCount
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Layers - 1)
-        Main.CloneToolStripMenuItem.PerformClick()
-        Assert.Equal(Layers + 1, Globals.NimbusScene.AnimationLayerCount)
+        Main.CloneStripButton2.PerformClick()
         Assert.Equal(Layers + 1, Main.SelectedObjectTree.Nodes("Bones").Nodes.Count)
+        ' Undo takes the copy out and leaves its source layer whole; Redo brings the copy back.
+        Main.UndoToolStripMenuItem.PerformClick()
+        Assert.Equal(Layers, Main.SelectedObjectTree.Nodes("Bones").Nodes.Count)
+        Assert.Equal(Layers, Globals.NimbusScene.AnimationLayerCount)
+        Assert.False(Globals.NimbusScene.AnimationLayer(Layers - 1).Disposed)
+        Main.RedoToolStripMenuItem.PerformClick()
+        Assert.Equal(Layers + 1, Globals.NimbusScene.AnimationLayerCount)
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Layers - 1)
         Main.DetachToolStripMenuItem.PerformClick()
         Assert.Equal(Count + 1, Globals.NimbusScene.GeometryCount)
         Assert.Equal(24, Globals.NimbusScene.Geometry(Count).NumberOfVertices)
+    End Sub
+
+    <Fact>
+    Public Sub GroupAllGeometriesJoinsThemIntoTheFirst()
+        Dim Main As MainForm = StartModeler()
+        NewBox(Main)
+        NewBox(Main)
+        Dim Vertices As Integer = 0
+        For i As Integer = 0 To Globals.NimbusScene.GeometryCount - 1
+            Vertices += Globals.NimbusScene.Geometry(i).NumberOfVertices
+        Next
+        ' The handler's progress window runs on a thread of its own; under Mono a tree scroll while
+        ' it runs waits for an X event that thread takes, so the tree is shown from its top first.
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Geometries")
+        Main.SelectedObjectTree.Nodes(0).EnsureVisible()
+        Main.GroupAllGeometriesToolStripMenuItem.PerformClick()
+        Assert.Equal(1, Globals.NimbusScene.GeometryCount)
+        Assert.Equal(1, Main.SelectedObjectTree.Nodes("Geometries").Nodes.Count)
+        Assert.Equal(Vertices, Globals.NimbusScene.Geometry(0).NumberOfVertices)
+    End Sub
+
+    <Fact>
+    Public Sub RemoveTakesTheGeometryOutOfItsLayer()
+        Dim Main As MainForm = StartModeler()
+        NewBox(Main)
+        Main.AddKeyToolStripMenuItem.PerformClick()
+        Dim Layer As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        ' The layer's node holds its root bone, and that bone the geometry's node.
+        Dim Bone As TreeNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Globals.NimbusScene.AnimationLayerCount - 1).Nodes(0)
+        Dim Name As String = Bone.Nodes(0).Name
+        Main.SelectedObjectTree.SelectedNode = Bone.Nodes(0)
+        Main.RemoveToolStripMenuItem4.PerformClick()
+        Assert.Equal(0, Layer.NumberOfContainers)
+        Assert.Empty(Bone.Nodes.Find(Name, True))
+    End Sub
+
+    <Fact>
+    Public Sub RemoveFromTheSkyMenuTakesTheSkyOutOfTheScene()
+        Dim Main As MainForm = StartModeler()
+        Main.CreationPannel1.CreateSkyToolStripButton.PerformClick()
+        Main.CreateSkyTool.ComboBox1.SelectedIndex = 0
+        Main.CreateSkyTool.Button2.PerformClick()
+        Dim Skies As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Effects").Nodes("Sky Dome Collection").Nodes
+        Dim Count As Integer = Globals.NimbusScene.SkyCount
+        Main.SelectedObjectTree.SelectedNode = Skies(Count - 1)
+        Answer(Sub() Main.RemoveToolStripMenuItem2.PerformClick(), True)
+        Assert.Equal(Count - 1, Globals.NimbusScene.SkyCount)
+        Assert.Equal(Count - 1, Skies.Count)
     End Sub
 End Class

@@ -79,8 +79,10 @@ Public Class GeometryEditJobTests
         Click(Main.ReverseFaceOrderToolStripMenuItem)
         Assert.Equal(Before(0), Indices(G)(2))
         G = NewBox()
+        Dim Corner As Microsoft.DirectX.Vector3 = Vertices(G)(Indices(G)(0)).Position
         Click(Main.SmoothFacesToolStripMenuItem)
-        Assert.True(G.NumberOfFaces >= 12)
+        Assert.Equal(12, G.NumberOfFaces)
+        Assert.False(Corner.Equals(Vertices(G)(Indices(G)(0)).Position))
     End Sub
 
     <Fact>
@@ -232,6 +234,31 @@ Public Class GeometryEditJobTests
         SelectSubset(0)
         Click(Main.SimplifyVerticesToolStripMenuItem)
         Assert.True(G.NumberOfVertices < 24)
+    End Sub
+
+    ' Where the faces stand in the world: the mean of their corners, moved by the geometry's transform.
+    Private Function Centre(ByVal G As Geometry) As Microsoft.DirectX.Vector3
+        G.Update()
+        Dim V() As FVFPositionNormalTextured = Vertices(G)
+        Return Indices(G).Aggregate(New Microsoft.DirectX.Vector3, Function(Sum, I) Sum + Microsoft.DirectX.Vector3.TransformCoordinate(V(I).Position, G.World)) * (1.0F / Indices(G).Length)
+    End Function
+
+    ' Simplify leaves material editing with the subset's node still selected; the next item waits for a new pick,
+    ' and Smooth Subdivide then reads the subset as the rejoined mesh holds it. The box stays where it was made.
+    <Fact>
+    Public Sub ASecondSubsetItemWorksOnTheChangedBox()
+        Dim G As Geometry = NewBox()
+        Dim Node As TreeNode = Main.SelectedObjectTree.SelectedNode
+        Dim Place As Microsoft.DirectX.Vector3 = Centre(G)
+        SelectSubset(0)
+        Click(Main.SimplifyToolStripMenuItem)
+        Assert.InRange((Centre(G) - Place).Length, 0.0F, 0.5F)
+        Dim Faces As Integer = G.NumberOfFaces
+        Main.SelectedObjectTree.SelectedNode = Node
+        SelectSubset(0)
+        Click(Main.SmoothSubdivideToolStripMenuItem)
+        Assert.Equal(Faces * 4, G.NumberOfFaces)
+        Assert.True(String.IsNullOrEmpty(G.Validate()))
     End Sub
 
     Private Function UVs(ByVal G As Geometry) As String

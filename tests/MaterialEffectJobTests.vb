@@ -56,7 +56,6 @@ Public Class MaterialEffectJobTests
         Return Sub(Box)
                    Dim Name As ComboBox = FindControl(Of ComboBox)(Box, Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("(*."))
                    Dim Ok As Button = FindControl(Of Button)(Box, Function(C) TypeOf C Is Button AndAlso (C.Text = "Open" OrElse C.Text = "&Open" OrElse C.Text = "Save" OrElse C.Text = "&Save"))
-                   IO.File.AppendAllText("/tmp/j6dlg.txt", (Name Is Nothing) & " " & (Ok Is Nothing) & vbLf)
                    Name.Text = FileName
                    Ok.PerformClick()
                End Sub
@@ -102,16 +101,175 @@ Public Class MaterialEffectJobTests
         Return FileName
     End Function
 
+    Private Shared Function RedPng() As String
+        Dim FileName As String = Path.Combine(ScratchFolder(), "red.png")
+        Using Bmp As New Bitmap(4, 4)
+            Graphics.FromImage(Bmp).Clear(Color.Red)
+            Bmp.Save(FileName, Imaging.ImageFormat.Png)
+        End Using
+        Return FileName
+    End Function
+
+    ''' <summary>
+    ''' Answers the colour window a tool opens with Colour.
+    ''' </summary>
+    Private Shared Function ColourAnswer(ByVal Colour As Color) As Action(Of Form)
+        Return Sub(Box)
+                   FindControl(Of ColorControl)(Box, Function(C) TypeOf C Is ColorControl).Color = Colour
+                   Box.Close()
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Lets the progress window of Assistant.StartWorker, which runs on a second UI thread, close before
+    ''' this thread works on windows again: without it this host stalled now and then under Xvfb.
+    ''' </summary>
+    Private Shared Sub Settle()
+        Threading.Thread.Sleep(500)
+    End Sub
+
+    ' A terrain made by the creation panel's terrain tool from a picture, selected in the tree.
+    Private Shared Function NewTerrain(ByVal Main As MainForm) As Terrain
+        Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
+        Main.TerrainCreationTool1.FractailOptions.Checked = True
+        Answering(Sub() Main.TerrainCreationTool1.LoadImage1.PerformClick(), FileDialogAnswer(NewPng(ScratchFolder(), "ground.png")))
+        Main.TerrainCreationTool1.Generate.PerformClick()
+        Settle()
+        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
+        Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
+        Return Globals.NimbusScene.Terrain(Globals.NimbusScene.SelectedObject)
+    End Function
+
+    ' A sprite and an animated sprite made from a.png by the 2D tab's tools.
+    Private Shared Sub NewSprites(ByVal Main As MainForm, ByVal Folder As String)
+        NewPng(Folder, "a.png")
+        Main.CreationType = CreationType.Sprite
+        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer(Path.Combine(Folder, "a.png")))
+        Main.CreationType = CreationType.AnimatedSprite
+        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer("""a.png"""))
+    End Sub
+
+    <Fact>
+    Public Sub SpritesRemovedLeaveTheOtherObjectsIndexed()
+        Dim Main As MainForm = StartModeler()
+        Dim S As MyScene = Globals.NimbusScene
+        NewSprites(Main, ScratchFolder())
+        Dim Indexed As Integer = S.ObjectIndexer.Count, Sprites As Integer = S.SpriteCount, Animated As Integer = S.AnimatedSpriteCount
+        Dim TwoD As TreeNode = Main.SelectedObjectTree.Nodes("TwoDimensions")
+        Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("Sprites").LastNode
+        Assert.Equal({"Deleting Object"}, Answering(Sub() Main.RemoveSpriteToolStripMenuItem.PerformClick(), Sub(Box) Box.Close()))
+        Assert.Equal(Sprites, S.SpriteCount)
+        Answering(Sub() Main.RemoveSpriteToolStripMenuItem.PerformClick(), Confirm)
+        Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("AnimatedSprites").LastNode
+        Answering(Sub() Main.RemoveAnimatedSpriteToolStripMenuItem.PerformClick(), Confirm)
+        Assert.Equal({Sprites - 1, Animated - 1, Indexed}, {S.SpriteCount, S.AnimatedSpriteCount, S.ObjectIndexer.Count})
+        Assert.Equal({Sprites - 1, Animated - 1}, {TwoD.Nodes("Sprites").Nodes.Count, TwoD.Nodes("AnimatedSprites").Nodes.Count})
+    End Sub
+
+    <Fact>
+    Public Sub SpriteMenusLoadATextureAndAddTextures()
+        Dim Main As MainForm = StartModeler()
+        Dim S As MyScene = Globals.NimbusScene, Folder As String = ScratchFolder()
+        Dim B As String = NewPng(Folder, "b.png")
+        NewSprites(Main, Folder)
+        Dim TwoD As TreeNode = Main.SelectedObjectTree.Nodes("TwoDimensions")
+        Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("Sprites").LastNode
+        Answering(Sub() Main.LoadTextureToolStripMenuItem.PerformClick(), FileDialogAnswer(B))
+        Assert.Equal(B, S.Sprite(S.SpriteCount - 1).FilePath)
+        Answering(Sub() Main.LoadTextureToolStripMenuItem.PerformClick())
+        Assert.Equal(B, S.Sprite(S.SpriteCount - 1).FilePath)
+        Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("AnimatedSprites").LastNode
+        Answering(Sub() Main.LoadTexturesToolStripMenuItem.PerformClick(), FileDialogAnswer("""a.png"" ""b.png"""))
+        Assert.Equal(3, S.AnimatedSprite(S.AnimatedSpriteCount - 1).Files.Count)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialMenuSetsTransparencyAndDeletesTheTextureAndAMaterial()
+        Dim Main As MainForm = StartModeler()
+        Dim G As Geometry = NewBoxMaterial(Main)
+        Main.TransparencyFromMaterialToolStripMenuItem.PerformClick()
+        Assert.True(G.Material(0).RenderState.AlphaBlendEnable)
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), FileDialogAnswer(NewPng(ScratchFolder(), "a.png")))
+        Main.TransparencyFromTextureToolStripMenuItem.PerformClick()
+        Assert.Equal(Microsoft.DirectX.Direct3D.TextureArgument.TextureColor, G.Material(0).Texture.TextureStage.AlphaArgument1)
+        Main.DeleteToolStripMenuItem2.PerformClick()
+        Assert.False(G.Material(0).Texture.Created)
+        ' The only material stays; of two more, given to faces 0 and 1, the last goes with its own node.
+        Main.DeleteMaterialToolStripMenuItem1.PerformClick()
+        Assert.Equal(1, G.NumberOfMaterials)
+        Dim Materials As TreeNodeCollection = Main.SelectedObjectTree.SelectedNode.Parent.Nodes
+        Main.EditViewFacesToolStripMenuItem1.PerformClick()
+        For Face As Integer = 0 To 1
+            Main.SelectedFacesIndex.Clear()
+            Main.SelectedFacesIndex.Add(Face)
+            Main.AddMaterialToolStripMenuItem.PerformClick()
+        Next
+        Answering(Sub() Main.EditViewFacesToolStripMenuItem1.PerformClick())
+        Assert.Equal(3, G.NumberOfMaterials)
+        Main.SelectedObjectTree.SelectedNode = Materials(2)
+        Main.DeleteMaterialToolStripMenuItem1.PerformClick()
+        Assert.Equal({G.Material(0).MaterialName, G.Material(1).MaterialName}, Materials.Cast(Of TreeNode).Select(Function(N) N.Text))
+    End Sub
+
+    <Fact>
+    Public Sub DisableAllMaterialsDrawsThePreviewUntilTurnedBack()
+        Dim Main As MainForm = StartModeler()
+        NewTerrain(Main)
+        NewBoxMaterial(Main)
+        Main.DisableAllMaterialsToolStripMenuItem.PerformClick()
+        Settle()
+        Assert.False(Globals.NimbusScene.DrawRealTime)
+        Globals.NimbusScene.Render(0.1)
+        Main.DisableAllMaterialsToolStripMenuItem.PerformClick()
+        Settle()
+        Assert.True(Globals.NimbusScene.DrawRealTime)
+    End Sub
+
+    <Fact>
+    Public Sub TerrainDetailTextureLoadedInTheTextureTool()
+        Dim Main As MainForm = StartModeler()
+        Dim Land As Terrain = NewTerrain(Main)
+        Dim Red As String = RedPng()
+        Assert.Equal({"Texture Tool", "Load Texture"}, Answering(Sub() Main.ToolStripMenuItem10.PerformClick(),
+                                                                 Later(Sub(Tool)
+                                                                           CType(Tool, TextureTool).ToolStripButton1.PerformClick()
+                                                                           Tool.Close()
+                                                                       End Sub),
+                                                                 FileDialogAnswer(Red)))
+        Assert.Equal(Color.Red.ToArgb, Land.DetailTexture(2).ToBitmap.GetPixel(1, 1).ToArgb)
+        Assert.Null(Land.DetailTexture(3))
+    End Sub
+
+    <Fact>
+    Public Sub EnviromentMapFaceAndSkyTextureEditedInTheTextureTool()
+        Dim Main As MainForm = StartModeler()
+        Main.CreationPannel1.CreateSkyToolStripButton.PerformClick()
+        Main.CreateSkyTool.Button2.PerformClick()
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("Sky Dome Collection").LastNode
+        Dim Red As String = RedPng()
+        Answering(Sub() Main.EditSkyTextureToolStripMenuItem.PerformClick(),
+                  Later(Sub(Tool)
+                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
+                            Tool.Close()
+                        End Sub),
+                  FileDialogAnswer(Red))
+        Assert.Equal(Color.Red.ToArgb, Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Texture.ToBitmap.GetPixel(1, 1).ToArgb)
+        Answering(Sub() Main.EditEnviromentMapToolStripMenuItem.PerformClick(),
+                  Later(Sub(Tool)
+                            CType(Tool, TextureTool).Load2.PerformClick()
+                            Tool.Close()
+                        End Sub),
+                  FileDialogAnswer(Red))
+        Dim Face As Nimbus.Texture = Globals.NimbusScene.EnvironmentMap.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
+        Assert.Equal(Color.Red.ToArgb, Face.ToBitmap.GetPixel(10, 10).ToArgb)
+    End Sub
+
     <Fact>
     Public Sub MaterialEditorAmbientColourReachesTheGeometry()
         Dim Main As MainForm = StartModeler()
         Dim G As Geometry = NewBoxMaterial(Main)
         Assert.True(Main.MaterialEditor1.Visible)
-        Dim Seen = Answering(Sub() Main.MaterialEditor1.AmbientButton.PerformClick(), Sub(Box)
-                                                                                         FindControl(Of ColorControl)(Box, Function(C) TypeOf C Is ColorControl).Color = Color.FromArgb(255, 10, 20, 30)
-                                                                                         Box.Close()
-                                                                                     End Sub)
-        Assert.Equal({"Ambient Color"}, Seen)
+        Assert.Equal({"Ambient Color"}, Answering(Sub() Main.MaterialEditor1.AmbientButton.PerformClick(), ColourAnswer(Color.FromArgb(255, 10, 20, 30))))
         Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb, G.Material(0).BaseMaterial.AmbientColor.ToArgb)
     End Sub
 
@@ -155,6 +313,7 @@ Public Class MaterialEffectJobTests
         Dim Seen = Answering(Sub() Main.MaterialEditor1.EditTexture.PerformClick(),
                              Later(Sub(Tool)
                                        CType(Tool, TextureTool).Noise.PerformClick()
+                                       Settle()
                                        CType(Tool, TextureTool).Save.PerformClick()
                                        Tool.Close()
                                    End Sub),

@@ -5,8 +5,8 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issues 16 and 17: sculpting a geometry and a terrain with mouse drags, Deform, the bone tool, keys played
-''' back through the track bar, and the animation recorded to a video file; each through MainForm's handlers.
+''' Issues 16 and 17 through MainForm's handlers: sculpting, Deform, the bone tool and its skeleton menu, keys and
+''' the track bar, the track mixer, and the animation recorded to a video file.
 ''' </summary>
 Public Class TerrainAnimationJobTests
     Private Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
@@ -25,18 +25,23 @@ Public Class TerrainAnimationJobTests
         GetType(Control).GetMethod("OnMouse" & Kind, Hidden).Invoke(Main.Viewer, New Object() {New MouseEventArgs(Button, 1, X, Y, 0)})
     End Sub
 
-    Private Shared Sub Drag(ByVal Main As MainForm, Optional ByVal Button As MouseButtons = MouseButtons.Left)
-        Dim X As Integer = Main.Viewer.ClientRectangle.Width \ 2, Y As Integer = Main.Viewer.ClientRectangle.Height \ 2
+    Private Shared Sub Drag(ByVal Main As MainForm, Optional ByVal Button As MouseButtons = MouseButtons.Left, Optional ByVal X As Integer = 0)
+        If X = 0 Then X = Main.Viewer.ClientRectangle.Width \ 2
+        Dim Y As Integer = Main.Viewer.ClientRectangle.Height \ 2
         For i As Integer = 0 To 4
             Mouse(Main, "Move", X + i, Y + i, Button)
         Next
     End Sub
 
+    Private Shared Sub Click(ByVal Main As MainForm, ByVal X As Integer, ByVal Y As Integer)
+        Mouse(Main, "Down", X, Y)
+        Mouse(Main, "Up", X, Y)
+    End Sub
+
     ''' <summary>A sphere made from the creation panel and a click in the viewer, then selected in the tree.</summary>
     Private Shared Function NewSphere(ByVal Main As MainForm) As Nimbus.Geometry
         Main.CreationPannel1.CreateSphereButton.PerformClick()
-        Mouse(Main, "Down", Main.Viewer.ClientRectangle.Width \ 2, Main.Viewer.ClientRectangle.Height \ 2)
-        Mouse(Main, "Up", Main.Viewer.ClientRectangle.Width \ 2, Main.Viewer.ClientRectangle.Height \ 2)
+        Click(Main, Main.Viewer.ClientRectangle.Width \ 2, Main.Viewer.ClientRectangle.Height \ 2)
         Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Geometries").Nodes
         Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
         Return Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
@@ -53,32 +58,38 @@ Public Class TerrainAnimationJobTests
     ''' a 64x48 picture of one second.
     ''' </summary>
     Private Shared Sub Answering(ByVal Work As Action, ByVal FileName As String)
+        Answering(Work,
+                  Sub(Box)
+                      Dim Options = TryCast(Box, VideoOptions)
+                      If Options IsNot Nothing Then
+                          Options.CustomSize.Checked = True
+                          Options.SizeWidth.Value = 64
+                          Options.SizeHeight.Value = 48
+                          Options.CheckBox1.Checked = False
+                          Options.NumericUpDown1.Value = 1
+                          Options.Button1.PerformClick()
+                      Else
+                          Dim Controls As New List(Of Control)
+                          Dim Walk As Action(Of Control) = Nothing
+                          Walk = Sub(C)
+                                     Controls.Add(C)
+                                     For Each Child As Control In C.Controls
+                                         Walk(Child)
+                                     Next
+                                 End Sub
+                          Walk(Box)
+                          Controls.First(Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("*")).Text = FileName
+                          Controls.OfType(Of Button)().First(Function(B) B.Text = "Save" OrElse B.Text = "Open").PerformClick()
+                      End If
+                  End Sub)
+    End Sub
+
+    ''' <summary>Runs Work and hands the modal window it opens to Reply.</summary>
+    Private Shared Sub Answering(ByVal Work As Action, ByVal Reply As Action(Of Form))
         Dim Answer As New System.Windows.Forms.Timer With {.Interval = 50}
         AddHandler Answer.Tick, Sub()
-                                    For Each Box As Form In Application.OpenForms
-                                        If Not Box.Modal Then Continue For
-                                        Dim Options = TryCast(Box, VideoOptions)
-                                        If Options IsNot Nothing Then
-                                            Options.CustomSize.Checked = True
-                                            Options.SizeWidth.Value = 64
-                                            Options.SizeHeight.Value = 48
-                                            Options.CheckBox1.Checked = False
-                                            Options.NumericUpDown1.Value = 1
-                                            Options.Button1.PerformClick()
-                                        Else
-                                            Dim Controls As New List(Of Control)
-                                            Dim Walk As Action(Of Control) = Sub(C)
-                                                                                 Controls.Add(C)
-                                                                                 For Each Child As Control In C.Controls
-                                                                                     Walk(Child)
-                                                                                 Next
-                                                                             End Sub
-                                            Walk(Box)
-                                            Controls.First(Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("*")).Text = FileName
-                                            Controls.OfType(Of Button)().First(Function(B) B.Text = "Save" OrElse B.Text = "Open").PerformClick()
-                                        End If
-                                        Exit For
-                                    Next
+                                    Dim Box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(F) F.Modal)
+                                    If Box IsNot Nothing Then Reply(Box)
                                 End Sub
         Answer.Start()
         Try
@@ -86,6 +97,14 @@ Public Class TerrainAnimationJobTests
         Finally
             Answer.Stop()
         End Try
+    End Sub
+
+    ''' <summary>Waits for the progress splash that Assistant.StartWorker shows from its own thread to close.</summary>
+    Private Shared Sub AfterWorker()
+        Dim Until As Date = Date.Now.AddSeconds(5)
+        While Date.Now < Until AndAlso Application.OpenForms.OfType(Of SceneSplash)().Any()
+            Threading.Thread.Sleep(50)
+        End While
     End Sub
 
     <Fact>
@@ -108,17 +127,18 @@ Public Class TerrainAnimationJobTests
     Public Sub SculptToolRaisesTheTerrainUnderTheDraggedBrush()
         Dim Main As MainForm = Modeler()
         Dim S As MyScene = Globals.NimbusScene
+        ' A fractal terrain made without a base texture, set active: it is drawn all the same.
         Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
         Main.TerrainCreationTool1.FractailOptions.Checked = True
-        Dim Picture As String = Path.Combine(ScratchFolder(), "ground.png")
-        Using Ground As New Bitmap(8, 8)
-            Ground.Save(Picture, Imaging.ImageFormat.Png)
-        End Using
-        Answering(Sub() Main.TerrainCreationTool1.LoadImage1.PerformClick(), Picture)
         Main.TerrainCreationTool1.Generate.PerformClick()
+        AfterWorker()
         Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
         Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
-        Dim Land As Nimbus.Terrain = S.Terrain(S.SelectedObject)
+        Main.SetAsActiveToolStripMenuItem.PerformClick()
+        Dim Land As Nimbus.Terrain = S.Terrain(S.CurrentTerrain)
+        Assert.Null(Land.Texture)
+        Main.CorePaint()
+        Assert.False(Land.IsDrawing)
         Main.ScoolpTerrainToolStripMenuItem.PerformClick()
         Main.SculptTool.ToolSize.Value = 200
         Drag(Main)
@@ -145,12 +165,15 @@ Public Class TerrainAnimationJobTests
         Assert.False(Main.DeformGeometry1.Visible)
     End Sub
 
-    ''' <summary>A root and two bones made with the bone tool of the creation panel, three clicks in the viewer.</summary>
+    ''' <summary>
+    ''' A root and two bones made with the bone tool of the creation panel, three clicks in the viewer, with a
+    ''' camera chosen first (with a bone chosen, the tool adds to its skeleton).
+    ''' </summary>
     Private Shared Sub NewSkeleton(ByVal Main As MainForm)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(0)
         Main.CreationPannel1.BoneTool.PerformClick()
         For i As Integer = 0 To 2
-            Mouse(Main, "Down", 400 + i * 40, 300)
-            Mouse(Main, "Up", 400 + i * 40, 300)
+            Click(Main, 30 + i * 30, 30)
         Next
         Main.CreationPannel1.BoneTool.PerformClick()
     End Sub
@@ -169,14 +192,27 @@ Public Class TerrainAnimationJobTests
     End Sub
 
     <Fact>
-    Public Sub CameraAddKeyStartsTheCameraAnimation()
+    Public Sub CameraAddKeyStartsTheCameraAnimationAndRemoveKeyTakesTheKeyOff()
         Dim Main As MainForm = Modeler()
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(0)
         Dim Lens As Nimbus.Camera = Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedObject)
+        AtFrame(Main, 30)
         Main.AddKeyToolStripMenuItem1.PerformClick()
         Assert.Equal("CameraPosition", Lens.Animation.ChildBone.Name)
-        Assert.True(Lens.Animation.ChildBone.NumberOfKeys(0) >= 1)
         Assert.Equal(2, Lens.Animation.ChildBone.NumberOfChilds)
+        ' The key at frame 30 beside the first one at 0; Remove Key takes the one at the thumb's frame.
+        Dim Keys As Integer = Lens.Animation.ChildBone.NumberOfKeys(0)
+        Assert.True(Keys >= 2)
+        Main.RemoveKeyToolStripMenuItem.PerformClick()
+        Assert.Equal(Keys - 1, Lens.Animation.ChildBone.NumberOfKeys(0))
+    End Sub
+
+    ''' <summary>60 frames at 30 a second on the track bar and its thumb on Frame; with Scrub, dragged there.</summary>
+    Private Shared Sub AtFrame(ByVal Main As MainForm, ByVal Frame As Integer, Optional ByVal Scrub As Boolean = False)
+        Main.AnimationController.MaxFrameInput.Text = "60"
+        GetType(Control).GetMethod("OnValidating", Hidden).Invoke(Main.AnimationController.MaxFrameInput, New Object() {New ComponentModel.CancelEventArgs()})
+        Main.AnimationController.Value = Frame
+        If Scrub Then GetType(TrackBar).GetMethod("OnScroll", Hidden).Invoke(Main.AnimationController.Track, New Object() {EventArgs.Empty})
     End Sub
 
     <Fact>
@@ -190,23 +226,20 @@ Public Class TerrainAnimationJobTests
         Assert.Equal(2, Skeleton.ChildBone.NumberOfChilds)
         Assert.Equal(Skeleton.ChildBone.Name, Skeleton.ChildBone.Find("Bone2").Parent.Parent.Name)
 
-        ' The skeleton chosen in the tree, 60 frames at 30 frames a second, the root moved and keyed at frame 30.
+        ' The skeleton chosen in the tree, 60 frames at 30 frames a second, the last bone moved and keyed at frame 30.
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
-        Main.AnimationController.MaxFrameInput.Text = "60"
-        GetType(Control).GetMethod("OnValidating", Hidden).Invoke(Main.AnimationController.MaxFrameInput, New Object() {New ComponentModel.CancelEventArgs()})
-        Main.AnimationController.Value = 30
-        Dim Root As AnimationFrameLayer = Skeleton.ChildBone
-        Dim Start As Nimbus.Vector3 = CType(Root.TransformationMatrix, Nimbus.Matrix).Position
-        Root.TransformationMatrix = Microsoft.DirectX.Matrix.Translation(Start.X + 6, Start.Y, Start.Z)
+        AtFrame(Main, 30)
+        Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
+        Dim Start As Nimbus.Vector3 = CType(Bone.TransformationMatrix, Nimbus.Matrix).Position
+        Bone.TransformationMatrix = Microsoft.DirectX.Matrix.Translation(Start.X + 6, Start.Y, Start.Z)
         Main.PositionToolStripMenuItem1.PerformClick()
-        Assert.Equal(2, Root.NumberOfKeys(0))
-        Assert.False(Root.Key(0, 1).ContainsRotation)
+        Assert.Equal(2, Bone.NumberOfKeys(0))
+        Assert.False(Bone.Key(0, 1).ContainsRotation)
 
-        ' Dragging the track bar to frame 15 plays the root halfway back.
-        Main.AnimationController.Value = 15
-        GetType(TrackBar).GetMethod("OnScroll", Hidden).Invoke(Main.AnimationController.Track, New Object() {EventArgs.Empty})
+        ' Dragging the track bar to frame 15 plays the bone halfway back.
+        AtFrame(Main, 15, True)
         Assert.Equal(0.5, S.CurrentAnimationTime, 3)
-        Assert.Equal(Start.X + 3, CType(Root.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
+        Assert.Equal(Start.X + 3, CType(Bone.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
     End Sub
 
     <Fact>
@@ -230,5 +263,154 @@ Public Class TerrainAnimationJobTests
             End While
             Assert.Equal(New Long() {0, 2000000, 4000000, 6000000, 8000000}, Times.ToArray())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub MixChannelBlendsTheTracksWeightedInTheTrackMixer()
+        Dim Main As MainForm = Modeler()
+        Dim S As MyScene = Globals.NimbusScene
+        NewSkeleton(Main)
+        Dim Skeleton = CType(S.AnimationLayer(S.AnimationLayerCount - 1), AnimationLayerRoot)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
+        Dim Bar As CustumTrackBar = Main.AnimationController
+        Answering(Sub() Bar.AddNewChannelToolStripMenuItem.PerformClick(),
+                  Sub(Box)
+                      Box.Controls.OfType(Of TextBox)().First().Text = "Walk"
+                      Box.AcceptButton.PerformClick()
+                  End Sub)
+        ' The new channel made active in the track bar's tree, the root moved and keyed in it.
+        Bar.AnimationSetView.SelectedNode = Bar.AnimationSetView.Nodes(0).Nodes(Skeleton.ChildBone.Name).Nodes("Walk")
+        Bar.SetActiveToolStripMenuItem.PerformClick()
+        Assert.Equal(1, Skeleton.CurrentAnimationIndex)
+        AtFrame(Main, 30)
+        Dim Root As AnimationFrameLayer = Skeleton.ChildBone
+        Dim Start As Nimbus.Vector3 = CType(Root.TransformationMatrix, Nimbus.Matrix).Position
+        Root.TransformationMatrix = Microsoft.DirectX.Matrix.Translation(Start.X + 6, Start.Y, Start.Z)
+        Main.PositionToolStripMenuItem1.PerformClick()
+
+        ' Both tracks on at half weight: the root plays halfway between the first channel and Walk.
+        Answering(Sub() Bar.MixChannelToolStripMenuItem.PerformClick(),
+                  Sub(Box)
+                      Dim Mixer As TrackMixer = CType(Box, TrackMixer)
+                      For i As Integer = 0 To 1
+                          Mixer.ListBox1.SelectedIndex = i
+                          Mixer.AnimationTrackEnabled.Checked = True
+                          Mixer.AnimationTrackWeight.Value = 0.5D
+                      Next
+                      Mixer.Button1.PerformClick()
+                  End Sub)
+        Assert.Equal(-1, Skeleton.CurrentAnimationIndex)
+        AtFrame(Main, 15, True)
+        Assert.Equal(Start.X + 3, CType(Root.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
+    End Sub
+
+    ''' <summary>A skeleton of three bones, and the tree node of its bone Name chosen.</summary>
+    Private Shared Function ChosenBone(ByVal Main As MainForm, ByVal Name As String) As AnimationEditor
+        NewSkeleton(Main)
+        Dim Skeleton = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1), AnimationEditor)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name).Nodes.Find(Name, True)(0)
+        Return Skeleton
+    End Function
+
+    <Fact>
+    Public Sub SkeletonChosenInTheTreeOpensInThePropertyPanel()
+        Dim Main As MainForm = Modeler()
+        NewSkeleton(Main)
+        Dim Skeleton = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
+        Dim Item As GridItem = Main.SelectedObjectProperty.SelectedGridItem
+        While Item.Parent IsNot Nothing
+            Item = Item.Parent
+        End While
+        Assert.Same(Skeleton, Main.SelectedObjectProperty.SelectedObject)
+        Assert.Equal(3, Item.GridItems(0).GridItems("NumberOfBones").Value)
+    End Sub
+
+    ''' <summary>A sphere made at X, then Add Geometry on bone Name in binding pose and a click on the sphere.</summary>
+    Private Shared Function SphereOnBone(ByVal Main As MainForm, ByVal Name As String, ByVal X As Integer) As AnimationEditor
+        Main.CreationPannel1.CreateSphereButton.PerformClick()
+        Click(Main, X, Main.Viewer.ClientRectangle.Height \ 2)
+        Dim Skeleton As AnimationEditor = ChosenBone(Main, Name)
+        ' Without the binding pose, the geometry is refused.
+        Assert.NotEmpty(CloseMessageBoxes(Sub() Main.AddGeometryToolStripMenuItem.PerformClick()))
+        Main.GotoBindingPoseToolStripMenuItem.PerformClick()
+        Assert.True(Skeleton.BindingPose)
+        Main.AddGeometryToolStripMenuItem.PerformClick()
+        Click(Main, X, Main.Viewer.ClientRectangle.Height \ 2)
+        Return Skeleton
+    End Function
+
+    <Fact>
+    Public Sub AddGeometryInBindingPoseMovesTheClickedGeometryUnderTheBone()
+        Dim Main As MainForm = Modeler()
+        Dim S As MyScene = Globals.NimbusScene
+        Dim Count As Integer = S.GeometryCount + 1
+        Dim Skeleton As AnimationEditor = SphereOnBone(Main, "Bone2", Main.Viewer.ClientRectangle.Width \ 4)
+        Assert.Equal(Count - 1, S.GeometryCount)
+        Assert.Equal(1, Skeleton.NumberOfContainers)
+        Assert.NotNull(Skeleton.ChildBone.Find("Bone2").MeshContainer)
+    End Sub
+
+    <Fact>
+    Public Sub AutoBindWeighsEachVertexOfTheBoneGeometryToItsBones()
+        Dim Main As MainForm = Modeler()
+        Dim Skeleton As AnimationEditor = SphereOnBone(Main, "Bone1", Main.Viewer.ClientRectangle.Width * 3 \ 4)
+        Main.CreateSkinnedMeshToolStripMenuItem.PerformClick()
+        Assert.True(Main.MapBonesToSkin1.Visible)
+        Main.MapBonesToSkin1.Controls.OfType(Of Button)().First(Function(B) B.Text = "Bind").PerformClick()
+        AfterWorker()
+        Assert.False(Main.MapBonesToSkin1.Visible)
+        Dim Container = CType(Skeleton.ChildBone.Find("Bone1").MeshContainer, GeometryContainerLayer)
+        Dim Skin = Container.SkinInformation
+        Assert.Equal(2, Skin.NumberBones)
+        Assert.True(Skin.GetNumBoneInfluences(0) + Skin.GetNumBoneInfluences(1) >= Container.GetOriginalMesh.NumberVertices)
+    End Sub
+
+    <Fact>
+    Public Sub EnabledAndSetBindingPoseActOnTheSkeletonChosenInTheTree()
+        Dim Main As MainForm = Modeler()
+        Dim Skeleton As AnimationEditor = ChosenBone(Main, "Bone2")
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.SelectedNode.Parent.Parent.Parent
+        Dim Before As Boolean = Skeleton.Enabled
+        Main.EnabledToolStripMenuItem.PerformClick()
+        Assert.NotEqual(Before, Skeleton.Enabled)
+        Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
+        Bone.TransformationMatrix = Microsoft.DirectX.Matrix.Translation(7, 8, 9)
+        Main.SetBindingPoseToolStripMenuItem.PerformClick()
+        Assert.Equal(8, Skeleton.GetSkinBindingPoseMatrix("Bone2").Position.Y)
+    End Sub
+
+    <Fact>
+    Public Sub RemoveTakesTheChosenBoneFromTheSkeletonAndTheTree()
+        Dim Main As MainForm = Modeler()
+        Dim Skeleton As AnimationEditor = ChosenBone(Main, "Bone2")
+        ' A keyed bone is not removed; its key deleted in the track bar, the bone chosen again is.
+        Assert.False(Main.RemoveToolStripMenuItem3.Enabled)
+        Dim Bar As CustumTrackBar = Main.AnimationController
+        Bar.AnimationSetView.SelectedNode = Bar.AnimationSetView.Nodes(0).Nodes("Bone2").Nodes(0).Nodes(0)
+        Bar.DeleteKeyToolStripMenuItem1.PerformClick()
+        Dim Node As TreeNode = Main.SelectedObjectTree.SelectedNode
+        Main.SelectedObjectTree.SelectedNode = Node.Parent
+        Main.SelectedObjectTree.SelectedNode = Node
+        Main.RemoveToolStripMenuItem3.PerformClick()
+        Assert.Null(Skeleton.ChildBone.Find("Bone2"))
+        Assert.NotNull(Skeleton.ChildBone.Find("Bone1"))
+        Assert.Empty(Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name).Nodes.Find("Bone2", True))
+    End Sub
+
+    <Fact>
+    Public Sub SculptToolOnTheSkeletonPullsTheGeometryOfItsBones()
+        Dim Main As MainForm = Modeler()
+        Dim X As Integer = Main.Viewer.ClientRectangle.Width \ 3
+        Dim Skeleton As AnimationEditor = SphereOnBone(Main, "Bone2", X)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
+        Dim Shape As Func(Of String) = Function() Convert.ToBase64String(CType(Skeleton.Container(0).GetOriginalMesh.LockVertexBuffer(GetType(Byte), Microsoft.DirectX.Direct3D.LockFlags.ReadOnly, Skeleton.Container(0).GetOriginalMesh.NumberVertices * Skeleton.Container(0).GetOriginalMesh.NumberBytesPerVertex), Byte()))
+        Dim Before As String = Shape()
+        Main.AnimationSculpToolMenuItem.PerformClick()
+        Assert.True(Main.SculptTool.Visible)
+        Drag(Main, MouseButtons.Left, X)
+        Main.AnimationSculpToolMenuItem.PerformClick()
+        Assert.False(Main.SculptTool.Visible)
+        Assert.NotEqual(Before, Shape())
     End Sub
 End Class

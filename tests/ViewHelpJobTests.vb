@@ -65,6 +65,95 @@ Public Class ViewHelpJobTests
     End Sub
 
     <Fact>
+    Public Sub PresetCamerasLookAlongTheirAxisAndPanInTheirPlane()
+        Dim Main As MainForm = StartModeler()
+        Dim Scene = Globals.NimbusScene
+        Dim Items() As ToolStripMenuItem = {Main.TopCameraToolStripMenuItem, Main.BottomCameraToolStripMenuItem, Main.LeftCameraToolStripMenuItem, Main.RightCameraToolStripMenuItem, Main.FrontCameraToolStripMenuItem, Main.BackCameraToolStripMenuItem}
+        Dim Sides() As Vector3 = {New Vector3(0, 20, 0), New Vector3(0, -20, 0), New Vector3(-20, 0, 0), New Vector3(20, 0, 0), New Vector3(0, 0, -20), New Vector3(0, 0, 20)}
+        For i As Integer = 0 To Items.Length - 1
+            Items(i).PerformClick()
+            Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(Scene.CameraCount - 1)
+            Main.SetAsCurrentViewToolStripMenuItem.PerformClick()
+            Dim Cam As Camera = Scene.Camera(Scene.SelectedCamera)
+            ' The origin lies straight ahead, 20 units away; up on screen is +Z from above or below, +Y from the sides.
+            Assert.Equal("0 0 20", Rounded(Microsoft.DirectX.Vector3.TransformCoordinate(New Vector3(0, 0, 0), UIRender.Core.View)))
+            Dim Up As Vector3 = If(i < 2, New Vector3(0, 0, 1), New Vector3(0, 1, 0))
+            Assert.Equal("0 1 20", Rounded(Microsoft.DirectX.Vector3.TransformCoordinate(Up, UIRender.Core.View)))
+
+            ' A drag with the space bar held moves position and target together within the view's plane.
+            Drag(Main, MouseButtons.Left)
+            Dim Moved As Vector3 = Cam.Position - Sides(i)
+            Assert.Equal(0.0F, Vector3.Dot(Moved, Sides(i)), 3)
+            Assert.Equal(2, {Moved.X, Moved.Y, Moved.Z}.Count(Function(c) Math.Abs(c) > 0.001))
+            Assert.Equal(Rounded(-Sides(i)), Rounded(Cam.Target - Cam.Position))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub APresetCameraLooksAlongItsAxisAgainInTheSavedScene()
+        Dim Main As MainForm = StartModeler()
+        Main.FrontCameraToolStripMenuItem.PerformClick()
+        Dim ScenePath As String = IO.Path.Combine(ScratchFolder(), "cameras.ns")
+        Globals.NimbusScene.SaveScene(ScenePath)
+        Dim Opened As New NimbusScene(UIRender.Core, False, False)
+        Opened.LoadScene(ScenePath)
+        Opened.Camera(Opened.CameraCount - 1).Update()
+        Assert.Equal("0 1 20", Rounded(Microsoft.DirectX.Vector3.TransformCoordinate(New Vector3(0, 1, 0), UIRender.Core.View)))
+        Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).Update()
+    End Sub
+
+    ' A diagonal drag in the viewer with the space bar held, as the user steers the active camera.
+    Private Shared Sub Drag(ByVal Main As MainForm, ByVal Button As MouseButtons)
+        Raise(Main.Viewer, "OnKeyDown", New KeyEventArgs(Keys.Space))
+        Raise(Main.Viewer, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 100, 100, 0))
+        Raise(Main.Viewer, "OnMouseMove", New MouseEventArgs(Button, 0, 160, 130, 0))
+        Raise(Main.Viewer, "OnKeyUp", New KeyEventArgs(Keys.Space))
+    End Sub
+
+    <Fact>
+    Public Sub FirstPersonCameraLooksAheadTurnsAndWalksWithTheMouse()
+        Dim Main As MainForm = StartModeler()
+        Dim Scene = Globals.NimbusScene
+        Main.FirstPersonCameraToolStripMenuItem.PerformClick()
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(Scene.CameraCount - 1)
+        Main.SetAsCurrentViewToolStripMenuItem.PerformClick()
+        Dim Cam As FirstPersonCamera = CType(Scene.Camera(Scene.SelectedCamera), FirstPersonCamera)
+        ' From (0, 2, 20) it looks along -Z, so the point 20 units ahead lies straight in front.
+        Assert.Equal("0 0 20", Rounded(Microsoft.DirectX.Vector3.TransformCoordinate(New Vector3(0, 2, 0), UIRender.Core.View)))
+        Drag(Main, MouseButtons.Left)
+        Dim Ahead As Vector3 = Cam.Target - Cam.Position
+        Assert.Equal(1.0F, Ahead.Length(), 3)
+        Assert.True(Ahead.X <> 0 AndAlso Ahead.Y <> 0)
+        Dim Before As Vector3 = Cam.Position
+        Drag(Main, MouseButtons.Right)
+        Assert.Equal(0.0F, Vector3.Cross(Cam.Position - Before, Ahead).Length(), 3)
+        Assert.NotEqual(Before, Cam.Position)
+    End Sub
+
+    Private Shared Function Rounded(ByVal V As Microsoft.DirectX.Vector3) As String
+        Return Math.Round(V.X, 3) + 0 & " " & Math.Round(V.Y, 3) + 0 & " " & Math.Round(V.Z, 3) + 0
+    End Function
+
+    <Fact>
+    Public Sub RestoreToDefaultLeavesATrackballAroundTheOriginAndAFirstPersonCamera()
+        Dim Main As MainForm = StartModeler()
+        Dim Scene = Globals.NimbusScene
+        Main.TopCameraToolStripMenuItem.PerformClick()
+        ' A closed question keeps every camera; OK leaves the two defaults.
+        Dim Count As Integer = Scene.CameraCount
+        CloseMessageBoxes(Sub() Main.RestoreToDefaultToolStripMenuItem.PerformClick())
+        Assert.Equal(Count, Scene.CameraCount)
+        AnswerOK(Sub() Main.RestoreToDefaultToolStripMenuItem.PerformClick())
+        Assert.Equal(2, Scene.CameraCount)
+        Assert.Equal(2, Main.SelectedObjectTree.Nodes("Cameras").Nodes.Count)
+        Assert.Equal(0, Scene.SelectedCamera)
+        Dim Track As TrackBallCamera = CType(Scene.Camera(0), TrackBallCamera)
+        Assert.Equal(5.0F, (Track.Position - Track.Target).Length(), 3)
+        Assert.Equal("0 0 5", Rounded(Microsoft.DirectX.Vector3.TransformCoordinate(New Vector3(0, 0, 0), UIRender.Core.View)))
+        Assert.IsType(Of FirstPersonCamera)(Scene.Camera(1))
+    End Sub
+
+    <Fact>
     Public Sub CameraAssistantWheelAndSpaceDragMoveTheActiveCamera()
         Dim Main As MainForm = StartModeler()
         Dim Scene = Globals.NimbusScene
@@ -81,10 +170,7 @@ Public Class ViewHelpJobTests
         Assert.NotEqual(Radius, Cam.TrackBallRadius)
 
         Dim Before As Vector3 = Cam.Position
-        Raise(Main.Viewer, "OnKeyDown", New KeyEventArgs(Keys.Space))
-        Raise(Main.Viewer, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 100, 100, 0))
-        Raise(Main.Viewer, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 160, 120, 0))
-        Raise(Main.Viewer, "OnKeyUp", New KeyEventArgs(Keys.Space))
+        Drag(Main, MouseButtons.Left)
         Assert.NotEqual(Before, Cam.Position)
     End Sub
 

@@ -572,15 +572,22 @@ Public Class Changes
                             ' If the stored geometry is missing or disposed, nothing is added and
                             ' no inverse is pushed, so the step leaves history.
                             If Not .Geometry.Disposed Then
+                                ' A record not marked Deleted holds an earlier state of a geometry
+                                ' still in the scene (Paste joined into it): that geometry is
+                                ' replaced, as DoAnimatedSprite does, and the inverse restores it.
+                                If Not .Deleted Then
+                                    Current.Geometry = Globals.NimbusScene.Geometry(.ObjectIndex).Clone
+                                    Globals.NimbusScene.RemoveObject(.ObjectIndex, NB.Geometry, Globals.MainForm.SelectedObjectTree)
+                                End If
                                 ' -- Restore change.
                                 Globals.NimbusScene.AddGeometry(.Geometry.Clone, Globals.MainForm.SelectedObjectTree)
                                 Current.ChangeType = ChangeType.Complete
                                 Current.ObjectType = NB.Geometry
                                 ' AddGeometry appends, so the restored object gets the last index,
-                                ' GeometryCount - 1, not the index it had before deletion. The
-                                ' inverse Delete record uses this new index.
+                                ' GeometryCount - 1, not the index it had before. The inverse
+                                ' record uses this new index.
                                 Current.ObjectIndex = Globals.NimbusScene.GeometryCount - 1
-                                Current.Action = ChangeAction.Delete
+                                Current.Action = If(.Deleted, ChangeAction.Delete, ChangeAction.Restore)
                                 Current.Deleted = False
 
                                 ' Add it to the undo/redo stack.
@@ -842,6 +849,32 @@ Public Class Changes
 
         With UndoAction
             Select Case .ChangeType
+                Case ChangeType.Complete
+                    ' A layer has no clone, so the record keeps the layer itself and takes it out of
+                    ' the scene undisposed (a cloned layer is the same instance as its source).
+                    Current.ChangeType = ChangeType.Complete
+                    Current.ObjectType = NB.Animation
+                    If .Action = ChangeAction.Delete Then
+                        Current.Action = ChangeAction.Restore
+                        Current.Deleted = True
+                        Current.Animation = Globals.NimbusScene.AnimationLayer(.ObjectIndex)
+                        Globals.MainForm.SelectedObjectTree.Nodes("Bones").Nodes.RemoveAt(.ObjectIndex)
+                        Globals.NimbusScene.RemoveObject(.ObjectIndex, NB.AnimationEditor, False)
+                    ElseIf .Animation IsNot Nothing Then
+                        Globals.NimbusScene.AddAnimation(.Animation, Globals.MainForm.SelectedObjectTree)
+                        Current.Action = ChangeAction.Delete
+                        Current.ObjectIndex = Globals.NimbusScene.AnimationLayerCount - 1
+                    Else
+                        Exit Select
+                    End If
+
+                    ' Add it to the undo/redo stack.
+                    If Undo Then
+                        RedoList.Push(Current)
+                    Else
+                        UndoList.Push(Current)
+                    End If
+
                 Case ChangeType.MeshContainer
                     If Not .Deleted Then
                         If .Action = ChangeAction.Restore Then

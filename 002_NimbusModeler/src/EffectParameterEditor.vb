@@ -205,10 +205,11 @@ Public Class EffectParameterEditor
             Else
                 Value = CType(param.ParameterValue, Single)
             End If
-            ' With no annotations the step is 0.1 and the range is the full Single range.
+            ' With no annotations the step is 0.1 and the range is the Integer range, which the
+            ' NumericUpDown's Decimal bounds can hold (the Single range overflows them).
             constructupdown(Value, CType(IIf(incre, incremento, 0.1!), Single), _
-            CType(IIf(start1, startval, Single.MinValue), Single), _
-            CType(IIf(end1, endval, Single.MaxValue), Single))
+            CType(IIf(start1, startval, Integer.MinValue), Single), _
+            CType(IIf(end1, endval, Integer.MaxValue), Single))
             Return
         ElseIf bounded Then
             If param.ParameterType = EffectParameterType.Float1 Then

@@ -642,10 +642,11 @@ Partial Public Class MainForm
         End If
         ' The subset is copied out before it is deleted from the geometry. The subdivided copy is
         ' then joined back in its place.
+        NimbusScene.Geometry(NimbusScene.SelectedObject).SplitGeometrySubsets()
         Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.TessellateNPatches(2, True)
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
-        NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, True, True)
+        NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
         ' The handler is detached so that repeated runs do not attach it more than once.
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
@@ -669,7 +670,7 @@ Partial Public Class MainForm
         Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.SimplifyFaces(MeshFlags.SimplifyFace)
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
-        NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, True, True)
+        NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
         ProgressNotificationBar.Visible = False
@@ -696,7 +697,7 @@ Partial Public Class MainForm
         Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.SimplifyVertices()
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
-        NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, True, True)
+        NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
         ProgressNotificationBar.Visible = False

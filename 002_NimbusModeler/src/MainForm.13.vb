@@ -295,9 +295,9 @@ Partial Public Class MainForm
                             PosB = DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Position
 
                             PosB.Y += Dify * 0.01F
-                            PosB.Z += Difx * 0.01F
+                            PosB.X += Difx * 0.01F
                             TargetB.Y += Dify * 0.01F
-                            TargetB.Z += Difx * 0.01F
+                            TargetB.X += Difx * 0.01F
 
                             DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Position = PosB
                             DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Target = TargetB
@@ -311,9 +311,9 @@ Partial Public Class MainForm
                             TargetC = DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Target
                             PosC = DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Position
 
-                            PosC.Y += Dify * 0.01F
+                            PosC.Z += Dify * 0.01F
                             PosC.X += Difx * 0.01F
-                            TargetC.Y += Dify * 0.01F
+                            TargetC.Z += Dify * 0.01F
                             TargetC.X += Difx * 0.01F
 
                             DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Position = PosC
@@ -344,9 +344,9 @@ Partial Public Class MainForm
                             PosD = DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Position
 
                             PosD.Y += Dify * 0.01F
-                            PosD.X += Difx * 0.01F
+                            PosD.Z += Difx * 0.01F
                             TargetD.Y += Dify * 0.01F
-                            TargetD.X += Difx * 0.01F
+                            TargetD.Z += Difx * 0.01F
 
                             DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Position = PosD
                             DirectCast(NimbusScene.Camera(NimbusScene.SelectedCamera), ConstrainedCamera).Target = TargetD

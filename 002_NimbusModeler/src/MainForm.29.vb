@@ -336,7 +336,7 @@ Partial Public Class MainForm
 #End Region
 
 #Region "Textures, Light and Effect Controls Events"
-    Private Sub EffectParameterEditor1_ParameterChanged(ByVal param As Nimbus.EffectParameter)
+    Private Sub EffectParameterEditor1_ParameterChanged(ByVal param As Nimbus.EffectParameter) Handles EffectParameterEditor1.ParameterChanged
         ' For an effect, the whole parameter at selectedparameter is replaced and the view
         ' repainted. For a geometry, only the value is copied, by parameter name, into the effect
         ' of the material at SelectedMaterialIndex.
@@ -463,7 +463,7 @@ Partial Public Class MainForm
                             If BoneNode.Length > 0 Then
                                 selectedBoneName = ""
                                 SelectedContainer = -1
-                                SelectedObjectTree.Nodes.Remove(BoneNode(0))
+                                BoneNode(0).Remove()
                             End If
                         End If
                     End If

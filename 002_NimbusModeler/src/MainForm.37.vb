@@ -120,8 +120,8 @@ Partial Public Class MainForm
                     If NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture Is Nothing Then
                         NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture = New Nimbus.CubeTexture(Format.A8R8G8B8, 256, Usage.AutoGenerateMipMap, Pool.Managed)
                         Editor.Texture = NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture
-                        NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture = Editor.Texture
                         Editor.ShowDialog()
+                        NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture = Editor.Texture
 
                     Else
                         If NimbusScene.SkyDome(NimbusScene.SelectedObject).SkyBoxTexture.Created Then
@@ -148,8 +148,8 @@ Partial Public Class MainForm
                         ' together with AutoGenerateMipMap.
                         NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Nimbus.Texture.InitializeEmptyTexture(Format.A8R8G8B8, 256, 256, 0, Usage.AutoGenerateMipMap, Pool.Managed, "Unknamed")
                         Editor.Texture = NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture
-                        NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Editor.Texture
                         Editor.ShowDialog()
+                        NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Editor.Texture
                     Else
                         If NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture.Created Then
                             Editor.Texture = NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture
@@ -161,6 +161,7 @@ Partial Public Class MainForm
                             NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Editor.Texture
                         End If
                         Editor.ShowDialog()
+                        NimbusScene.SkyDome(NimbusScene.SelectedObject).Texture = Editor.Texture
                     End If
 
                 End If

@@ -33,6 +33,8 @@ Public Class MyScene
     Public Sub New(ByVal CoreDevice As Core)
         MyBase.New(CoreDevice)
         NoMaterialGeo = New List(Of Microsoft.DirectX.Direct3D.Mesh)
+        MySceneShad = New Effect
+        MySceneShad.Create(My.Resources.PreviewShader)
         SelectedObject = -1
         SelectedObjectType = -1
         TicksPerSecond = 3000
@@ -310,11 +312,11 @@ Public Class MyScene
             ' Only a node with a Tag of type Bone is accepted. The Tag null check keeps
             ' DirectCast from failing on untagged nodes, and the first match wins. With no
             ' match, the bone is appended to the layer but gets no tree node.
-            For i As Integer = 0 To ObjectTree.Nodes("Bones").Nodes.Find(ParentName, True).Length - 1
+            For i As Integer = 0 To ObjectTree.Nodes("Bones").Nodes(RootIndex).Nodes.Find(ParentName, True).Length - 1
 
-                If Not ObjectTree.Nodes("Bones").Nodes.Find(ParentName, True)(i).Tag Is Nothing Then
-                    If DirectCast(ObjectTree.Nodes("Bones").Nodes.Find(ParentName, True)(i).Tag, ObjectNodeType).NodeType = ObjectTreeNodeType.Bone Then
-                        AddToObjectTree(ObjectTree.Nodes("Bones").Nodes.Find(ParentName, True)(i), Bone.Name, ObjectTreeNodeType.Bone)
+                If Not ObjectTree.Nodes("Bones").Nodes(RootIndex).Nodes.Find(ParentName, True)(i).Tag Is Nothing Then
+                    If DirectCast(ObjectTree.Nodes("Bones").Nodes(RootIndex).Nodes.Find(ParentName, True)(i).Tag, ObjectNodeType).NodeType = ObjectTreeNodeType.Bone Then
+                        AddToObjectTree(ObjectTree.Nodes("Bones").Nodes(RootIndex).Nodes.Find(ParentName, True)(i), Bone.Name, ObjectTreeNodeType.Bone)
                         Exit For
                     End If
                 End If

@@ -15,7 +15,7 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
     Friend jointsize1 As Single
     Friend xyzLoc As Vector3
     Friend xyzRot As Vector3
-    Friend xyzScale1 As Vector3
+    Friend xyzScale1 As Vector3 = New Vector3(1, 1, 1)
     Friend outerrot As Vector3
     Friend Transformed1 As Boolean
     Private canDeleteB As Boolean
@@ -630,9 +630,11 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
         RecursiveGetNumberOfBoneChannels(ChildBone, array)
 
         ' When no mixer exists, one is created with one output per bone and 255 sets, tracks
-        ' and events.
+        ' and events; when bones were added since, it is cloned with one output per bone.
         If AnimationMixer Is Nothing Then
             AnimationMixer = New AnimationController(ChildBone.NumberOfChilds + 1, 255, 255, 255)
+        ElseIf AnimationMixer.MaxNumberAnimationOutputs < NumberOfBones Then
+            AnimationMixer = AnimationMixer.Clone(NumberOfBones, 255, 255, 255)
         End If
         ' With no channels on any frame nothing is registered, though the mixer may just have
         ' been created.
@@ -648,6 +650,15 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
                 Dim srctickspersecond As Double = OldSet.SourceTicksPerSecond
                 AnimationMixer.UnregisterAnimationSet(AnimationMixer.GetAnimationSet(ChannelName))
                 AnimationMixer.RegisterAnimationSet(New Direct3D.KeyframedAnimationSet(ChannelName, srctickspersecond, Playbackmode, NumberOfBones, Nothing))
+                ' The sets of the later channels are registered again behind it, so that each set
+                ' keeps its channel's index.
+                For a As Integer = System.Array.IndexOf(array, ChannelName) + 1 To array.Length - 1
+                    Dim LaterSet As AnimationSet = AnimationMixer.GetAnimationSet(array(a))
+                    If LaterSet IsNot Nothing Then
+                        AnimationMixer.UnregisterAnimationSet(LaterSet)
+                        AnimationMixer.RegisterAnimationSet(LaterSet)
+                    End If
+                Next
 
                 Dim setIndex As Integer
                 ' The new set's index is looked up by name; if no name matches, setIndex stays

@@ -16,6 +16,18 @@ Public Structure CameraRestriction
         End Get
         Set(ByVal value As CameraTag)
             tag = value
+            ' A template leaves every range open; its view is kept by the caller moving Position
+            ' and Target together. Right is chosen so that ConstrainedCamera.Update's up vector,
+            ' Position crossed with Right, is +Z for the top and bottom views and +Y for the others.
+            Dim Open As New Range With {.Min = Single.MinValue, .Max = Single.MaxValue}
+            RestrictX = Open : RestrictY = Open : RestrictZ = Open
+            RestrictTX = Open : RestrictTY = Open : RestrictTZ = Open
+            Select Case value
+                Case CameraTag.TopCamera, CameraTag.FrontCamera, CameraTag.Limit2DMovement : Right = New Vector3(-1, 0, 0)
+                Case CameraTag.BottomCamera, CameraTag.BackCamera : Right = New Vector3(1, 0, 0)
+                Case CameraTag.LeftCamera : Right = New Vector3(0, 0, 1)
+                Case CameraTag.RightCamera : Right = New Vector3(0, 0, -1)
+            End Select
         End Set
     End Property
     ''' <summary>

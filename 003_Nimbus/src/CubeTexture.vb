@@ -261,14 +261,15 @@ Partial Public Class CubeTexture
         TransparentColorCopy = TransparentColor.ToArgb
     End Sub
     ''' <summary>
-    ''' An empty cube texture of Size pixels a face, made on the core's device at once; its faces
-    ''' are filled with SetSurface.
+    ''' An empty cube texture of Size pixels a face, made on the core's device at once and registered
+    ''' as InitializeEmptyTexture registers a flat one; its faces are filled with SetSurface.
     ''' </summary>
     Public Sub New(ByVal Format As Format, ByVal Size As Integer, ByVal Usage As Usage, ByVal Pool As Pool)
         Me.New(Nothing, Size, 1, Usage, Format, Pool, Microsoft.DirectX.Direct3D.Filter.None)
         Texture1 = New Microsoft.DirectX.Direct3D.CubeTexture(StrongInternals.CoreReference.Direct3DDevice, Size, 1, Usage, Format, Pool)
         DESC = Texture1.GetLevelDescription(0)
         Created1 = True
+        StrongInternals.CoreReference.ResourceManager1.RegisterTexture(Me, name1)
     End Sub
 
     Public Shared Function FromFile(ByVal FilePath As String) As CubeTexture

@@ -10,9 +10,10 @@ Public Class FirstPersonCamera
 
 #Region "Internal Variables"
 
-    Friend Right As Vector3
-    Friend Forward As Vector3
-    Friend up2 As Vector3
+    ' A new camera turns and walks from the default view: toward -Z, with Y up and -X on its right.
+    Friend Right As Vector3 = New Vector3(-1, 0, 0)
+    Friend Forward As Vector3 = New Vector3(0, 0, -1)
+    Friend up2 As Vector3 = New Vector3(0, 1, 0)
 
 #End Region
 

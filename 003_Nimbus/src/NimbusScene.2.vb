@@ -518,6 +518,8 @@ Partial Public Class NimbusScene
                 End If
             Case ObjectType.AnimatedSprite
                 If ObjectIndex >= 0 And ObjectIndex <= Me.AnimatedSprites.Count - 1 Then
+                    ' Sprites are added with no ObjectIndexer entry (AddSprite), so one is removed only if found.
+                    indexcount = -1
                     For Counter = 0 To Me.ObjectIndexer.Count - 1
                         If Me.ObjectIndexer(Counter).ObjectType = ObjectType.AnimatedSprite Then
                             ' Entries of the same type that sit after the removed object move
@@ -537,7 +539,7 @@ Partial Public Class NimbusScene
                         End If
                     Next
 
-                    Me.ObjectIndexer.RemoveAt(indexcount)
+                    If indexcount > -1 Then Me.ObjectIndexer.RemoveAt(indexcount)
                     If DisposeResouces = True Then
                         Me.AnimatedSprites(ObjectIndex).Dispose()
                     End If
@@ -713,6 +715,8 @@ Partial Public Class NimbusScene
                 End If
             Case ObjectType.Sprite
                 If ObjectIndex >= 0 And ObjectIndex <= Me.Sprites.Count - 1 Then
+                    ' Sprites are added with no ObjectIndexer entry (AddSprite), so one is removed only if found.
+                    indexcount = -1
                     For Counter = 0 To Me.ObjectIndexer.Count - 1
                         If Me.ObjectIndexer(Counter).ObjectType = ObjectType.Sprite Then
                             If Me.ObjectIndexer(Counter).Index > ObjectIndex Then
@@ -725,7 +729,7 @@ Partial Public Class NimbusScene
                         End If
                     Next
 
-                    Me.ObjectIndexer.RemoveAt(indexcount)
+                    If indexcount > -1 Then Me.ObjectIndexer.RemoveAt(indexcount)
 
                     If DisposeResouces = True AndAlso Me.Sprites(ObjectIndex).Disposed = False Then Me.Sprites(ObjectIndex).Dispose()
                     Me.Sprites.RemoveAt(ObjectIndex)

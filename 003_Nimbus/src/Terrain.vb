@@ -1234,10 +1234,10 @@ Partial Public Class Terrain
             End If
 
             ' With no effect or no bound detail textures, only the base texture is set and
-            ' each subset is drawn with fixed-function state. This path needs Texture1 to
-            ' exist.
+            ' each subset is drawn with fixed-function state; a terrain made without a base
+            ' texture is drawn untextured.
             If TerrainEffect Is Nothing Or detailcount = CInt(0) Then
-                Texture1.Render()
+                If Texture1 IsNot Nothing Then Texture1.Render()
 
                 Dim i As Integer
                 For i = 0 To WriteOnlyMesh.NumberAttributes - 1

@@ -10,7 +10,8 @@ Public Class TrackBallCamera
 
 #Region "Internal Variables"
 
-    Friend radius, hRadians, vRadians As Single
+    ' A new trackball starts at Restore's radius, 5, so it never sits on its target.
+    Friend radius As Single = 5, hRadians, vRadians As Single
     Friend Right As Vector3
     Friend Orbit1, OrbitH, OrbitV As Boolean
     Friend OrbitSpeed As Single

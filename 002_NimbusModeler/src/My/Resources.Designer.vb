@@ -5,7 +5,7 @@ Namespace My.Resources
 
     ''' <summary>
     ''' The modeler's images, read from My/Resources.resx (manifest name NimbusModeler.Resources);
-    ''' each is a blank placeholder.
+    ''' each is a blank placeholder. PreviewShader is the effect text MyScene draws with when all materials are disabled.
     ''' </summary>
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
     Friend Module Resources
@@ -467,6 +467,12 @@ Namespace My.Resources
         Friend ReadOnly Property Twist() As System.Drawing.Bitmap
             Get
                 Return CType(ResourceManager.GetObject("Twist", resourceCulture), System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend ReadOnly Property PreviewShader() As String
+            Get
+                Return ResourceManager.GetString("PreviewShader", resourceCulture)
             End Get
         End Property
 

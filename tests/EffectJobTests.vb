@@ -1,0 +1,149 @@
+Imports System.IO
+Imports Xunit
+Imports Nimbus
+Imports NimbusModeler
+
+''' <summary>
+''' Issue 15: effects added, edited and tuned through MainForm's own handlers.
+''' </summary>
+Public Class EffectJobTests
+    Private Const Technique As String = "float4 PS() : COLOR { return Gain; }" & vbLf & "technique Plain { pass P0 { PixelShader = compile ps_2_0 PS(); } }" & vbLf
+
+    ''' <summary>
+    ''' Runs Work and hands each modal window it opens to the next of Answers (closing those left over); returns their titles.
+    ''' </summary>
+    Friend Shared Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
+        Dim Seen As New List(Of String), Done As New List(Of Form), Busy As Boolean
+        Dim Watch As New Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   If Busy Then Exit Sub
+                                   For Each Box As Form In Application.OpenForms
+                                       If Box.Modal AndAlso Box.Visible AndAlso Not Done.Contains(Box) Then
+                                           Busy = True
+                                           Done.Add(Box)
+                                           Seen.Add(Box.Text)
+                                           Try
+                                               If Seen.Count <= Answers.Length Then Answers(Seen.Count - 1)(Box) Else Box.Close()
+                                           Catch ex As Exception
+                                               Seen.Add(ex.Message)
+                                               Box.Close()
+                                           Finally
+                                               Busy = False
+                                           End Try
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        Watch.Start()
+        Try
+            Work()
+        Finally
+            Watch.Stop()
+            Watch.Dispose()
+        End Try
+        Return Seen
+    End Function
+
+    ' Opens the modal EffectEditor with Work, puts Text in it, compiles and closes it.
+    Private Shared Sub CompileInEditor(ByVal Work As Action, ByVal Text As String)
+        Answering(Work, Sub(Box)
+                            CType(Box, EffectEditor).EffectString = Text
+                            CType(Box, EffectEditor).CompileToolStripButton.PerformClick()
+                            Box.Close()
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AddNewEffectTakesTextFromTheEditorAndAnUnboundedNumericEditor()
+        Dim Main As MainForm = StartModeler()
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Main.AddNewEffectToolStripMenuItem.PerformClick()
+        Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
+        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
+        Main.SelectedObjectTree.SelectedNode = Node
+        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "float Gain <string UIWidget=""NumericUpDown"";> = 1.5;" & vbLf & Technique)
+        Assert.Equal(1, Node.Nodes.Count)
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
+        Assert.True(Main.EffectParameterEditor1.NumericUpDown1.Visible)
+        Assert.Equal(1.5D, Main.EffectParameterEditor1.NumericUpDown1.Value)
+        Main.EffectParameterEditor1.NumericUpDown1.Value = -1234567D
+        Assert.Equal(-1234567.0!, CSng(Globals.NimbusScene.Effect(Effects).Parameters(0).ParameterValue))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterEditOfAPostProcessEffectReachesTheDeviceEffect()
+        Dim Main As MainForm = StartModeler()
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Main.AddNewEffectToolStripMenuItem.PerformClick()
+        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
+        Main.SelectedObjectTree.SelectedNode = Node
+        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "float Script : STANDARDSGLOBAL <string ScriptClass=""Scene""; string ScriptOrder=""PostProcess"";> = 0.8;" & vbLf &
+                        "float Gain <string UIWidget=""NumericUpDown""; float UIMin=0; float UIMax=9;> = 1.5;" & vbLf & Technique)
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects)
+        E.Enabled = True
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(1)
+        Main.EffectParameterEditor1.NumericUpDown1.Value = 7D
+        Assert.Equal(7.0!, Nimbus.Effect.ToDirect3DEffect(E).GetValueFloat(E.Parameters(1).Handle))
+    End Sub
+
+    <Fact>
+    Public Sub AnnotationsPickTheWidgetsAndColourAndTextureEditsReachTheParameter()
+        Dim Main As MainForm = StartModeler()
+        Dim Png As String = Path.Combine(ScratchFolder(), "t.png")
+        Using Bmp As New Bitmap(8, 8)
+            Bmp.Save(Png, Imaging.ImageFormat.Png)
+        End Using
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Main.AddNewEffectToolStripMenuItem.PerformClick()
+        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
+        Main.SelectedObjectTree.SelectedNode = Node
+        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "float Gain <string UIWidget=""Slider""; float UIMin=0; float UIMax=10;> = 2;" & vbLf &
+                        "float4 Tint <string UIWidget=""Color"";> = {1, 0, 0, 1};" & vbLf & "float3 Dir = {0, 1, 0};" & vbLf & "texture Tex;" & vbLf & Technique)
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects), Editor As EffectParameterEditor = Main.EffectParameterEditor1
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
+        Assert.Equal(2000, Editor.TrackBar1.Value)
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(2)
+        Assert.True(Editor.PropertyGrid1.Visible)
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(1)
+        Answering(Sub() GetType(Label).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Editor.Label2, {EventArgs.Empty}),
+                  Sub(Box)
+                      Box.Controls.OfType(Of ColorControl).First().Color = Color.Lime
+                      Box.Close()
+                  End Sub)
+        Assert.Equal(New Vector4(0, 1, 0, 1), E.Parameters(1).ParameterValue)
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(3)
+        Answering(Sub() Editor.Button1.PerformClick(), EffectEditorSnippetTests.PickFile(Png))
+        Assert.Equal(8, CType(E.Parameters(3).ParameterValue, Nimbus.Texture).Description.Width)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialEditorEditEffectCompilesOntoTheGeometryMaterial()
+        Dim Main As MainForm = StartModeler()
+        Main.CreationType = CreationType.Box
+        Main.AddNewObject(200, 200)
+        Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
+        Dim Box As TreeNode = Geometries.Nodes(Geometries.Nodes.Count - 1)
+        Main.SelectedObjectTree.SelectedNode = Box.Nodes(0)
+        CompileInEditor(Sub() Main.MaterialEditor1.EditEffectButton.PerformClick(), "float Gain <string UIWidget=""NumericUpDown""; float UIMin=0; float UIMax=9;> = 1.5;" & vbLf & Technique)
+        Dim Gain As TreeNode = Box.Nodes(0).Nodes(0).Nodes(0)
+        Assert.Equal("Gain", Gain.Text)
+        Main.SelectedObjectTree.SelectedNode = Gain
+        Main.EffectParameterEditor1.NumericUpDown1.Value = 7D
+        Assert.Equal(7.0!, CSng(Globals.NimbusScene.Geometry(Box.Index).Material(0).Effect.Parameter("Gain").ParameterValue))
+    End Sub
+
+    <Fact>
+    Public Sub LoadEffectFromFileAddsEachCompiledFileAndReportsTheBrokenOne()
+        Dim Main As MainForm = StartModeler()
+        Dim Folder As String = ScratchFolder()
+        File.WriteAllText(Path.Combine(Folder, "good.fx"), "float Gain = 1;" & vbLf & Technique)
+        File.WriteAllText(Path.Combine(Folder, "bad.fx"), "#endif" & vbLf & Technique)
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), Sub(Box) Box.Close())
+        Assert.Equal(Effects, Globals.NimbusScene.EffectCount)
+        Dim Seen = Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), EffectEditorSnippetTests.PickFile(Folder, """good.fx"" ""bad.fx"""), Sub(Box) Box.Close())
+        Assert.Equal("FX Compiler Error", Seen(1))
+        Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
+        Assert.Equal("good", Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects).Text)
+    End Sub
+End Class

@@ -1,0 +1,71 @@
+Imports Xunit
+Imports Nimbus
+Imports NimbusModeler
+
+''' <summary>
+''' Issue 13: the UV editor that a geometry's Edit/View UV opens, its points boxed and dragged with the
+''' mouse in the editor's viewport, as the user does it.
+''' </summary>
+Public Class UVEditorJobTests
+
+    ' Raises one of a control's protected input events (OnMouseDown, OnMouseMove...) as Windows would.
+    Private Shared Sub Raise(ByVal Target As Control, ByVal OnEvent As String, ByVal X As Integer, ByVal Y As Integer, ByVal Button As MouseButtons)
+        GetType(Control).GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {New MouseEventArgs(Button, 1, X, Y, 0)})
+    End Sub
+
+    Private Shared Function Vertices(ByVal G As Geometry) As FVFPositionNormalTextured()
+        Dim V() As FVFPositionNormalTextured = Nothing
+        G.GetVertices(V)
+        Return V
+    End Function
+
+    <Fact>
+    Public Sub PointsBoxedAndDraggedInTheEditorMoveTheGeometrysTextureCoordinates()
+        Dim Main As MainForm = StartModeler()
+        ' A box from the creation panel's Box tool, chosen in the scene tree.
+        Main.CreationType = CreationType.Box
+        Main.CreateBoxControl.Visible = True
+        Main.AddNewObject(200, 200)
+        Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
+        Main.SelectedObjectTree.SelectedNode = Geometries.Nodes(Geometries.Nodes.Count - 1)
+        Dim G As Geometry = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
+        Dim Before() As FVFPositionNormalTextured = Vertices(G)
+
+        Dim Picked As String = Nothing
+        Dim Watch As New Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   Dim Editor As UVEditor = Application.OpenForms.OfType(Of UVEditor)().FirstOrDefault(Function(F) F.Visible)
+                                   If Editor Is Nothing Then Return
+                                   Watch.Stop()
+                                   Try
+                                       Dim Panel As Control = Editor.RenderTarget
+                                       Editor.PaintAll()
+                                       ' The selection tool boxes the whole viewport...
+                                       Editor.Selector.Checked = True
+                                       Raise(Panel, "OnMouseDown", 0, 0, MouseButtons.Left)
+                                       Raise(Panel, "OnMouseMove", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                       Raise(Panel, "OnMouseUp", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                       Picked = Editor.Label2.Text
+                                       ' ...and the move tool drags what it picked 100 pixels to the right.
+                                       Editor.Translate.Checked = True
+                                       Raise(Panel, "OnMouseMove", 100, 100, MouseButtons.None)
+                                       Raise(Panel, "OnMouseMove", 200, 100, MouseButtons.Left)
+                                       Raise(Panel, "OnMouseUp", 200, 100, MouseButtons.Left)
+                                   Finally
+                                       Editor.Close()
+                                   End Try
+                               End Sub
+        Watch.Start()
+        Main.EditViewUVToolStripMenuItem.PerformClick()
+        Watch.Dispose()
+
+        Assert.Equal(Before.Length & "  Vertices Selected", Picked)
+        Dim After() As FVFPositionNormalTextured = Vertices(G)
+        Dim Shift As Single = After(0).Tu - Before(0).Tu
+        Assert.True(Shift > 0.05F)
+        For i As Integer = 0 To Before.Length - 1
+            Assert.Equal(Before(i).Tu + Shift, After(i).Tu, 4)
+            Assert.Equal(Before(i).Tv, After(i).Tv, 4)
+        Next
+    End Sub
+End Class
