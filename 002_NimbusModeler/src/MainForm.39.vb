@@ -93,7 +93,7 @@ Partial Public Class MainForm
                     ' removed bone.
                     selectedBoneName = ""
                     SelectedContainer = -1
-                    SelectedObjectTree.Nodes.Remove(ChildNode(0))
+                    ChildNode(0).Remove()
                 End If
             End If
         End If

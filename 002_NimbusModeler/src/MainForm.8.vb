@@ -80,7 +80,7 @@ Partial Public Class MainForm
                                     If SelNodes IsNot Nothing AndAlso SelNodes.Length > 0 Then
                                         selectedBoneName = ""
                                         SelectedContainer = -1
-                                        SelectedObjectTree.Nodes.Remove(SelNodes(0))
+                                        SelNodes(0).Remove()
                                     End If
                                     ' Cancel stops the shared removal below, so only the bone is
                                     ' removed, not the skin.
