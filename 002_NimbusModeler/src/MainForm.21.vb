@@ -417,15 +417,20 @@ Partial Public Class MainForm
             Globals.NimbusScene.Light(i).CreateLightRepresentation()
         Next
         OrientationGeometry.UpdateGeometry()
+        BuildSelectionHelpers()
+    End Sub
+
+    ''' <summary>
+    ''' The selection label and rectangle and the transformation assistants, built on a new device
+    ''' (Core_OnCreate) and again after a lost one (ViewerOnCoreLost).
+    ''' </summary>
+    Private Sub BuildSelectionHelpers()
         SelectedObjectNameString = New SelectedObjectInfo(40, 100, Color.FromArgb(128, 202, 229, 255), New System.Drawing.Font(FontFamily.GenericSerif, 12, FontStyle.Italic))
         SelectedObjectNameString.BorderColor = Color.Blue
         LineRec = New Nimbus.ScreenSpaceLine(New Nimbus.Vector2, New Nimbus.Vector2, System.Drawing.Color.LightGray, 1.5F)
         LineRec.Create()
         LineRec.AddPoints(New Nimbus.Vector2() {New Nimbus.Vector2, New Nimbus.Vector2, New Nimbus.Vector2})
-
         BuildTranslationAssistant()
-
-
     End Sub
 
 #Region "Mouse control in viewer and object manipulation(Core functionality)"

@@ -13,12 +13,7 @@ Partial Public Class MainForm
         ChangesList = New Changes
         RenderEditModeAssistant = New EditModeAssistant
         UIMessageBox.InitializeMessageBoxMesh()
-        SelectedObjectNameString = New SelectedObjectInfo(40, 100, Color.FromArgb(128, 202, 229, 255), New System.Drawing.Font(FontFamily.GenericSerif, 12, FontStyle.Italic))
-        SelectedObjectNameString.BorderColor = Color.Blue
-        LineRec = New Nimbus.ScreenSpaceLine(New Nimbus.Vector2, New Nimbus.Vector2, System.Drawing.Color.LightGray, 1.5F)
-        LineRec.Create()
-        LineRec.AddPoints(New Nimbus.Vector2() {New Nimbus.Vector2, New Nimbus.Vector2, New Nimbus.Vector2})
-        BuildTranslationAssistant()
+        BuildSelectionHelpers()
 
         ' The orientation indicator that AfterRender draws: the world's X, Y and Z axes in red,
         ' green and blue, and a small sphere where they meet.

@@ -204,35 +204,43 @@ Partial Public Class NimbusScene
     ''' </summary>
     Private Sub WriteGlobalRenderState()
         StreamWriter.Write(CType(201, Short))
+        WriteRenderStateValues(GlobalRenderState)
+    End Sub
+
+    ''' <summary>
+    ''' The 22 values of a render state in fixed order, for the global state (tag 201) and a
+    ''' material's (tag 203).
+    ''' </summary>
+    Private Sub WriteRenderStateValues(ByVal State As RenderState)
 
         ' Enum values are narrowed to one byte. A value outside 0 to 255 makes the conversion
         ' throw OverflowException and aborts the save.
-        StreamWriter.Write(CType(GlobalRenderState.AmbientMaterialSource, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.DiffuseMaterialSource, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.EmissiveMaterialSource, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.SpecularMaterialSource, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.AlphaBlendEnable, Boolean))
-        StreamWriter.Write(CType(GlobalRenderState.AlphaFunction, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.AlphaTestEnable, Boolean))
+        StreamWriter.Write(CType(State.AmbientMaterialSource, Byte))
+        StreamWriter.Write(CType(State.DiffuseMaterialSource, Byte))
+        StreamWriter.Write(CType(State.EmissiveMaterialSource, Byte))
+        StreamWriter.Write(CType(State.SpecularMaterialSource, Byte))
+        StreamWriter.Write(CType(State.AlphaBlendEnable, Boolean))
+        StreamWriter.Write(CType(State.AlphaFunction, Byte))
+        StreamWriter.Write(CType(State.AlphaTestEnable, Boolean))
         ' The colour is packed into one 32-bit ARGB Integer. For example, opaque white is stored
         ' as -1 (all bits set).
-        StreamWriter.Write(CType(GlobalRenderState.BlendFactor.ToArgb, Integer))
-        StreamWriter.Write(CType(GlobalRenderState.BlendOperation, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.ColorVertex, Boolean))
-        StreamWriter.Write(CType(GlobalRenderState.DestinationBlend, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.Lighting, Boolean))
-        StreamWriter.Write(CType(GlobalRenderState.PatchEdgeStyle, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.SourceBlend, Byte))
-        StreamWriter.Write(CType(GlobalRenderState.SpecularEnable, Boolean))
-        StreamWriter.Write(CType(GlobalRenderState.TweenFactor, Single))
+        StreamWriter.Write(CType(State.BlendFactor.ToArgb, Integer))
+        StreamWriter.Write(CType(State.BlendOperation, Byte))
+        StreamWriter.Write(CType(State.ColorVertex, Boolean))
+        StreamWriter.Write(CType(State.DestinationBlend, Byte))
+        StreamWriter.Write(CType(State.Lighting, Boolean))
+        StreamWriter.Write(CType(State.PatchEdgeStyle, Byte))
+        StreamWriter.Write(CType(State.SourceBlend, Byte))
+        StreamWriter.Write(CType(State.SpecularEnable, Boolean))
+        StreamWriter.Write(CType(State.TweenFactor, Single))
         ' Unlike the other enums, VertexBlend is stored as a full 4-byte Integer.
-        StreamWriter.Write(CType(GlobalRenderState.VertexBlend, Integer))
-        StreamWriter.Write(CType(GlobalRenderState.ZEnable, Boolean))
-        StreamWriter.Write(CType(GlobalRenderState.PointSize, Single))
-        StreamWriter.Write(CType(GlobalRenderState.DepthBias, Single))
-        StreamWriter.Write(CType(GlobalRenderState.SlopeScaleDepthBias, Single))
-        StreamWriter.Write(CType(GlobalRenderState.MaxTessellationLevel, Single))
-        StreamWriter.Write(CType(GlobalRenderState.MinTessellationLevel, Single))
+        StreamWriter.Write(CType(State.VertexBlend, Integer))
+        StreamWriter.Write(CType(State.ZEnable, Boolean))
+        StreamWriter.Write(CType(State.PointSize, Single))
+        StreamWriter.Write(CType(State.DepthBias, Single))
+        StreamWriter.Write(CType(State.SlopeScaleDepthBias, Single))
+        StreamWriter.Write(CType(State.MaxTessellationLevel, Single))
+        StreamWriter.Write(CType(State.MinTessellationLevel, Single))
 
     End Sub
 
