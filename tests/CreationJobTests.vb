@@ -15,53 +15,8 @@ Public Class CreationJobTests
         Return Main
     End Function
 
-    ''' <summary>
-    ''' Runs Work; each modal window it opens goes, in turn, to the next of Answers (Nothing closes it).
-    ''' </summary>
-    Private Shared Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
-        Dim Seen As New List(Of String), Busy As Boolean
-        Dim Watch As New Timer With {.Interval = 100}
-        AddHandler Watch.Tick, Sub()
-                                   If Busy Then Exit Sub
-                                   For Each Box As Form In Application.OpenForms
-                                       If Box.Modal AndAlso Box.Visible Then
-                                           Busy = True
-                                           Seen.Add(Box.Text)
-                                           If Seen.Count <= Answers.Length AndAlso Answers(Seen.Count - 1) IsNot Nothing Then Answers(Seen.Count - 1)(Box) Else Box.Close()
-                                           Busy = False
-                                           Exit For
-                                       End If
-                                   Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Stop()
-            Watch.Dispose()
-        End Try
-        Return Seen
-    End Function
-
-    ' A file dialog answered with FileName.
-    Private Shared Function Pick(ByVal FileName As String) As Action(Of Form)
-        Return Sub(Box)
-                   Find(Box, Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("(*.")).Text = FileName
-                   CType(Find(Box, Function(C) TypeOf C Is Button AndAlso C.Text.Replace("&", "") = "Open"), Button).PerformClick()
-               End Sub
-    End Function
-
     Private Shared Function Press(ByVal Text As String) As Action(Of Form)
-        Return Sub(Box) CType(Find(Box, Function(C) TypeOf C Is Button AndAlso (C.Text = Text OrElse C.Name = Text)), Button).PerformClick()
-    End Function
-
-    Private Shared Function Find(ByVal Parent As Control, ByVal Fits As Func(Of Control, Boolean)) As Control
-        For Each C As Control In Parent.Controls
-            If Fits(C) Then Return C
-            Dim Inner As Control = Find(C, Fits)
-            If Inner IsNot Nothing Then Return Inner
-        Next
-        Return Nothing
+        Return Sub(Box) CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso (C.Text = Text OrElse C.Name = Text)), Button).PerformClick()
     End Function
 
     Private Shared Function Picture() As String
@@ -129,7 +84,7 @@ Public Class CreationJobTests
         Dim Before As Integer = Globals.NimbusScene.SkyCount
 
         Main.CreationPannel1.CreateSkyToolStripButton.PerformClick()
-        Answering(Sub() Tool.LoadTexture.PerformClick(), Pick(Image))
+        Answering(Sub() Tool.LoadTexture.PerformClick(), PickFile(Image))
         Tool.Button2.PerformClick()
         Assert.Equal(Image, Globals.NimbusScene.SkyDome(Before).TexturePath)
         Assert.True(Globals.NimbusScene.CurrentSky >= 0)
@@ -161,8 +116,8 @@ Public Class CreationJobTests
         Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
         Tool.FractailOptions.Checked = True
         Tool.TileU.Value = 4
-        Answering(Sub() Tool.LoadImage1.PerformClick(), Pick(Image))
-        Answering(Sub() Tool.Button3.PerformClick(), Pick(Image))
+        Answering(Sub() Tool.LoadImage1.PerformClick(), PickFile(Image))
+        Answering(Sub() Tool.Button3.PerformClick(), PickFile(Image))
         Tool.Generate.PerformClick()
         Assert.Equal(Before + 1, Globals.NimbusScene.TerrainCount)
         Dim Fractal As Terrain = Globals.NimbusScene.Terrain(Before)
@@ -172,7 +127,7 @@ Public Class CreationJobTests
 
         Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
         Tool.FractailOptions.Checked = False
-        Answering(Sub() Tool.LoadImage2.PerformClick(), Pick(Image))
+        Answering(Sub() Tool.LoadImage2.PerformClick(), PickFile(Image))
         Tool.Generate.PerformClick()
         Assert.True(Globals.NimbusScene.Terrain(Before + 1).D3DMesh.NumberVertices > 0)
 
@@ -234,7 +189,7 @@ Public Class CreationJobTests
         Dim Image As String = Picture()
         Dim Before As Integer = Globals.NimbusScene.BillboardCount
         Main.CreationPannel1.CreateBillboard.PerformClick()
-        Answering(Sub() Main.AddNewObject(300, 300), Pick(Image))
+        Answering(Sub() Main.AddNewObject(300, 300), PickFile(Image))
         Assert.Equal(Before + 1, Globals.NimbusScene.BillboardCount)
         Assert.Equal(Image, Globals.NimbusScene.Billboard(Before).TexturePath)
         Assert.Equal(Before + 1, Nodes(Main, "Billboards").Count)

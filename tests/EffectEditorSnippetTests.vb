@@ -11,27 +11,6 @@ Public Class EffectEditorSnippetTests
     Private Shared ReadOnly Yes As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).OK_Button.PerformClick()
     Private Shared ReadOnly No As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).Cancel_Button.PerformClick()
 
-    Private Shared Iterator Function Inside(ByVal Parent As Control) As IEnumerable(Of Control)
-        For Each Child As Control In Parent.Controls
-            Yield Child
-            For Each Inner As Control In Inside(Child)
-                Yield Inner
-            Next
-        Next
-    End Function
-
-    ''' <summary>
-    ''' Answers a file dialog with each of Names in turn (a folder, then the files in it).
-    ''' </summary>
-    Friend Shared Function PickFile(ByVal ParamArray Names() As String) As Action(Of Form)
-        Return Sub(Box)
-                   For Each Name As String In Names
-                       Inside(Box).OfType(Of ComboBox).First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Name
-                       CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso {"Open", "Save"}.Contains(C.Text.Replace("&", ""))), Button).PerformClick()
-                   Next
-               End Sub
-    End Function
-
     Private Shared Function NewEditor(ByVal Text As String) As NimbusModeler.EffectEditor
         StartModeler()
         Dim Editor As New NimbusModeler.EffectEditor()
@@ -66,20 +45,20 @@ Public Class EffectEditorSnippetTests
         Dim Fx As String = Path.Combine(ScratchFolder(), "a.fx")
         File.WriteAllText(Fx, "float A = 1;")
         Dim Editor = NewEditor("unsaved")
-        Assert.Equal({"Effect Editor...", "Open for Insersion as:"}, EffectJobTests.Answering(Sub() Editor.OpenToolStripButton.PerformClick(), No, PickFile(Fx)))
+        Assert.Equal({"Effect Editor...", "Open for Insersion as:"}, Answering(Sub() Editor.OpenToolStripButton.PerformClick(), No, PickFile(Fx)))
         Assert.Equal("float A = 1;", Editor.EffectString)
         Editor.EditEffect.AppendText(" float B = 2;")
-        Assert.Equal({"Effect Editor..."}, EffectJobTests.Answering(Sub() Editor.NewToolStripButton.PerformClick(), Yes))
+        Assert.Equal({"Effect Editor..."}, Answering(Sub() Editor.NewToolStripButton.PerformClick(), Yes))
         Assert.Equal("", Editor.EffectString)
         Assert.Equal("float A = 1; float B = 2;", File.ReadAllText(Fx).TrimEnd())
-        Assert.Equal({"Effect"}, EffectJobTests.Answering(Sub() Editor.Close(), No))
+        Assert.Equal({"Effect"}, Answering(Sub() Editor.Close(), No))
     End Sub
 
     <Fact>
     Public Sub SaveWithoutAFileAsksWhereToWrite()
         Dim Fx As String = Path.Combine(ScratchFolder(), "b.fx")
         Dim Editor = NewEditor("float B = 2;")
-        Assert.Equal({"Save file as:"}, EffectJobTests.Answering(Sub() Editor.SaveToolStripButton.PerformClick(), PickFile(Fx)))
+        Assert.Equal({"Save file as:"}, Answering(Sub() Editor.SaveToolStripButton.PerformClick(), PickFile(Fx)))
         Assert.Equal("float B = 2;", File.ReadAllText(Fx).TrimEnd())
         Editor.Close()
     End Sub
@@ -108,7 +87,7 @@ Public Class EffectEditorSnippetTests
         Dim Editor = NewEditor("one two one two")
         Editor.EditEffect.Select(4, 3)
         Dim Found As String = Nothing
-        Assert.Equal({"Search"}, EffectJobTests.Answering(Sub() Editor.FindText.PerformClick(), Sub(Box)
+        Assert.Equal({"Search"}, Answering(Sub() Editor.FindText.PerformClick(), Sub(Box)
                                                                                                 Found = Inside(Box).OfType(Of TextBox).First().Text
                                                                                                 Inside(Box).OfType(Of Button).First().PerformClick()
                                                                                             End Sub))
@@ -122,7 +101,7 @@ Public Class EffectEditorSnippetTests
         File.WriteAllText(Dds, "")
         Dim Editor = NewEditor("string File = """";")
         Editor.EditEffect.Select(15, 0)
-        EffectJobTests.Answering(Sub() Editor.InsertFilePathToolStripMenuItem.PerformClick(), Yes, PickFile(Dds))
+        Answering(Sub() Editor.InsertFilePathToolStripMenuItem.PerformClick(), Yes, PickFile(Dds))
         Assert.Equal("string File = ""wood.dds"";", Editor.EffectString)
         Editor.Close()
     End Sub

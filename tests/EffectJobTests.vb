@@ -9,41 +9,6 @@ Imports NimbusModeler
 Public Class EffectJobTests
     Private Const Technique As String = "float4 PS() : COLOR { return Gain; }" & vbLf & "technique Plain { pass P0 { PixelShader = compile ps_2_0 PS(); } }" & vbLf
 
-    ''' <summary>
-    ''' Runs Work and hands each modal window it opens to the next of Answers (closing those left over); returns their titles.
-    ''' </summary>
-    Friend Shared Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
-        Dim Seen As New List(Of String), Done As New List(Of Form), Busy As Boolean
-        Dim Watch As New Timer With {.Interval = 100}
-        AddHandler Watch.Tick, Sub()
-                                   If Busy Then Exit Sub
-                                   For Each Box As Form In Application.OpenForms
-                                       If Box.Modal AndAlso Box.Visible AndAlso Not Done.Contains(Box) Then
-                                           Busy = True
-                                           Done.Add(Box)
-                                           Seen.Add(Box.Text)
-                                           Try
-                                               If Seen.Count <= Answers.Length Then Answers(Seen.Count - 1)(Box) Else Box.Close()
-                                           Catch ex As Exception
-                                               Seen.Add(ex.Message)
-                                               Box.Close()
-                                           Finally
-                                               Busy = False
-                                           End Try
-                                           Exit For
-                                       End If
-                                   Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Stop()
-            Watch.Dispose()
-        End Try
-        Return Seen
-    End Function
-
     ' Opens the modal EffectEditor with Work, puts Text in it, compiles and closes it.
     Private Shared Sub CompileInEditor(ByVal Work As Action, ByVal Text As String)
         Answering(Work, Sub(Box)
@@ -112,7 +77,7 @@ Public Class EffectJobTests
                   End Sub)
         Assert.Equal(New Vector4(0, 1, 0, 1), E.Parameters(1).ParameterValue)
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(3)
-        Answering(Sub() Editor.Button1.PerformClick(), EffectEditorSnippetTests.PickFile(Png))
+        Answering(Sub() Editor.Button1.PerformClick(), PickFile(Png))
         Assert.Equal(8, CType(E.Parameters(3).ParameterValue, Nimbus.Texture).Description.Width)
     End Sub
 
@@ -141,7 +106,7 @@ Public Class EffectJobTests
         Dim Effects As Integer = Globals.NimbusScene.EffectCount
         Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), Sub(Box) Box.Close())
         Assert.Equal(Effects, Globals.NimbusScene.EffectCount)
-        Dim Seen = Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), EffectEditorSnippetTests.PickFile(Folder, """good.fx"" ""bad.fx"""), Sub(Box) Box.Close())
+        Dim Seen = Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), PickFile(Folder, """good.fx"" ""bad.fx"""), Sub(Box) Box.Close())
         Assert.Equal("FX Compiler Error", Seen(1))
         Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
         Assert.Equal("good", Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects).Text)

@@ -16,64 +16,6 @@ Public Class MaterialEffectJobTests
         "float4 PS() : COLOR { return Tint * Scale + Bias; }" & vbLf &
         "technique Plain { pass P0 { VertexShader = compile vs_2_0 VS(); PixelShader = compile ps_2_0 PS(); } }" & vbLf
 
-    ''' <summary>
-    ''' Runs Work; each modal window it opens is handed, in turn, to the next of Answers
-    ''' (a file dialog: FileDialogAnswer; a window that opens others from its answer uses Later). Returns the titles of the windows answered.
-    ''' </summary>
-    Private Shared Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
-        Dim Seen As New List(Of String), Busy As Boolean, Handled As New List(Of Form)
-        Dim Watch As New Timer With {.Interval = 100}
-        AddHandler Watch.Tick, Sub()
-                                   If Busy Then Exit Sub
-                                   For Each Box As Form In Application.OpenForms
-                                       If Box.Modal AndAlso Box.Visible AndAlso Not Handled.Contains(Box) Then
-                                           Busy = True
-                                           Handled.Add(Box)
-                                           Seen.Add(Box.Text)
-                                           Try
-                                               If Seen.Count <= Answers.Length AndAlso Answers(Seen.Count - 1) IsNot Nothing Then Answers(Seen.Count - 1)(Box) Else Box.Close()
-                                           Finally
-                                               Busy = False
-                                           End Try
-                                           Exit For
-                                       End If
-                                   Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Stop()
-            Watch.Dispose()
-        End Try
-        Return Seen
-    End Function
-
-    ''' <summary>
-    ''' Answers a file dialog with FileName.
-    ''' </summary>
-    Private Shared Function FileDialogAnswer(ByVal FileName As String) As Action(Of Form)
-        Return Sub(Box)
-                   Dim Name As ComboBox = FindControl(Of ComboBox)(Box, Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("(*."))
-                   Dim Ok As Button = FindControl(Of Button)(Box, Function(C) TypeOf C Is Button AndAlso (C.Text = "Open" OrElse C.Text = "&Open" OrElse C.Text = "Save" OrElse C.Text = "&Save"))
-                   Name.Text = FileName
-                   Ok.PerformClick()
-               End Sub
-    End Function
-
-    Private Shared Function FindControl(Of T As Control)(ByVal Parent As Control, ByVal Fits As Func(Of Control, Boolean)) As T
-        For Each C As Control In Parent.Controls
-            If Fits(C) Then Return CType(C, T)
-            Dim Inner As T = FindControl(Of T)(C, Fits)
-            If Inner IsNot Nothing Then Return Inner
-        Next
-        Return Nothing
-    End Function
-
-    Private Shared Sub Click(ByVal Main As Object, ByVal Handler As String)
-        Main.GetType().GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Main, EventArgs.Empty})
-    End Sub
-
     ' A box made by the creation panel's Box tool, its first material node selected in the tree.
     Private Shared Function NewBoxMaterial(ByVal Main As MainForm) As Geometry
         Main.CreationType = CreationType.Box
@@ -115,7 +57,7 @@ Public Class MaterialEffectJobTests
     ''' </summary>
     Private Shared Function ColourAnswer(ByVal Colour As Color) As Action(Of Form)
         Return Sub(Box)
-                   FindControl(Of ColorControl)(Box, Function(C) TypeOf C Is ColorControl).Color = Colour
+                   CType(Inside(Box).First(Function(C) TypeOf C Is ColorControl), ColorControl).Color = Colour
                    Box.Close()
                End Sub
     End Function
@@ -132,7 +74,7 @@ Public Class MaterialEffectJobTests
     Private Shared Function NewTerrain(ByVal Main As MainForm) As Terrain
         Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
         Main.TerrainCreationTool1.FractailOptions.Checked = True
-        Answering(Sub() Main.TerrainCreationTool1.LoadImage1.PerformClick(), FileDialogAnswer(NewPng(ScratchFolder(), "ground.png")))
+        Answering(Sub() Main.TerrainCreationTool1.LoadImage1.PerformClick(), PickFile(NewPng(ScratchFolder(), "ground.png")))
         Main.TerrainCreationTool1.Generate.PerformClick()
         Settle()
         Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
@@ -144,9 +86,9 @@ Public Class MaterialEffectJobTests
     Private Shared Sub NewSprites(ByVal Main As MainForm, ByVal Folder As String)
         NewPng(Folder, "a.png")
         Main.CreationType = CreationType.Sprite
-        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer(Path.Combine(Folder, "a.png")))
+        Answering(Sub() Main.AddNewObject(50, 60), PickFile(Path.Combine(Folder, "a.png")))
         Main.CreationType = CreationType.AnimatedSprite
-        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer("""a.png"""))
+        Answering(Sub() Main.AddNewObject(50, 60), PickFile("""a.png"""))
     End Sub
 
     <Fact>
@@ -174,12 +116,12 @@ Public Class MaterialEffectJobTests
         NewSprites(Main, Folder)
         Dim TwoD As TreeNode = Main.SelectedObjectTree.Nodes("TwoDimensions")
         Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("Sprites").LastNode
-        Answering(Sub() Main.LoadTextureToolStripMenuItem.PerformClick(), FileDialogAnswer(B))
+        Answering(Sub() Main.LoadTextureToolStripMenuItem.PerformClick(), PickFile(B))
         Assert.Equal(B, S.Sprite(S.SpriteCount - 1).FilePath)
         Answering(Sub() Main.LoadTextureToolStripMenuItem.PerformClick())
         Assert.Equal(B, S.Sprite(S.SpriteCount - 1).FilePath)
         Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("AnimatedSprites").LastNode
-        Answering(Sub() Main.LoadTexturesToolStripMenuItem.PerformClick(), FileDialogAnswer("""a.png"" ""b.png"""))
+        Answering(Sub() Main.LoadTexturesToolStripMenuItem.PerformClick(), PickFile("""a.png"" ""b.png"""))
         Assert.Equal(3, S.AnimatedSprite(S.AnimatedSpriteCount - 1).Files.Count)
     End Sub
 
@@ -189,7 +131,7 @@ Public Class MaterialEffectJobTests
         Dim G As Geometry = NewBoxMaterial(Main)
         Main.TransparencyFromMaterialToolStripMenuItem.PerformClick()
         Assert.True(G.Material(0).RenderState.AlphaBlendEnable)
-        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), FileDialogAnswer(NewPng(ScratchFolder(), "a.png")))
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(NewPng(ScratchFolder(), "a.png")))
         Main.TransparencyFromTextureToolStripMenuItem.PerformClick()
         Assert.Equal(Microsoft.DirectX.Direct3D.TextureArgument.TextureColor, G.Material(0).Texture.TextureStage.AlphaArgument1)
         Main.DeleteToolStripMenuItem2.PerformClick()
@@ -235,7 +177,7 @@ Public Class MaterialEffectJobTests
                                                                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
                                                                            Tool.Close()
                                                                        End Sub),
-                                                                 FileDialogAnswer(Red)))
+                                                                 PickFile(Red)))
         Assert.Equal(Color.Red.ToArgb, Land.DetailTexture(2).ToBitmap.GetPixel(1, 1).ToArgb)
         Assert.Null(Land.DetailTexture(3))
     End Sub
@@ -252,14 +194,14 @@ Public Class MaterialEffectJobTests
                             CType(Tool, TextureTool).ToolStripButton1.PerformClick()
                             Tool.Close()
                         End Sub),
-                  FileDialogAnswer(Red))
+                  PickFile(Red))
         Assert.Equal(Color.Red.ToArgb, Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Texture.ToBitmap.GetPixel(1, 1).ToArgb)
         Answering(Sub() Main.EditEnviromentMapToolStripMenuItem.PerformClick(),
                   Later(Sub(Tool)
                             CType(Tool, TextureTool).Load2.PerformClick()
                             Tool.Close()
                         End Sub),
-                  FileDialogAnswer(Red))
+                  PickFile(Red))
         Dim Face As Nimbus.Texture = Globals.NimbusScene.EnvironmentMap.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
         Assert.Equal(Color.Red.ToArgb, Face.ToBitmap.GetPixel(10, 10).ToArgb)
     End Sub
@@ -278,7 +220,7 @@ Public Class MaterialEffectJobTests
         Dim Main As MainForm = StartModeler()
         Dim Png As String = NewPng(ScratchFolder(), "a.png")
         Dim G As Geometry = NewBoxMaterial(Main)
-        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), FileDialogAnswer(Png))
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(Png))
         Assert.Equal(8, CType(G.Material(0).Texture, Nimbus.Texture).Description.Width)
         Main.CopyToolStripMenuItem2.PerformClick()
         Main.CopyToolStripMenuItem3.PerformClick()
@@ -298,9 +240,9 @@ Public Class MaterialEffectJobTests
         NewPng(Folder, "b.png")
         Dim Sprites As Integer = Globals.NimbusScene.SpriteCount, Animated As Integer = Globals.NimbusScene.AnimatedSpriteCount
         Main.CreationType = CreationType.Sprite
-        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer(Path.Combine(Folder, "a.png")))
+        Answering(Sub() Main.AddNewObject(50, 60), PickFile(Path.Combine(Folder, "a.png")))
         Main.CreationType = CreationType.AnimatedSprite
-        Answering(Sub() Main.AddNewObject(50, 60), FileDialogAnswer("""a.png"" ""b.png"""))
+        Answering(Sub() Main.AddNewObject(50, 60), PickFile("""a.png"" ""b.png"""))
         Assert.Equal(Sprites + 1, Globals.NimbusScene.SpriteCount)
         Assert.Equal(2, Globals.NimbusScene.AnimatedSprite(Globals.NimbusScene.AnimatedSpriteCount - 1).Files.Count)
     End Sub
@@ -317,8 +259,8 @@ Public Class MaterialEffectJobTests
                                        CType(Tool, TextureTool).Save.PerformClick()
                                        Tool.Close()
                                    End Sub),
-                             Sub(Box) FindControl(Of Button)(Box, Function(C) C.Text = "Generate").PerformClick(),
-                             FileDialogAnswer(Saved))
+                             Sub(Box) CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso C.Text = "Generate"), Button).PerformClick(),
+                             PickFile(Saved))
         Assert.Equal({"Texture Tool", "Perlin Noise: Turbulence Generator", "Save Texture"}, Seen.Take(3))
         Using Loaded As Image = Image.FromFile(Saved)
             Assert.Equal(256, Loaded.Width)
@@ -332,7 +274,7 @@ Public Class MaterialEffectJobTests
         Dim Fx As String = Path.Combine(ScratchFolder(), "plain.fx")
         File.WriteAllText(Fx, EffectText)
         Dim Effects As Integer = Globals.NimbusScene.EffectCount
-        Answering(Sub() Main.LoadHLSLEffectFileToolStripMenuItem.PerformClick(), FileDialogAnswer(Fx))
+        Answering(Sub() Main.LoadHLSLEffectFileToolStripMenuItem.PerformClick(), PickFile(Fx))
         Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
         Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
         Assert.Equal(4, Node.Nodes.Count)

@@ -10,41 +10,6 @@ Imports Settings = NimbusModeler.My.MySettings
 Public Class SceneFileJobTests
 
     ''' <summary>
-    ''' Runs Work and hands the first modal window it opens to Answer.
-    ''' </summary>
-    Private Shared Sub OnModal(ByVal Answer As Action(Of Form), ByVal Work As Action)
-        Dim Watch As New Timer With {.Interval = 100}
-        AddHandler Watch.Tick, Sub()
-                                   For Each Box As Form In Application.OpenForms
-                                       If Box.Modal Then Watch.Stop() : Answer(Box) : Exit For
-                                   Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Stop()
-            Watch.Dispose()
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Answers Mono's file dialog with FileName: the name box is tab 1, Open/Save is tab 4.
-    ''' </summary>
-    Private Shared Sub Choose(ByVal Box As Form, ByVal FileName As String)
-        For Each C As Control In Box.Controls
-            If C.GetType() Is GetType(ComboBox) AndAlso C.TabIndex = 1 Then C.Text = FileName
-        Next
-        For Each C As Control In Box.Controls
-            If TypeOf C Is Button AndAlso C.TabIndex = 4 Then CType(C, Button).PerformClick()
-        Next
-    End Sub
-
-    Private Shared Sub Click(ByVal Main As MainForm, ByVal Handler As String)
-        Main.GetType().GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Main, EventArgs.Empty})
-    End Sub
-
-    ''' <summary>
     ''' A new scene with a textured box and a sphere placed as a viewer click places them (what the
     ''' creation panel's buttons set first), and a light from the Add Light item.
     ''' </summary>
@@ -102,11 +67,11 @@ Public Class SceneFileJobTests
         Dim ScenePath As String = Path.Combine(Folder, "three.ns")
         Settings.Default.SaveCompressed = False
 
-        OnModal(Sub(Box) Choose(Box, ScenePath), Sub() Click(Main, "SaveAsToolStripMenuItem_Click"))
+        Answering(Sub() Click(Main, "SaveAsToolStripMenuItem_Click"), PickFile(ScenePath))
         Main.Modified = False
         Click(Main, "NewSceneToolStripMenuItem_Click")
         Assert.Equal(0, Globals.NimbusScene.GeometryCount)
-        OnModal(Sub(Box) Choose(Box, ScenePath), Sub() Click(Main, "OpenToolStripMenuItem_Click"))
+        Answering(Sub() Click(Main, "OpenToolStripMenuItem_Click"), PickFile(ScenePath))
 
         Assert.Equal(Before, Describe(Globals.NimbusScene))
         Assert.Equal(Microsoft.DirectX.Direct3D.Format.A8R8G8B8, TextureFormat(Globals.NimbusScene))
@@ -162,7 +127,7 @@ Public Class SceneFileJobTests
         Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
         Main.Modified = False
         Dim Scene As MyScene = Globals.NimbusScene
-        OnModal(Sub(Box) Box.Close(), Sub() Click(Main, "OpenToolStripMenuItem_Click"))
+        Answering(Sub() Click(Main, "OpenToolStripMenuItem_Click"))
         Assert.Same(Scene, Globals.NimbusScene)
         Assert.Equal(2, Scene.GeometryCount)
         Assert.True(Main.Enabled)
@@ -172,10 +137,11 @@ Public Class SceneFileJobTests
     Public Sub SceneInformationShowsTheSceneCounts()
         Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
         Dim Shown As String = ""
-        OnModal(Sub(Box)
-                    Shown = Box.Text & vbLf & Box.Controls.OfType(Of RichTextBox)().Single().Text
-                    Box.Close()
-                End Sub, Sub() Click(Main, "SceneInformationToolStripMenuItem_Click"))
+        Answering(Sub() Click(Main, "SceneInformationToolStripMenuItem_Click"),
+                  Sub(Box)
+                      Shown = Box.Text & vbLf & Box.Controls.OfType(Of RichTextBox)().Single().Text
+                      Box.Close()
+                  End Sub)
         Assert.StartsWith("Scene Statistics", Shown)
         Assert.Contains("Number Of Static Geometries: 2", Shown)
         Assert.Contains("Number Of Textures: 1", Shown)
@@ -185,10 +151,11 @@ Public Class SceneFileJobTests
     Public Sub PreviewShowsTheSceneUntilClosed()
         Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
         Dim Opened As Form = Nothing
-        OnModal(Sub(Box)
-                    Opened = Box
-                    Box.Close()
-                End Sub, Sub() Click(Main, "PreviewSceneToolStripMenuItem_Click"))
+        Answering(Sub() Click(Main, "PreviewSceneToolStripMenuItem_Click"),
+                  Sub(Box)
+                      Opened = Box
+                      Box.Close()
+                  End Sub)
         Assert.IsType(Of Preview)(Opened)
         Assert.True(Main.Created1)
         Assert.True(Globals.NimbusScene.LineGrid(0).Enabled)
@@ -198,7 +165,7 @@ Public Class SceneFileJobTests
     Public Sub ScreenshotIsWrittenToTheChosenImageFile()
         Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
         Dim ShotPath As String = Path.Combine(ScratchFolder(), "shot.png")
-        OnModal(Sub(Box) Choose(Box, ShotPath), Sub() Click(Main, "CaptureScreenshotToolStrip_Click"))
+        Answering(Sub() Click(Main, "CaptureScreenshotToolStrip_Click"), PickFile(ShotPath))
         Using Shot As Image = Image.FromFile(ShotPath)
             Assert.Equal(Main.Viewer.Width, Shot.Width)
             Assert.Equal(Main.Viewer.Height, Shot.Height)

@@ -49,4 +49,73 @@ Friend Module TestHost
         End Try
         Return Texts
     End Function
+
+    ''' <summary>
+    ''' Runs Work and hands each modal window it opens to the next of Answers (closing those left over);
+    ''' returns their titles, and the message of an answer that failed.
+    ''' </summary>
+    Public Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
+        Dim Seen As New List(Of String), Done As New List(Of Form), Busy As Boolean
+        Dim Watch As New Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   If Busy Then Exit Sub
+                                   ' A window shown again (the modeler reuses its message box) is a new question.
+                                   Done.RemoveAll(Function(Box) Not Box.Visible)
+                                   For Each Box As Form In Application.OpenForms
+                                       If Box.Modal AndAlso Box.Visible AndAlso Not Done.Contains(Box) Then
+                                           Busy = True
+                                           Done.Add(Box)
+                                           Seen.Add(Box.Text)
+                                           Try
+                                               If Seen.Count <= Answers.Length AndAlso Answers(Seen.Count - 1) IsNot Nothing Then Answers(Seen.Count - 1)(Box) Else Box.Close()
+                                           Catch ex As Exception
+                                               Seen.Add(ex.Message)
+                                               Box.Close()
+                                           Finally
+                                               Busy = False
+                                           End Try
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        Watch.Start()
+        Try
+            Work()
+        Finally
+            Watch.Stop()
+            Watch.Dispose()
+        End Try
+        Return Seen
+    End Function
+
+    ''' <summary>
+    ''' Answers a file dialog with each of Names in turn (a folder, then the files in it).
+    ''' </summary>
+    Public Function PickFile(ByVal ParamArray Names() As String) As Action(Of Form)
+        Return Sub(Box)
+                   For Each Name As String In Names
+                       Inside(Box).OfType(Of ComboBox).First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Name
+                       CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso {"Open", "Save"}.Contains(C.Text.Replace("&", ""))), Button).PerformClick()
+                   Next
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Every control within Parent, at any depth.
+    ''' </summary>
+    Public Iterator Function Inside(ByVal Parent As Control) As IEnumerable(Of Control)
+        For Each Child As Control In Parent.Controls
+            Yield Child
+            For Each Inner As Control In Inside(Child)
+                Yield Inner
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Calls one of Form's own event handlers, as its menu item or button does.
+    ''' </summary>
+    Public Sub Click(ByVal Form As Object, ByVal Handler As String)
+        Form.GetType().GetMethod(Handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, {Form, EventArgs.Empty})
+    End Sub
 End Module
