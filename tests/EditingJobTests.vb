@@ -45,25 +45,6 @@ Public Class EditingJobTests
         Mouse(Main, "OnMouseUp")
     End Sub
 
-    ' Runs Work and answers the message box it shows: OK ("Delete") or Cancel.
-    Private Shared Sub Answer(ByVal Work As Action, ByVal Ok As Boolean)
-        Dim Watch As New Timer With {.Interval = 50}
-        AddHandler Watch.Tick, Sub()
-                                   For Each Box As Form In Application.OpenForms
-                                       If TypeOf Box Is MessageBoxForm AndAlso Box.Modal Then
-                                           If Ok Then DirectCast(Box, MessageBoxForm).OK_Button.PerformClick() Else DirectCast(Box, MessageBoxForm).Cancel_Button.PerformClick()
-                                           Exit For
-                                       End If
-                                   Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Stop()
-        End Try
-    End Sub
-
     <Fact>
     Public Sub CloneAddsAGeometryThatUndoRemovesAndRedoBringsBack()
         Dim Main As MainForm = StartModeler()
@@ -121,9 +102,9 @@ Public Class EditingJobTests
         Dim Main As MainForm = StartModeler()
         NewBox(Main)
         Dim Count As Integer = Globals.NimbusScene.GeometryCount
-        Answer(Sub() Main.DeleteToolStripMenuItem.PerformClick(), False)
+        Answering(Sub() Main.DeleteToolStripMenuItem.PerformClick(), No)
         Assert.Equal(Count, Globals.NimbusScene.GeometryCount)
-        Answer(Sub() Main.DeleteToolStripMenuItem1.PerformClick(), True)
+        Answering(Sub() Main.DeleteToolStripMenuItem1.PerformClick(), Yes)
         Assert.Equal(Count - 1, Globals.NimbusScene.GeometryCount)
         Assert.Equal(Count - 1, Main.SelectedObjectTree.Nodes("Geometries").Nodes.Count)
         Assert.Equal(-1, Globals.NimbusScene.SelectedObject)
@@ -287,7 +268,7 @@ Public Class EditingJobTests
         Dim Skies As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Effects").Nodes("Sky Dome Collection").Nodes
         Dim Count As Integer = Globals.NimbusScene.SkyCount
         Main.SelectedObjectTree.SelectedNode = Skies(Count - 1)
-        Answer(Sub() Main.RemoveToolStripMenuItem2.PerformClick(), True)
+        Answering(Sub() Main.RemoveToolStripMenuItem2.PerformClick(), Yes)
         Assert.Equal(Count - 1, Globals.NimbusScene.SkyCount)
         Assert.Equal(Count - 1, Skies.Count)
     End Sub

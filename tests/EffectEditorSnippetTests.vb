@@ -8,8 +8,6 @@ Imports Nimbus
 ''' file, clipboard, find and include jobs, on the editor shown modeless.
 ''' </summary>
 Public Class EffectEditorSnippetTests
-    Private Shared ReadOnly Yes As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).OK_Button.PerformClick()
-    Private Shared ReadOnly No As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).Cancel_Button.PerformClick()
 
     Private Shared Function NewEditor(ByVal Text As String) As NimbusModeler.EffectEditor
         StartModeler()

@@ -32,7 +32,6 @@ Public Class MaterialEffectJobTests
         Return Sub(Box) Box.BeginInvoke(New MethodInvoker(Sub() Work(Box)))
     End Function
 
-    Private Shared ReadOnly Confirm As Action(Of Form) = Sub(Box) CType(Box, MessageBoxForm).OK_Button.PerformClick()
 
     Private Shared Function NewPng(ByVal Folder As String, ByVal Name As String) As String
         Dim FileName As String = Path.Combine(Folder, Name)
@@ -101,9 +100,9 @@ Public Class MaterialEffectJobTests
         Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("Sprites").LastNode
         Assert.Equal({"Deleting Object"}, Answering(Sub() Main.RemoveSpriteToolStripMenuItem.PerformClick(), Sub(Box) Box.Close()))
         Assert.Equal(Sprites, S.SpriteCount)
-        Answering(Sub() Main.RemoveSpriteToolStripMenuItem.PerformClick(), Confirm)
+        Answering(Sub() Main.RemoveSpriteToolStripMenuItem.PerformClick(), Yes)
         Main.SelectedObjectTree.SelectedNode = TwoD.Nodes("AnimatedSprites").LastNode
-        Answering(Sub() Main.RemoveAnimatedSpriteToolStripMenuItem.PerformClick(), Confirm)
+        Answering(Sub() Main.RemoveAnimatedSpriteToolStripMenuItem.PerformClick(), Yes)
         Assert.Equal({Sprites - 1, Animated - 1, Indexed}, {S.SpriteCount, S.AnimatedSpriteCount, S.ObjectIndexer.Count})
         Assert.Equal({Sprites - 1, Animated - 1}, {TwoD.Nodes("Sprites").Nodes.Count, TwoD.Nodes("AnimatedSprites").Nodes.Count})
     End Sub
@@ -296,7 +295,7 @@ Public Class MaterialEffectJobTests
         Answering(Sub() Main.DeleteToolStripMenuItem3.PerformClick(), Sub(Box) Box.Close())
         Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
         Main.SelectedObjectTree.SelectedNode = Node
-        Answering(Sub() Main.DeleteToolStripMenuItem3.PerformClick(), Confirm)
+        Answering(Sub() Main.DeleteToolStripMenuItem3.PerformClick(), Yes)
         Assert.Equal(Effects, Globals.NimbusScene.EffectCount)
     End Sub
 End Class

@@ -50,6 +50,10 @@ Friend Module TestHost
         Return Texts
     End Function
 
+    ' The answers to the modeler's own questions (UIMessageBox): its OK button ("Delete", "Yes") and Cancel.
+    Public ReadOnly Yes As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).OK_Button.PerformClick()
+    Public ReadOnly No As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).Cancel_Button.PerformClick()
+
     ''' <summary>
     ''' Runs Work and hands each modal window it opens to the next of Answers (closing those left over);
     ''' returns their titles, and the message of an answer that failed.

@@ -16,22 +16,6 @@ Public Class ViewHelpJobTests
         GetType(Control).GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {Args})
     End Sub
 
-    ' Runs Work and answers OK to each of the modeler's own questions (UIMessageBox) that it asks.
-    Private Shared Sub AnswerOK(ByVal Work As Action)
-        Dim Watch As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler Watch.Tick, Sub()
-                                   For Each Box As MessageBoxForm In Application.OpenForms.OfType(Of MessageBoxForm)().ToList()
-                                       Box.OK_Button.PerformClick()
-                                   Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Dispose()
-        End Try
-    End Sub
-
     <Fact>
     Public Sub CameraMenuActivatesSetsLensAndRemovesTheSelectedCamera()
         Dim Main As MainForm = StartModeler()
@@ -58,7 +42,7 @@ Public Class ViewHelpJobTests
         ' Remove asks first: a cancelled question keeps the camera, Delete removes it and the view falls back.
         CloseMessageBoxes(Sub() Main.DeleteCameraToolStripMenuItem.PerformClick())
         Assert.Equal(Before + 2, Scene.CameraCount)
-        AnswerOK(Sub() Main.DeleteCameraToolStripMenuItem.PerformClick())
+        Answering(Sub() Main.DeleteCameraToolStripMenuItem.PerformClick(), Yes)
         Assert.Equal(Before + 1, Scene.CameraCount)
         Assert.Equal(Scene.CameraCount, Main.SelectedObjectTree.Nodes("Cameras").Nodes.Count)
         Assert.Equal(Before, Scene.SelectedCamera)
@@ -143,7 +127,7 @@ Public Class ViewHelpJobTests
         Dim Count As Integer = Scene.CameraCount
         CloseMessageBoxes(Sub() Main.RestoreToDefaultToolStripMenuItem.PerformClick())
         Assert.Equal(Count, Scene.CameraCount)
-        AnswerOK(Sub() Main.RestoreToDefaultToolStripMenuItem.PerformClick())
+        Answering(Sub() Main.RestoreToDefaultToolStripMenuItem.PerformClick(), Yes)
         Assert.Equal(2, Scene.CameraCount)
         Assert.Equal(2, Main.SelectedObjectTree.Nodes("Cameras").Nodes.Count)
         Assert.Equal(0, Scene.SelectedCamera)
