@@ -25,7 +25,7 @@ Public Class EditingJobTests
 
     ' Raises the viewer's mouse event, so that the handler MainForm joined to it runs.
     Private Shared Sub Mouse(ByVal Main As MainForm, ByVal Name As String)
-        GetType(Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main.Viewer, {New MouseEventArgs(MouseButtons.Left, 1, Cursor.X, Cursor.Y, 0)})
+        Raise(Main.Viewer, Name, New MouseEventArgs(MouseButtons.Left, 1, Cursor.X, Cursor.Y, 0))
     End Sub
 
     ' A Select click on empty sky; the first click only gives the viewer focus, as MainForm means.

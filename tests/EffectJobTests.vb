@@ -70,7 +70,7 @@ Public Class EffectJobTests
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(2)
         Assert.True(Editor.PropertyGrid1.Visible)
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(1)
-        Answering(Sub() GetType(Label).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Editor.Label2, {EventArgs.Empty}),
+        Answering(Sub() Raise(Editor.Label2, "OnClick", EventArgs.Empty),
                   Sub(Box)
                       Box.Controls.OfType(Of ColorControl).First().Color = Color.Lime
                       Box.Close()

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports Xunit
 Imports Nimbus
 Imports NimbusModeler
@@ -9,8 +8,6 @@ Imports NimbusModeler
 ''' the track bar, the track mixer, and the animation recorded to a video file.
 ''' </summary>
 Public Class TerrainAnimationJobTests
-    Private Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-
     ''' <summary>
     ''' The modeler as My.Application starts it: the panels reach MainForm through its default instance.
     ''' </summary>
@@ -22,7 +19,7 @@ Public Class TerrainAnimationJobTests
 
     ''' <summary>Raises a mouse event on the viewer, as the user's mouse does.</summary>
     Private Shared Sub Mouse(ByVal Main As MainForm, ByVal Kind As String, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Button As MouseButtons = MouseButtons.Left)
-        GetType(Control).GetMethod("OnMouse" & Kind, Hidden).Invoke(Main.Viewer, New Object() {New MouseEventArgs(Button, 1, X, Y, 0)})
+        Raise(Main.Viewer, "OnMouse" & Kind, New MouseEventArgs(Button, 1, X, Y, 0))
     End Sub
 
     Private Shared Sub Drag(ByVal Main As MainForm, Optional ByVal Button As MouseButtons = MouseButtons.Left, Optional ByVal X As Integer = 0)
@@ -54,50 +51,24 @@ Public Class TerrainAnimationJobTests
     End Function
 
     ''' <summary>
-    ''' Runs Work and answers the modal dialogs it opens: a file dialog gets FileName, the video options
-    ''' a 64x48 picture of one second.
+    ''' The answer to each of the recording's dialogs: the video options get a 64x48 picture of one second,
+    ''' a file dialog gets FileName.
     ''' </summary>
-    Private Shared Sub Answering(ByVal Work As Action, ByVal FileName As String)
-        Answering(Work,
-                  Sub(Box)
-                      Dim Options = TryCast(Box, VideoOptions)
-                      If Options IsNot Nothing Then
-                          Options.CustomSize.Checked = True
-                          Options.SizeWidth.Value = 64
-                          Options.SizeHeight.Value = 48
-                          Options.CheckBox1.Checked = False
-                          Options.NumericUpDown1.Value = 1
-                          Options.Button1.PerformClick()
-                      Else
-                          Dim Controls As New List(Of Control)
-                          Dim Walk As Action(Of Control) = Nothing
-                          Walk = Sub(C)
-                                     Controls.Add(C)
-                                     For Each Child As Control In C.Controls
-                                         Walk(Child)
-                                     Next
-                                 End Sub
-                          Walk(Box)
-                          Controls.First(Function(C) C.GetType() Is GetType(ComboBox) AndAlso Not C.Text.Contains("*")).Text = FileName
-                          Controls.OfType(Of Button)().First(Function(B) B.Text = "Save" OrElse B.Text = "Open").PerformClick()
-                      End If
-                  End Sub)
-    End Sub
-
-    ''' <summary>Runs Work and hands the modal window it opens to Reply.</summary>
-    Private Shared Sub Answering(ByVal Work As Action, ByVal Reply As Action(Of Form))
-        Dim Answer As New System.Windows.Forms.Timer With {.Interval = 50}
-        AddHandler Answer.Tick, Sub()
-                                    Dim Box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(F) F.Modal)
-                                    If Box IsNot Nothing Then Reply(Box)
-                                End Sub
-        Answer.Start()
-        Try
-            Work()
-        Finally
-            Answer.Stop()
-        End Try
-    End Sub
+    Private Shared Function RecordingAnswer(ByVal FileName As String) As Action(Of Form)
+        Return Sub(Box)
+                   Dim Options = TryCast(Box, VideoOptions)
+                   If Options Is Nothing Then
+                       PickFile(FileName)(Box)
+                   Else
+                       Options.CustomSize.Checked = True
+                       Options.SizeWidth.Value = 64
+                       Options.SizeHeight.Value = 48
+                       Options.CheckBox1.Checked = False
+                       Options.NumericUpDown1.Value = 1
+                       Options.Button1.PerformClick()
+                   End If
+               End Sub
+    End Function
 
     ''' <summary>Waits for the progress splash that Assistant.StartWorker shows from its own thread to close.</summary>
     Private Shared Sub AfterWorker()
@@ -156,7 +127,7 @@ Public Class TerrainAnimationJobTests
         Dim Before As String = Positions(Sphere)
         Main.DeformToolStripMenuItem.PerformClick()
         Assert.True(Main.DeformGeometry1.Visible)
-        GetType(Control).GetMethod("OnClick", Hidden).Invoke(Main.DeformGeometry1.CheckBox3, New Object() {EventArgs.Empty})
+        Raise(Main.DeformGeometry1.CheckBox3, "OnClick", EventArgs.Empty)
         Main.DeformGeometry1.NumericUpDown1.Value = 30
         Assert.NotEqual(Before, Positions(Sphere))
         Main.DeformGeometry1.NumericUpDown1.Value = 0
@@ -210,9 +181,9 @@ Public Class TerrainAnimationJobTests
     ''' <summary>60 frames at 30 a second on the track bar and its thumb on Frame; with Scrub, dragged there.</summary>
     Private Shared Sub AtFrame(ByVal Main As MainForm, ByVal Frame As Integer, Optional ByVal Scrub As Boolean = False)
         Main.AnimationController.MaxFrameInput.Text = "60"
-        GetType(Control).GetMethod("OnValidating", Hidden).Invoke(Main.AnimationController.MaxFrameInput, New Object() {New ComponentModel.CancelEventArgs()})
+        Raise(Main.AnimationController.MaxFrameInput, "OnValidating", New ComponentModel.CancelEventArgs())
         Main.AnimationController.Value = Frame
-        If Scrub Then GetType(TrackBar).GetMethod("OnScroll", Hidden).Invoke(Main.AnimationController.Track, New Object() {EventArgs.Empty})
+        If Scrub Then Raise(Main.AnimationController.Track, "OnScroll", EventArgs.Empty)
     End Sub
 
     <Fact>
@@ -248,7 +219,7 @@ Public Class TerrainAnimationJobTests
         Dim Movie As String = Path.Combine(ScratchFolder(), "take.wmv")
         NimbusModeler.My.MySettings.Default.VideoFPS = 5
         ' The save dialog gets the file name, the video options 64x48 and one second.
-        Answering(Sub() Main.ToolStripButton1.PerformClick(), Movie)
+        Answering(Sub() Main.ToolStripButton1.PerformClick(), RecordingAnswer(Movie), RecordingAnswer(Movie))
 
         Using Reader As New BinaryReader(File.OpenRead(Movie))
             Assert.Equal("WMSTANDIN1", New String(Reader.ReadChars(10)))

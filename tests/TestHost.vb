@@ -117,6 +117,13 @@ Friend Module TestHost
     End Function
 
     ''' <summary>
+    ''' Raises one of Target's protected events (OnMouseDown, OnClick, OnScroll...) as Windows would.
+    ''' </summary>
+    Public Sub Raise(ByVal Target As Control, ByVal OnEvent As String, ByVal Args As EventArgs)
+        Target.GetType().GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {Args})
+    End Sub
+
+    ''' <summary>
     ''' Calls one of Form's own event handlers, as its menu item or button does.
     ''' </summary>
     Public Sub Click(ByVal Form As Object, ByVal Handler As String)

@@ -10,7 +10,7 @@ Public Class UVEditorJobTests
 
     ' Raises one of a control's protected input events (OnMouseDown, OnMouseMove...) as Windows would.
     Private Shared Sub Raise(ByVal Target As Control, ByVal OnEvent As String, ByVal X As Integer, ByVal Y As Integer, ByVal Button As MouseButtons)
-        GetType(Control).GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {New MouseEventArgs(Button, 1, X, Y, 0)})
+        TestHost.Raise(Target, OnEvent, New MouseEventArgs(Button, 1, X, Y, 0))
     End Sub
 
     Private Shared Function Vertices(ByVal G As Geometry) As FVFPositionNormalTextured()

@@ -11,11 +11,6 @@ Imports NimbusModeler
 ''' </summary>
 Public Class ViewHelpJobTests
 
-    ' Raises one of the viewer's protected input events (OnMouseWheel, OnKeyDown...) as Windows would.
-    Private Shared Sub Raise(ByVal Target As Control, ByVal OnEvent As String, ByVal Args As EventArgs)
-        GetType(Control).GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {Args})
-    End Sub
-
     <Fact>
     Public Sub CameraMenuActivatesSetsLensAndRemovesTheSelectedCamera()
         Dim Main As MainForm = StartModeler()
