@@ -82,6 +82,26 @@ Public Class EffectJobTests
     End Sub
 
     <Fact>
+    Public Sub IntegerSliderKeepsTheValueItIsMovedTo()
+        Dim Main As MainForm = StartModeler()
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Main.AddNewEffectToolStripMenuItem.PerformClick()
+        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
+        Main.SelectedObjectTree.SelectedNode = Node
+        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "int Steps <string UIWidget=""Slider""; int UIMin=0; int UIMax=20;> = 7;" & vbLf & Technique)
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects), Editor As EffectParameterEditor = Main.EffectParameterEditor1
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
+        Assert.Equal(7, Editor.TrackBar1.Value)
+        Editor.TrackBar1.Value = 12
+        Raise(Editor.TrackBar1, "OnScroll", EventArgs.Empty)
+        Assert.Equal("12", Editor.Label4.Text)
+        Assert.Equal(12, E.Parameters(0).ParameterValue)
+        Main.SelectedObjectTree.SelectedNode = Node
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
+        Assert.Equal(12, Editor.TrackBar1.Value)
+    End Sub
+
+    <Fact>
     Public Sub MaterialEditorEditEffectCompilesOntoTheGeometryMaterial()
         Dim Main As MainForm = StartModeler()
         Main.CreationType = CreationType.Box

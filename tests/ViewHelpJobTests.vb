@@ -183,6 +183,26 @@ Public Class ViewHelpJobTests
     End Sub
 
     <Fact>
+    Public Sub PreviewClearsWithItsSetBackColorAndTheViewKeepsItsOwn()
+        Dim Main As MainForm = StartModeler()
+        Dim Own As Color = UIRender.Core.BackColor, Cleared As Integer
+        Using Chooser As New Preview
+            Answering(Sub() Click(Chooser, "SetBackColor1ToolStripMenuItem_Click"),
+                      Sub(Box)
+                          CType(Box.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box), ColorDialog).Color = Color.FromArgb(0, 128, 255)
+                          Box.Controls.OfType(Of Button)().First(Function(B) B.Text = "OK").PerformClick()
+                      End Sub)
+        End Using
+        Answering(Sub() Click(Main, "PreviewSceneToolStripMenuItem_Click"),
+                  Sub(Box)
+                      Cleared = CType(UIRender.Core.Direct3DDevice.GetBackBuffer(0, 0, BackBufferType.Mono).LockRectangle(GetType(Integer), LockFlags.ReadOnly, 1), Integer())(0)
+                      Box.Close()
+                  End Sub)
+        Assert.Equal(&H80FF, Cleared And &HFFFFFF)
+        Assert.Equal(Own, UIRender.Core.BackColor)
+    End Sub
+
+    <Fact>
     Public Sub ToolsAndHelpWindowsOpen()
         Dim Main As MainForm = StartModeler()
         Main.RadianToDegreeConverterToolStripMenuItem.PerformClick()

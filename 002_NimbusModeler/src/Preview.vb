@@ -101,9 +101,9 @@ Public Class Preview
 
     ''' <summary>
     ''' Runs its own render loop inside the Shown handler and returns only after the form starts
-    ''' closing. The core view, projection, shading and cull mode and the line grid are shared with
-    ''' the main scene. They are saved here and restored after the loop, so anything else changed
-    ''' here must be restored as well.
+    ''' closing. The core view, projection, shading and cull mode, back colour and the line grid are
+    ''' shared with the main scene. They are saved here and restored after the loop, so anything
+    ''' else changed here must be restored as well. The preview clears with PreviewBackColor.
     ''' </summary>
     Private Sub Preview_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
@@ -114,6 +114,7 @@ Public Class Preview
         Dim SaveProjection As Nimbus.Matrix = Globals.NimbusScene.Core.Projection
         Dim SaveShadingMode As ShadingMode = Globals.NimbusScene.Core.ShadingMode
         Dim SaveCullMode As Cull = Globals.NimbusScene.Core.CullMode
+        Dim SaveBackColor As Color = Globals.NimbusScene.Core.BackColor
 
         Globals.NimbusScene.LineGrid(0).Enabled = False
 
@@ -136,6 +137,7 @@ Public Class Preview
         ' never ends.
         While Not closing1
             TimeElapsed = Globals.NimbusScene.Core.GetElapsedTime()
+            Globals.NimbusScene.Core.BackColor = My.Settings.PreviewBackColor
             ' The scene is reorganized only when the camera has moved.
             If camera.IsTransformed Then
                 camera.Update()
@@ -152,6 +154,7 @@ Public Class Preview
         Globals.NimbusScene.Core.Projection = SaveProjection
         Globals.NimbusScene.Core.ShadingMode = SaveShadingMode
         Globals.NimbusScene.Core.CullMode = SaveCullMode
+        Globals.NimbusScene.Core.BackColor = SaveBackColor
 
         MainForm.Created1 = True
 

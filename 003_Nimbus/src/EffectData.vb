@@ -68,8 +68,9 @@ Public Enum EffectParameterType
     Surface = 28
     D3DMatrix = 29
     D3DMatrixArray = 30
-    ' The modeler's names, after the HLSL types.
-    Bool = [Boolean]
+    ' The modeler's names, after the HLSL types. Bool is the modeler's integer kind: an Integer
+    ' slider or a packed ARGB colour.
+    Bool = [Integer]
     Float1 = [Single]
     Float3 = Vector3
     Float1x3 = D3DVECTOR3
