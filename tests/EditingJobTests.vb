@@ -88,6 +88,19 @@ Public Class EditingJobTests
     End Sub
 
     <Fact>
+    Public Sub PasteWithAnEmptyClipboardRecordsNoUndoStep()
+        Dim Main As MainForm = StartModeler()
+        NewBox(Main)
+        Main.InternalClippboardToolStripMenuItem.PerformClick()
+        ClickEmptySpace(Main)
+        Dim Count As Integer = Globals.NimbusScene.GeometryCount
+        Dim Undo As String = Main.UndoToolStripMenuItem.ToolTipText
+        Main.PasteToolStripMenuItem.PerformClick()
+        Assert.Equal(Count, Globals.NimbusScene.GeometryCount)
+        Assert.Equal(Undo, Main.UndoToolStripMenuItem.ToolTipText)
+    End Sub
+
+    <Fact>
     Public Sub ASelectClickOnEmptySpaceShowsTheGroupNodeOfTheLastKind()
         Dim Main As MainForm = StartModeler()
         NewBox(Main)

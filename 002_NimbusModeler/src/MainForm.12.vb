@@ -381,6 +381,7 @@ Partial Public Class MainForm
                     Next
                 End If
             ElseIf Globals.NimbusScene.SelectedObjectType = Nimbus.NimbusScene.ObjectType.None AndAlso SelectedObjectTree.SelectedNode IsNot Nothing AndAlso SelectedObjectTree.SelectedNode.Name = "Geometries" Then
+                Dim Count As Integer = Globals.NimbusScene.GeometryCount
                 If MyClipBoard.GeometrySubsetCopy IsNot Nothing Then
                     If Not MyClipBoard.GeometrySubsetCopy.Disposed Then
                         Globals.NimbusScene.AddGeometry(MyClipBoard.GeometrySubsetCopy.Clone(), SelectedObjectTree)
@@ -388,8 +389,9 @@ Partial Public Class MainForm
                 ElseIf MyClipBoard.GeometryCopy IsNot Nothing AndAlso Not MyClipBoard.GeometryCopy.Disposed Then
                     Globals.NimbusScene.AddGeometry(MyClipBoard.GeometryCopy.Clone(), SelectedObjectTree)
                 End If
-                ' The undo entry deletes the last geometry, the one just appended by the paste.
-                RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.GeometryCount - 1, Nimbus.NimbusScene.ObjectType.Geometry, -1, "", -1, "Paste")
+                ' The undo entry deletes the last geometry, the one just appended by the paste; with
+                ' nothing pasted there is nothing to undo.
+                If Globals.NimbusScene.GeometryCount > Count Then RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.GeometryCount - 1, Nimbus.NimbusScene.ObjectType.Geometry, -1, "", -1, "Paste")
             End If
         End If
     End Sub
