@@ -185,6 +185,9 @@ Public Class EditingJobTests
         Main.TransformationsToolStripMenuItem.PerformClick()
         Main.DropToFlorToolStripMenuItem.PerformClick()
         Assert.Equal(0.0F, Box.Y + Box.BoundingBox.Min.Y, 4)
+        ' A box on the floor stays where it is.
+        Main.DropToFlorToolStripMenuItem.PerformClick()
+        Assert.Equal(0.0F, Box.Y + Box.BoundingBox.Min.Y, 4)
         Main.CenterGeometryToolStripMenuItem.PerformClick()
         Assert.Equal(0.0F, Box.BoundingBox.Min.Y + Box.BoundingBox.Max.Y, 4)
         Main.EnableToolStripMenuItem.PerformClick()
@@ -211,6 +214,9 @@ Public Class EditingJobTests
         Dim Box As Geometry = NewBox(Main)
         Assert.True(Main.PlantOnToTerrainToolStripMenuItem.Enabled)
         Dim Height As Single = Globals.NimbusScene.Terrain(Globals.NimbusScene.CurrentTerrain).GetSurfaceHeight(Box.X, Box.Z)
+        Main.PlantOnToTerrainToolStripMenuItem.PerformClick()
+        Assert.Equal(Height, Box.Y + Box.BoundingBox.Min.Y, 3)
+        ' Planted again, the box stays on the ground it flattened.
         Main.PlantOnToTerrainToolStripMenuItem.PerformClick()
         Assert.Equal(Height, Box.Y + Box.BoundingBox.Min.Y, 3)
     End Sub

@@ -501,16 +501,17 @@ Partial Public Class MainForm
             If NimbusScene.SelectedObject > -1 Then
                 If NimbusScene.CurrentTerrain > -1 Then
                     Dim terrainheight As Single = NimbusScene.Terrain(NimbusScene.CurrentTerrain).GetSurfaceHeight(NimbusScene.Geometry(NimbusScene.SelectedObject).X, NimbusScene.Geometry(NimbusScene.SelectedObject).Z)
-                    ' The bottom of the bounding box is moved to the terrain height sampled at the
-                    ' object's X and Z. With Min.Y = 5 and terrain height 2, Y drops by 3.
-                    NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= (NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y - terrainheight)
+                    ' The bottom of the bounding box (the vertices' own box, placed at Y) is moved to
+                    ' the terrain height sampled at the object's X and Z. With Min.Y = -1 and terrain
+                    ' height 2, Y becomes 3.
+                    NimbusScene.Geometry(NimbusScene.SelectedObject).Y = terrainheight - NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                 Else
-                    ' Without terrain, the box is shifted by -Min.Y, so Min.Y = -1 raises Y by 1,
-                    ' whether or not it reaches above zero.
+                    ' Without terrain, the bottom is moved to zero, so Min.Y = -1 gives Y = 1, whether
+                    ' or not the box reaches above zero.
                     If NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.Y > 0 Then
-                        NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
+                        NimbusScene.Geometry(NimbusScene.SelectedObject).Y = -NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                     Else
-                        NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
+                        NimbusScene.Geometry(NimbusScene.SelectedObject).Y = -NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                     End If
                 End If
                 Modified = True

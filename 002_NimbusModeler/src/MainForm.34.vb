@@ -266,17 +266,18 @@ Partial Public Class MainForm
                 ' a selected terrain.
                 Dim TerrainYHeight As Single = NimbusScene.Terrain(NimbusScene.CurrentTerrain).GetSurfaceHeight(NimbusScene.Geometry(NimbusScene.SelectedObject).X, NimbusScene.Geometry(NimbusScene.SelectedObject).Z)
 
-                ' Shift Y by the gap between the bottom of the bounding box and the terrain
-                ' height. With Min.Y at 5 and terrain at 2, Y drops by 3.
-                NimbusScene.Geometry(NimbusScene.SelectedObject).Y -= NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y - TerrainYHeight
-                ' The bounding box read next must reflect the new Y, so Update comes before it.
+                ' Set Y so that the bottom of the bounding box (the vertices' own box, placed at the
+                ' object's position) meets the terrain height. With Min.Y at -1 and terrain at 2, Y
+                ' becomes 3.
+                NimbusScene.Geometry(NimbusScene.SelectedObject).Y = TerrainYHeight - NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                 NimbusScene.Geometry(NimbusScene.SelectedObject).Update()
-                Dim GeoMinY As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
+                ' The footprint and base read next are the box placed at the new position.
+                Dim GeoMinY As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).Y + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Y
                 Dim Nov As Integer = NimbusScene.Terrain(NimbusScene.CurrentTerrain).D3DMesh.NumberVertices
-                Dim Geoz As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.Z
-                Dim Geoz2 As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Z
-                Dim Geox As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.X
-                Dim Geox2 As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.X
+                Dim Geoz As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).Z + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.Z
+                Dim Geoz2 As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).Z + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.Z
+                Dim Geox As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).X + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.X
+                Dim Geox2 As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).X + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.X
                 Dim Rec As New Rectangle3D(Geox2, Geoz2, Geox, Geoz)
                 ' The offset uses half of the Max coordinate, and the sign test looks only at Min.
                 ' With Min.X 10 and Max.X 20, the first argument is 20 and the third is 30.
