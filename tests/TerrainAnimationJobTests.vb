@@ -121,6 +121,20 @@ Public Class TerrainAnimationJobTests
     End Sub
 
     <Fact>
+    Public Sub SetAsReadOnlyMakesTheChosenTerrainReadOnly()
+        Dim Main As MainForm = Modeler()
+        Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
+        Main.TerrainCreationTool1.FractailOptions.Checked = True
+        Main.TerrainCreationTool1.Generate.PerformClick()
+        AfterWorker()
+        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
+        Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
+        Main.SToolStripMenuItem.PerformClick()
+        Assert.True(Globals.NimbusScene.Terrain(Nodes.Count - 1).IsReadonly)
+        Main.CorePaint()
+    End Sub
+
+    <Fact>
     Public Sub DeformFoldsTheGeometryFromTheFirstAngleAndZeroRestoresIt()
         Dim Main As MainForm = Modeler()
         Dim Sphere As Nimbus.Geometry = NewSphere(Main)

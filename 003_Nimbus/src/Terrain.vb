@@ -2477,6 +2477,7 @@ Partial Public Class Terrain
         ' Without the attribute table, DrawSubset on the copy would have no subset ranges to
         ' draw.
         WriteOnlyMesh.SetAttributeTable(objMesh.GetAttributeTable)
+        IsReadonly1 = True
         Created1 = True
     End Sub
 
