@@ -261,6 +261,23 @@ Public Class GeometryEditJobTests
         Assert.True(String.IsNullOrEmpty(G.Validate()))
     End Sub
 
+    ' Each subset item joins its subset back as the geometry's last material; the subset's node follows it, so
+    ' that every node still names the material it acts on, and the scene counts as modified.
+    <Fact>
+    Public Sub SubsetNodesFollowTheirSubsetsThroughEachSubsetItem()
+        Dim G As Geometry = TwoSubsetBox()
+        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.SelectedNode.Nodes
+        For Each Item As ToolStripMenuItem In {Main.SmoothSubdivideToolStripMenuItem, Main.SimplifyToolStripMenuItem, Main.SimplifyVerticesToolStripMenuItem}
+            SelectSubset(0)
+            Dim Name As String = Nodes(0).Text
+            Main.Modified = False
+            Click(Item)
+            Assert.Equal(Name, G.Material(1).MaterialName)
+            Assert.Equal({G.Material(0).MaterialName, Name}, Nodes.Cast(Of TreeNode).Select(Function(N) N.Text))
+            Assert.True(Main.Modified)
+        Next
+    End Sub
+
     Private Function UVs(ByVal G As Geometry) As String
         Return String.Join(" ", Vertices(G).Select(Function(V) V.Tu.ToString("0.###") & "," & V.Tv.ToString("0.###")))
     End Function

@@ -648,6 +648,7 @@ Partial Public Class MainForm
         tmpsubset.TessellateNPatches(2, True)
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
+        SubsetJoinedLast()
         ' The handler is detached so that repeated runs do not attach it more than once.
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
@@ -672,6 +673,7 @@ Partial Public Class MainForm
         tmpsubset.SimplifyFaces(MeshFlags.SimplifyFace)
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
+        SubsetJoinedLast()
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
         ProgressNotificationBar.Visible = False
@@ -699,11 +701,25 @@ Partial Public Class MainForm
         tmpsubset.SimplifyVertices()
         NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
+        SubsetJoinedLast()
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
         ProgressNotificationBar.Visible = False
         ExitEditMode(EditingMode.SelectObject)
         CorePaint()
+    End Sub
+
+    ''' <summary>
+    ''' A subset item deletes the subset and joins its changed copy back as the geometry's last
+    ''' material, so the subset's node is moved last too and chosen again, as a click chooses it.
+    ''' </summary>
+    Private Sub SubsetJoinedLast()
+        Dim Subset As TreeNode = SelectedObjectTree.Nodes("Geometries").Nodes(NimbusScene.SelectedObject).Nodes(SelectedMaterialIndex)
+        Dim Geometry As TreeNode = Subset.Parent
+        Subset.Remove()
+        Geometry.Nodes.Add(Subset)
+        SelectedObjectTree.SelectedNode = Subset
+        Modified = True
     End Sub
 
 #End Region
