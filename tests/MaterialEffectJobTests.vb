@@ -52,16 +52,6 @@ Public Class MaterialEffectJobTests
     End Function
 
     ''' <summary>
-    ''' Answers the colour window a tool opens with Colour.
-    ''' </summary>
-    Private Shared Function ColourAnswer(ByVal Colour As Color) As Action(Of Form)
-        Return Sub(Box)
-                   CType(Inside(Box).First(Function(C) TypeOf C Is ColorControl), ColorControl).Color = Colour
-                   Box.Close()
-               End Sub
-    End Function
-
-    ''' <summary>
     ''' Lets the progress window of Assistant.StartWorker, which runs on a second UI thread, close before
     ''' this thread works on windows again: without it this host stalled now and then under Xvfb.
     ''' </summary>
@@ -206,12 +196,24 @@ Public Class MaterialEffectJobTests
     End Sub
 
     <Fact>
-    Public Sub MaterialEditorAmbientColourReachesTheGeometry()
+    Public Sub MaterialEditorAmbientColourPickedOnTheWheelReachesTheGeometry()
         Dim Main As MainForm = StartModeler()
         Dim G As Geometry = NewBoxMaterial(Main)
         Assert.True(Main.MaterialEditor1.Visible)
-        Assert.Equal({"Ambient Color"}, Answering(Sub() Main.MaterialEditor1.AmbientButton.PerformClick(), ColourAnswer(Color.FromArgb(255, 10, 20, 30))))
-        Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb, G.Material(0).BaseMaterial.AmbientColor.ToArgb)
+        ' The window holds the whole colour control; a click on the wheel's right rim, white as the start, picks red.
+        Assert.Equal({"Ambient Color"}, Answering(Sub() Main.MaterialEditor1.AmbientButton.PerformClick(),
+                                                  Sub(Box)
+                                                      Dim Picker As ColorControl = Inside(Box).OfType(Of ColorControl).First()
+                                                      Assert.True(Picker.Bottom <= Box.ClientSize.Height)
+                                                      Picker.Color = Color.White
+                                                      Dim Wheel As Rectangle = Inside(Picker).First(Function(C) C.Name = "ColorPickerPanel").Bounds
+                                                      Dim At As New MouseEventArgs(MouseButtons.Left, 1, Wheel.Right - 2, Wheel.Top + Math.Min(Wheel.Width, Wheel.Height) \ 2, 0)
+                                                      Raise(Picker, "OnMouseDown", At)
+                                                      Picker.Refresh()
+                                                      Raise(Picker, "OnMouseUp", At)
+                                                      Box.Close()
+                                                  End Sub))
+        Assert.Equal(Color.Red.ToArgb, G.Material(0).BaseMaterial.AmbientColor.ToArgb)
     End Sub
 
     <Fact>

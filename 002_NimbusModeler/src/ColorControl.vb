@@ -37,6 +37,7 @@ Public Class ColorControl
 
     ReadOnly Property ExpandedSize() As Size
         Get
+            EnsureColorWheel()
             Return BigSize
         End Get
     End Property
@@ -331,9 +332,9 @@ Public Class ColorControl
 
                     dist = Math.Sqrt(vector.X * vector.X + vector.Y * vector.Y) / radius
 
-                    ' Only a drag can leave the wheel, because a click must hit colorRegion. Past
-                    ' the rim, saturation is held at 255 and the pointer is pinned to the edge.
-                    If currentState = MouseState.DragInColor AndAlso dist > 1 Then
+                    ' A drag, or a click on colorRegion's edge pixels, can land past the rim:
+                    ' there saturation is held at 255 and the pointer is pinned to the edge.
+                    If dist > 1 Then
                         dist = 1
                         oldColorPoint = GetPoint(degrees, radius, centerPoint)
                     End If
