@@ -217,6 +217,24 @@ Public Class MaterialEffectJobTests
     End Sub
 
     <Fact>
+    Public Sub MaterialEditorDeletesItsTextureAndItsEffect()
+        Dim Main As MainForm = StartModeler()
+        Dim Fx As String = Path.Combine(ScratchFolder(), "plain.fx")
+        File.WriteAllText(Fx, EffectText)
+        Dim G As Geometry = NewBoxMaterial(Main)
+        Dim MaterialNode As TreeNode = Main.SelectedObjectTree.SelectedNode
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(NewPng(ScratchFolder(), "a.png")))
+        Main.MaterialEditor1.DeleteTexture.PerformClick()
+        ' An X file export writes a TextureFilename only for a texture path.
+        Assert.Null(G.Material(0).TexturePath)
+        Answering(Sub() Main.MaterialEditor1.LoadEffectButton.PerformClick(), PickFile(Fx))
+        Assert.Equal(4, MaterialNode.Nodes(0).Nodes.Count)
+        Main.MaterialEditor1.DeleteEffectButton.PerformClick()
+        Assert.False(G.Material(0).Effect.Created)
+        Assert.Empty(MaterialNode.Nodes(0).Nodes)
+    End Sub
+
+    <Fact>
     Public Sub MaterialAndTextureCopiedOntoAnotherBox()
         Dim Main As MainForm = StartModeler()
         Dim Png As String = NewPng(ScratchFolder(), "a.png")

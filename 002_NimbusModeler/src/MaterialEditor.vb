@@ -1012,8 +1012,8 @@ Public Class MaterialEditor
     End Sub
 
     ''' <summary>
-    ''' Handles DeleteTexture. The texture is disposed, but the reference stays set on the material,
-    ''' so later checks find a disposed object rather than Nothing.
+    ''' Handles DeleteTexture. The texture is disposed and the material gets a blank one, as a new
+    ''' material has.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteTexture.Click
         If Initialized = True Then
@@ -1025,12 +1025,14 @@ Public Class MaterialEditor
                         If Geometry.Material(Editingmat.TextureReference).Texture.Disposed = False Then
                             Geometry.Material(Editingmat.TextureReference).Texture.Dispose()
                         End If
+                        Geometry.Material(Editingmat.TextureReference).Texture = Texture.CreateNewTexture()
                     End If
                 ElseIf Not Geometry1 Is Nothing Then
                     If Not Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture Is Nothing Then
                         If Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Disposed = False Then
                             Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Dispose()
                         End If
+                        Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture = Texture.CreateNewTexture()
                     End If
                 End If
             Else
@@ -1039,6 +1041,7 @@ Public Class MaterialEditor
                         If Editingmat.Texture.Disposed = False Then
                             Editingmat.Texture.Dispose()
                         End If
+                        Editingmat.Texture = Texture.CreateNewTexture()
                     End If
                 End If
             End If
@@ -1333,7 +1336,7 @@ Public Class MaterialEditor
     End Sub
 
     ''' <summary>
-    ''' Disposes and disables the effect. Effect still points at the disposed object afterwards.
+    ''' Disposes and disables the effect; the material gets a blank one, as a new material has.
     ''' </summary>
     Private Sub DeleteEffectButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteEffectButton.Click
         If Initialized = True Then
@@ -1344,6 +1347,7 @@ Public Class MaterialEditor
 
                     Editingmat.Effect.Dispose()
                     Editingmat.EffectEnabled = False
+                    Editingmat.Effect = New Effect
                 End If
             End If
 
