@@ -140,6 +140,11 @@ Public Class MaterialEffectJobTests
         Main.SelectedObjectTree.SelectedNode = Materials(2)
         Main.DeleteMaterialToolStripMenuItem1.PerformClick()
         Assert.Equal({G.Material(0).MaterialName, G.Material(1).MaterialName}, Materials.Cast(Of TreeNode).Select(Function(N) N.Text))
+        ' Of the last two, the second goes with its node too.
+        Main.SelectedObjectTree.SelectedNode = Materials(1)
+        Main.DeleteMaterialToolStripMenuItem1.PerformClick()
+        Assert.Equal(1, G.NumberOfMaterials)
+        Assert.Equal({G.Material(0).MaterialName}, Materials.Cast(Of TreeNode).Select(Function(N) N.Text))
     End Sub
 
     <Fact>

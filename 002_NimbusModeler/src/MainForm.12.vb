@@ -73,11 +73,8 @@ Partial Public Class MainForm
                     ' shorter material list before Organize.
                     Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).Optimize(MeshFlags.OptimizeAttributeSort)
                     Globals.NimbusScene.Organize(Globals.NimbusScene.SelectedObject, Nimbus.NimbusScene.ObjectType.Geometry)
-                    ' The material's tree node is removed only while more than one material
-                    ' remains after removal, at the removed material's index.
-                    If Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).NumberOfMaterials > 1 Then
-                        SelectedObjectTree.Nodes("Geometries").Nodes(Globals.NimbusScene.SelectedObject).Nodes.RemoveAt(SelectedMaterialIndex)
-                    End If
+                    ' The material's tree node goes with it, at the removed material's index.
+                    SelectedObjectTree.Nodes("Geometries").Nodes(Globals.NimbusScene.SelectedObject).Nodes.RemoveAt(SelectedMaterialIndex)
                     ' The index is clamped after removal. For example, with 3 materials and index
                     ' 2 removed, 2 remain and the index becomes 0.
                     If SelectedMaterialIndex >= Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).NumberOfMaterials Then
