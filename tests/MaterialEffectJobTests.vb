@@ -240,6 +240,26 @@ Public Class MaterialEffectJobTests
     End Sub
 
     <Fact>
+    Public Sub TextureToolBumpMakesANormalMapOfTheImage()
+        Dim Main As MainForm = StartModeler()
+        Dim G As Geometry = NewBoxMaterial(Main)
+        ' One red dot at (1, 1) on black: the red channel (the slope across rows) is level along the dot's row, and
+        ' flat areas face straight out.
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(NewPng(ScratchFolder(), "dot.png")))
+        Answering(Sub() Main.MaterialEditor1.EditTexture.PerformClick(),
+                  Later(Sub(Tool)
+                            CType(Tool, TextureTool).Bump.PerformClick()
+                            Settle()
+                            Tool.Close()
+                        End Sub))
+        Dim Map As Bitmap = CType(G.Material(0).Texture, Nimbus.Texture).ToBitmap
+        For X As Integer = 0 To 7
+            Assert.Equal(128, CInt(Map.GetPixel(X, 1).R))
+        Next
+        Assert.Equal(Color.FromArgb(255, 128, 128, 255).ToArgb, Map.GetPixel(5, 5).ToArgb)
+    End Sub
+
+    <Fact>
     Public Sub MaterialAndTextureCopiedOntoAnotherBox()
         Dim Main As MainForm = StartModeler()
         Dim Png As String = NewPng(ScratchFolder(), "a.png")

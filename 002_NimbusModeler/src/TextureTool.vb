@@ -1473,6 +1473,8 @@ Public Class TextureTool
             Dim mag As Single
             ' TextureIntData is indexed as (column, row) throughout this loop, matching (J, I).
             TextureIntData = tex.GetData
+            ' The normals go into a copy, so every pixel reads the heights of the image.
+            Dim BumpData(,) As Integer = CType(TextureIntData.Clone, Integer(,))
             For I As Integer = 0 To tex.Height - 1
                For J As Integer = 0 To tex.Width - 1
                   ' Neighbour indexes wrap around the edges, so the border pixels sample the
@@ -1498,7 +1500,7 @@ Public Class TextureTool
                   dX += (c.R / 255.0F) * (-2)
                   c = Color.FromArgb(TextureIntData((J - 1 + tex.Width) Mod tex.Width, (I + 1) Mod tex.Height))
                   dX += (c.R / 255.0F) * (-1)
-                  c = Color.FromArgb(TextureIntData((J + tex.Width) Mod tex.Width, (I - 1 + tex.Height) Mod tex.Height))
+                  c = Color.FromArgb(TextureIntData((J + 1) Mod tex.Width, (I - 1 + tex.Height) Mod tex.Height))
                   dX += (c.R / 255.0F) * (1)
                   c = Color.FromArgb(TextureIntData((J + 1 + tex.Width) Mod tex.Width, (I) Mod tex.Height))
                   dX += (c.R / 255.0F) * (2)
@@ -1520,10 +1522,10 @@ Public Class TextureTool
                                        CInt(MathAide.PackFloatInByte(dZ)), _
                                        CInt(MathAide.PackFloatInByte(DepthF)), _
                                        CInt(MathAide.PackFloatInByte(d)))
-                  TextureIntData(J, I) = c.ToArgb
+                  BumpData(J, I) = c.ToArgb
                Next
             Next
-            tex.SetData(TextureIntData)
+            tex.SetData(BumpData)
             SetBitmapToUI()
          Catch ex As Exception
          Finally
