@@ -58,6 +58,8 @@ Public Class UVEditorJobTests
         Watch.Start()
         Main.EditViewUVToolStripMenuItem.PerformClick()
         Watch.Dispose()
+        ' The closed editor hands input back to the main window.
+        Assert.True(Main.Enabled)
 
         Assert.Equal(Before.Length & "  Vertices Selected", Picked)
         Dim After() As FVFPositionNormalTextured = Vertices(G)

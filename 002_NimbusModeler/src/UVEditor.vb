@@ -66,12 +66,10 @@ Public Class UVEditor
         End Set
     End Property
     ''' <summary>
-    ''' Closing only hides the window, so the same instance and its edits survive for the next
-    ''' showing.
+    ''' The window closes as a dialog does, which hands input back to its owner; the instance and
+    ''' its edits stay for GetUV.
     ''' </summary>
     Private Sub UVEditor_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        e.Cancel = True
-        Me.Visible = False
         Me.DialogResult = Windows.Forms.DialogResult.OK
         ' Table edits write only to Vertices1 and Vertices2, so this copy is what brings them into
         ' UV. Vertices1 must be at least as long as UV.
