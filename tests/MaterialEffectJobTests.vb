@@ -140,11 +140,15 @@ Public Class MaterialEffectJobTests
         Main.SelectedObjectTree.SelectedNode = Materials(2)
         Main.DeleteMaterialToolStripMenuItem1.PerformClick()
         Assert.Equal({G.Material(0).MaterialName, G.Material(1).MaterialName}, Materials.Cast(Of TreeNode).Select(Function(N) N.Text))
-        ' Of the last two, the second goes with its node too.
-        Main.SelectedObjectTree.SelectedNode = Materials(1)
+        ' Of the last two, the first goes with its node too, its faces given to the second.
+        Dim Second As String = G.Material(1).MaterialName
+        Main.SelectedObjectTree.SelectedNode = Materials(0)
         Main.DeleteMaterialToolStripMenuItem1.PerformClick()
         Assert.Equal(1, G.NumberOfMaterials)
-        Assert.Equal({G.Material(0).MaterialName}, Materials.Cast(Of TreeNode).Select(Function(N) N.Text))
+        Assert.Equal({Second}, Materials.Cast(Of TreeNode).Select(Function(N) N.Text))
+        Dim Ids() As Integer = Nothing
+        G.GetAttributeBuffer(Ids)
+        Assert.All(Ids, Sub(Id) Assert.Equal(0, Id))
     End Sub
 
     <Fact>

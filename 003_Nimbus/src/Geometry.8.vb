@@ -61,6 +61,8 @@ Partial Public Class Geometry
                     If mIndices(i) = MaterialID Then
                         mIndices(i) = MergeWithMaterial
                     End If
+                    ' The later materials move down one slot, and their faces with them.
+                    If mIndices(i) > MaterialID Then mIndices(i) -= 1
                 Next
             Else
                 For i = 0 To mIndices.Length - 1
@@ -88,6 +90,7 @@ Partial Public Class Geometry
                     If mIndices(k) = MaterialID Then
                         mIndices(k) = MergeWithMaterial
                     End If
+                    If mIndices(k) > MaterialID Then mIndices(k) -= 1
                 Next
             Else
                 For l = 0 To mIndices.Length - 1
@@ -102,7 +105,7 @@ Partial Public Class Geometry
             Next k
 
             Dim Mats() As Material = Me.GetMaterials
-            ReDim Preserve Mats(Me.NumberOfMaterials - 1)
+            ReDim Preserve Mats(Me.NumberOfMaterials - 2)
             Me.SetMaterials(Mats)
         End If
 

@@ -975,6 +975,8 @@ Public Class GeometryContainerLayer
                 If MergeWithMaterial >= 0 And MergeWithMaterial <= NumberOfMaterials - 1 Then
                     For i As Integer = 0 To IDBuffer.Length - 1
                         If IDBuffer(i) = MaterialID Then IDBuffer(i) = MergeWithMaterial
+                        ' The later materials move down one slot, and their faces with them.
+                        If IDBuffer(i) > MaterialID Then IDBuffer(i) -= 1
                     Next
                 Else
                     ' Without a merge target, every id from MaterialID up moves down one, e.g.
@@ -995,6 +997,8 @@ Public Class GeometryContainerLayer
                 If MergeWithMaterial >= 0 And MergeWithMaterial <= NumberOfMaterials - 1 Then
                     For i As Integer = 0 To IDBuffer.Length - 1
                         If IDBuffer(i) = MaterialID Then IDBuffer(i) = MergeWithMaterial
+                        ' The later materials move down one slot, and their faces with them.
+                        If IDBuffer(i) > MaterialID Then IDBuffer(i) -= 1
                     Next
                 Else
                     For i As Integer = 0 To IDBuffer.Length - 1
@@ -1006,7 +1010,7 @@ Public Class GeometryContainerLayer
                     Me.Material(i) = Me.Material(i + 1)
                 Next
                 Dim materials() As Material = mat2
-                ReDim Preserve materials(NumberOfMaterials - 1)
+                ReDim Preserve materials(NumberOfMaterials - 2)
                 SetMaterials(materials)
             End If
 
