@@ -352,6 +352,28 @@ Public Class TerrainAnimationJobTests
     End Sub
 
     <Fact>
+    Public Sub RenamedBoneChosenAgainOpensAndTakesGeometry()
+        Dim Main As MainForm = Modeler()
+        Dim X As Integer = Main.Viewer.ClientRectangle.Width \ 5
+        Main.CreationPannel1.CreateSphereButton.PerformClick()
+        Click(Main, X, Main.Viewer.ClientRectangle.Height \ 2)
+        Dim Skeleton As AnimationEditor = ChosenBone(Main, "Bone2")
+        ' The label edited in the tree as the user types it.
+        Dim Node As TreeNode = Main.SelectedObjectTree.SelectedNode
+        Node.BeginEdit()
+        Main.SelectedObjectTree.Controls.OfType(Of TextBox)().First().Text = "Arm"
+        Node.EndEdit(False)
+        Assert.Equal("Arm", Node.Text)
+        Main.SelectedObjectTree.SelectedNode = Node.Parent
+        Main.SelectedObjectTree.SelectedNode = Node
+        Assert.Same(Skeleton.ChildBone.Find("Arm"), Main.SelectedObjectProperty.SelectedObject)
+        Main.GotoBindingPoseToolStripMenuItem.PerformClick()
+        Main.AddGeometryToolStripMenuItem.PerformClick()
+        Click(Main, X, Main.Viewer.ClientRectangle.Height \ 2)
+        Assert.NotNull(Skeleton.ChildBone.Find("Arm").MeshContainer)
+    End Sub
+
+    <Fact>
     Public Sub EnabledAndSetBindingPoseActOnTheSkeletonChosenInTheTree()
         Dim Main As MainForm = Modeler()
         Dim Skeleton As AnimationEditor = ChosenBone(Main, "Bone2")

@@ -242,6 +242,9 @@ Partial Public Class MainForm
                     Else
                         If CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(e.Node.Text) IsNot Nothing Then
                             CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(e.Node.Text).Name = e.Label
+                            ' The node's Name is the key that selecting the bone looks it up by.
+                            e.Node.Name = e.Label
+                            If e.Node Is SelectedObjectTree.SelectedNode Then selectedBoneName = e.Label
                             ' Refreshes the layer and reloads it into the animation controller so
                             ' the renamed bone appears there.
                             CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).Refresh()
