@@ -349,6 +349,14 @@ Public Class TerrainAnimationJobTests
         Dim Skin = Container.SkinInformation
         Assert.Equal(2, Skin.NumberBones)
         Assert.True(Skin.GetNumBoneInfluences(0) + Skin.GetNumBoneInfluences(1) >= Container.GetOriginalMesh.NumberVertices)
+        ' In the binding pose the skinned sphere stands where the bone drew the mesh.
+        Dim Mesh = Container.GetOriginalMesh.Clone(Microsoft.DirectX.Direct3D.MeshFlags.Managed, Microsoft.DirectX.Direct3D.VertexFormats.Position, Container.GetOriginalMesh.Device)
+        Dim V = CType(Mesh.LockVertexBuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionOnly), Microsoft.DirectX.Direct3D.LockFlags.ReadOnly, Mesh.NumberVertices), Microsoft.DirectX.Direct3D.CustomVertex.PositionOnly())
+        Mesh.UnlockVertexBuffer()
+        Dim Placed = V.Select(Function(P) Microsoft.DirectX.Vector3.TransformCoordinate(P.Position, Skeleton.ChildBone.Find("Bone1").CombinedTransformationMatrix)).ToArray()
+        Skeleton.ComputeBoundingBox()
+        Assert.Equal(Placed.Min(Function(P) P.X), Skeleton.BoundingBox.Min.X, 2)
+        Assert.Equal(Placed.Max(Function(P) P.Z), Skeleton.BoundingBox.Max.Z, 2)
     End Sub
 
     <Fact>

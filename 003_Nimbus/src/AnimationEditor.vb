@@ -346,10 +346,11 @@ Public Class AnimationEditor
                 poses(i).Matrix = ChildBones(ChildBones.Count - 1).combined
                 poses(i).Name = ChildBones(ChildBones.Count - 1).Name
                 poses(i).Parent = ChildBones(ChildBones.Count - 1).ParentName
-                ' The offset is the inverse of the bone's bind-pose combined matrix. Offset times
-                ' Combined is then the identity in the bind pose, so vertices stay put until a
-                ' bone moves.
-                OffsetMatrices(i) = Matrix.Invert(poses(i).Matrix)
+                ' The offset takes the mesh's own vertices (in the space of Frame, the bone that
+                ' holds it) into the bone's space: Frame's combined matrix times the inverse of the
+                ' bone's bind-pose combined matrix. Offset times Combined is then Frame's combined
+                ' matrix in the bind pose, so the skin stays where the mesh was until a bone moves.
+                OffsetMatrices(i) = Matrix.Multiply(Frame.combined, Matrix.Invert(poses(i).Matrix))
                 geocontainer.SkinInformation.SetBoneOffsetMatrix(i, OffsetMatrices(i))
             End If
         Next
@@ -599,7 +600,7 @@ Public Class AnimationEditor
                 poses(i).Matrix = ChildBones(ChildBones.Count - 1).combined
                 poses(i).Name = ChildBones(ChildBones.Count - 1).Name
                 poses(i).Parent = ChildBones(ChildBones.Count - 1).ParentName
-                OffsetMatrices(i) = Microsoft.DirectX.Matrix.Invert(poses(i).Matrix)
+                OffsetMatrices(i) = Microsoft.DirectX.Matrix.Multiply(Frame.combined, Microsoft.DirectX.Matrix.Invert(poses(i).Matrix))
                 geocontainer.SkinInformation.SetBoneOffsetMatrix(i, OffsetMatrices(i))
             End If
         Next
