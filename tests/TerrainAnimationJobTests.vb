@@ -211,8 +211,11 @@ Public Class TerrainAnimationJobTests
         Assert.Equal(2, Skeleton.ChildBone.NumberOfChilds)
         Assert.Equal(Skeleton.ChildBone.Name, Skeleton.ChildBone.Find("Bone2").Parent.Parent.Name)
 
-        ' The skeleton chosen in the tree, 60 frames at 30 frames a second, the last bone moved and keyed at frame 30.
+        ' The skeleton chosen in the tree, 60 frames at 30 frames a second, the track bar dragged while every key is
+        ' at time 0, then the last bone moved and keyed at frame 30.
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
+        AtFrame(Main, 20, True)
+        AtFrame(Main, 40, True)
         AtFrame(Main, 30)
         Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
         Dim Start As Nimbus.Vector3 = CType(Bone.TransformationMatrix, Nimbus.Matrix).Position

@@ -538,8 +538,9 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
         Dim period As Double = GetCurrentAnimationTotalTime()
         ' The mixer is rewound to zero and advanced by period minus the remainder, so it lands
         ' that far before the end of the cycle. Period 2.0 and Time 0.5 give mixer time 1.5.
-        ' TimeElapsed still grows by the full Time.
-        Dim unit As Double = Time Mod period
+        ' TimeElapsed still grows by the full Time. A period of 0 (every key at time 0) leaves no
+        ' remainder, where Mod would give NaN.
+        Dim unit As Double = If(period > 0, Time Mod period, 0)
         AnimationMixer.ResetTime()
         AnimationMixer.AdvanceTime(period - unit)
         TimeElapsed += Time
@@ -548,8 +549,9 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
         Dim period As Double = GetCurrentAnimationTotalTime()
         ' Advancing by period minus the remainder first carries the mixer to the next whole
         ' period before ResetTime. For example, mixer time 3.5 with period 2.0 advances 0.5 to
-        ' reach 4.0.
-        Dim unit As Double = AnimationMixer.Time Mod period
+        ' reach 4.0. With a period of 0 (every key at time 0), where Mod would give NaN, the
+        ' mixer is carried back to 0, so its tracks keep in step with its time.
+        Dim unit As Double = If(period > 0, AnimationMixer.Time Mod period, AnimationMixer.Time)
         AnimationMixer.AdvanceTime(period - unit)
         AnimationMixer.ResetTime()
         ' Frames are rebuilt against identity, not Root.World, and the next Update applies the
