@@ -228,6 +228,17 @@ Public Class TerrainAnimationJobTests
         AtFrame(Main, 15, True)
         Assert.Equal(0.5, S.CurrentAnimationTime, 3)
         Assert.Equal(Start.X + 3, CType(Bone.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
+        ' On to frame 25 and back to 10; past the keys, frame 45 loops to 15 while key editing is off.
+        For Each Frame As Integer In {25, 10, 45}
+            AtFrame(Main, Frame, True)
+            Assert.Equal(Start.X + 6 * ((Frame Mod 30) / 30), CType(Bone.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
+        Next
+        ' With key editing on the layer does not loop, and dragging back still shows the pose at the bar's time.
+        Main.AllowKeys.PerformClick()
+        AtFrame(Main, 25, True)
+        AtFrame(Main, 10, True)
+        Main.AllowKeys.PerformClick()
+        Assert.Equal(Start.X + 2, CType(Bone.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
     End Sub
 
     <Fact>

@@ -727,6 +727,8 @@ Partial Public Class MainForm
         AnimationController.ClearNodes()
         ' The animation controller is reset to the length and tick rate of the empty scene.
         AnimationController.SetScene(NimbusScene.MaxAnimationTime, NimbusScene.TicksPerSecond)
+        ' Looping is on while key editing (AllowKeys) is off, as after opening a scene.
+        NimbusScene.LoopAnimations = Not AllowKeys.Checked
 
         ' The scene is kept disabled while objects are added, and enabled only at the end.
         NimbusScene.Enabled = False

@@ -113,10 +113,9 @@ Public Class MyScene
 
                 If Me.CurrentAnimationTime1 < Me.AnimationLayer(i).GetTotalAnimationTime Then 'hack to stop animations from overwriting themselves when the scene animation time ends before the animations do 
 
-                    ' This clamps to the layer's end. For example, with a total of 10, a
-                    ' current position of 4 and Time of 7, the sum is 11, which exceeds 10, so
-                    ' the layer is set to 10 rather than 7.
-                    If Me.AnimationLayer(i).GetCurrentTimePosition + Time > Me.AnimationLayer(i).GetTotalAnimationTime Then
+                    ' This clamps to the layer's end: Time is the absolute position that
+                    ' SetCurrentTime takes.
+                    If Time > Me.AnimationLayer(i).GetTotalAnimationTime Then
                         Me.AnimationLayer(i).SetCurrentTime(Me.AnimationLayer(i).GetTotalAnimationTime)
                     Else
                         Me.AnimationLayer(i).SetCurrentTime(Time)
