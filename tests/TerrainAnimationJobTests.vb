@@ -242,6 +242,30 @@ Public Class TerrainAnimationJobTests
     End Sub
 
     <Fact>
+    Public Sub PastedChannelIsACopyThatMovesWithoutItsSource()
+        Dim Main As MainForm = Modeler()
+        NewSkeleton(Main)
+        Dim Skeleton = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1), AnimationLayerRoot)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
+        Dim Bar As CustumTrackBar = Main.AnimationController
+        Dim Text As Func(Of String, Action(Of Form)) = Function(Value) Sub(Box)
+                                                                          Box.Controls.OfType(Of TextBox)().First().Text = Value
+                                                                          Box.AcceptButton.PerformClick()
+                                                                      End Sub
+        Answering(Sub() Bar.AddNewChannelToolStripMenuItem.PerformClick(), Text("Walk"))
+        ' Bone2's first channel copied, pasted into its Walk channel, and the pasted channel's time offset by 2.
+        Dim BoneNode As TreeNode = Bar.AnimationSetView.Nodes(0).Nodes("Bone2")
+        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes(0)
+        Bar.CurrentBoneChannelToolStripMenuItem1.PerformClick()
+        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes("Walk")
+        Bar.CurrentChannelToolStripMenuItem.PerformClick()
+        Answering(Sub() Bar.CurrentBoneChannelToolStripMenuItem.PerformClick(), Text("2"))
+        Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
+        Assert.Equal(0.0, Bone.Channel(0)(0).Time)
+        Assert.Equal(2.0, Bone.Channel("Walk")(0).Time)
+    End Sub
+
+    <Fact>
     Public Sub RecordingWritesOneFrameInEachVideoFpsStepToTheFile()
         Dim Main As MainForm = Modeler()
         Dim Movie As String = Path.Combine(ScratchFolder(), "take.wmv")

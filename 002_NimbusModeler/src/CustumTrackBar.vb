@@ -1219,7 +1219,7 @@ Public Class CustumTrackBar
             If BoneVal IsNot Nothing Then
                 ' Pasted keys go after the existing ones whatever their Time, and OrganizeKeys is
                 ' then called on the bone.
-                BoneVal.Channel(SelectedAnimationIndex).AddRange(ChannelCopy)
+                BoneVal.Channel(SelectedAnimationIndex).AddRange(CopyOfKeys(ChannelCopy))
                 AnimationFrameLayer.OrganizeKeys(BoneVal)
                 anim.Refresh()
             End If
@@ -1241,7 +1241,7 @@ Public Class CustumTrackBar
             Dim BoneVal As Nimbus.AnimationFrameLayer = anim.ChildBone.Find(AnimationSetView.Nodes(SelectedRootIndex).Nodes(SelectedBoneIndex).Name)
             If BoneVal IsNot Nothing Then
                 Dim ChannelCopyWithOffset As New List(Of ScaleRotatePosition)
-                ChannelCopyWithOffset.AddRange(ChannelCopy)
+                ChannelCopyWithOffset.AddRange(CopyOfKeys(ChannelCopy))
                 ' The offset is the Time of the target channel's last key. With a last key at 2.0,
                 ' copied keys at 0 and 0.5 land at 2.0 and 2.5. An empty target channel gives
                 ' index -1 and the lookup throws.
@@ -1277,6 +1277,14 @@ Public Class CustumTrackBar
 
     End Sub
 
+    ''' <summary>
+    ''' New keys with the values of the copied ones, so a pasted channel shares no key with its source.
+    ''' </summary>
+    Private Shared Function CopyOfKeys(ByVal Keys As List(Of ScaleRotatePosition)) As List(Of ScaleRotatePosition)
+        Return Keys.ConvertAll(Function(K) New ScaleRotatePosition With {.Time = K.Time, .Position = K.Position, .Rotation = K.Rotation, .Scale = K.Scale,
+            .ContainsPosition = K.ContainsPosition, .ContainsRotation = K.ContainsRotation, .ContainsScale = K.ContainsScale, .BoneName = K.BoneName, .BoneIndex = K.BoneIndex, .KeyIndex = K.KeyIndex})
+    End Function
+
     Private Sub PerformChannelPasteExactNameAction(ByVal Bone As Nimbus.AnimationFrameLayer, ByVal NoInfo As Object)
         If Bone.Name = "" Then
             Exit Sub
@@ -1286,7 +1294,7 @@ Public Class CustumTrackBar
             EntireChannelCopy.Item(Bone.Name).Keys.CopyTo(Keystrings, 0)
             For i As Integer = 0 To EntireChannelCopy.Item(Bone.Name).Keys.Count - 1
                 ' Each stored channel is added as a new channel under its stored name.
-                Bone.AddChannel(EntireChannelCopy.Item(Bone.Name).Item(Keystrings(i)).ToArray, Keystrings(i))
+                Bone.AddChannel(CopyOfKeys(EntireChannelCopy.Item(Bone.Name).Item(Keystrings(i))).ToArray, Keystrings(i))
             Next
         End If
     End Sub
