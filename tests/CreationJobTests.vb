@@ -184,6 +184,39 @@ Public Class CreationJobTests
     End Sub
 
     <Fact>
+    Public Sub LibraryButtonsApplyAMaterialAddASceneEffectAndMakeASkeleton()
+        Dim Main As MainForm = Modeler()
+        Dim P As CreationPannel = Main.CreationPannel1
+        Dim Button = Function(Strip As ToolStrip, Tip As String) Strip.Items.OfType(Of ToolStripButton)().First(Function(B) B.ToolTipText = Tip)
+        ' The Library ships beside the program; the test runner loads the program from a shadow copy.
+        Dim Shipped As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(MainForm).Assembly.CodeBase).LocalPath), "Library")
+        For Each Item As String In IO.Directory.GetFiles(Shipped, "*", IO.SearchOption.AllDirectories)
+            Dim Beside As String = NimbusModeler.My.MyProject.Application.Info.DirectoryPath & "/Library" & Item.Substring(Shipped.Length)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Beside))
+            IO.File.Copy(Item, Beside, True)
+        Next
+        P.PerformEffectPluggins()
+        Place(Main, P.CreateBoxButton)
+        Dim Box As TreeNode = Nodes(Main, "Geometries")(Globals.NimbusScene.GeometryCount - 1)
+        Main.SelectedObjectTree.SelectedNode = Box
+        Button(P.MaterialsToolStrip, "Plastic").PerformClick()
+        Assert.Equal("Plastic", Globals.NimbusScene.Geometry(Box.Index).Material(0).Effect.Name)
+        Dim Shininess As TreeNode = Box.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(N) N.Text = "Shininess")
+        Main.SelectedObjectTree.SelectedNode = Shininess
+        Assert.True(Main.EffectParameterEditor1.TrackBar1.Visible)
+        Button(P.CreateEffectsToolStrip, "Pulse").PerformClick()
+        Assert.Equal("Pulse", Globals.NimbusScene.Geometry(Box.Index).Material(0).Effect.Name)
+
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Button(P.SceneEffectsToolStrip, "Tint").PerformClick()
+        Assert.Equal("Tint", Globals.NimbusScene.Effect(Effects).Name)
+        Dim Layers As Integer = Globals.NimbusScene.AnimationLayerCount
+        Button(P.AnimationCreationToolStrep, "Bone Template").PerformClick()
+        Assert.Equal(Layers + 1, Globals.NimbusScene.AnimationLayerCount)
+        Assert.Equal("Arm", Globals.NimbusScene.AnimationLayer(Layers).Name)
+    End Sub
+
+    <Fact>
     Public Sub BillboardToolAddsABillboardWithTheChosenTexture()
         Dim Main As MainForm = Modeler()
         Dim Image As String = Picture()

@@ -217,7 +217,9 @@ Public Enum ParameterSemanticType
     Texture = 3
     [Object] = 4
     [Global] = 5
-    Include = 6
+    ' The creation panel's name for the effect's header (STANDARDSGLOBAL), where it reads the
+    ' effect's name and tab.
+    Include = [Global]
 End Enum
 
 Public Enum ProceduralTextureSize
