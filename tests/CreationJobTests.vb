@@ -180,6 +180,8 @@ Public Class CreationJobTests
         Assert.Equal(6, Seen.Count)
         Assert.Equal(Before + 1, Globals.NimbusScene.ParticleSystemCount)
         Assert.True(Globals.NimbusScene.ParticleSystem(Before).Texture.Created)
+        UIRender.Core.RenderOnDemand()
+        Assert.True(Globals.NimbusScene.ParticleSystem(Before).NumberOfLiveParticles > 0)
         Assert.Equal(Before + 1, Nodes(Main, "Effects", "Particle Effects").Count)
     End Sub
 

@@ -482,6 +482,12 @@ Public Class ParticleSystem
         TextureFile1 = TextureFile
         ColorTransparent = TransparentColor
         PredefinedEffect = EffectType
+        ' Fire480 brings its own count, 480 particles, and a range; the modeler's Fire button sets
+        ' neither.
+        If EffectType = CustomParticleEffect.CustomParticleType.Fire480 Then
+            numpart = 480
+            Velocity1 = 4
+        End If
     End Sub
     ''' <summary>
     ''' As above, drawn with Texture.

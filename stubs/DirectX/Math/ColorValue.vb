@@ -24,14 +24,15 @@ Namespace Microsoft.DirectX.Direct3D
             Return FromColor(System.Drawing.Color.FromArgb(color))
         End Function
 
-        ' Packs into 32-bit ARGB as D3DXCOLOR does: each channel clamped to 0..1, scaled to 255 and rounded.
+        ' Packs into 32-bit ARGB as D3DXCOLOR does: each channel clamped to 0..1, scaled to 255 and rounded;
+        ' a channel that is not a number (a lerp by an infinite amount) packs as 0.
         Public Function ToArgb() As Integer
             Return (CInt(ToByte(Alpha)) << 24) Or (CInt(ToByte(Red)) << 16) Or (CInt(ToByte(Green)) << 8) Or ToByte(Blue)
         End Function
 
         Private Shared Function ToByte(ByVal value As Single) As Integer
             If value >= 1 Then Return 255
-            If value <= 0 Then Return 0
+            If Not value > 0 Then Return 0
             Return CInt(Math.Floor(value * 255.0F + 0.5F))
         End Function
 
