@@ -64,6 +64,11 @@ Public Class CreationJobTests
         Assert.Equal("3 2 4", Size(Place(Main, P.CreateBoxButton, Main.CreateBoxControl.BoxWidth, 3, Main.CreateBoxControl.BoxHeight, 2, Main.CreateBoxControl.BoxDepth, 4)))
         Assert.Equal(2.5, Place(Main, P.CreateSphereButton, Main.CreateSphereControl.InnerRadius, 2.5).BoundingBox.Max.Y, 3)
         Assert.Equal("4 4 5", Size(Place(Main, P.CreateCylinderButton, Main.CreateCylinderControl.InnerRadius, 2, Main.CreateCylinderControl.ConeHeight, 5)))
+        ' Open: radii 0.5 and 1 scale the ring, not the height.
+        Main.CreateCylinderControl.CheckBox1.Checked = True
+        Dim Open As Geometry = Place(Main, P.CreateCylinderButton, Main.CreateCylinderControl.InnerRadius, 0.5, Main.CreateCylinderControl.NumericUpDown2, 1, Main.CreateCylinderControl.ConeHeight, 2)
+        Assert.Equal(2, Open.BoundingBox.Max.Y - Open.BoundingBox.Min.Y, 3)
+        Main.CreateCylinderControl.CheckBox1.Checked = False
         Assert.Equal("2 2 4", Size(Place(Main, P.CreateConeButton, Main.CreateConeControl.ConeHeight, 4, Main.CreateConeControl.Slices, 4)))
         Assert.Equal(4, Place(Main, P.CreateTorusButton, Main.CreateTorusControl.ConeHeight, 3, Main.CreateTorusControl.InnerRadius, 1).BoundingBox.Max.X, 3)
         Assert.Equal(16, Place(Main, P.CreatePlaneButton, Main.CreatePlaneControl.PlaneWidth, 6, Main.CreatePlaneControl.Subdivisions, 3).NumberOfVertices)
@@ -73,7 +78,7 @@ Public Class CreationJobTests
         Assert.Equal(-2, Place(Main, P.CreateTextButton, Main.CreateTextControl.TextBox1, "Hi", Main.CreateTextControl.ConeHeight, 2).BoundingBox.Min.Z, 3)
         ' Empty text places nothing.
         Assert.Null(Place(Main, P.CreateTextButton, Main.CreateTextControl.TextBox1, ""))
-        Assert.Equal(Before + 10, Globals.NimbusScene.GeometryCount)
+        Assert.Equal(Before + 11, Globals.NimbusScene.GeometryCount)
     End Sub
 
     <Fact>

@@ -53,11 +53,11 @@ Partial Public Class Geometry
                 ' sit at the same angle with Tu 0 and 1. Slices = 4 gives angles of 0, 120, 240
                 ' and 360 degrees and Tu of 0, 1/3, 2/3 and 1.
                 Dim Theta As Single = CSng(2 * Math.PI * i) / Divisions
-                Vertices(2 * i).Position = New Vector3(Math.Sin(Theta), -Cylinder.Length / 2, Math.Cos(Theta)) * Cylinder.Radius1
+                Vertices(2 * i).Position = New Vector3(Math.Sin(Theta) * Cylinder.Radius1, -Cylinder.Length / 2, Math.Cos(Theta) * Cylinder.Radius1)
                 Vertices(2 * i).Normal = New Vector3(Math.Sin(Theta), 0, Math.Cos(Theta))
                 Vertices(2 * i).Tu = CSng(i) / CSng(Divisions)
                 Vertices(2 * i).Tv = 1
-                Vertices(2 * i + 1).Position = New Vector3(Math.Sin(Theta), Cylinder.Length / 2, Math.Cos(Theta)) * Cylinder.Radius2
+                Vertices(2 * i + 1).Position = New Vector3(Math.Sin(Theta) * Cylinder.Radius2, Cylinder.Length / 2, Math.Cos(Theta) * Cylinder.Radius2)
                 Vertices(2 * i + 1).Normal = New Vector3(Math.Sin(Theta), 0, Math.Cos(Theta))
                 Vertices(2 * i + 1).Tu = CType(i, Single) / CType(Divisions, Single)
                 Vertices(2 * i + 1).Tv = 0
