@@ -92,6 +92,10 @@ Public Class CreationJobTests
         Answering(Sub() Tool.LoadTexture.PerformClick(), PickFile(Image))
         Tool.Button2.PerformClick()
         Assert.Equal(Image, Globals.NimbusScene.SkyDome(Before).TexturePath)
+        Dim Sky As SkyDome = Globals.NimbusScene.SkyDome(Before)
+        Assert.Equal(32, Sky.Texture.Description.Width)
+        Sky.Render(0.1)
+        Assert.Same(Sky.Texture, UIRender.Core.ResourceManager.GetStageTexture(0))
         Assert.True(Globals.NimbusScene.CurrentSky >= 0)
 
         ' Dynamic clouds, with a value edited in the panel's property grid as the grid edits it.

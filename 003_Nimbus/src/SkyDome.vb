@@ -619,6 +619,11 @@ Public Class SkyDome
             Me.TextureStage.AlphaOperation = Direct3D.TextureOperation.SelectArgument1
             Me.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
             Me.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArgument1
+        ElseIf RenderTechnique = SkyTechnique.None AndAlso Texture1 Is Nothing AndAlso Me.Path <> "" Then
+            ' A textured dome: the picture at Path, unless a texture was handed in (as a scene file
+            ' hands in its own).
+            Texture1 = Nimbus.Texture.CreateNewTexture(Me.Path)
+            If Not Texture1.Created Then Texture1.Create()
         End If
     End Sub
     Private tmacum As Double
@@ -634,8 +639,18 @@ Public Class SkyDome
         If tmacum >= 120 Then tmacum = ElapsedTime
         ' no technique: use the custom renderer
         If RenderTechnique = SkyTechnique.None Then
-            ' With no delegate set, nothing is drawn.
-            If Not OwnerRender Is Nothing Then OwnerRender.Invoke(Me)
+            ' With no delegate set, the dome is drawn with its texture, seen from inside, so nothing
+            ' is culled.
+            If Not OwnerRender Is Nothing Then
+                OwnerRender.Invoke(Me)
+            ElseIf Texture1 IsNot Nothing AndAlso Texture1.Created Then
+                OldCulling = CoreReference.CullMode
+                CoreReference.CullMode = Direct3D.Cull.None
+                CoreReference.World = Matrix.Identity
+                Texture1.Render()
+                InternalMesh.WriteOnlyMesh.DrawSubset(0)
+                CoreReference.CullMode = OldCulling
+            End If
             ' blue sky technique
         ElseIf Me.RenderTechnique = SkyTechnique.DynamicSphericalClouds Then
             ' Cull mode is saved before the pass and put back afterwards, so any cull state the
