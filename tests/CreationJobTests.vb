@@ -127,6 +127,8 @@ Public Class CreationJobTests
         Tool.TileU.Value = 4
         Answering(Sub() Tool.LoadImage1.PerformClick(), PickFile(Image))
         Answering(Sub() Tool.Button3.PerformClick(), PickFile(Image))
+        ' Scrolled to Generate as a user does: the panel scrolls back when the tool closes, with the progress window up.
+        Main.RightPanel.ScrollControlIntoView(Tool.Generate)
         Tool.Generate.PerformClick()
         Assert.Equal(Before + 1, Globals.NimbusScene.TerrainCount)
         Dim Fractal As Terrain = Globals.NimbusScene.Terrain(Before)

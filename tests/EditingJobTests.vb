@@ -253,10 +253,11 @@ Public Class EditingJobTests
         For i As Integer = 0 To Globals.NimbusScene.GeometryCount - 1
             Vertices += Globals.NimbusScene.Geometry(i).NumberOfVertices
         Next
-        ' The handler's progress window runs on a thread of its own; under Mono a tree scroll while
-        ' it runs waits for an X event that thread takes, so the tree is shown from its top first.
+        ' The tree is scrolled to its end, so taking the joined geometries' nodes out scrolls it while the
+        ' handler's progress window is up.
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Geometries")
-        Main.SelectedObjectTree.Nodes(0).EnsureVisible()
+        Main.SelectedObjectTree.Nodes("Geometries").ExpandAll()
+        Main.SelectedObjectTree.Nodes(Main.SelectedObjectTree.Nodes.Count - 1).EnsureVisible()
         Main.GroupAllGeometriesToolStripMenuItem.PerformClick()
         Assert.Equal(1, Globals.NimbusScene.GeometryCount)
         Assert.Equal(1, Main.SelectedObjectTree.Nodes("Geometries").Nodes.Count)

@@ -52,12 +52,14 @@ Public Class MaterialEffectJobTests
     End Function
 
     ''' <summary>
-    ''' Lets the progress window of Assistant.StartWorker, which runs on a second UI thread, close before
-    ''' this thread works on windows again: without it this host stalled now and then under Xvfb.
+    ''' Answers the colour window a tool opens with Colour.
     ''' </summary>
-    Private Shared Sub Settle()
-        Threading.Thread.Sleep(500)
-    End Sub
+    Private Shared Function ColourAnswer(ByVal Colour As Color) As Action(Of Form)
+        Return Sub(Box)
+                   CType(Inside(Box).First(Function(C) TypeOf C Is ColorControl), ColorControl).Color = Colour
+                   Box.Close()
+               End Sub
+    End Function
 
     ' A terrain made by the creation panel's terrain tool from a picture, selected in the tree.
     Private Shared Function NewTerrain(ByVal Main As MainForm) As Terrain
@@ -65,7 +67,6 @@ Public Class MaterialEffectJobTests
         Main.TerrainCreationTool1.FractailOptions.Checked = True
         Answering(Sub() Main.TerrainCreationTool1.LoadImage1.PerformClick(), PickFile(NewPng(ScratchFolder(), "ground.png")))
         Main.TerrainCreationTool1.Generate.PerformClick()
-        Settle()
         Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
         Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
         Return Globals.NimbusScene.Terrain(Globals.NimbusScene.SelectedObject)
@@ -157,11 +158,9 @@ Public Class MaterialEffectJobTests
         NewTerrain(Main)
         NewBoxMaterial(Main)
         Main.DisableAllMaterialsToolStripMenuItem.PerformClick()
-        Settle()
         Assert.False(Globals.NimbusScene.DrawRealTime)
         Globals.NimbusScene.Render(0.1)
         Main.DisableAllMaterialsToolStripMenuItem.PerformClick()
-        Settle()
         Assert.True(Globals.NimbusScene.DrawRealTime)
     End Sub
 
@@ -253,7 +252,6 @@ Public Class MaterialEffectJobTests
         Answering(Sub() Main.MaterialEditor1.EditTexture.PerformClick(),
                   Later(Sub(Tool)
                             CType(Tool, TextureTool).Bump.PerformClick()
-                            Settle()
                             Tool.Close()
                         End Sub))
         Dim Map As Bitmap = CType(G.Material(0).Texture, Nimbus.Texture).ToBitmap
@@ -303,7 +301,6 @@ Public Class MaterialEffectJobTests
         Dim Seen = Answering(Sub() Main.MaterialEditor1.EditTexture.PerformClick(),
                              Later(Sub(Tool)
                                        CType(Tool, TextureTool).Noise.PerformClick()
-                                       Settle()
                                        CType(Tool, TextureTool).Save.PerformClick()
                                        Tool.Close()
                                    End Sub),

@@ -351,6 +351,10 @@ End Class
 
 Public Class Assistant
     Private Shared Working As Boolean
+    ' Mono's X11 driver lets one thread at a time read the X events: the progress window's thread reads
+    ' them only while it opens its window, with StartWorker waiting, and StopWorker waits for it to end.
+    Private Shared Shown As Boolean
+    Private Shared Worker As Thread
     Public Shared MultipleTextures As Boolean = False
     Friend Shared OpenXFileDialog As OpenFileDialog = New OpenFileDialog()
     Friend Shared TextureDialog As SaveFileDialog = New SaveFileDialog
@@ -533,10 +537,15 @@ Public Class Assistant
             LabelText.Visible = True
 
             TempForm.Refresh()
+            For Pump As Integer = 1 To 10
+                Application.DoEvents()
+                Thread.Sleep(10)
+            Next
+            Shown = True
             Dim Tick As Integer = 0
             Do While Working
                 Tick += 1
-                If Tick >= 1500 Then
+                If Tick >= 30 Then
                     Tick = 0
                     If MyProgressBar.Value = MyProgressBar.Maximum Then
                         MyProgressBar.Value = 0
@@ -548,7 +557,7 @@ Public Class Assistant
                         TempForm.Visible = True
                     End If
                 End If
-                Application.DoEvents()
+                Thread.Sleep(10)
             Loop
             MyProgressBar.Dispose()
             LabelText.Dispose()
@@ -579,13 +588,19 @@ Public Class Assistant
     End Sub
     Public Shared Sub StopWorker()
         Working = False
+        If Not Worker Is Nothing Then Worker.Join()
+        Worker = Nothing
     End Sub
     Public Shared Sub StartWorker(ByVal Text As String, Optional ByVal Priority As ThreadPriority = Threading.ThreadPriority.Lowest)
         Dim MyThread As Thread = New Thread(New ParameterizedThreadStart(AddressOf Progress))
         Working = True
+        Shown = False
         MyThread.Priority = Priority
         MyThread.Start(Text)
-        MyThread = Nothing
+        Do Until Shown OrElse Not MyThread.IsAlive
+            Thread.Sleep(10)
+        Loop
+        Worker = MyThread
     End Sub
     Public Shared Sub Dispose()
         If Not OpenXFileDialog Is Nothing Then
