@@ -47,6 +47,8 @@ Public Class Nimbus3dsLoader
     Friend m_CurrentObject As String
     ' Where the vertices of the object being read start in MeshVertices_PNT
     Friend ObjectVertexStart As Integer
+    ' Where the faces of the object being read start in Faces
+    Friend ObjectFaceStart As Integer
 
     ' This holds the data we need to read into
     Friend gBuffer(50000) As Byte
@@ -578,10 +580,11 @@ Public Class Nimbus3dsLoader
                 Next
 
             Next
-            ' The faces are followed by their own sub-chunks, which are read past
+            ' The faces are followed by their own sub-chunks, among them the material of each group of faces
             pPreviousChunk.bytesRead += shortData * 8
-            SkipBytes(pPreviousChunk.length - pPreviousChunk.bytesRead)
-            pPreviousChunk.bytesRead += (pPreviousChunk.length - pPreviousChunk.bytesRead)
+            ReDim Preserve tModel.Attributes2(tModel.NumberOfFaces - 1)
+            ObjectFaceStart = tModel.NumberOfFaces - shortData
+            ProcessNextObjectChunk(pPreviousChunk)
         Catch ex As Exception
             MsgBox(" Exception captured at ReadVertexIndices Method: " + Name + ControlChars.NewLine + ex.ToString)
         End Try
@@ -668,8 +671,13 @@ Public Class Nimbus3dsLoader
         Try
             Dim materialName As String = Nothing
             pPreviousChunk.bytesRead += GetString(materialName)
-            'ASSIGNS MATERIAL TO OBJECT
-            tModel.Materials(tModel.NumberofSubsets - 1).MaterialName = materialName
+            'ASSIGNS MATERIAL TO the faces of the object that the chunk lists
+            Dim MaterialID As Integer = Math.Max(0, Array.FindIndex(Materials, Function(M) M.MaterialName = materialName))
+            Dim Count As UInt16 = File.ReadUInt16
+            For i As Integer = 1 To Count
+                tModel.Attributes2(ObjectFaceStart + File.ReadUInt16) = MaterialID
+            Next
+            pPreviousChunk.bytesRead += 2 + Count * 2
             ' Now that we have the material name, we need to move the file pointer to the 
             ' end of this chunk.
             SkipBytes(pPreviousChunk.length - pPreviousChunk.bytesRead)

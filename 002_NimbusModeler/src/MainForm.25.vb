@@ -300,7 +300,7 @@ Partial Public Class MainForm
 
                     Case ".obj"
                         Dim Geom As [lib].Geometry
-                        Geom = New [lib].Geometry
+                        Geom = New [lib].Geometry(FileName)
                         Try
                             Dim ObjLoader As NimbusOBJLoader.ObjLoader
                             ObjLoader = New NimbusOBJLoader.ObjLoader

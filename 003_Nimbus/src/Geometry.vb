@@ -68,12 +68,11 @@ Partial Public Class Geometry
         RestructuredVertexFormat = VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1
     End Sub
     ''' <summary>
-    ''' As New(), to be loaded by Create from the mesh file FileName.
+    ''' As New(), to be loaded by Create from the mesh file FileName; its textures are looked up beside it.
     ''' </summary>
     Public Sub New(ByVal FileName As String)
         Me.New()
         FilePath = FileName
-        FileName1 = FileName
     End Sub
 
     'Implement functions, properties and events from IWorldObject

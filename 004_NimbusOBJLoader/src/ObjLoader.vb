@@ -125,7 +125,7 @@ Public Class ObjLoader
                                     'Make sure we only have 1 space between each data entry
                                     Line = LTrim(RTrim(Line))
                                     'Split our line into an array of strings delimited by a space char
-                                    Dim Temp() As String = Split(Line, " ")
+                                    Dim Temp() As String = Line.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                                     'Add our new vector3 into our list of vertices
                                     NEWVERTICES.Add(New Microsoft.DirectX.Vector3(Single.Parse(Temp(0)), Single.Parse(Temp(1)), Single.Parse(Temp(2))))
                                 Catch x As Exception
@@ -140,7 +140,7 @@ Public Class ObjLoader
                                 'Make sure we only have 1 space between each data entry
                                 Line = LTrim(RTrim(Line))
                                 'Split our line into an array of strings delimited by a space char
-                                Dim Temp() As String = Split(Line, " ")
+                                Dim Temp() As String = Line.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                                 'Add our new Vector2 into our list of texture coordinates
                                 Try
                                     t.Add(New Vector2(Single.Parse(Temp(0)), Single.Parse(Temp(1))))
@@ -611,9 +611,9 @@ Public Class ObjLoader
 				ReDim Preserve Model.Materials(Model.NumberofSubsets)
 			End If
 			' MaterialNames must hold one entry per face group, in file order, because the subset
-			' number picks its name by position. The name "(null)" becomes a Default#n material,
-			' where n is the subset number.
-			If MaterialNames(Model.Materials.Length - 1) = "(null)" Then
+			' number picks its name by position. A group without usemtl, or the name "(null)", becomes a
+			' Default#n material, where n is the subset number.
+			If Model.Materials.Length > MaterialNames.Count OrElse MaterialNames(Model.Materials.Length - 1) = "(null)" Then
 				Model.Materials(Model.Materials.Length - 1) = New Material("Default#" & (Model.Materials.Length - 1).ToString())
 			Else
 				Model.Materials(Model.Materials.Length - 1) = New Material(MaterialNames(Model.Materials.Length - 1))

@@ -136,6 +136,10 @@ Namespace Microsoft.DirectX.Direct3D
                         at += 1
                     End While
                     at += 1
+                ElseIf String.Equals(t, "template", StringComparison.OrdinalIgnoreCase) Then
+                    ' A template declares members, not data: skipped to its closing brace (templates hold no braces)
+                    at = list.IndexOf("}", at) + 1
+                    If at = 0 Then at = list.Count
                 ElseIf IsNumber(t) OrElse t.StartsWith("""") Then
                     owner.Values.Add(t)
                     at += 1
@@ -149,7 +153,7 @@ Namespace Microsoft.DirectX.Direct3D
                     End If
                     If at < list.Count AndAlso list(at) = "{" Then at += 1
                     ReadBody(list, at, child, True)
-                    If Not String.Equals(t, "template", StringComparison.OrdinalIgnoreCase) Then owner.Children.Add(child)
+                    owner.Children.Add(child)
                 End If
             End While
         End Sub
