@@ -2645,6 +2645,11 @@ Partial Public Class Terrain
                 Else
                     textureFile &= Me.Texture.Name
                 End If
+            Else
+                ' A texture loaded from a file is written under Textures\ by that file's name, as .dds.
+                textureFile = IO.Path.GetDirectoryName(Path) & "\Textures\"
+                Directory.CreateDirectory(textureFile)
+                textureFile &= IO.Path.GetFileNameWithoutExtension(Me.Texture.FileName) & ".dds"
             End If
             materials(0).TextureFilename = textureFile
             ' The base texture is written in DDS format whatever extension textureFile has.
@@ -2654,7 +2659,7 @@ Partial Public Class Terrain
             For i = 0 To Detail.Length - 1
                 ' Disposed slots are skipped. A detail texture without a file name is saved as
                 ' its Name plus ".dds", or as TerrainDetailTexture followed by the slot
-                ' number, for example TerrainDetailTexture2.dds.
+                ' number, for example TerrainDetailTexture2.dds; one loaded from a file as that file's name with ".dds".
                 If Detail(i) IsNot Nothing AndAlso Not Detail(i).Disposed Then
                     Dim detailTexture As Texture = Detail(i)
                     detailFile = ""
@@ -2688,6 +2693,10 @@ Partial Public Class Terrain
                         Else
                             detailFile = detailFile & detailTexture.Name & ".dds"
                         End If
+                    Else
+                        detailFile = IO.Path.GetDirectoryName(Path) & "\Textures\"
+                        Directory.CreateDirectory(detailFile)
+                        detailFile &= IO.Path.GetFileNameWithoutExtension(detailTexture.FileName) & ".dds"
                     End If
                     detailTexture.Save(detailFile, ImageFileFormat.Dds, False, -1)
                     detailTexture = Nothing
