@@ -78,6 +78,17 @@ Public Class TerrainAnimationJobTests
         End While
     End Sub
 
+    ''' <summary>A fractal terrain made by the creation panel's terrain tool, chosen in the tree; the terrain nodes.</summary>
+    Private Shared Function NewFractalTerrain(ByVal Main As MainForm) As TreeNodeCollection
+        Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
+        Main.TerrainCreationTool1.FractailOptions.Checked = True
+        Main.TerrainCreationTool1.Generate.PerformClick()
+        AfterWorker()
+        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
+        Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
+        Return Nodes
+    End Function
+
     <Fact>
     Public Sub SculptToolPullsTheGeometryUnderTheDraggedBrush()
         Dim Main As MainForm = Modeler()
@@ -99,12 +110,7 @@ Public Class TerrainAnimationJobTests
         Dim Main As MainForm = Modeler()
         Dim S As MyScene = Globals.NimbusScene
         ' A fractal terrain made without a base texture, set active: it is drawn all the same.
-        Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
-        Main.TerrainCreationTool1.FractailOptions.Checked = True
-        Main.TerrainCreationTool1.Generate.PerformClick()
-        AfterWorker()
-        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
-        Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
+        Dim Nodes As TreeNodeCollection = NewFractalTerrain(Main)
         Main.SetAsActiveToolStripMenuItem.PerformClick()
         Dim Land As Nimbus.Terrain = S.Terrain(S.CurrentTerrain)
         Assert.Null(Land.Texture)
@@ -123,12 +129,7 @@ Public Class TerrainAnimationJobTests
     <Fact>
     Public Sub SetAsReadOnlyMakesTheChosenTerrainReadOnly()
         Dim Main As MainForm = Modeler()
-        Main.CreationPannel1.CreateTerrainToolStrip.PerformClick()
-        Main.TerrainCreationTool1.FractailOptions.Checked = True
-        Main.TerrainCreationTool1.Generate.PerformClick()
-        AfterWorker()
-        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Landscapes").Nodes
-        Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
+        Dim Nodes As TreeNodeCollection = NewFractalTerrain(Main)
         Main.SToolStripMenuItem.PerformClick()
         Assert.True(Globals.NimbusScene.Terrain(Nodes.Count - 1).IsReadonly)
         Main.CorePaint()
