@@ -1,7 +1,6 @@
 #!/usr/bin/env bash
 # Builds everything, then runs each test class in its own test host under Xvfb: the modeler keeps one
-# MainForm and one engine Core for a process, so each class starts from the modeler's start. A class whose
-# host stalls on a modal file dialog under Xvfb is run once more.
+# MainForm and one engine Core for a process, so each class starts from the modeler's start.
 set -uo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
@@ -9,15 +8,12 @@ dotnet build Nimbus.sln "$@" || exit 1
 log=$(mktemp); one=$(mktemp); failedclasses=0
 for file in tests/*Tests.vb; do
   class=$(basename "$file" .vb)
-  for try in 1 2; do
-    # Each class starts from the modeler's default settings, as on a new machine (My.Settings of the test host).
-    rm -rf "$HOME/.local/share/Mono development team/Nimbus.Tests_"*
-    if xvfb-run -a dotnet test tests/Nimbus.Tests.vbproj --no-build "$@" --blame-hang-timeout 2m \
-         --filter "FullyQualifiedName~Nimbus.Tests.$class." > "$one" 2>&1; then
-      break
-    fi
-    [ "$try" -eq 2 ] && { failedclasses=1; echo "FAILED: $class"; }
-  done
+  # Each class starts from the modeler's default settings, as on a new machine (My.Settings of the test host).
+  rm -rf "$HOME/.local/share/Mono development team/Nimbus.Tests_"*
+  if ! xvfb-run -a dotnet test tests/Nimbus.Tests.vbproj --no-build "$@" --blame-hang-timeout 2m \
+       --filter "FullyQualifiedName~Nimbus.Tests.$class." > "$one" 2>&1; then
+    failedclasses=1; echo "FAILED: $class"
+  fi
   cat "$one"; cat "$one" >> "$log"
 done
 passed=$(grep -oE "Passed: +[0-9]+" "$log" | awk '{s += $2} END {print s + 0}')
