@@ -264,6 +264,10 @@ End Class
 Public Class MainSplash
 
     Private Shared Working As Boolean
+    ' As with Assistant's progress window, the splash's thread works its window only while it fades
+    ' in, with ShowSplash waiting, and while it fades out, with CloseSplash waiting for it to end.
+    Private Shared Shown As Boolean
+    Private Shared Splash As Thread
 
     Private Shared Sub Progress(ByVal TextToShow As Object)
 
@@ -292,8 +296,8 @@ Public Class MainSplash
 
         Try
             AddHandler NewC.FormClosing, AddressOf TempFormClosing
+            Shown = True
             While Working
-                Application.DoEvents()
                 Threading.Thread.Sleep(100)
             End While
         Catch ex As Exception
@@ -337,13 +341,19 @@ Public Class MainSplash
     End Sub
     Public Shared Sub CloseSplash()
         Working = False
+        If Not Splash Is Nothing Then Splash.Join()
+        Splash = Nothing
     End Sub
     Public Shared Sub ShowSplash(Optional ByVal Priority As ThreadPriority = Threading.ThreadPriority.Lowest)
         Dim MyThread As Thread = New Thread(New ParameterizedThreadStart(AddressOf Progress))
         Working = True
+        Shown = False
         MyThread.Priority = Priority
         MyThread.Start(Nothing)
-        MyThread = Nothing
+        Do Until Shown OrElse Not MyThread.IsAlive
+            Thread.Sleep(10)
+        Loop
+        Splash = MyThread
     End Sub
 
 
