@@ -2639,9 +2639,9 @@ Partial Public Class Terrain
                     End Try
                 End If
                 If Me.Texture.Name Is Nothing Then
-                    textureFile &= "TerrainTexture.png"
+                    textureFile &= "TerrainTexture.dds"
                 ElseIf Me.Texture.Name = "" Then
-                    textureFile &= "TerrainTexture.png"
+                    textureFile &= "TerrainTexture.dds"
                 Else
                     textureFile &= Me.Texture.Name
                 End If
