@@ -18,33 +18,36 @@ Public Class EffectJobTests
                         End Sub)
     End Sub
 
+    ' A new effect from Add New Effect, chosen in the tree, its text compiled in the editor; its node.
+    Private Shared Function NewEffect(ByVal Main As MainForm, ByVal Text As String) As TreeNode
+        Dim Effects As Integer = Globals.NimbusScene.EffectCount
+        Main.AddNewEffectToolStripMenuItem.PerformClick()
+        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
+        Main.SelectedObjectTree.SelectedNode = Node
+        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), Text)
+        Return Node
+    End Function
+
     <Fact>
     Public Sub AddNewEffectTakesTextFromTheEditorAndAnUnboundedNumericEditor()
         Dim Main As MainForm = StartModeler()
         Dim Effects As Integer = Globals.NimbusScene.EffectCount
-        Main.AddNewEffectToolStripMenuItem.PerformClick()
+        Dim Node As TreeNode = NewEffect(Main, "float Gain <string UIWidget=""NumericUpDown"";> = 1.5;" & vbLf & Technique)
         Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
-        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
-        Main.SelectedObjectTree.SelectedNode = Node
-        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "float Gain <string UIWidget=""NumericUpDown"";> = 1.5;" & vbLf & Technique)
         Assert.Equal(1, Node.Nodes.Count)
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
         Assert.True(Main.EffectParameterEditor1.NumericUpDown1.Visible)
         Assert.Equal(1.5D, Main.EffectParameterEditor1.NumericUpDown1.Value)
         Main.EffectParameterEditor1.NumericUpDown1.Value = -1234567D
-        Assert.Equal(-1234567.0!, CSng(Globals.NimbusScene.Effect(Effects).Parameters(0).ParameterValue))
+        Assert.Equal(-1234567.0!, CSng(Globals.NimbusScene.Effect(Node.Index).Parameters(0).ParameterValue))
     End Sub
 
     <Fact>
     Public Sub ParameterEditOfAPostProcessEffectReachesTheDeviceEffect()
         Dim Main As MainForm = StartModeler()
-        Dim Effects As Integer = Globals.NimbusScene.EffectCount
-        Main.AddNewEffectToolStripMenuItem.PerformClick()
-        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
-        Main.SelectedObjectTree.SelectedNode = Node
-        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "float Script : STANDARDSGLOBAL <string ScriptClass=""Scene""; string ScriptOrder=""PostProcess"";> = 0.8;" & vbLf &
+        Dim Node As TreeNode = NewEffect(Main, "float Script : STANDARDSGLOBAL <string ScriptClass=""Scene""; string ScriptOrder=""PostProcess"";> = 0.8;" & vbLf &
                         "float Gain <string UIWidget=""NumericUpDown""; float UIMin=0; float UIMax=9;> = 1.5;" & vbLf & Technique)
-        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects)
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Node.Index)
         E.Enabled = True
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(1)
         Main.EffectParameterEditor1.NumericUpDown1.Value = 7D
@@ -58,13 +61,9 @@ Public Class EffectJobTests
         Using Bmp As New Bitmap(8, 8)
             Bmp.Save(Png, Imaging.ImageFormat.Png)
         End Using
-        Dim Effects As Integer = Globals.NimbusScene.EffectCount
-        Main.AddNewEffectToolStripMenuItem.PerformClick()
-        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
-        Main.SelectedObjectTree.SelectedNode = Node
-        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "float Gain <string UIWidget=""Slider""; float UIMin=0; float UIMax=10;> = 2;" & vbLf &
+        Dim Node As TreeNode = NewEffect(Main, "float Gain <string UIWidget=""Slider""; float UIMin=0; float UIMax=10;> = 2;" & vbLf &
                         "float4 Tint <string UIWidget=""Color"";> = {1, 0, 0, 1};" & vbLf & "float3 Dir = {0, 1, 0};" & vbLf & "texture Tex;" & vbLf & Technique)
-        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects), Editor As EffectParameterEditor = Main.EffectParameterEditor1
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Node.Index), Editor As EffectParameterEditor = Main.EffectParameterEditor1
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
         Assert.Equal(2000, Editor.TrackBar1.Value)
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(2)
@@ -84,12 +83,8 @@ Public Class EffectJobTests
     <Fact>
     Public Sub IntegerSliderKeepsTheValueItIsMovedTo()
         Dim Main As MainForm = StartModeler()
-        Dim Effects As Integer = Globals.NimbusScene.EffectCount
-        Main.AddNewEffectToolStripMenuItem.PerformClick()
-        Dim Node As TreeNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects)
-        Main.SelectedObjectTree.SelectedNode = Node
-        CompileInEditor(Sub() Main.EditToolStripMenuItem1.PerformClick(), "int Steps <string UIWidget=""Slider""; int UIMin=0; int UIMax=20;> = 7;" & vbLf & Technique)
-        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Effects), Editor As EffectParameterEditor = Main.EffectParameterEditor1
+        Dim Node As TreeNode = NewEffect(Main, "int Steps <string UIWidget=""Slider""; int UIMin=0; int UIMax=20;> = 7;" & vbLf & Technique)
+        Dim E As Nimbus.Effect = Globals.NimbusScene.Effect(Node.Index), Editor As EffectParameterEditor = Main.EffectParameterEditor1
         Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
         Assert.Equal(7, Editor.TrackBar1.Value)
         Editor.TrackBar1.Value = 12

@@ -29,8 +29,7 @@ Friend Module TestHost
     ''' </summary>
     Public Function CloseMessageBoxes(ByVal Work As Action) As List(Of String)
         Dim Texts As New List(Of String)
-        Dim Watch As New Timer With {.Interval = 50}
-        AddHandler Watch.Tick, Sub()
+        WhileTicking(Work, 50, Sub()
                                    For Each Box As Form In Application.OpenForms
                                        If Box.Modal Then
                                            Dim Field = Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -39,7 +38,14 @@ Friend Module TestHost
                                            Exit For
                                        End If
                                    Next
-                               End Sub
+                               End Sub)
+        Return Texts
+    End Function
+
+    ' Runs Work while the main thread's timer calls Tick every Interval milliseconds.
+    Private Sub WhileTicking(ByVal Work As Action, ByVal Interval As Integer, ByVal Tick As Action)
+        Dim Watch As New Timer With {.Interval = Interval}
+        AddHandler Watch.Tick, Sub() Tick()
         Watch.Start()
         Try
             Work()
@@ -47,8 +53,7 @@ Friend Module TestHost
             Watch.Stop()
             Watch.Dispose()
         End Try
-        Return Texts
-    End Function
+    End Sub
 
     ' The answers to the modeler's own questions (UIMessageBox): its OK button ("Delete", "Yes") and Cancel.
     Public ReadOnly Yes As Action(Of Form) = Sub(Box) CType(Box, NimbusModeler.MessageBoxForm).OK_Button.PerformClick()
@@ -60,8 +65,7 @@ Friend Module TestHost
     ''' </summary>
     Public Function Answering(ByVal Work As Action, ByVal ParamArray Answers() As Action(Of Form)) As List(Of String)
         Dim Seen As New List(Of String), Done As New List(Of Form), Busy As Boolean
-        Dim Watch As New Timer With {.Interval = 100}
-        AddHandler Watch.Tick, Sub()
+        WhileTicking(Work, 100, Sub()
                                    If Busy Then Exit Sub
                                    ' A window shown again (the modeler reuses its message box) is a new question.
                                    Done.RemoveAll(Function(Box) Not Box.Visible)
@@ -81,14 +85,7 @@ Friend Module TestHost
                                            Exit For
                                        End If
                                    Next
-                               End Sub
-        Watch.Start()
-        Try
-            Work()
-        Finally
-            Watch.Stop()
-            Watch.Dispose()
-        End Try
+                               End Sub)
         Return Seen
     End Function
 
