@@ -207,6 +207,11 @@ Public Class GeometryEditJobTests
         Click(Main.DeleteSubsetToolStripMenuItem)
         Assert.Equal(10, G.NumberOfFaces)
         Assert.Equal(1, G.SubsetCount)
+        ' The last subset takes its geometry with it: Direct3D makes no mesh of no faces (issue 32).
+        Count = Globals.NimbusScene.GeometryCount
+        SelectSubset(0)
+        Click(Main.DeleteSubsetToolStripMenuItem)
+        Assert.Equal(Count - 1, Globals.NimbusScene.GeometryCount)
     End Sub
 
     <Fact>

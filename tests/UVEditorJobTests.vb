@@ -40,11 +40,14 @@ Public Class UVEditorJobTests
                                    Try
                                        Dim Panel As Control = Editor.RenderTarget
                                        Editor.PaintAll()
-                                       ' The selection tool boxes the whole viewport...
+                                       ' The selection tool boxes the whole viewport, twice: the second box gives the
+                                       ' first one's points back their material colour (issue 32)...
                                        Editor.Selector.Checked = True
-                                       Raise(Panel, "OnMouseDown", 0, 0, MouseButtons.Left)
-                                       Raise(Panel, "OnMouseMove", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
-                                       Raise(Panel, "OnMouseUp", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                       For Box As Integer = 1 To 2
+                                           Raise(Panel, "OnMouseDown", 0, 0, MouseButtons.Left)
+                                           Raise(Panel, "OnMouseMove", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                           Raise(Panel, "OnMouseUp", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                       Next
                                        Picked = Editor.Label2.Text
                                        ' ...and the move tool drags what it picked 100 pixels to the right.
                                        Editor.Translate.Checked = True

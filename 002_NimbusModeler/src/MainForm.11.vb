@@ -641,13 +641,13 @@ Partial Public Class MainForm
             ExitEditMode(EditingMode.SelectObject)
             Exit Sub
         End If
-        ' The subset is copied out before it is deleted from the geometry. The subdivided copy is
-        ' then joined back in its place.
+        ' The subset is copied out, the subdivided copy joined back, and then the old subset is
+        ' deleted, so that a geometry of one subset never holds no faces (Direct3D makes no empty mesh).
         NimbusScene.Geometry(NimbusScene.SelectedObject).SplitGeometrySubsets()
         Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.TessellateNPatches(2, True)
-        NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
+        NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         SubsetJoinedLast()
         ' The handler is detached so that repeated runs do not attach it more than once.
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
@@ -671,8 +671,8 @@ Partial Public Class MainForm
         NimbusScene.Geometry(NimbusScene.SelectedObject).SplitGeometrySubsets()
         Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.SimplifyFaces(MeshFlags.SimplifyFace)
-        NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
+        NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         SubsetJoinedLast()
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
@@ -699,8 +699,8 @@ Partial Public Class MainForm
         NimbusScene.Geometry(NimbusScene.SelectedObject).SplitGeometrySubsets()
         Dim tmpsubset As Nimbus.Geometry = NimbusScene.Geometry(NimbusScene.SelectedObject).GetSubset(SelectedMaterialIndex)
         tmpsubset.SimplifyVertices()
-        NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         NimbusScene.Geometry(NimbusScene.SelectedObject).Join(tmpsubset, False, True)
+        NimbusScene.Geometry(NimbusScene.SelectedObject).DeleteGeometrySubset(SelectedMaterialIndex)
         SubsetJoinedLast()
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False

@@ -190,9 +190,9 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub DeleteGeometrySubsetToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteSubsetToolStripMenuItem.Click
-        ' A mesh with subsets loses only the subset at SelectedMaterialIndex, since material index
-        ' and subset index are the same here. A mesh without subsets is removed whole.
-        If Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).SubsetCount > 0 Then
+        ' A mesh with several subsets loses only the subset at SelectedMaterialIndex, since material
+        ' index and subset index are the same here. A mesh of one subset is removed whole.
+        If Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).SubsetCount > 1 Then
             If SelectedMaterialIndex < 0 Then
                 Exit Sub
             End If

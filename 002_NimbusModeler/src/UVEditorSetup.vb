@@ -16,7 +16,7 @@ Partial Public Class UVEditor
     ''' </summary>
     Public Sub SetVertices(ByVal Vertices() As Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalTextured, ByVal Sphere As BoundingSphere, ByVal Attributes() As Integer, ByVal Indices() As Integer, ByVal Indices16() As Short, ByVal SubsetCount As Integer, ByVal GeometryMaterials() As Material)
         ORIGINAL = Vertices
-        ATTRIBUTES = Attributes
+        Me.ATTRIBUTES = Attributes
         ind = Indices
         ind16 = Indices16
         Materials = GeometryMaterials

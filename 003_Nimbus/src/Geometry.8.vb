@@ -308,7 +308,7 @@ Partial Public Class Geometry
             .objMesh.UnlockAttributeBuffer()
 
             ' T1 and T2 are reused here as face and vertex counts. Only faces are dropped, so the
-            ' new mesh keeps every vertex, including ones no longer referenced.
+            ' new mesh keeps every vertex until the compaction below.
             T1 = .objMesh.NumberFaces
             T2 = .objMesh.NumberVertices
             Dim OPTION1 As Microsoft.DirectX.Direct3D.MeshFlags = .objMesh.Options.Value
@@ -361,8 +361,9 @@ Partial Public Class Geometry
             tempAdjacency = Nothing
 
             Dim adjacency() As Integer = .objMesh.ConvertPointRepsToAdjacency(New Integer() {})
-            ' The attribute sort rebuilds the attribute table for the reduced face set.
-            .objMesh.OptimizeInPlace(MeshFlags.OptimizeAttributeSort, adjacency)
+            ' The attribute sort rebuilds the attribute table for the reduced face set; the
+            ' compaction drops the vertices that only the deleted faces used.
+            .objMesh.OptimizeInPlace(MeshFlags.OptimizeAttributeSort Or MeshFlags.OptimizeCompact, adjacency)
 
             Me.Mat1(SubsetID).Texture.Dispose()
             ' The slot is cleared so the loop below compacts Mat1 without it, keeping material

@@ -53,8 +53,8 @@ Namespace Microsoft.DirectX.Direct3D
             vertexDecl = MeshLayout.Ended(decl)
             fvf = format
             stride = MeshLayout.VertexSize(vertexDecl)
-            ' A layout without any vertex component (an FVF of 0, say) makes no mesh.
-            If stride = 0 Then Throw New InvalidCallException()
+            ' A layout without any vertex component (an FVF of 0, say) makes no mesh, nor do zero faces or vertices.
+            If stride = 0 OrElse numFaces <= 0 OrElse numVertices <= 0 Then Throw New InvalidCallException()
             ownerDevice = device
             Dim usage As Usage = If((options And MeshFlags.WriteOnly) <> 0, Usage.WriteOnly, Usage.None)
             Dim pool As Pool = If((options And MeshFlags.Managed) <> 0, Pool.Managed, If((options And MeshFlags.SystemMemory) <> 0, Pool.SystemMemory, Pool.Default))
