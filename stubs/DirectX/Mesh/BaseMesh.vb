@@ -58,10 +58,10 @@ Namespace Microsoft.DirectX.Direct3D
             ownerDevice = device
             Dim usage As Usage = If((options And MeshFlags.WriteOnly) <> 0, Usage.WriteOnly, Usage.None)
             Dim pool As Pool = If((options And MeshFlags.Managed) <> 0, Pool.Managed, If((options And MeshFlags.SystemMemory) <> 0, Pool.SystemMemory, Pool.Default))
-            vb = New VertexBuffer(device, Math.Max(0, numVertices) * stride, usage, format, pool)
+            vb = New VertexBuffer(device, numVertices * stride, usage, format, pool)
             Dim sixteen As Boolean = (options And MeshFlags.Use32Bit) = 0
-            ib = New IndexBuffer(device, Math.Max(0, numFaces) * 3 * If(sixteen, 2, 4), usage, pool, sixteen)
-            ReDim faceAttributes(Math.Max(0, numFaces) - 1)
+            ib = New IndexBuffer(device, numFaces * 3 * If(sixteen, 2, 4), usage, pool, sixteen)
+            ReDim faceAttributes(numFaces - 1)
             attributeTable = New AttributeRange() {}
         End Sub
 
