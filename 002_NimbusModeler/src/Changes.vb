@@ -656,6 +656,9 @@ Public Class Changes
                             ' The effect is rebuilt from its source text rather than reused, so
                             ' records only keep a string.
                             NewEffect.Create(.Effect)
+                            If Not (Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect Is Nothing) Then
+                                If Not Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect.Disposed Then Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect.Dispose()
+                            End If
                             Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect = NewEffect
 
                             Dim Index As Integer
@@ -711,7 +714,9 @@ Public Class Changes
                             My.Forms.MainForm.SelectedObjectTree.Nodes("Geometries").Nodes(.ObjectIndex).Nodes(.MaterialIndex).Nodes.Clear()
 
                             ' Set the effect.
-                            Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect.Dispose()
+                            If Not (Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect Is Nothing) Then
+                                Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect.Dispose()
+                            End If
                             Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect = Nothing
                             Globals.NimbusScene.Geometry(.ObjectIndex).Material(.MaterialIndex).Effect = New Nimbus.Effect
 
@@ -1456,6 +1461,7 @@ Public Class Changes
                             ' -- Restore change.
                             .Texture.CopyTo(Globals.NimbusScene.Terrain(.ObjectIndex).DetailTexture(.MaterialIndex - 1))
                         End If
+                        .Texture.Dispose()
 
                         ' Add it to the undo/redo stack.
                         If Undo Then
@@ -1711,12 +1717,13 @@ Public Class Changes
                         Current.ChangeType = ChangeType.Texture
 
                         ' The current texture is saved only when one exists. The record's texture
-                        ' is copied into the sprite's and is not disposed here.
+                        ' is copied into the sprite's and then disposed.
                         If Not (Globals.NimbusScene.Sprite(.ObjectIndex).Texture Is Nothing) Then
                             Globals.NimbusScene.Sprite(.ObjectIndex).Texture.CopyTo(Current.Texture)
                         End If
                         ' -- Restore change.
                         .Texture.CopyTo(Globals.NimbusScene.Sprite(.ObjectIndex).Texture)
+                        .Texture.Dispose()
 
                         ' Add it to the undo/redo stack.
                         If Undo Then
@@ -1749,7 +1756,9 @@ Public Class Changes
 
                         ' The slot then holds a blank texture from CreateNewTexture instead of
                         ' Nothing.
-                        Globals.NimbusScene.Sprite(.ObjectIndex).Texture.Dispose()
+                        If Not (Globals.NimbusScene.Sprite(.ObjectIndex).Texture Is Nothing) Then
+                            Globals.NimbusScene.Sprite(.ObjectIndex).Texture.Dispose()
+                        End If
                         Globals.NimbusScene.Sprite(.ObjectIndex).Texture = Texture.CreateNewTexture
 
                     End If
