@@ -97,7 +97,9 @@ Public Class ColorControl
     End Property
 
     Private Sub myColorWheel_ColorChanged(ByVal sender As Object, ByVal e As ColorChangedEventArgs) Handles myColorWheel.ColorChanged
-        SetRGB(e.RGB)
+        Dim eventRGB As ColorHandler.RGB = e.RGB
+        eventRGB.Alpha = ABar.Value
+        SetRGB(eventRGB)
         SetHSV(e.HSV)
     End Sub
 
