@@ -483,66 +483,73 @@ Public Class CreationPannel
                     Catch ex As Exception
                         ' An effect that fails to build, or whose string cannot be read, gets no
                         ' button and no click handler.
+                        Eff.Dispose()
                         Continue For
                     End Try
 
-                    AddHandler Material.Click, AddressOf MaterialButtonClick
-                    ' Names are only read from SAS-compliant effects that expose parameters. Every
-                    ' other effect keeps the fallback label.
-                    If Eff.Parameters IsNot Nothing AndAlso Eff.IsSasCompliant Then
-                        For i As Integer = 0 To Eff.Parameters.Count - 1
-                            If Eff.Parameter(i).SemanticType = Nimbus.ParameterSemanticType.Include Then
-                                For n As Integer = 0 To Eff.Parameter(i).NumberOfAnnotations - 1
-                                    ' Annotation names are compared in lower case, so "Name",
-                                    ' "UIName" and similar spellings all match.
-                                    If Eff.Parameters(i).Annotation(n).Name.ToLower = "name" Or _
-                                        Eff.Parameters(i).Annotation(n).Name.ToLower = "uiname" Then
-                                        ' A name annotation that is not a string, or has no value,
-                                        ' stops the search without setting a name. The button then
-                                        ' falls back to "Material".
-                                        If Not Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String OrElse _
-                                            Eff.Parameter(i).Annotation(n).Value Is Nothing Then Exit For
-                                        If Not Eff.Parameter(i).Annotation(n).Value = "" Then
-                                            Material.Text = CStr(Eff.Parameter(i).Annotation(n).Value)
-                                            Material.ToolTipText = Material.Text
+                    Try
+                        AddHandler Material.Click, AddressOf MaterialButtonClick
+                        ' Names are only read from SAS-compliant effects that expose parameters. Every
+                        ' other effect keeps the fallback label.
+                        If Eff.Parameters IsNot Nothing AndAlso Eff.IsSasCompliant Then
+                            For i As Integer = 0 To Eff.Parameters.Count - 1
+                                If Eff.Parameter(i).SemanticType = Nimbus.ParameterSemanticType.Include Then
+                                    For n As Integer = 0 To Eff.Parameter(i).NumberOfAnnotations - 1
+                                        ' Annotation names are compared in lower case, so "Name",
+                                        ' "UIName" and similar spellings all match.
+                                        If Eff.Parameters(i).Annotation(n).Name.ToLower = "name" Or _
+                                            Eff.Parameters(i).Annotation(n).Name.ToLower = "uiname" Then
+                                            ' A name annotation that is not a string, or has no value,
+                                            ' stops the search without setting a name. The button then
+                                            ' falls back to "Material".
+                                            If Not Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String OrElse _
+                                                Eff.Parameter(i).Annotation(n).Value Is Nothing Then Exit For
+                                            If Not Eff.Parameter(i).Annotation(n).Value = "" Then
+                                                Material.Text = CStr(Eff.Parameter(i).Annotation(n).Value)
+                                                Material.ToolTipText = Material.Text
+                                            End If
+                                            Exit For 'No More neccesary
                                         End If
-                                        Exit For 'No More neccesary
-                                    End If
-                                Next
-                                Exit For
-                            End If
-                        Next
-                    End If
-                    ' Fallback label when no usable name annotation was found. For example,
-                    ' "Glass.fx" gives the text "Material" and the tooltip "Material:  Glass".
-                    If Material.Text = "" Then
-                        Material.Text = "Material"
-                        Material.ToolTipText &= ":  " & Path.GetFileNameWithoutExtension(Effectfile.FullName)
-                    End If
-                    Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
-                    Dim Folder As String = Effectfile.DirectoryName & "\"
-                    ' The icon is looked up next to the .fx file under the same base name. The
-                    ' order is .bmp, then .png, then .jpg, and the first file found wins. With
-                    ' none of them the built-in Material image is used.
-                    If File.Exists(Folder & EffectFileName & ".bmp") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
-                        ' A 32x32 thumbnail matches the strip's 32x32 ImageScalingSize, so
-                        ' SizeToFit does not rescale it again.
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".png") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    Else
-                        Material.Image = My.Resources.Material
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    End If
-                    MaterialsToolStrip.Items.Add(Material)
+                                    Next
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                        ' Fallback label when no usable name annotation was found. For example,
+                        ' "Glass.fx" gives the text "Material" and the tooltip "Material:  Glass".
+                        If Material.Text = "" Then
+                            Material.Text = "Material"
+                            Material.ToolTipText &= ":  " & Path.GetFileNameWithoutExtension(Effectfile.FullName)
+                        End If
+                        Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
+                        Dim Folder As String = Effectfile.DirectoryName & "\"
+                        ' The icon is looked up next to the .fx file under the same base name. The
+                        ' order is .bmp, then .png, then .jpg, and the first file found wins. With
+                        ' none of them the built-in Material image is used.
+                        If File.Exists(Folder & EffectFileName & ".bmp") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
+                            ' A 32x32 thumbnail matches the strip's 32x32 ImageScalingSize, so
+                            ' SizeToFit does not rescale it again.
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".png") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        Else
+                            Material.Image = My.Resources.Material
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        End If
+                        MaterialsToolStrip.Items.Add(Material)
+                    Catch ex As Exception
+                    End Try
                     Eff.Dispose()
                     Eff = Nothing
                 Next
@@ -551,9 +558,9 @@ Public Class CreationPannel
 
             'Load Effects in the default effect folder
             Try
-                ' Only DirectoryNotFoundException is caught here. Any other exception from this
-                ' folder, such as a bad image file or a failing annotation read, leaves
-                ' PerformEffectPluggins and skips the scene effect and bone folders.
+                ' A file whose button fails, on a bad image file or a failing annotation read,
+                ' gets no button; any other exception ends this folder only, and the scene
+                ' effect and bone folders are still scanned.
                 EffectsFolder = New DirectoryInfo(My.Application.Info.DirectoryPath & "\Library\Effects\Misc")
                 EffectFiles = EffectsFolder.GetFiles("*.fx")
                 If EffectFiles Is Nothing Then
@@ -575,78 +582,85 @@ Public Class CreationPannel
                         Eff.Create()
                         Material.Tag = Eff.EffectString
                     Catch ex As Exception
+                        Eff.Dispose()
                         Continue For
                     End Try
-                    Dim Tab As String = ""
+                    Try
+                        Dim Tab As String = ""
 
-                    AddHandler Material.Click, AddressOf MaterialButtonClick
-                    If Eff.Parameters IsNot Nothing AndAlso Eff.IsSasCompliant Then
-                        For i As Integer = 0 To Eff.Parameters.Count - 1
-                            If Eff.Parameter(i).SemanticType = Nimbus.ParameterSemanticType.Include Then
-                                For n As Integer = 0 To Eff.Parameter(i).NumberOfAnnotations - 1
-                                    If Eff.Parameters(i).Annotation(n).Name.ToLower = "name" Or _
-                                        Eff.Parameters(i).Annotation(n).Name.ToLower = "uiname" Then
-                                        If Not Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String OrElse _
-                                            Eff.Parameter(i).Annotation(n).Value Is Nothing Then Exit For
-                                        If Not Eff.Parameter(i).Annotation(n).Value = "" Then
-                                            Material.Text = CStr(Eff.Parameter(i).Annotation(n).Value)
-                                            Material.ToolTipText = Material.Text
-                                        End If
-                                        ' The search ends at the first name or uiname annotation.
-                                        ' A tab annotation placed after it is never read, and the
-                                        ' button then goes to the Materials tab.
-                                        Exit For
-                                    ElseIf Eff.Parameters(i).Annotation(n).Name.ToLower = "tab" Then
-                                        If Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String Then
-                                            If Not Eff.Parameter(i).Annotation(n).Value Is Nothing Then
-                                                Tab = CStr(Eff.Parameter(i).Annotation(n).Value)
+                        AddHandler Material.Click, AddressOf MaterialButtonClick
+                        If Eff.Parameters IsNot Nothing AndAlso Eff.IsSasCompliant Then
+                            For i As Integer = 0 To Eff.Parameters.Count - 1
+                                If Eff.Parameter(i).SemanticType = Nimbus.ParameterSemanticType.Include Then
+                                    For n As Integer = 0 To Eff.Parameter(i).NumberOfAnnotations - 1
+                                        If Eff.Parameters(i).Annotation(n).Name.ToLower = "name" Or _
+                                            Eff.Parameters(i).Annotation(n).Name.ToLower = "uiname" Then
+                                            If Not Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String OrElse _
+                                                Eff.Parameter(i).Annotation(n).Value Is Nothing Then Exit For
+                                            If Not Eff.Parameter(i).Annotation(n).Value = "" Then
+                                                Material.Text = CStr(Eff.Parameter(i).Annotation(n).Value)
+                                                Material.ToolTipText = Material.Text
+                                            End If
+                                            ' The search ends at the first name or uiname annotation.
+                                            ' A tab annotation placed after it is never read, and the
+                                            ' button then goes to the Materials tab.
+                                            Exit For
+                                        ElseIf Eff.Parameters(i).Annotation(n).Name.ToLower = "tab" Then
+                                            If Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String Then
+                                                If Not Eff.Parameter(i).Annotation(n).Value Is Nothing Then
+                                                    Tab = CStr(Eff.Parameter(i).Annotation(n).Value)
+                                                End If
                                             End If
                                         End If
-                                    End If
-                                Next
-                                ' Only the first parameter with the Include semantic is examined.
-                                ' Annotations on later Include parameters never name or route a
-                                ' button.
-                                Exit For
-                            End If
-                        Next
-                    End If
-                    If Material.Text = "" Then
-                        Material.Text = "Material"
-                        Material.ToolTipText &= ":  " & Path.GetFileNameWithoutExtension(Effectfile.FullName)
-                    End If
-                    Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
-                    Dim Folder As String = Effectfile.DirectoryName & "\"
-                    If File.Exists(Folder & EffectFileName & ".bmp") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".png") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    Else
-                        Material.Image = My.Resources.Material
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    End If
+                                    Next
+                                    ' Only the first parameter with the Include semantic is examined.
+                                    ' Annotations on later Include parameters never name or route a
+                                    ' button.
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                        If Material.Text = "" Then
+                            Material.Text = "Material"
+                            Material.ToolTipText &= ":  " & Path.GetFileNameWithoutExtension(Effectfile.FullName)
+                        End If
+                        Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
+                        Dim Folder As String = Effectfile.DirectoryName & "\"
+                        If File.Exists(Folder & EffectFileName & ".bmp") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".png") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        Else
+                            Material.Image = My.Resources.Material
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        End If
 
-                    ' Routing is case-insensitive. No tab annotation, or "material", goes to
-                    ' Materials and "effects" goes to Effects. Any other value adds the button to
-                    ' no strip, so it never appears.
-                    If Tab.ToLower = "material" Or Tab.ToLower = "" Then
-                        MaterialsToolStrip.Items.Add(Material)
-                    ElseIf Tab.ToLower = "effects" Then
-                        CreateEffectsToolStrip.Items.Add(Material)
-                    End If
+                        ' Routing is case-insensitive. No tab annotation, or "material", goes to
+                        ' Materials and "effects" goes to Effects. Any other value adds the button to
+                        ' no strip, so it never appears.
+                        If Tab.ToLower = "material" Or Tab.ToLower = "" Then
+                            MaterialsToolStrip.Items.Add(Material)
+                        ElseIf Tab.ToLower = "effects" Then
+                            CreateEffectsToolStrip.Items.Add(Material)
+                        End If
+                    Catch ex As Exception
+                    End Try
 
                     Eff.Dispose()
                     Eff = Nothing
                 Next
-            Catch ex As DirectoryNotFoundException
+            Catch ex As Exception
             End Try
 
             'Load Scene Effect in the scene Effect Folder
@@ -673,57 +687,64 @@ Public Class CreationPannel
                         Eff.Create()
                         Material.Tag = Eff.EffectString
                     Catch ex As Exception
+                        Eff.Dispose()
                         Continue For
                     End Try
 
-                    ' Scene effect buttons raise AddEffectScene through MaterialButton2Click
-                    ' instead of AddEffectMaterial.
-                    AddHandler Material.Click, AddressOf MaterialButton2Click
-                    If Eff.Parameters IsNot Nothing AndAlso Eff.IsSasCompliant Then
-                        For i As Integer = 0 To Eff.Parameters.Count - 1
-                            If Eff.Parameter(i).SemanticType = Nimbus.ParameterSemanticType.Include Then
-                                For n As Integer = 0 To Eff.Parameter(i).NumberOfAnnotations - 1
-                                    If Eff.Parameters(i).Annotation(n).Name.ToLower = "name" Or _
-                                        Eff.Parameters(i).Annotation(n).Name.ToLower = "uiname" Then
-                                        If Not Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String OrElse _
-                                            Eff.Parameter(i).Annotation(n).Value Is Nothing Then Exit For
-                                        If Not Eff.Parameter(i).Annotation(n).Value = "" Then
-                                            Material.Text = CStr(Eff.Parameter(i).Annotation(n).Value)
-                                            Material.ToolTipText = Material.Text
+                    Try
+                        ' Scene effect buttons raise AddEffectScene through MaterialButton2Click
+                        ' instead of AddEffectMaterial.
+                        AddHandler Material.Click, AddressOf MaterialButton2Click
+                        If Eff.Parameters IsNot Nothing AndAlso Eff.IsSasCompliant Then
+                            For i As Integer = 0 To Eff.Parameters.Count - 1
+                                If Eff.Parameter(i).SemanticType = Nimbus.ParameterSemanticType.Include Then
+                                    For n As Integer = 0 To Eff.Parameter(i).NumberOfAnnotations - 1
+                                        If Eff.Parameters(i).Annotation(n).Name.ToLower = "name" Or _
+                                            Eff.Parameters(i).Annotation(n).Name.ToLower = "uiname" Then
+                                            If Not Eff.Parameter(i).Annotation(n).ValueType = Nimbus.EffectParameterType.String OrElse _
+                                                Eff.Parameter(i).Annotation(n).Value Is Nothing Then Exit For
+                                            If Not Eff.Parameter(i).Annotation(n).Value = "" Then
+                                                Material.Text = CStr(Eff.Parameter(i).Annotation(n).Value)
+                                                Material.ToolTipText = Material.Text
+                                            End If
+                                            Exit For
                                         End If
-                                        Exit For
-                                    End If
-                                Next
-                                Exit For
-                            End If
-                        Next
-                    End If
-                    If Material.Text = "" Then
-                        Material.Text = "Scene Effect"
-                        Material.ToolTipText &= ":  " & Path.GetFileNameWithoutExtension(Effectfile.FullName)
-                    End If
-                    Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
-                    Dim Folder As String = Effectfile.DirectoryName & "\"
-                    If File.Exists(Folder & EffectFileName & ".bmp") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".png") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    Else
-                        Material.Image = My.Resources.Material
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    End If
+                                    Next
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                        If Material.Text = "" Then
+                            Material.Text = "Scene Effect"
+                            Material.ToolTipText &= ":  " & Path.GetFileNameWithoutExtension(Effectfile.FullName)
+                        End If
+                        Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
+                        Dim Folder As String = Effectfile.DirectoryName & "\"
+                        If File.Exists(Folder & EffectFileName & ".bmp") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".png") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        Else
+                            Material.Image = My.Resources.Material
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        End If
 
-                    ' Every scene effect that builds is added here. There is no tab annotation
-                    ' routing in this folder.
-                    SceneEffectsToolStrip.Items.Add(Material)
+                        ' Every scene effect that builds is added here. There is no tab annotation
+                        ' routing in this folder.
+                        SceneEffectsToolStrip.Items.Add(Material)
+                    Catch ex As Exception
+                    End Try
 
                     Eff.Dispose()
                     Eff = Nothing
@@ -756,26 +777,32 @@ Public Class CreationPannel
                     Dim EffectFileName As String = Path.GetFileNameWithoutExtension(Effectfile.FullName)
                     AddHandler Material.Click, AddressOf BoneButton_Click
                     Dim Folder As String = Effectfile.DirectoryName & "\"
-                    If File.Exists(Folder & EffectFileName & ".bmp") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".png") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
-                        Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
-                        Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    Else
-                        Material.Image = My.Resources.Material
-                        Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
-                    End If
-                    ' Bone template buttons are appended after BoneTool on the Animation strip.
-                    ' Their text stays empty, so only the icon and the "Bone Template" tooltip
-                    ' identify them.
-                    AnimationCreationToolStrep.Items.Add(Material)
+                    Try
+                        If File.Exists(Folder & EffectFileName & ".bmp") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".bmp")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".png") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".png")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        ElseIf File.Exists(Folder & EffectFileName & ".jpg") Then
+                            Dim LoadedBitmap As New Bitmap(Folder & EffectFileName & ".jpg")
+                            Material.Image = LoadedBitmap.GetThumbnailImage(32, 32, Nothing, Nothing)
+                            LoadedBitmap.Dispose()
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        Else
+                            Material.Image = My.Resources.Material
+                            Material.ImageScaling = ToolStripItemImageScaling.SizeToFit
+                        End If
+                        ' Bone template buttons are appended after BoneTool on the Animation strip.
+                        ' Their text stays empty, so only the icon and the "Bone Template" tooltip
+                        ' identify them.
+                        AnimationCreationToolStrep.Items.Add(Material)
+                    Catch ex As Exception
+                    End Try
                 Next
             Catch ex As Exception
             End Try
