@@ -367,6 +367,7 @@ Public Class CustumTrackBar
                 ' the sign is dropped here.
                 If NumberOfFramesvalid < 0 Then
                     NumberOfFramesvalid = 0 - NumberOfFramesvalid
+                    MaxFrameInput.Text = NumberOfFramesvalid.ToString
                     MaxFramesLebel.Text = NumberOfFramesvalid.ToString
                 End If
 
@@ -404,7 +405,7 @@ Public Class CustumTrackBar
         End If
         If Not ISInternal Then
             Dim framesPerSec As Integer
-            If Integer.TryParse(FramesPerSecondInput.Text, framesPerSec) Then
+            If Integer.TryParse(FramesPerSecondInput.Text, framesPerSec) AndAlso framesPerSec <> 0 Then
                 If framesPerSec < 0 Then
                     framesPerSec = 0 - framesPerSec
                 End If
@@ -413,8 +414,7 @@ Public Class CustumTrackBar
                 ' "30". Non-integer text stays in the box without cancelling, and the rate keeps
                 ' its old value.
                 FramsXSecond = framesPerSec
-                ' A rate of 0 is accepted. 1 / 0 is Infinity in Double arithmetic, so TimeAnim
-                ' becomes Infinity, or NaN when NumberOfFrames is 0.
+                ' A rate of 0 is not accepted here, and the rate keeps its old value.
                 TimeAnim = 1 / FramsXSecond * NumberOfFrames
 
                 RaiseEvent MaxTimeChanged(TimeAnim)
@@ -485,9 +485,10 @@ Public Class CustumTrackBar
         If selectedBoneName <> "" Then
             If Not anim.RemoveBone(selectedBoneName) Then
                 UIMessageBox.MessageBox("Can Not Delete", "The selected bone can not be removed until it's input connections are deleted. Please delete any skin linked to this bone or any of its child bones from the object before removing this bone.", MessageType.Information, "", "")
+            Else
+                ' BoneDeleted is raised only when RemoveBone succeeded.
+                RaiseEvent BoneDeleted(selectedBoneName)
             End If
-            ' BoneDeleted is raised whether or not RemoveBone succeeded.
-            RaiseEvent BoneDeleted(selectedBoneName)
 
             ' SetAnimation rebuilds the whole tree and reapplies the menu visibility.
             SetAnimation(anim)
@@ -551,7 +552,7 @@ Public Class CustumTrackBar
 
             ' Nodes.ContainsKey looks only at top-level nodes, so the name is compared with the
             ' root node's name, not with channel or bone names.
-            While AnimationSetView.Nodes.ContainsKey(AnimName) And Result <> DialogResult.Cancel And Not IsValid
+            While (AnimName Is Nothing OrElse AnimName = "" OrElse AnimationSetView.Nodes.ContainsKey(AnimName)) And Result <> DialogResult.Cancel And Not IsValid
                 Result = TextInputBox.ShowInputBoxModal(Me.ParentForm, "Animation Channel Name:", AnimName, "Ok", "Cancel", True, False)
 
                 If Result = DialogResult.Cancel Then Exit Sub
@@ -647,9 +648,10 @@ Public Class CustumTrackBar
             ClearNodes()
             Exit Sub
         End If
-        Dim NewTrackMixer As New TrackMixer
-        NewTrackMixer.SetAnim(anim)
-        NewTrackMixer.ShowDialog(Me.ParentForm)
+        Using NewTrackMixer As New TrackMixer
+            NewTrackMixer.SetAnim(anim)
+            NewTrackMixer.ShowDialog(Me.ParentForm)
+        End Using
     End Sub
 
     Private Sub DisableChannelMixtToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DisableChannelMixtToolStripMenuItem.Click
@@ -808,7 +810,7 @@ Public Class CustumTrackBar
 
     ''' <summary>
     ''' Merges BVH channels by walking both hierarchies in step. Each file has its own Try, so a
-    ''' file that fails is skipped and the rest still load. The outer Try swallows dialog and
+    ''' file that fails is skipped and the rest still load. The outer Try reports dialog and
     ''' settings errors.
     ''' </summary>
     Private Sub FollowBoneHierarchyToolStripMenuItem1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FollowBoneHierarchyToolStripMenuItem1.Click
@@ -843,9 +845,10 @@ Public Class CustumTrackBar
                     My.MySettings.Default.LastImportFilePath = IO.Path.GetDirectoryName(ofd.FileNames(0)) & "\"
                     My.MySettings.Default.Save()
                     For I As Integer = 0 To ofd.FileNames.Length - 1
+                        Dim newAnim As AnimationEditor = Nothing
                         Try
                             'Load a bvh file (Optimized Animation Set, always uses one Animation Set index)
-                            Dim newAnim As New AnimationEditor
+                            newAnim = New AnimationEditor
                             newAnim.FromBVHFile(ofd.FileNames(I))
                             newAnim.JointSize = CSng(My.Settings.JointSize)
 
@@ -864,7 +867,9 @@ Public Class CustumTrackBar
                             newAnim.Dispose()
                             newAnim = Nothing
                         Catch ex As Exception
-
+                            UIMessageBox.MessageBox("Animation", "Could not import " & ofd.FileNames(I) & ": " & ex.Message, MessageType.Information, "ok", "")
+                        Finally
+                            If newAnim IsNot Nothing Then newAnim.Dispose()
                         End Try
 
                     Next
@@ -874,7 +879,7 @@ Public Class CustumTrackBar
                 End If
             End If
         Catch ex As Exception
-
+            UIMessageBox.MessageBox("Animation", ex.Message, MessageType.Information, "ok", "")
         End Try
     End Sub
 
@@ -910,9 +915,10 @@ Public Class CustumTrackBar
                     My.MySettings.Default.LastImportFilePath = IO.Path.GetDirectoryName(ofd.FileNames(0)) & "\"
                     My.MySettings.Default.Save()
                     For I As Integer = 0 To ofd.FileNames.Length - 1
+                        Dim newAnim As AnimationEditor = Nothing
                         Try
                             'Load a bvh file (Optimized Animation Set, always uses one Animation Set index)
-                            Dim newAnim As New AnimationEditor
+                            newAnim = New AnimationEditor
                             newAnim.FromBVHFile(ofd.FileNames(I))
                             newAnim.JointSize = CSng(My.Settings.JointSize)
 
@@ -929,6 +935,9 @@ Public Class CustumTrackBar
                             newAnim.Dispose()
                             newAnim = Nothing
                         Catch ex As Exception
+                            UIMessageBox.MessageBox("Animation", "Could not import " & ofd.FileNames(I) & ": " & ex.Message, MessageType.Information, "ok", "")
+                        Finally
+                            If newAnim IsNot Nothing Then newAnim.Dispose()
                         End Try
 
                     Next
@@ -936,6 +945,7 @@ Public Class CustumTrackBar
                 End If
             End If
         Catch ex As Exception
+            UIMessageBox.MessageBox("Animation", ex.Message, MessageType.Information, "ok", "")
         End Try
 
     End Sub
@@ -995,9 +1005,10 @@ Public Class CustumTrackBar
                     My.MySettings.Default.LastImportFilePath = IO.Path.GetDirectoryName(ofd.FileNames(0)) & "\"
                     My.MySettings.Default.Save()
                     For I As Integer = 0 To ofd.FileNames.Length - 1
+                        Dim newAnim As AnimationEditor = Nothing
                         Try
                             'Load a bvh file (Optimized Animation Set, always uses one Animation Set index)
-                            Dim newAnim As New AnimationEditor
+                            newAnim = New AnimationEditor
                             newAnim.FromBVHFile(ofd.FileNames(I))
                             newAnim.JointSize = CSng(My.Settings.JointSize)
 
@@ -1014,6 +1025,9 @@ Public Class CustumTrackBar
                             newAnim.Dispose()
                             newAnim = Nothing
                         Catch ex As Exception
+                            UIMessageBox.MessageBox("Animation", "Could not import " & ofd.FileNames(I) & ": " & ex.Message, MessageType.Information, "ok", "")
+                        Finally
+                            If newAnim IsNot Nothing Then newAnim.Dispose()
                         End Try
 
                     Next
@@ -1021,6 +1035,7 @@ Public Class CustumTrackBar
                 End If
             End If
         Catch ex As Exception
+            UIMessageBox.MessageBox("Animation", ex.Message, MessageType.Information, "ok", "")
         End Try
     End Sub
 
@@ -1050,9 +1065,10 @@ Public Class CustumTrackBar
                     My.MySettings.Default.LastImportFilePath = IO.Path.GetDirectoryName(ofd.FileNames(0)) & "\"
                     My.MySettings.Default.Save()
                     For I As Integer = 0 To ofd.FileNames.Length - 1
+                        Dim newAnim As AnimationEditor = Nothing
                         Try
                             'Load a bvh file (Optimized Animation Set, always uses one Animation Set index)
-                            Dim newAnim As New AnimationEditor
+                            newAnim = New AnimationEditor
                             newAnim.FromBVHFile(ofd.FileNames(I))
                             newAnim.JointSize = CSng(My.Settings.JointSize)
 
@@ -1069,6 +1085,9 @@ Public Class CustumTrackBar
                             newAnim.Dispose()
                             newAnim = Nothing
                         Catch ex As Exception
+                            UIMessageBox.MessageBox("Animation", "Could not import " & ofd.FileNames(I) & ": " & ex.Message, MessageType.Information, "ok", "")
+                        Finally
+                            If newAnim IsNot Nothing Then newAnim.Dispose()
                         End Try
 
                     Next
@@ -1076,6 +1095,7 @@ Public Class CustumTrackBar
                 End If
             End If
         Catch ex As Exception
+            UIMessageBox.MessageBox("Animation", ex.Message, MessageType.Information, "ok", "")
         End Try
     End Sub
 
@@ -1244,8 +1264,8 @@ Public Class CustumTrackBar
                 ChannelCopyWithOffset.AddRange(CopyOfKeys(ChannelCopy))
                 ' The offset is the Time of the target channel's last key. With a last key at 2.0,
                 ' copied keys at 0 and 0.5 land at 2.0 and 2.5. An empty target channel gives
-                ' index -1 and the lookup throws.
-                Dim OffsetTime As Double = BoneVal.Channel(SelectedAnimationIndex)(BoneVal.Channel(SelectedAnimationIndex).Count - 1).Time
+                ' an offset of 0.
+                Dim OffsetTime As Double = If(BoneVal.Channel(SelectedAnimationIndex).Count > 0, BoneVal.Channel(SelectedAnimationIndex)(BoneVal.Channel(SelectedAnimationIndex).Count - 1).Time, 0.0)
                 For I As Integer = 0 To ChannelCopyWithOffset.Count - 1
                     ChannelCopyWithOffset(I).Time += OffsetTime
                 Next
@@ -1304,7 +1324,7 @@ Public Class CustumTrackBar
     ''' <summary>
     ''' Renames the selected bone in the model and then in the tree node's Name and Text, so later
     ''' Find calls by node name still resolve. The name check works as in AddNewChannel and compares
-    ''' against top-level nodes only. Exceptions are swallowed.
+    ''' against top-level nodes only. Exceptions are shown in a message box.
     ''' </summary>
     Private Sub RenameToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RenameToolStripMenuItem.Click
         Dim IsValid As Boolean
@@ -1315,7 +1335,7 @@ Public Class CustumTrackBar
                 If Result = DialogResult.OK Then
                     If AnimName Is Nothing Or AnimName = "" Then IsValid = False
 
-                    While AnimationSetView.Nodes.ContainsKey(AnimName) And Result <> DialogResult.Cancel And Not IsValid
+                    While (AnimName Is Nothing OrElse AnimName = "" OrElse AnimationSetView.Nodes.ContainsKey(AnimName)) And Result <> DialogResult.Cancel And Not IsValid
                         Result = TextInputBox.ShowInputBoxModal(Me.ParentForm, "Animation Channel Name:", AnimName, "Ok", "Cancel", True, False)
 
                         If Result = DialogResult.Cancel Then Exit Sub
@@ -1331,12 +1351,15 @@ Public Class CustumTrackBar
                         End If
 
                     End While
+                    Dim oldBoneName As String = AnimationSetView.Nodes(SelectedRootIndex).Nodes(SelectedBoneIndex).Name
                     anim.RenameBone(AnimationSetView.Nodes(SelectedRootIndex).Nodes(SelectedBoneIndex).Name, AnimName)
                     AnimationSetView.Nodes(SelectedRootIndex).Nodes(SelectedBoneIndex).Name = AnimName
                     AnimationSetView.Nodes(SelectedRootIndex).Nodes(SelectedBoneIndex).Text = AnimName
+                    RaiseEvent BoneRenamed(oldBoneName, AnimName)
                 End If
             End If
         Catch ex As Exception
+            UIMessageBox.MessageBox("Can Not Rename", ex.Message, MessageType.Information, "ok", "")
         End Try
     End Sub
 
@@ -1451,7 +1474,7 @@ Public Class CustumTrackBar
                         If Bone.GetChannelIndex(AnimationFrame.GetChannelName(I)) >= 0 Then
                             Dim Channeltemp As New List(Of ScaleRotatePosition)
                             Channeltemp.AddRange(AnimationFrame.Channel(I))
-                            Dim OffsetTime As Double = anim.Mixer.GetAnimationSet(Bone.GetChannelName(I)).Period
+                            Dim OffsetTime As Double = anim.Mixer.GetAnimationSet(AnimationFrame.GetChannelName(I)).Period
                             For C As Integer = 0 To Channeltemp.Count - 1
                                 ' With a Period of 2.0, imported keys at 0 and 0.5 become 2.0 and
                                 ' 2.5.
