@@ -166,7 +166,7 @@ Public Class DeformGeometry
                 Try
 
                     If degree > 0 Then
-                        pos.Y += Math.Sin((Math.Abs(pos.X) - bs.Radius / 2) * Nimbus.MathAide.DegreeToRadian(degree))
+                        pos.Y += (Math.Abs(pos.X) - bs.Radius / 2) * Nimbus.MathAide.DegreeToRadian(degree)
                     ElseIf degree < 0 Then
                         pos.Y -= (Math.Abs(pos.X) - bs.Radius / 2) * Nimbus.MathAide.DegreeToRadian(degree)
                     End If
