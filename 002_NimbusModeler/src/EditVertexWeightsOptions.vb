@@ -13,6 +13,9 @@ Public Class EditVertexWeightsOptions
         Set(ByVal Value As WeightOperation)
             ' After Load, setting Checked raises CheckedChanged, whose handler assigns selected
             ' again.
+            If Value = WeightOperation.Reassign Then
+                RadioButton1.Checked = True
+            End If
             selected = Value
             If Value = WeightOperation.add Then
                 addvalue.Checked = True
@@ -107,6 +110,11 @@ Public Class EditVertexWeightsOptions
 
 
     Private Sub RadioButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton1.CheckedChanged
+        If RadioButton1.Checked Then
+            If selected <> WeightOperation.Reassign Then weightsetValue = NumericUpDown1.Value
+        Else
+            bonesetValue = CInt(NumericUpDown1.Value)
+        End If
         selected = WeightOperation.Reassign
         ' Zero lies inside both the 0..1 and 0..4 ranges, so setting it first keeps Maximum,
         ' Minimum and the later Value from ever meeting an out-of-range value.
