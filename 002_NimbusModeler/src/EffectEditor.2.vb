@@ -1,6 +1,9 @@
 Partial Public Class EffectEditor
     Inherits System.Windows.Forms.Form
 
+    ' Full paths of the include files currently being expanded.
+    Private IncludeStack As New System.Collections.Generic.List(Of String)
+
     Private Sub ToolStripButton1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CompileToolStripButton.Click
         ' This local hides the EffectString property, so the text box is read but never written
         ' during a compile.
@@ -27,12 +30,17 @@ Partial Public Class EffectEditor
 
         MyEffect = New Nimbus.Effect
         EffectString = EditEffect.Text
-        ' If expansion throws, the error is dropped. Compilation goes on with the text expanded up
-        ' to that point, since PerformInclude edits it in place.
+        ' If expansion throws, the error is shown and the compile stops, since PerformInclude
+        ' edits the text in place.
         Try
-            PerformInclude(EffectString, System.IO.Path.GetDirectoryName(EffectFileLoad) & "\")
+            Dim IncludePath As String = ""
+            If Not String.IsNullOrEmpty(EffectFileLoad) Then IncludePath = System.IO.Path.GetDirectoryName(EffectFileLoad) & "\"
+            PerformInclude(EffectString, IncludePath)
         Catch ex As Exception
-
+            TextBox1.Text += ex.Message & vbNewLine
+            EditEffect.Enabled = True
+            Assistant.StopWorker()
+            Exit Sub
         End Try
 
         Try
@@ -88,12 +96,18 @@ Partial Public Class EffectEditor
 
             If IncludeCounter >= 0 Then
                 'We must seperate the name of the include file
-                Dim IncludeIndexEnd As Integer = EffectFile.IndexOf(">", IncludeCounter)
-                ' Takes the text from "#include" through the first ">" after it. For "#include
+                Dim IncludeOpen As Integer = EffectFile.IndexOfAny(New Char() {"<"c, """"c}, IncludeCounter)
+                Dim IncludeIndexEnd As Integer = -1
+                If IncludeOpen >= 0 AndAlso EffectFile.Chars(IncludeOpen) = """"c Then
+                    IncludeIndexEnd = EffectFile.IndexOf(""""c, IncludeOpen + 1)
+                ElseIf IncludeOpen >= 0 Then
+                    IncludeIndexEnd = EffectFile.IndexOf(">"c, IncludeOpen + 1)
+                End If
+                ' Takes the text from "#include" through the closing ">" or quote. For "#include
                 ' <lib//n.fxh>" the name becomes "lib\n.fxh".
                 Dim IncludeString As String = EffectFile.Substring(IncludeCounter, IncludeIndexEnd - IncludeCounter + 1)
-                Dim IncludeBegin As Integer = IncludeString.IndexOf("<")
-                Dim IncludeFileName As String = IncludeString.Substring(IncludeBegin + 1, IncludeString.IndexOf(">") - IncludeBegin - 1)
+                Dim IncludeBegin As Integer = IncludeOpen - IncludeCounter
+                Dim IncludeFileName As String = IncludeString.Substring(IncludeBegin + 1, IncludeString.Length - IncludeBegin - 2)
 
                 If IncludeFileName.Contains("//") Then
                     IncludeFileName = IncludeFileName.Replace("//", "\")
@@ -115,13 +129,13 @@ Partial Public Class EffectEditor
                         IncludeFileName = EffectFilePath & IncludeFileName
                         IncludeString2 = System.IO.File.ReadAllText(IncludeFileName)
                         'Do some RECURSION!!!
-                        PerformInclude(IncludeString2, EffectFilePath)
+                        IncludeOnce(IncludeString2, IncludeFileName, EffectFilePath)
                     End If
                 Else
                     Try
                         IncludeString2 = System.IO.File.ReadAllText(IncludeFileName)
                         'Do some RECURSION!!!
-                        PerformInclude(IncludeString2, EffectFilePath)
+                        IncludeOnce(IncludeString2, IncludeFileName, EffectFilePath)
                     Catch ex As Exception
                         TextBox1.Text += "Includ file: " & IncludeFileName & " ---> WAS NOT FOUND" & vbNewLine
                     End Try
@@ -138,6 +152,21 @@ Partial Public Class EffectEditor
                 End If
             End If
         Loop Until IncludeCounter < 0
+    End Sub
+
+    ' Expands the includes of a file unless that file is already being expanded.
+    Private Sub IncludeOnce(ByRef IncludeString2 As String, ByVal IncludeFileName As String, ByVal EffectFilePath As String)
+        Dim FullName As String = System.IO.Path.GetFullPath(IncludeFileName).ToLowerInvariant()
+        If IncludeStack.Contains(FullName) Then
+            IncludeString2 = ""
+            Return
+        End If
+        IncludeStack.Add(FullName)
+        Try
+            PerformInclude(IncludeString2, EffectFilePath)
+        Finally
+            IncludeStack.Remove(FullName)
+        End Try
     End Sub
 
     Private Sub EffectEditor_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -218,9 +247,10 @@ Partial Public Class EffectEditor
         Dim result2 As Windows.Forms.DialogResult = LoadDialog.ShowDialog(Me)
         If result2 = Windows.Forms.DialogResult.OK Then
             EffectFileLoad = LoadDialog.FileName
-            ' Setting Lines raises TextChanged, so CHANGED is already True right after a file is
+            ' Setting Lines raises TextChanged, so CHANGED is reset right after a file is
             ' opened.
             EditEffect.Lines = System.IO.File.ReadAllLines(EffectFileLoad)
+            CHANGED = False
             My.MySettings.Default.LastEffectFilePath = System.IO.Path.GetDirectoryName(LoadDialog.FileName) & "\"
             My.MySettings.Default.Save()
             EditEffect.Focus()
@@ -234,9 +264,11 @@ Partial Public Class EffectEditor
                 SaveToolStripButton_Click(sender, e)
             End If
         End If
-        ' This sets the property, which raises TextChanged, so CHANGED becomes True again.
-        ' EffectFileLoad is kept, so a later Save overwrites the last opened file.
+        ' This sets the property, which raises TextChanged, so CHANGED is reset afterwards.
+        ' EffectFileLoad is cleared, so a later Save asks for a file name.
         EffectString = ""
+        CHANGED = False
+        EffectFileLoad = ""
     End Sub
 
     Private Sub CutToolStripButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CutToolStripButton.Click, ToolStripMenuItemCut.Click

@@ -601,13 +601,19 @@ Partial Public Class Effect
             searchInt = EffectFile.IndexOf("#include", searchInt)
 
             If searchInt >= 0 Then
-                ' Only the angle-bracket form is read. The name runs from the first "<" to the
-                ' first ">" after the directive.
-                Dim searchIntEnd As Integer = EffectFile.IndexOf(">", searchInt)
+                ' The name runs from the first "<" or quote after the directive to its closing ">"
+                ' or quote.
+                Dim searchIntOpen As Integer = EffectFile.IndexOfAny(New Char() {"<"c, """"c}, searchInt)
+                Dim searchIntEnd As Integer = -1
+                If searchIntOpen >= 0 AndAlso EffectFile.Chars(searchIntOpen) = """"c Then
+                    searchIntEnd = EffectFile.IndexOf(""""c, searchIntOpen + 1)
+                ElseIf searchIntOpen >= 0 Then
+                    searchIntEnd = EffectFile.IndexOf(">"c, searchIntOpen + 1)
+                End If
 
                 Dim IncludeName As String = EffectFile.Substring(searchInt, searchIntEnd - searchInt + 1)
-                Dim _startPos As Integer = IncludeName.IndexOf("<")
-                IncludeName = IncludeName.Substring(_startPos + 1, IncludeName.IndexOf(">") - _startPos - 1)
+                Dim _startPos As Integer = searchIntOpen - searchInt
+                IncludeName = IncludeName.Substring(_startPos + 1, IncludeName.Length - _startPos - 2)
                 ' Doubled separators are collapsed. For example, "lib//common.fxh" becomes
                 ' "lib\common.fxh". Single "/" characters are left as they are.
                 If (IncludeName.Contains("//")) Then
@@ -626,14 +632,14 @@ Partial Public Class Effect
                         includeFile = File.ReadAllText(IncludeName)
                         ' Nested includes resolve against the top-level effect's directory, not
                         ' the directory of the file that includes them.
-                        PerformInclude(includeFile, EffectFilePath, CompilationErrors)
+                        IncludeOnce(includeFile, IncludeName, EffectFilePath, CompilationErrors)
                     Else
                         CompilationErrors &= "Includ file: " & IncludeName & " ---> WAS NOT FOUND" & vbNewLine
                     End If
                 Else
                     Try
                         includeFile = File.ReadAllText(IncludeName)
-                        PerformInclude(includeFile, EffectFilePath, CompilationErrors)
+                        IncludeOnce(includeFile, IncludeName, EffectFilePath, CompilationErrors)
                     Catch ex As System.Exception
                         CompilationErrors &= "Includ file: " & IncludeName & " ---> WAS NOT FOUND" & vbNewLine
                     End Try
@@ -653,6 +659,24 @@ Partial Public Class Effect
         Loop Until searchInt <= -1
 
 
+    End Sub
+
+    ' Full paths of the include files currently being expanded.
+    Private IncludeStack As New List(Of String)
+
+    ' Expands the includes of a file unless that file is already being expanded.
+    Private Sub IncludeOnce(ByRef includeFile As String, ByVal IncludeName As String, ByVal EffectFilePath As String, ByRef CompilationErrors As String)
+        Dim FullName As String = Path.GetFullPath(IncludeName).ToLowerInvariant()
+        If IncludeStack.Contains(FullName) Then
+            includeFile = ""
+            Return
+        End If
+        IncludeStack.Add(FullName)
+        Try
+            PerformInclude(includeFile, EffectFilePath, CompilationErrors)
+        Finally
+            IncludeStack.Remove(FullName)
+        End Try
     End Sub
 #End Region
 
