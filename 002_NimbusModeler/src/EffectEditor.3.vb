@@ -416,6 +416,7 @@ Partial Public Class EffectEditor
                 i = EditEffect.Find(data.Text, 0, RichTextBoxFinds.None)
             End If
         End If
+        f.Dispose()
     End Sub
 
     ''' <summary>
