@@ -360,7 +360,10 @@ Public Class EffectParameterEditor
         Button2.Visible = True
         If Not Texture Is Nothing Then
             ' The preview uses GetSurface(0) only.
-            PictureBox1.BackgroundImage = Texture.GetSurface(0).ToBitmap
+            Dim surfa = Texture.GetSurface(0)
+            PictureBox1.BackgroundImage = surfa.ToBitmap
+            surfa.Dispose()
+            surfa = Nothing
             Label5.Text = Texture.FilePath
         Else
             PictureBox1.BackgroundImage = Nothing
@@ -371,7 +374,10 @@ Public Class EffectParameterEditor
     Private Sub constructTexture(ByVal Texture As CubeTexture)
         If Not Texture Is Nothing Then
             ' The preview shows the PositiveZ face only.
-            PictureBox1.BackgroundImage = Texture.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ).ToBitmap
+            Dim surfa = Texture.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
+            PictureBox1.BackgroundImage = surfa.ToBitmap
+            surfa.Dispose()
+            surfa = Nothing
             Label5.Text = Texture.FilePath
         Else
             PictureBox1.BackgroundImage = Nothing
@@ -406,8 +412,8 @@ Public Class EffectParameterEditor
         TrackBar1.Left() = 2
         TrackBar1.Top = Label1.Top + Label1.Height
         ' Minimum and Maximum are set before Value, so Value is checked against the new range.
-        TrackBar1.Minimum = CType(min * 1000, Integer)
-        TrackBar1.Maximum = CType(max * 1000, Integer)
+        TrackBar1.Minimum = CType(Math.Max(CDbl(min) * 1000, Integer.MinValue), Integer)
+        TrackBar1.Maximum = CType(Math.Min(CDbl(max) * 1000, Integer.MaxValue), Integer)
         TrackBar1.Width = Me.ClientRectangle.Width - 4
         Label4.Top() = TrackBar1.Top() + TrackBar1.Height
         Label4.Left = 2
@@ -465,8 +471,12 @@ Public Class EffectParameterEditor
         NumericUpDown1.Width = Me.Width - NumericUpDown1.Left - 2
         ' The bounds are set before Value. An out-of-range value throws and is ignored, leaving
         ' the previous value.
-        NumericUpDown1.Minimum = CType(min, Decimal)
-        NumericUpDown1.Maximum = CType(max, Decimal)
+        Dim lo As Decimal = Decimal.MinValue
+        Dim hi As Decimal = Decimal.MaxValue
+        If min > Decimal.MinValue Then lo = CType(min, Decimal)
+        If max < Decimal.MaxValue Then hi = CType(max, Decimal)
+        NumericUpDown1.Minimum = lo
+        NumericUpDown1.Maximum = hi
         Try
             ' Once Load has attached the handlers, this assignment raises ValueChanged when the
             ' value differs, so SetParameter itself can report a change.
@@ -583,7 +593,10 @@ Public Class EffectParameterEditor
                             tex.Create()
                             param1.ParameterValue = tex
                             param1.Automatic = True
-                            PictureBox1.BackgroundImage = tex.GetSurface(0).ToBitmap
+                            Dim surfa = tex.GetSurface(0)
+                            PictureBox1.BackgroundImage = surfa.ToBitmap
+                            surfa.Dispose()
+                            surfa = Nothing
                             PictureBox1.Invalidate()
                         Catch ex As Exception
                             PictureBox1.BackgroundImage = Nothing
@@ -603,7 +616,10 @@ Public Class EffectParameterEditor
                             tex.Create()
                             param1.ParameterValue = tex
                             param1.Automatic = True
-                            PictureBox1.BackgroundImage = tex.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveX).ToBitmap
+                            Dim surfa = tex.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
+                            PictureBox1.BackgroundImage = surfa.ToBitmap
+                            surfa.Dispose()
+                            surfa = Nothing
                             PictureBox1.Invalidate()
                         Catch ex As Exception
                             param1.ParameterValue = Nothing
