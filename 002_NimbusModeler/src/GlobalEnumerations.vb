@@ -73,7 +73,7 @@ Public Enum SelectedObjectType
     Light0 = 200
     Light1
     Light2
-    Camera0 = 200
+    Camera0
     Camera1
     Camera2
     Material = 300
