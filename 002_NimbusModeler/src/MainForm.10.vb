@@ -31,7 +31,7 @@ Partial Public Class MainForm
 
         If NimbusScene.SelectedObjectType = NimbusScene.ObjectType.StaticGeometry Then
             If NimbusScene.SelectedObject >= 0 Then
-                If SelectedMaterialIndex < 0 Then
+                If SelectedMaterialIndex < 0 OrElse NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect Is Nothing Then
                     Exit Sub
                 Else
                     EffectEditor.EffectString = NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect.EffectString
@@ -54,6 +54,7 @@ Partial Public Class MainForm
             EffectEditor.ShowDialog()
 
         End If
+        EffectEditor.Dispose()
 
     End Sub
     Private Sub MaterialEditor1_MaterialModified(ByVal material As Nimbus.Material) Handles MaterialEditor1.MaterialModified
@@ -89,10 +90,11 @@ Partial Public Class MainForm
             ' Find searches all descendants, so a container name matching several nodes gives no
             ' single node to attach to.
             If Bone.Length > 1 Then Exit Sub 'Ambigous selection
-            If Bone Is Nothing Then Exit Sub
+            If Bone Is Nothing OrElse Bone.Length = 0 Then Exit Sub
             Dim I As Integer
+            Bone(0).Nodes(SelectedMaterialIndex).Nodes(0).Nodes.Clear()
             For I = 0 To material.Effect.Parameters.Count - 1
-                MyScene.AddToObjectTree(Bone(0).Nodes(SelectedMaterialIndex), material.Effect.Parameters(I).Name, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
+                MyScene.AddToObjectTree(Bone(0).Nodes(SelectedMaterialIndex).Nodes(0), material.Effect.Parameters(I).Name, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
             Next
         End If
         CorePaint()
