@@ -364,9 +364,9 @@ Partial Public Class MainForm
 
                     'Verifies the mouse's movement axis
                     Dim v As Vector3 = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Right * (Difx * 0.01F)
-                    ' Both terms read Difx, so for the X and Z axes only horizontal mouse movement
-                    ' changes the scale, and Dify has no effect.
-                    v += -(NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Up * (Difx * 0.01F))
+                    ' The Right term reads Difx and the Up term reads Dify, so for the X and Z axes
+                    ' both horizontal and vertical mouse movement change the scale.
+                    v += -(NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Up * (Dify * 0.01F))
                     Layer.Scale += New Vector3(v.X, 0, 0) 'Modifies the geometry's scale
                     Modified = True 'Indicates that the scene was modified
 
@@ -380,7 +380,7 @@ Partial Public Class MainForm
 
                     'Verifies the mouse's movement axis
                     Dim v As Vector3 = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Right * (Difx * 0.01F)
-                    v += -(NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Up * (Difx * 0.01F))
+                    v += -(NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Up * (Dify * 0.01F))
                     Layer.Scale += New Vector3(0, 0, v.Z) 'Modifies the geometry's scale
                     Modified = True 'Indicates that the scene was modified
 
