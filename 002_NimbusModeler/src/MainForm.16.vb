@@ -341,8 +341,9 @@ Partial Public Class MainForm
                 End If
 
                 ' Only the component of the chosen axis is assigned above, and each one starts at
-                ' zero. No translation to a center is applied, unlike rotation.
-                Dim MatrixScale As Nimbus.Matrix = Nimbus.Matrix.Scaling(AnimScale.X, AnimScale.Y, AnimScale.Z)
+                ' zero, so each factor is one plus its component. No translation to a center is
+                ' applied, unlike rotation.
+                Dim MatrixScale As Nimbus.Matrix = Nimbus.Matrix.Scaling(1.0F + AnimScale.X, 1.0F + AnimScale.Y, 1.0F + AnimScale.Z)
 
                 Dim Modified As Boolean
                 For iMeshIndex As Integer = 0 To VertexWeightModifyMeches.Length - 1 Step 1
