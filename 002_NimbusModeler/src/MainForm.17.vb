@@ -61,7 +61,7 @@ Partial Public Class MainForm
                         backupPos.X = axisDelta.X
                         Modified = True
                     ElseIf TransformType = CartesianCoordinateAxis.Y Then
-                        backupPos.Y = Dify * 0.005F * backupDis
+                        backupPos.Y = -Dify * 0.005F * backupDis
                         Modified = True
                     ElseIf TransformType = CartesianCoordinateAxis.Z Then
                         Dim axisDelta As Vector3 = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Right * (Difx * 0.005F * backupDis)
