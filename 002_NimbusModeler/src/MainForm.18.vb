@@ -28,7 +28,11 @@ Partial Public Class MainForm
             Case MouseOperation.Translate
                 Me.Dragging = False
                 If Not DirectCast(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).BindingPose Then
-                    animFrameLayer = DirectCast(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(selectedBoneName)
+                    If selectedBoneName <> "" Then
+                        animFrameLayer = DirectCast(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(selectedBoneName)
+                    Else
+                        animFrameLayer = DirectCast(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone
+                    End If
                     moveTrans = animFrameLayer.TransformationMatrix
                     ' The step scales with half the camera-to-bone distance, so a drag covers
                     ' about the same screen span whether the bone is near or far. For example, 20
