@@ -380,9 +380,9 @@ Partial Public Class MainForm
 
 
         If Not Globals.NimbusScene Is Nothing Then
-            If Globals.NimbusScene.SelectedCamera >= 0 AndAlso Globals.NimbusScene.CameraCount > Globals.NimbusScene.SelectedCamera Then
-                ' The camera lens follows the viewer's current aspect ratio before the size check
-                ' below.
+            If Viewer.Height > 1 AndAlso Viewer.Width > 1 AndAlso Globals.NimbusScene.SelectedCamera >= 0 AndAlso Globals.NimbusScene.CameraCount > Globals.NimbusScene.SelectedCamera Then
+                ' The camera lens follows the viewer's current aspect ratio while the viewer is
+                ' not collapsed.
                 Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).AspectRatio = CSng(Viewer.Width / Viewer.Height)
                 Globals.NimbusScene.Camera(Globals.NimbusScene.SelectedCamera).ApplyLensChanges()
             End If
