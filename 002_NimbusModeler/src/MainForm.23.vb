@@ -536,11 +536,13 @@ Partial Public Class MainForm
                     End Try
 
 
-                    'We add the geometry to the scene
-                    Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
+                    If Not ShapeDefinition Is Nothing Then
+                        'We add the geometry to the scene
+                        Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
 
-                    'We record the change
-                    RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                        'We record the change
+                        RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                    End If
                 ElseIf CreateParticleTextureMessage = DialogResult.OK AndAlso Not ShapeDefinition.Texture Is Nothing AndAlso ShapeDefinition.Texture.Created = True Then
                     ShapeDefinition.Create()
                     'We add the geometry to the scene
@@ -577,11 +579,13 @@ Partial Public Class MainForm
                     End Try
 
 
-                    'We add the geometry to the scene
-                    Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
+                    If Not ShapeDefinition Is Nothing Then
+                        'We add the geometry to the scene
+                        Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
 
-                    'We record the change
-                    RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                        'We record the change
+                        RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                    End If
                 ElseIf CreateParticleTextureMessage = DialogResult.OK AndAlso Not ShapeDefinition.Texture Is Nothing AndAlso ShapeDefinition.Texture.Created = True Then
                     ShapeDefinition.Create()
                     'We add the geometry to the scene
@@ -620,11 +624,13 @@ Partial Public Class MainForm
                     End Try
 
 
-                    'We add the geometry to the scene
-                    Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
+                    If Not ShapeDefinition Is Nothing Then
+                        'We add the geometry to the scene
+                        Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
 
-                    'We record the change
-                    RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                        'We record the change
+                        RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                    End If
                 ElseIf CreateParticleTextureMessage = DialogResult.OK AndAlso Not ShapeDefinition.Texture Is Nothing AndAlso ShapeDefinition.Texture.Created = True Then
                     ShapeDefinition.Create()
                     'We add the geometry to the scene
@@ -664,11 +670,13 @@ Partial Public Class MainForm
                     End Try
 
 
-                    'We add the geometry to the scene
-                    Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
+                    If Not ShapeDefinition Is Nothing Then
+                        'We add the geometry to the scene
+                        Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
 
-                    'We record the change
-                    RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                        'We record the change
+                        RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                    End If
                 ElseIf CreateParticleTextureMessage = DialogResult.OK AndAlso Not ShapeDefinition.Texture Is Nothing AndAlso ShapeDefinition.Texture.Created = True Then
                     ShapeDefinition.Create()
                     'We add the geometry to the scene
@@ -702,14 +710,17 @@ Partial Public Class MainForm
                     Catch ex As Exception
                         UIMessageBox.MessageBox("Failure creating resource.", "Could not create the specified object. Please check that the texture specified is a valid texture resource.", MessageType.Critical, "", "")
                         ShapeDefinition.Dispose()
+                        ShapeDefinition = Nothing
                     End Try
 
 
-                    'We add the geometry to the scene
-                    Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
+                    If Not ShapeDefinition Is Nothing Then
+                        'We add the geometry to the scene
+                        Globals.NimbusScene.AddParticleSystem(ShapeDefinition, SelectedObjectTree)
 
-                    'We record the change
-                    RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                        'We record the change
+                        RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.ParticleSystemCount - 1, Nimbus.NimbusScene.ObjectType.ParticleSystem, -1, "", -1, "Add Object")
+                    End If
                 ElseIf CreateParticleTextureMessage = DialogResult.OK AndAlso Not ShapeDefinition.Texture Is Nothing AndAlso ShapeDefinition.Texture.Created = True Then
                     ShapeDefinition.Create()
                     'We add the geometry to the scene
@@ -887,9 +898,9 @@ Partial Public Class MainForm
                 selectedBoneName = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Name
             End If
             Modified = True
-            ' In every bone case, including child bones, the undo entry indexes the last skeleton
-            ' layer, AnimationLayerCount - 1.
-            RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.AnimationLayerCount - 1, Nimbus.NimbusScene.ObjectType.Bone, -1, "", -1, "Add Object")
+            ' In every bone case, including child bones, the undo entry indexes the skeleton
+            ' layer that received the bone, SelectedObject.
+            RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Delete, Globals.NimbusScene.SelectedObject, Nimbus.NimbusScene.ObjectType.Bone, -1, "", -1, "Add Object")
         End If
         ' Bone placement keeps its mode so that successive clicks keep extending the chain from
         ' selectedBoneName. Every other type placed here goes back to object selection after one
