@@ -103,6 +103,8 @@ Partial Public Class MainForm
             Assistant.StopWorker()
         End If
 
+        Picker.Dispose()
+
         Return FinalTexture
     End Function
 
@@ -506,13 +508,13 @@ Partial Public Class MainForm
                     My.MySettings.Default.LastSceneFilePath = Path.GetDirectoryName(buttom.FileName) + "\"
                     My.MySettings.Default.Save()
                     NimbusScene.SaveScene(buttom.FileName)
+                    ' This runs only when SaveScene succeeded. Cancelling the dialog leaves Modified
+                    ' unchanged.
+                    Modified = False
                 Catch ex As Exception
                     UIMessageBox.MessageBox("Open File Method Exception: ", ex.ToString, MessageType.OverCritical, "", "")
                 Finally
                     Assistant.StopWorker()
-                    ' This runs even when SaveScene threw. Cancelling the dialog leaves Modified
-                    ' unchanged.
-                    Modified = False
                 End Try
             End If
         Else
@@ -520,6 +522,7 @@ Partial Public Class MainForm
                 Assistant.StartWorker("Saving Scene...", ThreadPriority.Lowest)
                 NimbusScene.CompressTextures = My.MySettings.Default.SaveCompressed
                 NimbusScene.SaveScene(NimbusScene.SceneFileName)
+                Modified = False
                 ' Undo history is cleared only when saving to an existing file name, not on the
                 ' first save of a new scene.
                 ChangesList.Clear()
@@ -529,7 +532,6 @@ Partial Public Class MainForm
                 UIMessageBox.MessageBox("Open File Method Exception: ", ex.ToString, MessageType.OverCritical, "", "")
             Finally
                 Assistant.StopWorker()
-                Modified = False
             End Try
         End If
         Me.Enabled = True
