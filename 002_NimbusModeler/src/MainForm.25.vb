@@ -22,7 +22,7 @@ Partial Public Class MainForm
 
     ''' <summary>
     ''' Loads one file into the open scene, choosing the loader by its extension. Every exception is
-    ''' caught and dropped, so a failed or unknown file shows no message and the caller goes on to
+    ''' caught and shown in a message, an unknown file loads nothing, and the caller goes on to
     ''' the next file.
     ''' </summary>
     Public Sub LoadFile(ByVal FileName As String)
@@ -141,7 +141,7 @@ Partial Public Class MainForm
                                 RecordChange(ChangeType.Complete, ChangeAction.Delete, NimbusScene.GeometryCount - 1, [lib].NimbusScene.ObjectType.Geometry, -1, "", -1, "Import Object")
                                 ' Kept in its own Try so that a failure while computing normals
                                 ' leaves the geometry already added and recorded for undo. Other
-                                ' exception types fall through to the Catch below and are dropped.
+                                ' exception types fall through to the Catch below and are shown.
                                 Try
                                     NimbusScene.Geometry(NimbusScene.GeometryCount - 1).ComputeNormals(True)
                                 Catch Ex2 As GeometryException
@@ -197,6 +197,7 @@ Partial Public Class MainForm
                                     End If
                                 End If
                             Catch Except As Exception
+                                UIMessageBox.MessageBox("Nimbus File Loader", "Unable to load " + Path.GetFileName(FileName) + ": " + Except.Message, MessageType.Exclamation, "", "")
                             End Try
                         End Try
                     Case ".ns"
@@ -349,6 +350,7 @@ Partial Public Class MainForm
                                 End If
                             End If
                         Catch Ex As Exception
+                            UIMessageBox.MessageBox("Nimbus File Loader", "Unable to load " + Path.GetFileName(FileName) + ": " + Ex.Message, MessageType.Exclamation, "", "")
                         Finally
                         End Try
                     Case ".3ds"
@@ -404,6 +406,7 @@ Partial Public Class MainForm
                                 End If
                             End If
                         Catch Ex As Exception
+                            UIMessageBox.MessageBox("Nimbus File Loader", "Unable to load " + Path.GetFileName(FileName) + ": " + Ex.Message, MessageType.Exclamation, "", "")
                         Finally
                         End Try
                     Case ".bvh"
@@ -423,13 +426,15 @@ Partial Public Class MainForm
                             ' Added without a change record or a camera fit check.
                             NimbusScene.AddAnimation(Animation, SelectedObjectTree)
                         Catch Ex As Exception
+                            UIMessageBox.MessageBox("Nimbus File Loader", "Unable to load " + Path.GetFileName(FileName) + ": " + Ex.Message, MessageType.Exclamation, "", "")
                         End Try
 
                 End Select
             End If
         Catch Ex As Exception
+            UIMessageBox.MessageBox("Nimbus File Loader", "Unable to load " + Path.GetFileName(FileName) + ": " + Ex.Message, MessageType.Exclamation, "", "")
         Finally
-            ' Runs on every path, including an empty file name or a swallowed error, so the worker
+            ' Runs on every path, including an empty file name or a caught error, so the worker
             ' started above is always stopped.
             StopWorker()
         End Try
@@ -453,7 +458,7 @@ Partial Public Class MainForm
             ' Called once after all files so the timeline takes the longest length that any of
             ' them set.
             AnimationController.SetScene(NimbusScene.MaxAnimationTime, NimbusScene.TicksPerSecond)
-            ' Set even when every file failed, because LoadFile reports no failure.
+            ' Set even when every file failed, because LoadFile returns no failure to its caller.
             Modified = True
 
             CorePaint()
