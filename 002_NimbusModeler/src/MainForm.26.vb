@@ -64,8 +64,8 @@ Partial Public Class MainForm
 
             ' Build the rotation assistant
             ' Combine the circle meshes into a single mesh.
-            RotationYMesh.TransformVertices(RotationXMesh.World, True)
-            RotationZMesh.TransformVertices(RotationYMesh.World, True)
+            RotationYMesh.TransformVertices(RotationYMesh.World, True)
+            RotationZMesh.TransformVertices(RotationZMesh.World, True)
 
         End With
 
