@@ -625,6 +625,9 @@ Partial Public Class MainForm
                     Else
                         'No bone is selected but tell user animation layer is selected
                         If SelectedContainer > -1 Then
+                            isRotating = (Me.MouseOperation = NimbusModeler.MouseOperation.Rotate) Or (Me.MouseOperation = NimbusModeler.MouseOperation.RotateAround)
+                            isTranslating = (Me.MouseOperation = NimbusModeler.MouseOperation.Translate)
+                            isScaling = (Me.MouseOperation = NimbusModeler.MouseOperation.Scale)
                             ' The label goes to the frame that the selected container names as its
                             ' parent. If that frame is not found, it goes to the upper right of
                             ' the layer's bounding sphere.
