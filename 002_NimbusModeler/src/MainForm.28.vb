@@ -606,6 +606,8 @@ Partial Public Class MainForm
 
         Catch exc As Exception
 
+            UIMessageBox.MessageBox("Unknown exception: ", exc.ToString, MessageType.OverCritical, "", "")
+
         Finally
 
             AddHandler UIRender.Core.Render, AddressOf Core_OnRender
@@ -637,6 +639,7 @@ Partial Public Class MainForm
         RTB.Dock = DockStyle.Fill
         InformationForm.Text = "Scene Statistics"
         InformationForm.ShowDialog(Me)
+        InformationForm.Dispose()
 
     End Sub
 
@@ -651,8 +654,8 @@ Partial Public Class MainForm
 
             If Result = Windows.Forms.DialogResult.OK Then
 
-                ' The scene stays disabled through the save. If the save is declined it is enabled
-                ' again only at the end of the rebuild.
+                ' The scene stays disabled through the save. If the save is cancelled or fails it is
+                ' enabled again and kept; otherwise it is enabled only at the end of the rebuild.
                 NimbusScene.Enabled = False
 
                 Dim SFD As New SaveFileDialog
@@ -673,18 +676,22 @@ Partial Public Class MainForm
 
                         NimbusScene.CompressTextures = My.Settings.SaveCompressed
                         NimbusScene.SaveScene(SFD.FileName)
+                        Modified = False
 
 
                     Catch exc As Exception
 
                         UIMessageBox.MessageBox("Open File Method Exception: ", exc.ToString, MessageType.OverCritical, "", "")
 
-                    Finally
-                        Modified = False
-
                     End Try
                 End If
 
+                ' A cancelled dialog or a failed save keeps the current scene.
+                If Modified Then
+                    NimbusScene.Enabled = True
+                    Created1 = True
+                    Exit Sub
+                End If
 
             End If
 
