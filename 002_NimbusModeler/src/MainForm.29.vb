@@ -19,15 +19,18 @@ Partial Public Class MainForm
         ' The render handler is swapped so the capture is drawn by ScreenShotRender. The handlers,
         ' grid and light are put back in reverse order once the image is saved.
         AddHandler UIRender.Core.Render, AddressOf ScreenShotRender
-        NimbusScene.LineGrid(0).Enabled = False
-        UIRender.Core.RenderToTexture(Result, Viewer.Width, Viewer.Height, Direct3D.Filter.Box, 0)
-        Assistant.SaveTexture(Result, "Save Screen Shot", "")
-        Result.Dispose()
-        Result = Nothing
-        RemoveHandler UIRender.Core.Render, AddressOf ScreenShotRender
-        AddHandler UIRender.Core.Render, AddressOf Core_OnRender
-        NimbusScene.LineGrid(0).Enabled = True
-        NimbusScene.DrawLight = True
+        Try
+            NimbusScene.LineGrid(0).Enabled = False
+            UIRender.Core.RenderToTexture(Result, Viewer.Width, Viewer.Height, Direct3D.Filter.Box, 0)
+            Assistant.SaveTexture(Result, "Save Screen Shot", "")
+            Result.Dispose()
+            Result = Nothing
+        Finally
+            RemoveHandler UIRender.Core.Render, AddressOf ScreenShotRender
+            AddHandler UIRender.Core.Render, AddressOf Core_OnRender
+            NimbusScene.LineGrid(0).Enabled = True
+            NimbusScene.DrawLight = True
+        End Try
     End Sub
 
     Private Sub PointsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PointsToolStripMenuItem.Click
@@ -135,7 +138,7 @@ Partial Public Class MainForm
             If Not (Viewer Is Nothing) Then Viewer.SuspendLayout()
             ' Width is the distance from the mouse to the form's right side; with a client width
             ' of 1200 and the mouse at 900 the panel becomes 300 wide.
-            RightPanel.Size = New System.Drawing.Size(ClientRectangle.Width - MousePosition.X, 0)
+            RightPanel.Size = New System.Drawing.Size(ClientRectangle.Width - PointToClient(MousePosition).X, 0)
             ViewerContainer.ResumeLayout()
             If Not (Viewer Is Nothing) Then Viewer.ResumeLayout()
             LeftPanel.ResumeLayout()
@@ -174,7 +177,7 @@ Partial Public Class MainForm
     Private Sub LeftPanel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LeftPanel.MouseMove
 
         ' The grip is the panel's right edge, its last two pixel columns.
-        If e.X = LeftPanel.Width Or e.X = LeftPanel.Width - 1 Then
+        If e.X = LeftPanel.Width - 2 Or e.X = LeftPanel.Width - 1 Then
             LeftPanel.Cursor = System.Windows.Forms.Cursors.SizeWE
         Else
             LeftPanel.Cursor = Cursors.Arrow
@@ -188,7 +191,7 @@ Partial Public Class MainForm
                 LeftPanel.Controls.Item(i).SuspendLayout()
             Next
             ' The width follows the mouse directly; a mouse at 250 gives a panel 250 wide.
-            LeftPanel.Size = New System.Drawing.Size(MousePosition.X, 0)
+            LeftPanel.Size = New System.Drawing.Size(PointToClient(MousePosition).X, 0)
             ViewerContainer.ResumeLayout()
             If Not (Viewer Is Nothing) Then Viewer.ResumeLayout()
             LeftPanel.ResumeLayout()
@@ -256,12 +259,12 @@ Partial Public Class MainForm
                 End If
             Catch ex As Exception
                 UIMessageBox.MessageBox("Nimbus Standard Edition", "Nimbus was unable to add the selected geometry to the bone specified.", MessageType.Critical, "Ok", "")
+                Exit Sub
             End Try
 
             ' Once the layer holds the geometry, it is removed from the scene's geometry list so
             ' the mesh lives only under the bone.
             NimbusScene.RemoveObject(GeometryIndex, Nimbus.NimbusScene.ObjectType.Geometry, SelectedObjectTree)
-            MyScene.AddToObjectTree(SelectedObjectTree.SelectedNode, NewMeshLayer.Name, ObjectTreeNodeType.BoneGeometry)
             'Now we need to fix the materials if there any. Just in case.
             If NewMeshLayer Is Nothing Then
                 Exit Sub
@@ -271,6 +274,7 @@ Partial Public Class MainForm
             ElseIf NewMeshLayer.Name = "" Then
                 NewMeshLayer.Name = "Geometry Container"
             End If
+            MyScene.AddToObjectTree(SelectedObjectTree.SelectedNode, NewMeshLayer.Name, ObjectTreeNodeType.BoneGeometry)
             For i As Integer = 0 To NewMeshLayer.NumberOfMaterials - 1
                 If NewMeshLayer.Materials(i) Is Nothing Then
                     Continue For
@@ -371,6 +375,9 @@ Partial Public Class MainForm
             Dim CallResult As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
             ' Only the Fix button, returning OK, goes on to split bowties and tessellate.
             If CallResult <> Windows.Forms.DialogResult.OK Then
+                RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
+                ProgressNotificationLable.Visible = False
+                ProgressNotificationBar.Visible = False
                 Exit Sub
             End If
             NimbusScene.Geometry(NimbusScene.SelectedObject).Clean(CleanType.Bowties)
@@ -379,6 +386,9 @@ Partial Public Class MainForm
             NimbusScene.Geometry(NimbusScene.SelectedObject).TessellateNPatches(2, True)
         Else
             UIMessageBox.MessageBox("Direct3D Warning", Validate, MessageType.Exclamation, "", "")
+            RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
+            ProgressNotificationLable.Visible = False
+            ProgressNotificationBar.Visible = False
             Exit Sub
 
         End If
