@@ -152,10 +152,10 @@ Partial Public Class MainForm
                             Dim NormalVector As New Vector3(gm.Read(vt), gm.Read(vt), gm.Read(vt))
                             'if the normal is visible by the camera
                             If Vector3.Dot(NormalVector, CamViewForwardVector) <= 0 Then
-                                ' Moves the vertex by tolerance along +X. Neither the normal's
-                                ' direction nor Displacement affects the distance here.
-                                position = position + New Vector3(1 * tolerance, 0, 0)
-                                position2 = position2 + New Vector3(1 * tolerance, 0, 0)
+                                ' Moves the vertex by tolerance along +X, capped at Displacement.
+                                ' The normal's direction does not affect the distance here.
+                                position = position + New Vector3(Math.Min(1 * tolerance, Displacement), 0, 0)
+                                position2 = position2 + New Vector3(Math.Min(1 * tolerance, Displacement), 0, 0)
 
                                 'go back 1 position. cause the NormalVector read
                                 gm.Position -= 24 '1 position
@@ -418,7 +418,7 @@ Partial Public Class MainForm
                             If Vector3.Dot(NormalVector, CamViewForwardVector) <= 0 Then
                                 position = position - New Vector3(System.Math.Min(dispHorizontal.X, Displacement), System.Math.Min(dispHorizontal.Y, Displacement), System.Math.Min(dispHorizontal.Z, Displacement))
                                 position = position + New Vector3(System.Math.Min(dispVertical.X, Displacement), System.Math.Min(dispVertical.Y, Displacement), System.Math.Min(dispVertical.Z, Displacement))
-                                position2 = position2 + New Vector3(System.Math.Min(dispHorizontal.X, Displacement), System.Math.Min(dispHorizontal.Y, Displacement), System.Math.Min(dispHorizontal.Z, Displacement))
+                                position2 = position2 - New Vector3(System.Math.Min(dispHorizontal.X, Displacement), System.Math.Min(dispHorizontal.Y, Displacement), System.Math.Min(dispHorizontal.Z, Displacement))
                                 position2 = position2 + New Vector3(System.Math.Min(dispVertical.X, Displacement), System.Math.Min(dispVertical.Y, Displacement), System.Math.Min(dispVertical.Z, Displacement))
                                 'go back 1 position. cause the NormalVector read
                                 gm.Position -= 24 '1 position
@@ -1316,27 +1316,46 @@ Partial Public Class MainForm
                                 gm2.Write(p2.Z)
                             ElseIf seqIndices.Count = 2 Then
                                 Dim p1 As New Nimbus.Vector3
+                                Dim p2 As New Nimbus.Vector3
                                 gm.Position = indexlst(seqIndices(0)) * offset_gm
                                 Dim pointa As New Nimbus.Vector3(gm.Read(vt), gm.Read(vt), gm.Read(vt))
                                 gm.Position = indexlst(seqIndices(1)) * offset_gm
                                 Dim pointb As New Nimbus.Vector3(gm.Read(vt), gm.Read(vt), gm.Read(vt))
                                 p1 = Nimbus.Vector3.Lerp(pointa, pointb, 0.5)
 
+                                gm2.Position = indexlst(seqIndices(0)) * offset_gm2
+                                pointa = New Nimbus.Vector3(gm2.Read(vt), gm2.Read(vt), gm2.Read(vt))
+                                gm2.Position = indexlst(seqIndices(1)) * offset_gm2
+                                pointb = New Nimbus.Vector3(gm2.Read(vt), gm2.Read(vt), gm2.Read(vt))
+                                p2 = Nimbus.Vector3.Lerp(pointa, pointb, 0.5)
+
                                 gm.Position = index
                                 gm.Write(p1.X)
                                 gm.Write(p1.Y)
                                 gm.Write(p1.Z)
+                                gm2.Position = index2
+                                gm2.Write(p2.X)
+                                gm2.Write(p2.Y)
+                                gm2.Write(p2.Z)
                             Else
                                 Dim p1 As New Nimbus.Vector3
+                                Dim p2 As New Nimbus.Vector3
                                 For im1 As Integer = 1 To seqIndices.Count - 1
                                     gm.Position = indexlst(seqIndices(im1)) * offset_gm
                                     p1 += Nimbus.Vector3.LerpCosine(New Nimbus.Vector3(gm.Read(vt), gm.Read(vt), gm.Read(vt)), position, 0.5)
+                                    gm2.Position = indexlst(seqIndices(im1)) * offset_gm2
+                                    p2 += Nimbus.Vector3.LerpCosine(New Nimbus.Vector3(gm2.Read(vt), gm2.Read(vt), gm2.Read(vt)), position2, 0.5)
                                 Next
                                 p1 /= (seqIndices.Count - 1)
+                                p2 /= (seqIndices.Count - 1)
                                 gm.Position = index
                                 gm.Write(p1.X)
                                 gm.Write(p1.Y)
                                 gm.Write(p1.Z)
+                                gm2.Position = index2
+                                gm2.Write(p2.X)
+                                gm2.Write(p2.Y)
+                                gm2.Write(p2.Z)
                             End If
                             seqIndices.Clear()
                             H = Nothing
