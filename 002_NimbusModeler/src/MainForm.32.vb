@@ -76,9 +76,9 @@ Partial Public Class MainForm
                     ElseIf SculptTool.x.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            ' In this branch the step is a fixed tolerance along X and does not
-                            ' depend on the normal or on displacement.
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position += New Vector3(1 * tolerance, 0.0, 0.0)
+                            ' Only the X component of the normal drives the step, capped by
+                            ' displacement as in the other axis branches.
+                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position += New Vector3(Math.Min(verticesdata(j).Normal.X * tolerance, displacement), 0.0, 0.0)
                         Next
                     ElseIf SculptTool.y.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
@@ -162,11 +162,11 @@ Partial Public Class MainForm
                     ElseIf SculptTool.y.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            ' This branch tests the direction of the vertex position from the
-                            ' origin against the camera forward vector, not the vertex normal.
-                            Dim pointposition As Vector3 = Vector3.Normalize(verticesdata(j).Position)
+                            ' This branch tests the vertex normal against the camera forward
+                            ' vector, like the other branches.
+                            Dim pointposition As Vector3 = verticesdata(j).Normal
                             Dim dotproduct = Vector3.Dot(pointposition, vertices)
-                            If dotproduct < 0 Then
+                            If dotproduct <= 0 Then
                                 verticesdata(j).Position -= New Vector3(0.0, Math.Min(verticesdata(j).Normal.Y * tolerance, displacement), 0.0)
                             End If
 
@@ -221,6 +221,7 @@ Partial Public Class MainForm
                         ' The buffer holds NumberFaces * 3 entries, three per triangle, so slot /
                         ' 3 is the triangle and slot Mod 3 is the corner.
                         indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
 
                             ' The smoothing filter uses a strict < 0, unlike the <= 0 of pull and
@@ -333,6 +334,7 @@ Partial Public Class MainForm
                         ' Short entries. The weights and branches are the same.
                         Dim indices As New List(Of Short)
                         indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Short), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
 
                             If Vector3.Dot(verticesdata(indicesofpoint(i)).Normal, vertices) < 0.0 Then
@@ -413,6 +415,7 @@ Partial Public Class MainForm
                     If NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.Options.Use32Bit Then
                         Dim indices As New List(Of Integer)
                         indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
                             ' Without BackVertices, every vertex in the rectangle is smoothed,
                             ' whichever way it faces.
@@ -488,6 +491,7 @@ Partial Public Class MainForm
                     Else
                         Dim indices As New List(Of Short)
                         indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Short), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
                             indextoFind = indicesofpoint(i)
                             Dim vIndices As New List(Of Integer)
