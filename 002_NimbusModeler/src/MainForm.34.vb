@@ -67,7 +67,10 @@ Partial Public Class MainForm
             ' Simplify works on the clone, so the terrain mesh is replaced only when a result
             ' comes back.
             Dim _simplified As Microsoft.DirectX.Direct3D.Mesh = Microsoft.DirectX.Direct3D.Mesh.Simplify(_mesh, _adjacency, newFaceCount, CType(Microsoft.DirectX.Direct3D.MeshFlags.SimplifyFace, Integer))
+            Dim _oldMesh As Microsoft.DirectX.Direct3D.Mesh = NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh
             NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh = _simplified
+            _oldMesh.Dispose()
+            _mesh.Dispose()
         Catch ex As InsufficientMemoryException
             If NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh Is Nothing Then
                 NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh = _mesh
@@ -90,7 +93,10 @@ Partial Public Class MainForm
             ' quadratic normal interpolation.
             Dim _tessellated As Microsoft.DirectX.Direct3D.Mesh = Microsoft.DirectX.Direct3D.Mesh.TessellateNPatches(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh, _adjacency, 2.0F, True)
 
+            Dim _oldMesh As Microsoft.DirectX.Direct3D.Mesh = NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh
             NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh = _tessellated
+            _oldMesh.Dispose()
+            _mesh.Dispose()
         Catch ex As InsufficientMemoryException
             If NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh Is Nothing Then
                 NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh = _mesh
@@ -279,9 +285,9 @@ Partial Public Class MainForm
                 Dim Geox As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).X + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Max.X
                 Dim Geox2 As Single = NimbusScene.Geometry(NimbusScene.SelectedObject).X + NimbusScene.Geometry(NimbusScene.SelectedObject).BoundingBox.Min.X
                 Dim Rec As New Rectangle3D(Geox2, Geoz2, Geox, Geoz)
-                ' The offset uses half of the Max coordinate, and the sign test looks only at Min.
-                ' With Min.X 10 and Max.X 20, the first argument is 20 and the third is 30.
-                Dim Rec2 As New Rectangle3D(IIf(Geox2 < 0, Geox2 - (Geox / 2), Geox2 + (Geox / 2)), IIf(Geoz2 < 0, Geoz2 - (Geoz / 2), Geoz2 + (Geoz / 2)), Geox + (Geox / 2), Geoz + (Geoz / 2))
+                ' The margin is half the magnitude of the Max coordinate, taken outward on both sides.
+                ' With Min.X 10 and Max.X 20, the first argument is 0 and the third is 30.
+                Dim Rec2 As New Rectangle3D(Geox2 - Math.Abs(Geox / 2), Geoz2 - Math.Abs(Geoz / 2), Geox + Math.Abs(Geox / 2), Geoz + Math.Abs(Geoz / 2))
 
                 Dim y As Type = GetType(System.Single)
                 Dim sr As GraphicsStream = NimbusScene.Terrain(NimbusScene.CurrentTerrain).D3DMesh.LockVertexBuffer(Microsoft.DirectX.Direct3D.LockFlags.None)
@@ -324,9 +330,8 @@ Partial Public Class MainForm
 
     Private Sub JoinVerticesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles JoinVerticesToolStripMenuItem.Click
         If EditMode = EditingMode.EditGeometryVertices Then
-            ChangesList.RecordChange(Nimbus.UIRender.Core, Changes.ChangeType.Mesh, Changes.ChangeAction.Restore, NimbusScene.SelectedObject, NimbusScene.SelectedObjectType, -1, "", -1, "Join Vertices")
-
             If SelectedVertices.Count >= 2 Then
+                ChangesList.RecordChange(Nimbus.UIRender.Core, Changes.ChangeType.Mesh, Changes.ChangeAction.Restore, NimbusScene.SelectedObject, NimbusScene.SelectedObjectType, -1, "", -1, "Join Vertices")
                 Dim c As Integer
                 Dim NormalVer() As Nimbus.FVFPositionNormalTextured = Nothing
                 Dim IndiciesCopy As New List(Of Integer)
@@ -394,6 +399,7 @@ Partial Public Class MainForm
                     ' Only the first selected vertex moves to the average. The others stay in the
                     ' vertex buffer, but no index refers to them any more.
                     NormalVer(SelectedVertices(0)).Position = Pos
+                    EditVertices(SelectedVertices(0)) = New Nimbus.FVFPositionColored(Pos, EditVertices(SelectedVertices(0)).Color)
                     .SetVertices(NormalVer)
 
                     .SetIndices(IndiciesCopy.ToArray, Nothing, True)
