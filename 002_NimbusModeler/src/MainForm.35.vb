@@ -97,12 +97,12 @@ Partial Public Class MainForm
                 If (My.Settings.CompressXFiles = True) Then
                     format = format Or XFileFormat.Compressed
                 End If
-                ' In project mode each item has its own Try, and a failure is swallowed so the
+                ' In project mode each item has its own Try, and a failure is reported so the
                 ' remaining items are still exported.
                 Try
                     NimbusScene.Geometry(I).Save(ModelProjectRootPath & "\" & SelectedObjectTree.Nodes("Geometries").Nodes(I).Text & ".X", format, True, My.Settings.MakeTexturePathRelative, My.Settings.CompressXFileTextures, XNAModelTexturePath, XNAModelEffektPath)
                 Catch ex As Exception
-
+                    UIMessageBox.MessageBox("Export Failed", ex.ToString, MessageType.Information)
                 End Try
             Next
 
@@ -119,7 +119,7 @@ Partial Public Class MainForm
                     ' Models\Textures together with Models\Effects.
                     NimbusScene.AnimationLayer(I).SaveToFile(ModelProjectRootPath & "\" & SelectedObjectTree.Nodes("Bones").Nodes(I).Text & ".X", format, My.Settings.MakeTexturePathRelative, ProjectTexturePath, My.Settings.CompressXFileTextures)
                 Catch ex As Exception
-
+                    UIMessageBox.MessageBox("Export Failed", ex.ToString, MessageType.Information)
                 End Try
             Next
 
@@ -294,7 +294,9 @@ Partial Public Class MainForm
         ' the shadow fades into the background.
         For I = 0 To 24
             cl += 2
-            e.Graphics.DrawLines(New Pen(System.Drawing.Color.FromArgb(ca - I, cl, cl, cl)), New PointF() {New PointF(b, m + cf), New PointF(k + cf, m + cf), New PointF(k + cf, a)})
+            Using ShadowPen As New Pen(System.Drawing.Color.FromArgb(ca - I, cl, cl, cl))
+                e.Graphics.DrawLines(ShadowPen, New PointF() {New PointF(b, m + cf), New PointF(k + cf, m + cf), New PointF(k + cf, a)})
+            End Using
             cf += 0.25
 
         Next
@@ -544,12 +546,13 @@ Partial Public Class MainForm
             End If
         ElseIf NimbusScene.SelectedObjectType = Nimbus.NimbusScene.ObjectType.Geometry Then
             ' A material index of -1 means no material is selected, so nothing opens.
-            If NimbusScene.SelectedObject >= 0 AndAlso SelectedMaterialIndex >= 0 Then
+            If NimbusScene.SelectedObject >= 0 AndAlso SelectedMaterialIndex >= 0 AndAlso NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect IsNot Nothing Then
                 EffectEditorDialog.EffectString = NimbusScene.Geometry(NimbusScene.SelectedObject).Material(SelectedMaterialIndex).Effect.EffectString
                 AddHandler EffectEditorDialog.EffectCompiled, AddressOf EffectCompiled
                 EffectEditorDialog.ShowDialog()
             End If
         End If
+        EffectEditorDialog.Dispose()
     End Sub
 
 #End Region
