@@ -65,6 +65,9 @@ Partial Public Class MainForm
         ' is changed.
         Result = VideoDialogForm.ShowDialog(Me)
         If Result = Windows.Forms.DialogResult.Cancel Then
+            VideoDialogForm.Dispose()
+            RootForm.Dispose()
+            ScreenShotForm.Dispose()
             Return
         End If
 
@@ -72,10 +75,10 @@ Partial Public Class MainForm
         ' window.
         ScreenShotForm.Height = Viewer.Height / 3
         ScreenShotForm.Width = Viewer.Width / 3
-        ScreenShotForm.Left = RootForm.Left - ScreenShotForm.Width - 1
 
         RootForm.Show()
-        ' Show places RootForm at the centre of the screen, so its Top is read only after that.
+        ' Show places RootForm at the centre of the screen, so its Left and Top are read only after that.
+        ScreenShotForm.Left = RootForm.Left - ScreenShotForm.Width - 1
         ScreenShotForm.Top = RootForm.Top
         ScreenShotForm.Show()
 
@@ -109,6 +112,7 @@ Partial Public Class MainForm
                 ' capturing. The normal handler is put back after WMVideo.Close.
                 RemoveHandler Nimbus.UIRender.Core.Render, AddressOf Core_OnRender
                 AddHandler Nimbus.UIRender.Core.Render, AddressOf ScreenShotRender
+                Try
 
 
                 ' The editor grid is hidden for the capture and re-enabled after it.
@@ -149,11 +153,13 @@ Partial Public Class MainForm
                             ProgressLabel.Text = "Processing Frame " & Frame.ToString
                             RootForm.Refresh()
                             Dim TempBitmap As System.Drawing.Bitmap = Image.FromStream(Streams(C2))
+                            Dim SourceBitmap As System.Drawing.Bitmap = TempBitmap
                             ' AdjustImage swaps TempBitmap for the resized copy, so the Dispose
                             ' below acts on that copy.
                             AdjustImage(TempBitmap, VideoSize.Width, VideoSize.Height, ShouldStresh)
                             WMVideo.AppendNewFrame(TempBitmap)
                             TempBitmap.Dispose()
+                            SourceBitmap.Dispose()
                             TempBitmap = Nothing
                             Streams(C2).Close()
                             Streams(C2).Dispose()
@@ -177,9 +183,11 @@ Partial Public Class MainForm
                     ProgressLabel.Text = "Processing Frame " & Frame.ToString
                     RootForm.Refresh()
                     Dim TempBitmap As System.Drawing.Bitmap = Image.FromStream(Streams(C2))
+                    Dim SourceBitmap As System.Drawing.Bitmap = TempBitmap
                     AdjustImage(TempBitmap, VideoSize.Width, VideoSize.Height, ShouldStresh)
                     WMVideo.AppendNewFrame(TempBitmap)
                     TempBitmap.Dispose()
+                    SourceBitmap.Dispose()
                     TempBitmap = Nothing
                     Streams(C2).Close()
                     Streams(C2).Dispose()
@@ -189,6 +197,7 @@ Partial Public Class MainForm
                 Streams.Clear()
                 Streams = Nothing
 
+                Finally
                 WMVideo.Close()
                 RemoveHandler Nimbus.UIRender.Core.Render, AddressOf ScreenShotRender
                 AddHandler Nimbus.UIRender.Core.Render, AddressOf Core_OnRender
@@ -200,6 +209,7 @@ Partial Public Class MainForm
                 NimbusScene.DrawBones = True
                 System.GC.Collect(GC.MaxGeneration, GCCollectionMode.Forced)
                 System.GC.WaitForPendingFinalizers()
+                End Try
             End If
         Finally
             ' Whether the export finishes or throws, the animation time is reset and both helper
@@ -208,6 +218,7 @@ Partial Public Class MainForm
             RootForm.Close()
             RootForm.Dispose()
             ScreenShotForm.Dispose()
+            VideoDialogForm.Dispose()
         End Try
     End Sub
     ''' <summary>
@@ -228,6 +239,7 @@ Partial Public Class MainForm
         Else
             gr.DrawImageUnscaledAndClipped(image, New Rectangle(0, 0, Width, Height))
         End If
+        gr.Dispose()
         image = NewImage
     End Sub
 
@@ -362,6 +374,8 @@ Partial Public Class MainForm
                 NimbusScene.AnimationLayer(NimbusScene.SelectedObject).SaveToFile(SaveFileDialog1.FileName, Params, My.Settings.MakeTexturePathRelative, "", My.Settings.CompressXFileTextures)
             End If
         End If
+        SaveFileDialog1.Dispose()
+        SaveFileDialog1 = Nothing
     End Sub
 
     Private Sub DeleteToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteToolStripMenuItem2.Click
@@ -409,7 +423,8 @@ Partial Public Class MainForm
                 BoneLayer.MeshContainer = Nothing
                 NimbusScene.RecursiveAddBonesToTree(BoneLayer, ParentNode)
             End If
-        Catch
+        Catch ex As Exception
+            UIMessageBox.MessageBox("Remove Failed", ex.Message, MessageType.Information)
         End Try
     End Sub
 
