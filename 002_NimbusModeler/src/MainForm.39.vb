@@ -54,7 +54,19 @@ Partial Public Class MainForm
                                 NimbusScene.Geometry(NimbusScene.SelectedObject).SetVertices(vertices)
                                 CorePaint()
                             Catch ex As Exception
-                                'Invalid value input
+                                'Invalid value input, so the cell is shown with the value the mesh still holds
+                                Select Case e.ColumnIndex
+                                    Case 1
+                                        DataGridView1(e.ColumnIndex, e.RowIndex).Value = vertices(SelectedVertices(e.RowIndex)).X
+                                    Case 2
+                                        DataGridView1(e.ColumnIndex, e.RowIndex).Value = vertices(SelectedVertices(e.RowIndex)).Y
+                                    Case 3
+                                        DataGridView1(e.ColumnIndex, e.RowIndex).Value = vertices(SelectedVertices(e.RowIndex)).Z
+                                    Case 4
+                                        DataGridView1(e.ColumnIndex, e.RowIndex).Value = vertices(SelectedVertices(e.RowIndex)).Tu
+                                    Case 5
+                                        DataGridView1(e.ColumnIndex, e.RowIndex).Value = vertices(SelectedVertices(e.RowIndex)).Tv
+                                End Select
                             End Try
                         End If
                     End If
@@ -132,10 +144,16 @@ Partial Public Class MainForm
                     NimbusScene.Geometry(NimbusScene.SelectedObject).Clean(Microsoft.DirectX.Direct3D.CleanType.Bowties)
                     NimbusScene.Geometry(NimbusScene.SelectedObject).TessellateNPatches(4, True)
                 Else
+                    RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf Me.GeometryOperationProgressNotification
+                    ProgressNotificationLable.Visible = False
+                    ProgressNotificationBar.Visible = False
                     Exit Sub
                 End If
             ElseIf (WarningText <> "") Then
                 UIMessageBox.MessageBox("Direct3D Warning", WarningText, MessageType.Exclamation, "", "")
+                RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf Me.GeometryOperationProgressNotification
+                ProgressNotificationLable.Visible = False
+                ProgressNotificationBar.Visible = False
                 Exit Sub
             Else
                 NimbusScene.Geometry(NimbusScene.SelectedObject).TessellateNPatches(4, True)
