@@ -40,7 +40,11 @@ Partial Public Class MainForm
             ' Drops any earlier viewer and the container's first child so that rebuilding leaves a
             ' single viewer in the container.
             If Viewer IsNot Nothing AndAlso Not Viewer.IsDisposed Then Viewer.Dispose()
-            If ViewerContainer.Controls IsNot Nothing AndAlso ViewerContainer.Controls.Count > 0 AndAlso ViewerContainer.Controls(0) IsNot Nothing AndAlso Not (ViewerContainer.Controls(0).IsDisposed) Then ViewerContainer.Controls(0).Dispose() : ViewerContainer.Controls.RemoveAt(0)
+            If ViewerContainer.Controls IsNot Nothing AndAlso ViewerContainer.Controls.Count > 0 AndAlso ViewerContainer.Controls(0) IsNot Nothing AndAlso Not (ViewerContainer.Controls(0).IsDisposed) Then
+                Dim oldChild As Control = ViewerContainer.Controls(0)
+                ViewerContainer.Controls.RemoveAt(0)
+                oldChild.Dispose()
+            End If
             Viewer = New UIRender
             ' Layout stays suspended while the viewer is added and sized, so it is laid out once
             ' at its final bounds.
@@ -156,6 +160,7 @@ Partial Public Class MainForm
             Next
         End If
 
+        opt.Dispose()
         opt = Nothing
         ExitEditMode(EditingMode.SelectObject)
         If RestartNimbus Then RestartNimbusApplication() Else UIRender.Core.EnableScenePostProcessing = My.Settings.EnablePostProcessing
@@ -181,11 +186,16 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub SelectedObjectProperty_PropertyValueChanged(ByVal s As System.Object, ByVal e As PropertyValueChangedEventArgs)
+        Dim valueChanged As Boolean = True
+        Try
+            valueChanged = CBool(e.OldValue <> e.ChangedItem.Value)
+        Catch ex As InvalidCastException
+        End Try
         Try
             ' The <> is a late-bound comparison. Values that cannot be compared raise
-            ' InvalidCastException, which the Catch swallows, so no repaint happens and Modified
-            ' is not set. Equal values still repaint and set Modified.
-            If e.OldValue <> e.ChangedItem.Value Then
+            ' InvalidCastException, and such a change is then treated as a real one. Equal
+            ' values still repaint and set Modified.
+            If valueChanged Then
                 Select Case EditMode
                     Case EditingMode.EditGeometryVertices
                 End Select
