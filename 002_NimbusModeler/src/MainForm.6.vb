@@ -324,7 +324,7 @@ Partial Public Class MainForm
 
             ' This always merges the last geometry into index 0 and then removes it. Index 0 is
             ' never removed, and each successful pass lowers GeometryCount by one. An exception in
-            ' a pass is caught and the loop carries on, so it ends only once GeometryCount is 1.
+            ' a pass is caught and ends the grouping, leaving the remaining geometries in place.
             While NimbusScene.GeometryCount > 1
                 Try
                     report = ""
@@ -339,7 +339,8 @@ Partial Public Class MainForm
                     NimbusScene.Geometry(0).Join(NimbusScene.Geometry(NimbusScene.GeometryCount - 1), True, True)
                     NimbusScene.RemoveObject(NimbusScene.GeometryCount - 1, NimbusScene.ObjectType.Geometry, Me.SelectedObjectTree)
                 Catch ex
-
+                    Me.Modified = True
+                    Exit Sub
                 End Try
             End While
 
@@ -610,6 +611,7 @@ Partial Public Class MainForm
         statistics.Dock = System.Windows.Forms.DockStyle.Fill
         statisticsForm.Text = "Geometry Statistics"
         statisticsForm.ShowDialog(Me)
+        statisticsForm.Dispose()
 
     End Sub
 
