@@ -154,8 +154,8 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Each click clears the check mark in every branch, so Checked never records whether
-    ''' normals are shown. ShowFaceNormals is the state the rest of the form reads.
+    ''' The check mark is kept only when normals are shown; every other branch clears it.
+    ''' ShowFaceNormals is the state the rest of the form reads.
     ''' </summary>
     Private Sub ViewFaceNormalsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EditViewFaceNormalsToolStripMenuItem.Click
         If EditMode = EditingMode.EditGeometryFaces Then
@@ -185,7 +185,7 @@ Partial Public Class MainForm
                         ShowFaceNormals = True
                         normals = Nothing
                         startNormals = Nothing
-                        EditViewFaceNormalsToolStripMenuItem.Checked = False
+                        EditViewFaceNormalsToolStripMenuItem.Checked = True
                     Else
                         ShowFaceNormals = False
                         EditNormals = Nothing
@@ -301,10 +301,14 @@ Partial Public Class MainForm
             Exit Sub
         End If
         Try
-            ' Any exception from Smooth is swallowed; normals and bounds are still recomputed
-            ' afterwards.
+            ' An exception from Smooth is reported and the operation stops; the handler is
+            ' still removed in Finally.
             NimbusScene.Geometry(NimbusScene.SelectedObject).Smooth()
         Catch ex As Exception
+            ProgressNotificationLable.Visible = False
+            ProgressNotificationBar.Visible = False
+            UIMessageBox.MessageBox("Operation Failed", ex.Message, MessageType.Exclamation, "", "")
+            Exit Sub
         Finally
             RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         End Try
@@ -325,6 +329,7 @@ Partial Public Class MainForm
 
         NimbusScene.Geometry(NimbusScene.SelectedObject).ComputeBoundingBox()
         NimbusScene.Geometry(NimbusScene.SelectedObject).ComputeBoundingSphere()
+        Modified = True
         ProgressNotificationLable.Visible = False
         ProgressNotificationBar.Visible = False
         If NimbusScene.DrawRealTime = False Then
@@ -347,8 +352,7 @@ Partial Public Class MainForm
         Try
             NimbusScene.Geometry(NimbusScene.SelectedObject).WeldVertices()
         Catch ex As GeometryException
-            ' A GeometryException with any other message is swallowed and processing continues
-            ' as if the weld succeeded.
+            ' A GeometryException with any other message is reported and the operation stops.
             If ex.Message.StartsWith("D3DXValidMesh: A bowtie") Then
                 Dim dl As DialogResult = UIMessageBox.MessageBox("Operation Failed", "Bowties where found in this mesh. A bowtie is the usage of a " & _
                                                            "single vertex by two separate fans of triangles. Will you like to fix this " & _
@@ -366,6 +370,12 @@ Partial Public Class MainForm
                     ProgressNotificationLable.Visible = False
                     ProgressNotificationBar.Visible = False
                 End If
+            Else
+                RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
+                ProgressNotificationLable.Visible = False
+                ProgressNotificationBar.Visible = False
+                UIMessageBox.MessageBox("Operation Failed", ex.Message, MessageType.Exclamation, "", "")
+                Exit Sub
             End If
         End Try
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
@@ -398,6 +408,9 @@ Partial Public Class MainForm
         RemoveHandler NimbusScene.Geometry(NimbusScene.SelectedObject).Progress, AddressOf GeometryOperationProgressNotification
         ProgressNotificationLable.Visible = False
         ProgressNotificationBar.Visible = False
+        If NimbusScene.DrawRealTime = False Then
+            NimbusScene.ModifyNoRealTime(NimbusScene.SelectedObject)
+        End If
         CorePaint()
     End Sub
 
