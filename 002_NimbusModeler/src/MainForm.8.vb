@@ -34,12 +34,13 @@ Partial Public Class MainForm
                             NimbusScene.AnimationLayer(NimbusScene.SelectedObject).Container(SelectedContainer) = Nothing
                             ' A container with a parent frame name is hooked onto that bone in
                             ' place of the one removed.
-                            If Not (nextCont.ParentFrameName = "") Then
+                            If nextCont IsNot Nothing AndAlso Not (nextCont.ParentFrameName = "") Then
                                 CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(nextCont.ParentFrameName).MeshContainer = nextCont
                             End If
                             CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).Refresh()
                             AnimationController.SetAnimation(NimbusScene.AnimationLayer(NimbusScene.SelectedObject))
                             ChangesList.Clear(NimbusScene.SelectedObject, NimbusScene.SelectedObjectType)
+                            Modified = True
                             ' The container delete is already done here. Cancel keeps the
                             ' whole-object removal below from also deleting the skin.
                             result = DialogResult.Cancel
@@ -53,14 +54,14 @@ Partial Public Class MainForm
                         Else
                             Dim selBoneLayer As AnimationFrameLayer = CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(selectedBoneName)
                             ' A bone name that cannot be found, or the root bone, is treated like
-                            ' the whole hierarchy. The animation view is cleared before the answer
-                            ' is read.
+                            ' the whole hierarchy. The animation view is cleared only when the
+                            ' answer is Delete.
                             If selBoneLayer Is Nothing Then
                                 result = UIMessageBox.MessageBox("Deleting Object", "This action will delete de entire bone hierarchy not just the selected bone. Do you really which to continue?" & ControlChars.NewLine & "To delete this particular bone you will need to open the the Animation Controller Window and select the delete bone from the menu.", MessageType.Exclamation, "Delete", "Cancel")
-                                AnimationController.SetAnimation(Nothing)
+                                If result = DialogResult.OK Then AnimationController.SetAnimation(Nothing)
                             ElseIf selBoneLayer.IsRoot Then
                                 result = UIMessageBox.MessageBox("Deleting Object", "This action will delete de entire bone hierarchy not just the selected bone. Do you really which to continue?" & ControlChars.NewLine & "To delete this particular bone you will need to open the the Animation Controller Window and select the delete bone from the menu.", MessageType.Exclamation, "Delete", "Cancel")
-                                AnimationController.SetAnimation(Nothing)
+                                If result = DialogResult.OK Then AnimationController.SetAnimation(Nothing)
                             Else
                                 result = UIMessageBox.MessageBox("Deleting Object", "Do you really which to delete this Item?", MessageType.Exclamation, "Delete", "Cancel")
                                 If result = DialogResult.OK Then
@@ -82,6 +83,7 @@ Partial Public Class MainForm
                                         SelectedContainer = -1
                                         SelNodes(0).Remove()
                                     End If
+                                    Modified = True
                                     ' Cancel stops the shared removal below, so only the bone is
                                     ' removed, not the skin.
                                     result = DialogResult.Cancel
@@ -108,6 +110,7 @@ Partial Public Class MainForm
                                 ' The first child of the material node holds the effect's entries.
                                 ' Only those entries are cleared, and the material node stays.
                                 SelectedObjectTree.Nodes("Geometries").Nodes(NimbusScene.SelectedObject).Nodes(SelectedMaterialIndex).Nodes(0).Nodes.Clear()
+                                Modified = True
                                 ChangesList.Clear(NimbusScene.SelectedObject, NimbusScene.SelectedObjectType)
                                 ' Cancel keeps the geometry itself from being removed below.
                                 result = DialogResult.Cancel
