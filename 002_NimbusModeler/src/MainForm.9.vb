@@ -305,7 +305,6 @@ Partial Public Class MainForm
                     CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).Enabled = True
                 End If
                 EditAnimationWeightsMenuItem.Checked = False
-                CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).Enabled = True
             Case EditingMode.EditSculptGeometry
                 If (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.AnimationLayer) Or (NimbusScene.SelectedObjectType = NimbusScene.ObjectType.RagDoll) Then
                     ' Sculpting animated meshes and rag dolls uses the same helper meshes,
@@ -363,8 +362,6 @@ Partial Public Class MainForm
         ' Reset on every switch so that no translate, rotate or scale action carries over into the
         ' new mode.
         MouseOperation = MouseOperation.None
-        ' Container selection is cleared on every switch, before the new mode is opened below.
-        SelectedContainer = -1
         SelectedMaterialIndex = -1
         TranslateButton.Checked = False
         RotateButton.Checked = False
@@ -485,6 +482,8 @@ Partial Public Class MainForm
                         End If
                 End Select
         End Select
+        ' Container selection is cleared on every switch, after the new mode has been opened above.
+        SelectedContainer = -1
         ' Set on every switch, before the repaint, so the next CorePaint draws with the new mode
         ' in place.
         NimbusScene.ReorganizeIndices = True
