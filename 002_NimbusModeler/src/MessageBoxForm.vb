@@ -56,13 +56,13 @@ Partial Public Class MessageBoxForm
 
         ' The loop runs on the UI thread and keeps going only because DoEvents pumps messages.
         Do Until closing1 = True
-            UIRender.Core.ShadingMode = ShadingMode.Flat
-            UIRender.Core.CullMode = Microsoft.DirectX.Direct3D.Cull.CounterClockwise
             elapsedTime = UIRender.Core.GetElapsedTime()
             RunningTime += elapsedTime
             ' A frame is drawn only after at least 1/60 s has built up. RunningTime is then reset
             ' to 0.
             If RunningTime >= FramesPerSecond Then
+                UIRender.Core.ShadingMode = ShadingMode.Flat
+                UIRender.Core.CullMode = Microsoft.DirectX.Direct3D.Cull.CounterClockwise
                 UIRender.Core.View = Matrix.LookAtLH(New Vector3(0, 0.5, 1.5), New Vector3(0, 0, -2), New Vector3(0, 1, 0))
                 ' This is a 45 degree field of view, with the aspect taken from the control's size
                 ' and depth clipped to between 1 and 5.
