@@ -22,7 +22,7 @@ Public Class SaveVertexFormatOptions
         ' element, which ends a Direct3D declaration, and later elements are ignored.
         For I = 0 To (format.Length - 1)
             If format(I).DeclarationType <> Microsoft.DirectX.Direct3D.DeclarationType.Unused Then
-                VertexFormatsToSave.Items.Add(format(I).DeclarationType.ToString)
+                VertexFormatsToSave.Items.Add(format(I).DeclarationUsage.ToString)
             Else
                 Exit For
             End If
