@@ -14,6 +14,7 @@ Public Class TrackMixer
         anim = animation
         ' One entry per animation; entry i pairs with list entry i.
         ReDim tracks(anim.NumberOfAnimations - 1)
+        currentAnimationSeleted = -1
         ListBox1.Items.Clear()
         Dim SourceAnimNames As String() = anim.RegisteredAnimations()
         Dim i As Integer
