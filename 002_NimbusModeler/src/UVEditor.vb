@@ -383,16 +383,19 @@ Public Class UVEditor
         ' Post-processing is off for this view and is restored in Finally even if drawing fails.
         Dim ime As Boolean = corecopy.EnableScenePostProcessing
         corecopy.EnableScenePostProcessing = False
+        Dim c1, c3 As Boolean, cc1 As Boolean
+        Dim myrenditions As Boolean,
+        projection, view, world As Matrix, nk As WrapCoordinates, cctrs As Boolean, shooo As Boolean, hhh As Boolean
+        Dim matricesSaved, wrapSaved, statesSaved As Boolean
         Try
             Try
-                Dim tam As New BaseMaterial(Color.Gray, Color.Gray, Color.Empty, Color.Empty, 0), c1, c3 As Boolean, cc1 As Boolean
-                Dim myrenditions As Boolean,
-                projection, view, world As Matrix, nk As WrapCoordinates, cctrs As Boolean, shooo As Boolean, hhh As Boolean
+                Dim tam As New BaseMaterial(Color.Gray, Color.Gray, Color.Empty, Color.Empty, 0)
                 ' The shared core's matrices are saved here and put back after Present, so this
                 ' camera does not disturb the main viewport.
                 projection = corecopy.Projection
                 view = corecopy.View
                 world = corecopy.World
+                matricesSaved = True
                 If corecopy Is Nothing Then
                     Exit Sub
                 End If
@@ -422,6 +425,7 @@ Public Class UVEditor
 
                 ' Wrapping on stage 0 is off only for the mesh draw, then restored.
                 nk = myrenderstate.Wrap0
+                wrapSaved = True
                 myrenderstate.Wrap0 = 0
 
                 If drawonmesh.Transformed Then drawonmesh.Update()
@@ -441,6 +445,7 @@ Public Class UVEditor
                 c1 = myrenderstate.ZWriteEnable
                 c3 = myrenderstate.ZEnable
                 cc1 = myrenderstate.AntiAliasedLineEnable
+                statesSaved = True
                 myrenderstate.ZWriteEnable = False
                 myrenderstate.ZEnable = False
                 myrenderstate.Clipping = False
@@ -642,6 +647,22 @@ Public Class UVEditor
                 corecopy.View = view
                 corecopy.World = world
             Catch ex As Exception
+                System.Diagnostics.Debug.WriteLine(ex.ToString())
+                If wrapSaved Then myrenderstate.Wrap0 = nk
+                If statesSaved Then
+                    myrenderstate.AlphaBlendEnable = myrenditions
+                    myrenderstate.Lighting = shooo
+                    myrenderstate.ColorVertex = hhh
+                    myrenderstate.Clipping = cctrs
+                    myrenderstate.ZEnable = c3
+                    myrenderstate.ZWriteEnable = c1
+                    myrenderstate.AntiAliasedLineEnable = cc1
+                End If
+                If matricesSaved Then
+                    corecopy.Projection = projection
+                    corecopy.View = view
+                    corecopy.World = world
+                End If
             End Try
         Finally
             If corecopy IsNot Nothing Then corecopy.EnableScenePostProcessing = ime
@@ -668,21 +689,9 @@ Public Class UVEditor
             decide_for_rendering = True
         End If
         If Dragging Then
-            If a1 < DragginRectangle.X Then
-                Dim a2 As Integer = DragginRectangle.X
-                DragginRectangle.X = a1
-                DragginRectangle.Width = a2 - DragginRectangle.X
-            Else
-                DragginRectangle.Width = a1 - DragginRectangle.X
-            End If
+            DragginRectangle.Width = a1 - DragginRectangle.X
 
-            If b1 < DragginRectangle.Y Then
-                Dim a2 As Integer = DragginRectangle.Y
-                DragginRectangle.Y = b1
-                DragginRectangle.Height = a2 - DragginRectangle.Y
-            Else
-                DragginRectangle.Height = b1 - DragginRectangle.Y
-            End If
+            DragginRectangle.Height = b1 - DragginRectangle.Y
 
             DragginRectangleScreenSpace.Width = a1 - DragginRectangleScreenSpace.X
             DragginRectangleScreenSpace.Height = b1 - DragginRectangleScreenSpace.Y
