@@ -49,7 +49,7 @@ Partial Class VideoOptions
         Me.ComboBox1.Name = "ComboBox1"
         Me.ComboBox1.Size = New System.Drawing.Size(97, 21)
         Me.ComboBox1.TabIndex = 0
-        Me.ComboBox1.Text = "1024X760"
+        Me.ComboBox1.Text = "1024X768"
         '
         'Label1
         '

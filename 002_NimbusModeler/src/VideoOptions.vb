@@ -35,8 +35,7 @@ Public Class VideoOptions
             If RegularSize.Checked Then
                 If SIZES Is Nothing Then Return Nothing
                 If ComboBox1 Is Nothing Then Return Nothing
-                ' Typed text, including the initial text, leaves SelectedIndex at -1; 1024x768 is
-                ' then used.
+                ' Typed text that names no item leaves SelectedIndex at -1; 1024x768 is then used.
                 If ComboBox1.SelectedIndex < 0 Then Return New Size(1024, 768)
                 Return SIZES.Item(ComboBox1.SelectedIndex)
             Else
