@@ -250,7 +250,7 @@ Public Class AnimatedMesh
             For containerid = 0 To ContainerList.Length - 1
                 acchelper += ContainerList(containerid).NumberOfMaterials
                 If Index < acchelper Then
-                    Return ContainerList(containerid).Material(acchelper - Index - 1)
+                    Return ContainerList(containerid).Material(Index - acchelper + ContainerList(containerid).NumberOfMaterials)
                 End If
             Next
             'Materials bestaan niet.
@@ -265,7 +265,8 @@ Public Class AnimatedMesh
             For containerid = 0 To ContainerList.Length - 1
                 Acchelper += ContainerList(containerid).NumberOfMaterials
                 If Index < Acchelper Then
-                    ContainerList(containerid).Material(Acchelper - Index - 1) = value
+                    ContainerList(containerid).Material(Index - Acchelper + ContainerList(containerid).NumberOfMaterials) = value
+                    Exit Property
                 End If
             Next
         End Set
@@ -277,7 +278,7 @@ Public Class AnimatedMesh
             ' A negative id or a container id past the end gives Nothing instead of an exception.
             If ContainerID < 0 Or MaterialID < 0 Then Return Nothing
             If ContainerID > ContainerList.Length - 1 Then Return Nothing
-            If MaterialID > ContainerList(ContainerID).NumberOfMaterials Then Return Nothing
+            If MaterialID >= ContainerList(ContainerID).NumberOfMaterials Then Return Nothing
             Return ContainerList(ContainerID).Material(MaterialID)
         End Get
         Set(ByVal value As Material)
@@ -403,7 +404,8 @@ Public Class AnimatedMesh
         Center.RadiusVar = Frame.CalculateBoundingSphere(rootframe, Center.CenterVar)
         Me.BoundingSphere = Center
         ' Bones are found by name from rootframe, so this must run after rootframe is set. Each
-        ' call appends the hierarchy's containers to ContainerList, which is never cleared here.
+        ' call rebuilds ContainerList from the hierarchy's containers.
+        ContainerList = Nothing
         SetupBoneMatrices(rootframe)
         'Continu met het transformeren van het object
         Dim Center2 As Microsoft.DirectX.Vector3 = New Microsoft.DirectX.Vector3(0, 0, 0)
@@ -447,6 +449,7 @@ Public Class AnimatedMesh
         Dim Center As BoundingSphere
         Center.RadiusVar = Frame.CalculateBoundingSphere(rootframe, Center.CenterVar)
         Me.BoundingSphere = Center
+        ContainerList = Nothing
         If Not rootframe Is Nothing Then
             SetupBoneMatrices(rootframe)
         End If
@@ -505,6 +508,7 @@ Public Class AnimatedMesh
         Dim Center As BoundingSphere
         Center.RadiusVar = Frame.CalculateBoundingSphere(rootframe, Center.CenterVar)
         Me.BoundingSphere = Center
+        ContainerList = Nothing
         SetupBoneMatrices(rootframe)
 
         'Continu met het transformeren van het object
@@ -566,6 +570,7 @@ Public Class AnimatedMesh
         Dim vcDirection As Microsoft.DirectX.Vector3 = CType(MousePos, Microsoft.DirectX.Vector3)
         vcDirection.Z = 1
         vcDirection = Microsoft.DirectX.Vector3.Unproject(vcDirection, vp, prMat, ViMat, CType(Me.World, Microsoft.DirectX.Matrix))
+        vcDirection = Microsoft.DirectX.Vector3.Subtract(vcDirection, vcOrigin)
         Dim intersection As IntersectInformation
 
         Dim Containers() As GeometryContainerLayer
@@ -644,7 +649,6 @@ Public Class AnimatedMesh
     Public Sub ResetAnimationTime()
         Dim animationSet1 As KeyframedAnimationSet
         animationSet1 = CType(controller.GetAnimationSet(0), KeyframedAnimationSet)
-        MsgBox(controller.Time)
         Dim CP As Double
         ' Advances by the rest of the current cycle to land on a cycle boundary before ResetTime.
         ' With a period of 2.0 and 5.5 elapsed, CP is 1.5 and the advance is 0.5. Only animation
@@ -825,12 +829,12 @@ Public Class AnimatedMesh
                     frame.MeshContainer.MeshData.Mesh.Validate(Adjacency)
                 Catch ex As InvalidMeshException
                     Try
-                    Catch ex1 As Exception
                         Dim m2 As MeshData = New MeshData()
                         m2.Mesh = Mesh.Clean(CleanType.BackFacing Or CleanType.Bowties, frame.MeshContainer.MeshData.Mesh, Adjacency, Adjacency)
                         frame.MeshContainer.MeshData.Mesh.Dispose()
                         frame.MeshContainer.MeshData = Nothing
                         frame.MeshContainer.MeshData = m2
+                    Catch ex1 As Exception
                     End Try
                     frame.MeshContainer.MeshData.Mesh.ComputeNormals()
                 End Try
@@ -1113,6 +1117,7 @@ Public Class AnimatedMesh
 
             If meshData.Mesh Is Nothing Then
                 MsgBox("Create: 1045. Mesh has no data.")
+                Throw New AnimationException("Create. Loaded Mesh has no data or data is corrupt.")
             End If
             Dim NewMesh As New GeometryContainerLayer
             NewMesh.Name = name
@@ -1143,6 +1148,7 @@ Public Class AnimatedMesh
 
                 ComputeMesh.ComputeNormals(Adjacent)
 
+                meshData.Mesh.Dispose()
                 meshData.Mesh = ComputeMesh.Clone(ComputeMesh.Options.Value, ComputeMesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
                 ComputeMesh.Dispose()
                 ComputeMesh = Nothing
@@ -1165,6 +1171,7 @@ Public Class AnimatedMesh
                 'Hier zal onze materiaal stijl moeten bereken worden
                 matList(matcount) = materials(matcount).Material3D
                 matList(matcount).Ambient = materials(matcount).Material3D.Diffuse
+                materials(matcount).Material3D = matList(matcount)
             Next matcount
             NewMesh.SetMaterials(materials)
 
