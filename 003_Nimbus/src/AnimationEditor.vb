@@ -59,6 +59,7 @@ Public Class AnimationEditor
             ' ContainerList, so it can differ from a sum over the NumberOfContainers entries.
             Dim containers() As GeometryContainerLayer = Nothing
             GetContainers(Root, containers)
+            If containers Is Nothing Then Return result
             For i As Integer = 0 To containers.Length - 1
                 result += containers(i).NumberOfMaterials
             Next
@@ -97,11 +98,10 @@ Public Class AnimationEditor
             Dim lastbound As Integer = 0
             For i As Integer = 0 To ContainerList.Count - 1
                 lastbound += ContainerList(i).NumberOfMaterials
-                ' Inside a container the materials are counted from the end. Example: with
-                ' containers of 3 and 2 materials, index 1 gives container 0 material 1, index 3
-                ' gives container 1 material 1, and index 4 gives container 1 material 0. An index
-                ' past the total returns Nothing.
-                If Index < lastbound Then Return ContainerList(i).Material(lastbound - Index - 1)
+                ' Example: with containers of 3 and 2 materials, index 1 gives container 0 material
+                ' 1, index 3 gives container 1 material 0, and index 4 gives container 1 material
+                ' 1. An index past the total returns Nothing.
+                If Index < lastbound Then Return ContainerList(i).Material(Index - lastbound + ContainerList(i).NumberOfMaterials)
             Next
             Return Nothing
         End Get
@@ -112,7 +112,10 @@ Public Class AnimationEditor
                 Dim lastbound As Integer
                 For i As Integer = 0 To ContainerList.Count - 1
                     lastbound += ContainerList(i).NumberOfMaterials
-                    If Index < lastbound Then ContainerList(i).Material(lastbound - Index - 1) = Value
+                    If Index < lastbound Then
+                        ContainerList(i).Material(Index - lastbound + ContainerList(i).NumberOfMaterials) = Value
+                        Exit For
+                    End If
                 Next
             End If
         End Set
@@ -244,15 +247,15 @@ Public Class AnimationEditor
                     ContainerList.Add(containers(i))
                     ' An unnamed container takes the frame's name.
                     If ContainerList(ContainerList.Count - 1).Name = "" Then ContainerList(ContainerList.Count - 1).Name = animframe.Name
-                    If animframe.MeshContainer Is Nothing Then
+                    If Not animframe.MeshContainer Is Nothing AndAlso Not animframe.MeshContainer Is ContainerList(ContainerList.Count - 1) Then
                         Dim linkedgeo As GeometryContainerLayer = animframe.MeshContainer
                         While Not linkedgeo.NextContainer Is Nothing
                             linkedgeo = linkedgeo.NextContainer
                         End While
                         linkedgeo.NextContainer = ContainerList(ContainerList.Count - 1)
                     Else
-                        ' A frame that already holds a container gets it replaced by this one, not
-                        ' chained.
+                        ' A frame without a container takes this one directly; the frame that already
+                        ' holds it keeps it as it is.
                         animframe.MeshContainer = ContainerList(ContainerList.Count - 1)
                     End If
                 Else
@@ -395,10 +398,10 @@ Public Class AnimationEditor
                 poseposition.TransformCoordinate(poses(i).Matrix)
                 infos = Nothing
                 ' Frame's own bone is a candidate by distance alone. Any other bone counts only
-                ' when Intersect, called from its pose position with center as the second
-                ' argument, reports this face as its first hit.
+                ' when Intersect, cast from its pose position toward center, reports this face as
+                ' its first hit.
                 If poses(i).Name <> Frame.Name Then
-                    If newmesh.Intersect(CType(poseposition, Microsoft.DirectX.Vector3), CType(center, Microsoft.DirectX.Vector3), infos) Then
+                    If newmesh.Intersect(CType(poseposition, Microsoft.DirectX.Vector3), CType(center - poseposition, Microsoft.DirectX.Vector3), infos) Then
                         If infos Is Nothing Then Continue For
                         If infos.Length <> 0 Then
                             If infos(0).FaceIndex = bone Then
@@ -503,8 +506,10 @@ Public Class AnimationEditor
                                 Weight3 = distance2 / (distance1 + distance2 + distance3)
                                 Weight2 = distance3 / (distance1 + distance2 + distance3)
                                 'translate weights (at least one bone should be acting on it)
-                                Weight2 = Weight3 / (Weight1 + Weight2 + Weight3)
-                                Weight3 = Weight2 / (Weight1 + Weight2 + Weight3)
+                                Dim weightsum As Single = Weight1 + Weight2 + Weight3
+                                Weight1 = Weight1 / weightsum
+                                Weight2 = Weight2 / weightsum
+                                Weight3 = Weight3 / weightsum
                             End If
                             If MaxInfluence > 3 Then
                                 If ClosestBoneForthChild > -1 Then
@@ -512,7 +517,10 @@ Public Class AnimationEditor
                                     Weight3 = distance4 / (distance1 + distance2 + distance3 + distance4)
                                     Weight4 = distance3 / (distance1 + distance2 + distance3 + distance4)
                                     'translate weights (at least one bone should be acting on it)
-                                    Weight3 = Weight4 / (Weight1 + Weight2 + Weight3 + Weight4)
+                                    Dim weightsum As Single = Weight1 + Weight2 + Weight3 + Weight4
+                                    Weight1 = Weight1 / weightsum
+                                    Weight2 = Weight2 / weightsum
+                                    Weight3 = Weight3 / weightsum
                                     ' Weight4 takes whatever is left of 1 after the first three
                                     ' weights.
                                     Weight4 = 1.0F - Weight1 - Weight2 - Weight3
@@ -558,6 +566,7 @@ Public Class AnimationEditor
                 Next
             End If
         Next
+        newmesh.Dispose()
         'set weights to mesh
         For i As Integer = 0 To MeshModifications.Count - 1
             ' One call per bone, including bones that received no vertices, which pass a count of
@@ -773,15 +782,20 @@ Public Class AnimationEditor
                         Weight3 = distance2 / (distance1 + distance2 + distance3)
                         Weight2 = distance3 / (distance1 + distance2 + distance3)
                         'translate weights (at least one bone should be acting on it)
-                        Weight2 = Weight3 / (Weight1 + Weight2 + Weight3)
-                        Weight3 = Weight2 / (Weight1 + Weight2 + Weight3)
+                        Dim weightsum As Single = Weight1 + Weight2 + Weight3
+                        Weight1 = Weight1 / weightsum
+                        Weight2 = Weight2 / weightsum
+                        Weight3 = Weight3 / weightsum
                     End If
                     If MaxInfluence > 3 And ClosestBoneForthChild > -1 Then
                         distance4 = (MathAide.Distance(poses(ClosestBoneForthChild).Matrix.Position, lockedptr(face(j)).Position) ^ 2)
                         Weight3 = distance4 / (distance1 + distance2 + distance3 + distance4)
                         Weight4 = distance3 / (distance1 + distance2 + distance3 + distance4)
                         'translate weights (at least one bone should be acting on it)
-                        Weight3 = Weight4 / (Weight1 + Weight2 + Weight3 + Weight4)
+                        Dim weightsum As Single = Weight1 + Weight2 + Weight3 + Weight4
+                        Weight1 = Weight1 / weightsum
+                        Weight2 = Weight2 / weightsum
+                        Weight3 = Weight3 / weightsum
                         Weight4 = 1.0F - Weight1 - Weight2 - Weight3
                     End If
                     'Set to mesh modifications
@@ -825,6 +839,7 @@ Public Class AnimationEditor
             i += 1
         End While
 
+        newmesh.Dispose()
         'set weights to mesh
         i = 0
         While (i < MeshModifications.Count)
@@ -942,7 +957,7 @@ Public Class AnimationEditor
         ' The box is always recomputed first.
         ComputeBoundingBox()
         boundingsphere1 = New BoundingSphere
-        boundingsphere1.Center = BoundingBox1.Max - BoundingBox1.Min
+        boundingsphere1.Center = (BoundingBox1.Max + BoundingBox1.Min) / 2.0F
         ' The radius is half the box diagonal. Example: Min (0,0,0) and Max (2,2,1) give a
         ' diagonal of 3 and a radius of 1.5.
         boundingsphere1.Radius = MathAide.Distance(BoundingBox1.Max, BoundingBox1.Min) / 2
@@ -1040,6 +1055,7 @@ Public Class AnimationEditor
                         Dim v2 As Microsoft.DirectX.Vector3 = MousePos
                         v2.Z = 1.0F
                         v2 = Microsoft.DirectX.Vector3.Unproject(v2, iview, iprojection, iview2, ov)
+                        v2 = Microsoft.DirectX.Vector3.Subtract(v2, v1)
                         Dim IsIntersecting As Boolean
                         Dim info As IntersectInformation
                         IsIntersecting = Containers(i).MeshData.Mesh.Intersect(v1, v2, info)
@@ -1118,6 +1134,7 @@ Public Class AnimationEditor
         Animation.ApplytransformationsEx()
     End Sub
     Dim RenamedSavedContainerList As Dictionary(Of String, String)
+    Dim TextureSaveError As Exception
     ''' <summary>
     ''' Each container's materials before the save rewrote texture names, keyed by the name it
     ''' carried during the save.
@@ -1125,15 +1142,20 @@ Public Class AnimationEditor
     Dim OriginalFilePath As Dictionary(Of String, ExtendedMaterial())
     ''' <summary>
     ''' SetupForSave changes the names, materials, skins and meshes of the live containers, and
-    ''' RestoreFromSave undoes them after writing. If SaveHierarchyToFile throws, the restore does
-    ''' not run and the containers keep their save-time state.
+    ''' RestoreFromSave undoes them after writing. If SaveHierarchyToFile throws, the restore still
+    ''' runs before the exception passes on.
     ''' </summary>
     Public Overloads Sub SaveToFile(ByVal FilePath As String, ByVal Format As XFileFormat, Optional ByVal RelativePath As Boolean = False, Optional ByVal TexturePath As String = "", Optional ByVal CompressedTextures As Boolean = False)
         RenamedSavedContainerList = New Dictionary(Of String, String)
         OriginalFilePath = New Dictionary(Of String, ExtendedMaterial())
+        TextureSaveError = Nothing
         SetupForSave(Root, TexturePath, RelativePath, CompressedTextures)
-        Microsoft.DirectX.Direct3D.Mesh.SaveHierarchyToFile(FilePath, Format, Root, AnimationMixer, Nothing)
-        RestoreFromSave(Root, RelativePath, TexturePath, CompressedTextures)
+        Try
+            If Not TextureSaveError Is Nothing Then Throw TextureSaveError
+            Microsoft.DirectX.Direct3D.Mesh.SaveHierarchyToFile(FilePath, Format, Root, AnimationMixer, Nothing)
+        Finally
+            RestoreFromSave(Root, RelativePath, TexturePath, CompressedTextures)
+        End Try
         RenamedSavedContainerList.Clear()
         RenamedSavedContainerList = Nothing
     End Sub
@@ -1202,6 +1224,7 @@ Public Class AnimationEditor
                             Try
                                 geo.Material(TextureCount).Texture.Save(mat(TextureCount).TextureFilename, ImageFileFormat.Tga, CompressedTextures, -1)
                             Catch ex As Exception
+                                If TextureSaveError Is Nothing AndAlso mat(TextureCount).TextureFilename <> "" Then TextureSaveError = ex
                             End Try
                         End If
                     End If
@@ -1237,8 +1260,8 @@ Public Class AnimationEditor
                 geo = geo.NextContainer
             End While
         End If
-        If Not CurrentFrame.FrameSibling Is Nothing Then SetupForSave(CurrentFrame.FrameSibling)
-        If Not CurrentFrame.FrameFirstChild Is Nothing Then SetupForSave(CurrentFrame.FrameFirstChild)
+        If Not CurrentFrame.FrameSibling Is Nothing Then SetupForSave(CurrentFrame.FrameSibling, TexturePath, RelativePath, CompressedTextures)
+        If Not CurrentFrame.FrameFirstChild Is Nothing Then SetupForSave(CurrentFrame.FrameFirstChild, TexturePath, RelativePath, CompressedTextures)
 
     End Sub
     Private Sub RestoreFromSave(ByVal CurrentFrame As AnimationFrameLayer, Optional ByVal RelativePath As Boolean = False, Optional ByVal TexturePath As String = "", Optional ByVal CompressedTextures As Boolean = False)
@@ -1279,8 +1302,8 @@ Public Class AnimationEditor
                 geo = geo.NextContainer
             End While
         End If
-        If Not CurrentFrame.FrameSibling Is Nothing Then RestoreFromSave(CurrentFrame.FrameSibling)
-        If Not CurrentFrame.FrameFirstChild Is Nothing Then RestoreFromSave(CurrentFrame.FrameFirstChild)
+        If Not CurrentFrame.FrameSibling Is Nothing Then RestoreFromSave(CurrentFrame.FrameSibling, RelativePath, TexturePath, CompressedTextures)
+        If Not CurrentFrame.FrameFirstChild Is Nothing Then RestoreFromSave(CurrentFrame.FrameFirstChild, RelativePath, TexturePath, CompressedTextures)
 
     End Sub
     Public Overloads Sub Dispose()
