@@ -357,6 +357,7 @@ Public Class AnimationFrameLayer
 
         'ADDING KEYS 
 
+        If Value Is Nothing Then Return
         For Index = 0 To (Value.Length - 1)
             A = Value(Index)
             A.BoneName = Me.Name
@@ -868,12 +869,15 @@ Public Class AnimationFrameLayer
             Key = L(Index)
             'Scaling Given Animation
             Key.Scale = Key.Scale * S
+            L(Index) = Key
             'Rotation Given Animation
             Key = L(Index)
             Key.Rotation = Key.Rotation * Q
+            L(Index) = Key
             'Given Position
             Key = L(Index)
             Key.Position = Key.Position * Pos
+            L(Index) = Key
         Next
         L = Nothing
     End Sub
