@@ -327,7 +327,6 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
         If Options = AddKeyOptions.All Or Options = AddKeyOptions.Position Then
             key.Position = CurrentTransformation.Position
             key.HasPos = True
-            key.HasScl = True
         Else
             key.HasPos = False
         End If
@@ -511,8 +510,8 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
             End Try
             If bone.MeshContainer IsNot Nothing Then
                 bone.MeshContainer.AnimFrameName = NewName
-                bone.Name = NewName
             End If
+            bone.Name = NewName
             Refresh()
         End If
     End Sub
@@ -583,7 +582,6 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
                 Next
             ElseIf frame.NumberOfChannels > animationNames.Length Then
                 ReDim Preserve animationNames(frame.NumberOfChannels - 1)
-                ReDim animationNames(frame.NumberOfChannels - 1)
                 For a As Integer = 0 To animationNames.Length - 1
                     'look 4 "" confirm that any empty entry is not already registered
                     If animationNames(a) Is Nothing Or animationNames(a) = "" Then
@@ -904,9 +902,9 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
             AnimationMixer.SetTrackEnable(0, True)
 
         Catch ex As Exception
-            ' A failure is only logged, and the steps below still run on whatever Root and
-            ' mixer were set.
+            ' A failure is only logged, and the steps below are skipped.
             Debugger.Log(1, "Animation", "Invalid Operation while restoring track descriptions.")
+            Exit Sub
         End Try
         AdvanceAnimationTime(0) 'forces a single block transformation trough a left handed matrix
         ' The current local transforms are captured as each bone's binding pose.
