@@ -11,8 +11,7 @@ Friend Structure AnimationVertex
     Dim Blend1 As Single
     Dim Blend2 As Single
     Dim Blend3 As Single
-    Dim Blend4 As Single
-    Dim Indexes As Double
+    Dim Indexes As Integer
     Dim N As Microsoft.DirectX.Vector3
     Dim Tu As Single
     Dim Tv As Single
