@@ -146,7 +146,7 @@ Public Structure BaseMaterial
         Return New BaseMaterial With {.AmbientColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustContrast(BaseMaterial.AmbientColor.ToArgb(), Contrast)), _
          .DiffuseColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustContrast(BaseMaterial.DiffuseColor.ToArgb(), Contrast)), _
           .SpecularColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustContrast(BaseMaterial.SpecularColor.ToArgb(), Contrast)), _
-          .EmissiveColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustContrast(BaseMaterial.EmissiveColor.ToArgb(), Contrast))}
+          .EmissiveColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustContrast(BaseMaterial.EmissiveColor.ToArgb(), Contrast)), .SpecularSharpness = BaseMaterial.SpecularSharpness}
     End Function
     ''' <summary>
     ''' Applies the same saturation factor to all four colors.
@@ -155,7 +155,7 @@ Public Structure BaseMaterial
         Return New BaseMaterial With {.AmbientColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustSaturation(BaseMaterial.AmbientColor.ToArgb(), Saturation)), _
          .DiffuseColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustSaturation(BaseMaterial.DiffuseColor.ToArgb(), Saturation)), _
           .SpecularColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustSaturation(BaseMaterial.SpecularColor.ToArgb(), Saturation)), _
-          .EmissiveColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustSaturation(BaseMaterial.EmissiveColor.ToArgb(), Saturation))}
+          .EmissiveColor = Color.FromArgb(Microsoft.DirectX.Direct3D.ColorOperator.AdjustSaturation(BaseMaterial.EmissiveColor.ToArgb(), Saturation)), .SpecularSharpness = BaseMaterial.SpecularSharpness}
     End Function
     ''' <summary>
     ''' Returns at the first field that differs. Color comparison in System.Drawing also checks the
