@@ -72,7 +72,12 @@ Public Structure Box
         End Set
     End Property
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        If TypeOf obj Is Box Then Return True
+        If TypeOf obj Is Box Then
+            Dim other As Box = CType(obj, Box)
+            Return Width1 = other.Width1 AndAlso Height1 = other.Height1 AndAlso Depth1 = other.Depth1 _
+                AndAlso Color1.Equals(other.Color1) AndAlso Rounded1 = other.Rounded1 _
+                AndAlso Math.Max(subDivCount, 1) = Math.Max(other.subDivCount, 1) AndAlso TexTile = other.TexTile
+        End If
         Return False
     End Function
     ''' <summary>
