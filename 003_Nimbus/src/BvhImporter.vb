@@ -160,8 +160,8 @@ Friend Class BVHImporter
                         If state = "ROOT" Or state = "JOINT" Then
                             joint.Name = line.Split(WhiteSpace)(1)
                             ' Names must be unique because joints are later found by name with
-                            ' root.Find. A repeated name gets the count of earlier equal names
-                            ' appended, e.g. a second "Hip" becomes "Hip1".
+                            ' root.Find. A repeated name gets the first free number, starting at the
+                            ' count of earlier equal names, appended, e.g. a second "Hip" becomes "Hip1".
                             If bonenames.Contains(joint.Name) Then
                                 Dim plus As Integer = 0
                                 For index As Integer = 0 To bonenames.Count - 1
@@ -169,6 +169,9 @@ Friend Class BVHImporter
                                         plus += 1
                                     End If
                                 Next
+                                Do While bonenames.Contains(joint.Name & plus.ToString)
+                                    plus += 1
+                                Loop
                                 joint.Name = joint.Name & plus.ToString
                             End If
                             bonenames.Add(joint.Name)
@@ -186,6 +189,9 @@ Friend Class BVHImporter
                                         plus += 1
                                     End If
                                 Next
+                                Do While bonenames.Contains(joint.Name & plus.ToString)
+                                    plus += 1
+                                Loop
                                 joint.Name = joint.Name & plus.ToString
                             End If
                             bonenames.Add(joint.Name)
@@ -199,7 +205,7 @@ Friend Class BVHImporter
 
                         line = readLine(rd, ln)
                         ' OFFSET must be the first line inside the brace.
-                        If line <> "" And line.StartsWith("OFFSET") Then
+                        If line <> "" AndAlso line.StartsWith("OFFSET") Then
                             Dim coordinates() As String = line.Split(WhiteSpace)
 
                             Dim offset As New List(Of String)
