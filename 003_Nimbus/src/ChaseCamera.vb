@@ -165,6 +165,7 @@ Partial Public Class ChaseCamera
     ''' normalized.
     ''' </summary>
     Private Sub setTarget(ByVal target2 As Vector3)
+        Target1 = target2
         Forward = Target1 - Position1
         Forward.Normalize()
         Right = Vector3.Cross(Up, Forward)
