@@ -299,6 +299,7 @@ Public Class CollisionAide
         ByVal View As Matrix, _
         ByVal Projection As Matrix, _
         ByRef IntersectedIndices As List(Of Integer)) As Boolean
+        Dim startCount As Integer = IntersectedIndices.Count
         Try
             For i As Integer = 0 To Vertices.Length - 1
                 Dim V As Vector3 = Vertices(i).Position
@@ -308,6 +309,7 @@ Public Class CollisionAide
                 End If
             Next
         Catch ex As OverflowException
+            IntersectedIndices.RemoveRange(startCount, IntersectedIndices.Count - startCount)
             Return False
         End Try
         Return (IntersectedIndices.Count > 0)
@@ -403,16 +405,16 @@ Public Class CollisionAide
    ByVal View As Matrix, _
    ByVal Projection As Matrix, _
    ByVal IntersectedIndices As List(Of Integer)) As Boolean
-        Try
-            For i As Integer = 0 To Vertices.Length - 1
+        For i As Integer = 0 To Vertices.Length - 1
+            Try
                 Dim V As Vector3 = Vertices(i).Position
                 V = Vector3.Project(V, Core.ViewPort, Projection, View, World)
                 If Rec.Contains(V.X, V.Y) Then
                     IntersectedIndices.Add(i)
                 End If
-            Next
-        Catch ex As Exception
-        End Try
+            Catch ex As Exception
+            End Try
+        Next
         Return (IntersectedIndices.Count > 0)
 
     End Function
@@ -715,11 +717,10 @@ NextCheck:
         Dim Val As Microsoft.DirectX.Vector3 = Microsoft.DirectX.Vector3.Project(Vector, CoreViewPort, Projection, View, VectorWorld)
         V2.X = Val.X ' convert from c#DX vector to VB.NET DX vector
         V2.Y = Val.Y ' convert from c#DX vector to VB.NET DX vector
-        ' Unit is the projected point's distance from (0, 0) of the screen coordinates minus the
-        ' centre's distance from (0, 0). For example, with the centre at (30, 40), which has
-        ' length 50, and a radius of 5, any point 45 to 55 pixels from (0, 0) passes. A negative
-        ' radius passes nothing.
-        Dim Unit As Single = (V2.Length - CircleCenter.Length)
+        ' Unit is the projected point's distance from the circle centre in screen coordinates.
+        ' For example, with the centre at (30, 40) and a radius of 5, any point within 5 pixels
+        ' of (30, 40) passes. A negative radius passes nothing.
+        Dim Unit As Single = (V2 - CircleCenter).Length
         If Unit <= 0.0F Then
             If Unit >= -CircleRadius Then
                 Return True
