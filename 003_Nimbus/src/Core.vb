@@ -757,7 +757,7 @@ Partial Public NotInheritable Class Core
         ' Set through the fields because the View and Projection setters call SetTransform, and
         ' the device does not exist yet.
         ViewVar = Matrix.LookAtLH(New Vector3(0, 0, 10), New Vector3(0, 0, 0), New Vector3(0, 1, 0))
-        ProjectionVar = Matrix.PerspectiveFovLH(CSng(PI / 4), CSng(CurrentViewPort.Width) / CurrentViewPort.Width, 1, 200)
+        ProjectionVar = Matrix.PerspectiveFovLH(CSng(PI / 4), CSng(CurrentViewPort.Width) / CurrentViewPort.Height, 1, 200)
         DeviceCreationParametersVar.AutoDepthStencilFormat = DeviceTypeInformation.SelectedDriver.SelectedDeviceType.SelectedResolution.DepthFormat
         ' Auto depth-stencil is enabled only if the selected depth format works with this adapter
         ' and back buffer format. Otherwise the device is created without one.
@@ -1013,6 +1013,7 @@ Partial Public NotInheritable Class Core
 
 
                     AddHandler DeviceVar.DeviceLost, AddressOf OnDeviceLost
+                    Lost = False
 
 
                     ' OnLost and OnReset are raised back to back only once the device is usable
@@ -1197,15 +1198,13 @@ Partial Public NotInheritable Class Core
                                     StrongInternals.CoreReference.ResourceManager1.UnuseStageTexture(0)
                                 Else
 
-                                    elap = Current
-                                    abso += elap
                                     DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1, 0)
                                     DeviceVar.BeginScene()
-                                    RaiseEvent Render(Current)
+                                    RaiseEvent Render(ElapsedReached)
                                     DeviceVar.EndScene()
                                 End If
-                                ' A loss during the events ends Run without presenting. Run does
-                                ' not resume by itself.
+                                ' A loss left unrecovered during the events ends Run without
+                                ' presenting. Run does not resume by itself.
                                 If Lost Then Exit Sub
                                 If DeviceVar Is Nothing Then Exit Sub
                                 ' Presents into RenderControl, which may be a different control
@@ -1788,9 +1787,10 @@ Partial Public NotInheritable Class Core
             DeviceVar.SetRenderTarget(0, original_Back_Buffer)
         End If
 
-        ' Copies the current render target, which is the original back buffer by this point, into
-        ' level 0 of the texture. Linear filtering scales the image if the sizes differ.
-        SurfaceLoader.FromSurface(CType(Texture.D3DTexture, Direct3D.Texture).GetSurfaceLevel(0), DeviceVar.GetRenderTarget(0), Direct3D.Filter.Linear, 0)
+        ' With post-processing, copies the current render target, which is the original back
+        ' buffer by this point, into level 0 of the texture. Linear filtering scales the image if
+        ' the sizes differ.
+        If UseScenePostProcessing1 Then SurfaceLoader.FromSurface(CType(Texture.D3DTexture, Direct3D.Texture).GetSurfaceLevel(0), DeviceVar.GetRenderTarget(0), Direct3D.Filter.Linear, 0)
         If NewViewPort Then DeviceVar.Viewport = OriginalViewport
         Rendering = False
     End Sub
@@ -1967,6 +1967,9 @@ Partial Public NotInheritable Class Core
                 DeviceVar.Dispose()
                 DeviceVar = Nothing
             End If
+            RemoveHandler Control.Disposed, AddressOf Close
+            RemoveHandler Control.Resize, AddressOf WindowControlResize
+            RemoveHandler Control.Disposed, AddressOf OnDeviceDispose
             Initialize(VerticalRetraseAligned, createstencil)
         Catch Except As Exception
 
@@ -3418,7 +3421,7 @@ Partial Public NotInheritable Class Core
     End Function
     Public Function InitializeVertexBuffer(ByVal Type As Type, ByVal NumberOfVertices As Integer, ByVal Format As VertexFormats, ByVal Pool As Direct3D.Pool) As VertexBuffer
         Try
-            Return New VertexBuffer(Type, NumberOfVertices, DeviceVar, IIf(CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.HardwareVertexProcessing OrElse CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.MixedVertexProcessing, Usage.None, Usage.SoftwareProcessing), Format, Direct3D.Pool.Managed)
+            Return New VertexBuffer(Type, NumberOfVertices, DeviceVar, IIf(CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.HardwareVertexProcessing OrElse CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.MixedVertexProcessing, Usage.None, Usage.SoftwareProcessing), Format, Pool)
         Catch Except As Exception
 
             MsgBox(" Exception captured at InitializeVertexBuffer Method: " & vbCrLf & Except.ToString)
@@ -3548,7 +3551,7 @@ Partial Public NotInheritable Class Core
         DeviceVar.DepthStencilSurface.Dispose()
         DeviceVar.DepthStencilSurface = DepthSurface
         DeviceVar.SetRenderTarget(0, newrendertarget)
-        PostProcessQuad1.Dispose()
+        If PostProcessQuad1 Is Nothing = False Then PostProcessQuad1.Dispose()
         PostProcessQuad1 = New TransformedScreenQuad
         If Not renderToSurface1 Is Nothing Then
             If renderToSurface1.Disposed = False Then renderToSurface1.Dispose()
