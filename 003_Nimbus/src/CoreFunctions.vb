@@ -71,7 +71,7 @@ Public Structure PixelShaderCapabilities
     ''' <remarks></remarks>
     Public ReadOnly Property NumberOfStaticFlowInstruction() As Integer
         Get
-            Return DynamicFlowControlInstructionSupported0
+            Return StaticFlowControlInstructionSupported0
         End Get
     End Property
 
@@ -83,7 +83,7 @@ Public Structure PixelShaderCapabilities
     ''' <remarks></remarks>
     Public ReadOnly Property IsStaticFlowControlSupported() As Boolean
         Get
-            Return SupportsDynamicFlowControl0
+            Return SupportsStaticFlowControl0
         End Get
     End Property
 
@@ -245,7 +245,7 @@ Public Structure VertexShaderCapabilities
     ''' <remarks></remarks>
     Public ReadOnly Property NumberOfStaticFlowInstruction() As Integer
         Get
-            Return DynamicFlowControlInstructionSupported0
+            Return StaticFlowControlInstructionSupported0
         End Get
     End Property
 
@@ -257,7 +257,7 @@ Public Structure VertexShaderCapabilities
     ''' <remarks></remarks>
     Public ReadOnly Property IsStaticFlowControlSupported() As Boolean
         Get
-            Return SupportsDynamicFlowControl0
+            Return SupportsStaticFlowControl0
         End Get
     End Property
 
@@ -348,6 +348,7 @@ Public Structure GeneralTextureCapabilities
     ''' </summary>
     Friend Sub New(ByVal Driver As Integer)
 
+        DriverID = Driver
         TexturesFormatCaps = New List(Of Microsoft.DirectX.Direct3D.Format)
         CubeTextureFormatCaps = New List(Of Microsoft.DirectX.Direct3D.Format)
         VolumeTextureFormatCaps = New List(Of Microsoft.DirectX.Direct3D.Format)

@@ -88,8 +88,8 @@ Partial Friend Class DeviceType
         ' IIf returns Object, so this relies on implicit conversion to Boolean. A depth of 0 gives
         ' False and any other depth, for example 24, gives True.
         PixelShaderCapabilities0.SupportsDynamicFlowControl0 = IIf(Caps.PixelShaderCaps.DynamicFlowControlDepth = 0, False, True)
-        PixelShaderCapabilities0.DynamicFlowControlInstructionSupported0 = Caps.PixelShaderCaps.StaticFlowControlDepth
-        PixelShaderCapabilities0.SupportsDynamicFlowControl0 = IIf(Caps.PixelShaderCaps.StaticFlowControlDepth = 0, False, True)
+        PixelShaderCapabilities0.StaticFlowControlInstructionSupported0 = Caps.PixelShaderCaps.StaticFlowControlDepth
+        PixelShaderCapabilities0.SupportsStaticFlowControl0 = IIf(Caps.PixelShaderCaps.StaticFlowControlDepth = 0, False, True)
         PixelShaderCapabilities0.IsSwizzleSupported0 = Caps.PixelShaderCaps.SupportsArbitrarySwizzle
         PixelShaderCapabilities0.NumberInstructionSlots0 = Caps.PixelShaderCaps.NumberInstructionSlots
         PixelShaderCapabilities0.NumberOfRegistersSupported0 = Caps.PixelShaderCaps.NumberTemps
@@ -105,6 +105,7 @@ Partial Friend Class DeviceType
         VertexShaderCapabilities0.SupportsDynamicFlowControl0 = IIf(Caps.VertexShaderCaps.DynamicFlowControlDepth = 0, False, True)
         VertexShaderCapabilities0.DynamicFlowControlInstructionSupported0 = Caps.VertexShaderCaps.DynamicFlowControlDepth
         VertexShaderCapabilities0.SupportsStaticFlowControl0 = IIf(Caps.VertexShaderCaps.StaticFlowControlDepth = 0, False, True)
+        VertexShaderCapabilities0.StaticFlowControlInstructionSupported0 = Caps.VertexShaderCaps.StaticFlowControlDepth
         VertexShaderCapabilities0.SupportsPredication = Caps.VertexShaderCaps.SupportsPredication
 
         VertexProcessingCapabilities0.SupportsHardwareRestarization0 = Caps.DeviceCaps.SupportsHardwareRasterization
@@ -127,7 +128,6 @@ Partial Friend Class DeviceType
             MiscellaneousCapabilities1.CanUse32BitIndices1 = True
         End If
 
-        TextureCapabilities1.DriverID = 0
         TextureCapabilities1.CubeTextureFilterCaps = Caps.CubeTextureFilterCaps
         TextureCapabilities1.TextureFilterCaps = Caps.TextureFilterCaps
         TextureCapabilities1.VolumeTextureCaps = Caps.VertexTextureFilterCaps
