@@ -179,6 +179,9 @@ Partial Public Class CubeTexture
         End If
 
         'Create the resource
+        If IsNothing(StrongInternals.CoreReference) = True OrElse StrongInternals.CoreReference.Created = False Then
+            Throw New NimbusNotInitialized("Texture Resources need the Nimbus Core to be initialized before they can be created.")
+        End If
         If ResourceManager.IsRegistered(Me) = False Then
             ' The resource is registered under its current name before loading. A failed load
             ' still leaves it registered.
@@ -435,7 +438,10 @@ Partial Public Class CubeTexture
         T = Texture.InitializeEmptyTexture(Surface.Description.Format, Surface.Description.Width, Surface.Description.Height, 1, Surface.Description.Usage, Surface.Description.Pool, "TempTexture")
         ' Copies level 0 of the face into the new texture's level 0 with linear filtering and
         ' no color key.
-        SurfaceLoader.FromSurface(CType(T.D3DTexture, Microsoft.DirectX.Direct3D.Texture).GetSurfaceLevel(0), Surface, Microsoft.DirectX.Direct3D.Filter.Linear, 0)
+        Dim Level As Surface = CType(T.D3DTexture, Microsoft.DirectX.Direct3D.Texture).GetSurfaceLevel(0)
+        SurfaceLoader.FromSurface(Level, Surface, Microsoft.DirectX.Direct3D.Filter.Linear, 0)
+        Level.Dispose()
+        Surface.Dispose()
         Return T
     End Function
 
@@ -461,6 +467,7 @@ Partial Public Class CubeTexture
         ' The source is scaled with Filter to fill the whole face, using the size recorded in
         ' Description.
         SurfaceLoader.FromSurface(Face1, New Rectangle(0, 0, Description.Width, Description.Height), Surface, Filter, 0)
+        Face1.Dispose()
 
 
     End Sub
