@@ -72,8 +72,8 @@ Public Class CustomParticleEffect
             ' Particles are laid out in rows of 50. For 500 particles with none alive this gives
             ' (499)\50 = 9, and the loops below make 10 rows of 50, which is 500.
             N_Zeniths = (e.NumberOfParticles - e.NumberOfLiveParticles - 1) \ 50
-            Rad = (Math.PI) / N_Zeniths
-            N_Meridians = (Math.PI * 2) / N_Zeniths
+            Rad = (Math.PI) / Math.Max(N_Zeniths, 1)
+            N_Meridians = (Math.PI * 2) / Math.Max(N_Zeniths, 1)
             For i = 1 To N_Zeniths + 1
                 Dim k As Single = Math.Sin(i * Rad)
                 Dim l As Single = Math.Cos(i * Rad)
@@ -116,10 +116,10 @@ Public Class CustomParticleEffect
             Dim Rad, N_Meridians As Single
             Dim N_Zeniths As Integer
             Dim P As Particle
-            RaiseEvent OnEffect(CustomParticleEffect.CustomParticleType.SphericalExplosion)
+            RaiseEvent OnEffect(CustomParticleEffect.CustomParticleType.Implosion)
             N_Zeniths = (e.NumberOfParticles - e.NumberOfLiveParticles - 1) \ 50
-            Rad = (Math.PI) / N_Zeniths
-            N_Meridians = (Math.PI * 2) / N_Zeniths
+            Rad = (Math.PI) / Math.Max(N_Zeniths, 1)
+            N_Meridians = (Math.PI * 2) / Math.Max(N_Zeniths, 1)
             For i = 1 To N_Zeniths + 1
                 Dim k As Single = Math.Sin(i * Rad)
                 Dim l As Single = Math.Cos(i * Rad)
