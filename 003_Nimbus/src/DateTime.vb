@@ -71,13 +71,13 @@ Public Class DateTime
     ''' </summary>
     ''' <returns></returns>
     Friend Function FPS() As Single
-        Dim Time As Double = Me.GetAbsoluteTime()
+        Dim Time As Double = Me.GetAbsoluteTimeDouble()
         ' Counts one frame per call, so this must be called exactly once per rendered frame.
         Me.LastStatsUpdateFrames += 1
         ' The rate is recomputed only after more than one second has passed, and the cached value
         ' is returned in between. Example: 61 frames over 1.02 seconds give about 59.8.
         If Time - Me.LastStatsUpdateTime > 1.0F Then
-            Dim FrameRate As Single = CType(Me.LastStatsUpdateFrames, Single) / (CType(Time, Single) - CType(Me.LastStatsUpdateTime, Single))
+            Dim FrameRate As Single = CType(CType(Me.LastStatsUpdateFrames, Double) / (Time - Me.LastStatsUpdateTime), Single)
             Me.CurrentFrameRate = FrameRate
             Me.LastStatsUpdateFrames = 0
             Me.LastStatsUpdateTime = Time
@@ -97,8 +97,17 @@ Public Class DateTime
         Dim CurTime As Long
         CurTime = 0
         Native.QueryPerformanceCounter(CurTime)
-        Time = CType(CType(CurTime, Single) / CType(Me.TicksPerSecond, Single), Single)
+        Time = CType(CType(CurTime, Double) / CType(Me.TicksPerSecond, Double), Single)
         Return Time
+    End Function
+
+    ''' <summary>
+    ''' Gets the system time since system start up in seconds, at double precision.
+    ''' </summary>
+    Private Function GetAbsoluteTimeDouble() As Double
+        Dim CurTime As Long = 0
+        Native.QueryPerformanceCounter(CurTime)
+        Return CType(CurTime, Double) / CType(Me.TicksPerSecond, Double)
     End Function
 #End Region
 
