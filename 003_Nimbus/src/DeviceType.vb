@@ -130,7 +130,7 @@ Partial Friend Class DeviceType
 
         TextureCapabilities1.CubeTextureFilterCaps = Caps.CubeTextureFilterCaps
         TextureCapabilities1.TextureFilterCaps = Caps.TextureFilterCaps
-        TextureCapabilities1.VolumeTextureCaps = Caps.VertexTextureFilterCaps
+        TextureCapabilities1.VolumeTextureCaps = Caps.VolumeTextureFilterCaps
 
         PrimitiveCapabilities1.MaxPrimitivesAllowed1 = Caps.MaxPrimitiveCount
         ' This is stored as reported. It is not the same as the 32-bit index flag above, which is

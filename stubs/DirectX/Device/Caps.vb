@@ -77,7 +77,7 @@ Namespace Microsoft.DirectX.Direct3D
             End Get
         End Property
 
-        Public ReadOnly Property VertexTextureFilterCaps As FilterCaps
+        Public ReadOnly Property VolumeTextureFilterCaps As FilterCaps
             Get
                 Return New FilterCaps
             End Get
