@@ -251,6 +251,7 @@ Friend Class DriverCollection
 				Dim crmode As Microsoft.DirectX.Direct3D.Format
 				Dim quality As Integer
 				Dim result As Integer
+				Dim depthquality As Integer
 
 				'Select Display Format
 				crmode = Microsoft.DirectX.Direct3D.Manager.Adapters.Default.CurrentDisplayMode.Format
@@ -276,14 +277,14 @@ Friend Class DriverCollection
 				SelectedDriver0.SelectedDevice.SelectedDisplay0.SelectedResolution.DepthFormat = SelectedDriver0.SelectedDevice.SelectedDisplay0.SupportedDepthFormats(SelectedDriver0.SelectedDevice.SelectedDisplay0.SupportedDepthFormats.Count - 1)
 
 				' Unlike createMultisamples, this loop adds to the Multisample object made at the
-				' start of New. It checks only the back buffer format, and supportedQuality gets
-				' the raw level count, not count minus one.
+				' start of New. It checks the back buffer and depth formats, and supportedQuality
+				' gets the highest quality index both accept.
 				For i As Microsoft.DirectX.Direct3D.MultiSampleType = 0 To 16
 					' result receives the call's result code and quality receives the number of
 					' quality levels. Both are for windowed mode.
-					If Microsoft.DirectX.Direct3D.Manager.CheckDeviceMultiSampleType(SelectedDriver0.DriverID, SelectedDriver0.SelectedDeviceType.Type, SelectedDriver0.SelectedDevice.SelectedDisplay0.SelectedResolution.BackBufferFormat, True, i, result, quality) = True Then
+					If Microsoft.DirectX.Direct3D.Manager.CheckDeviceMultiSampleType(SelectedDriver0.DriverID, SelectedDriver0.SelectedDeviceType.Type, SelectedDriver0.SelectedDevice.SelectedDisplay0.SelectedResolution.BackBufferFormat, True, i, result, quality) = True And Microsoft.DirectX.Direct3D.Manager.CheckDeviceMultiSampleType(SelectedDriver0.DriverID, SelectedDriver0.SelectedDeviceType.Type, SelectedDriver0.SelectedDevice.SelectedDisplay0.SelectedResolution.DepthFormat, True, i, result, depthquality) = True Then
 						Multisample.Supported.Add(i)
-						Multisample.supportedQuality.Add(quality)
+						Multisample.supportedQuality.Add(Math.Max(Math.Min(quality, depthquality), 1) - 1)
 						Multisample.MaxMultisample = i
 						Multisample.MultySampleType = i
 						Multisample.MaxQuality = quality
