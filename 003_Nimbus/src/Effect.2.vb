@@ -264,6 +264,10 @@ Partial Public Class Effect
             Catch e As IOException
                 Debugger.Log(10, "Effect", "File System Error")
                 Return "Could not find original file"
+            Catch ex As Exception
+                If Not StreamReader Is Nothing Then StreamReader.Dispose()
+                StreamReader = Nothing
+                Throw
             End Try
             Return "No source found for this effect." 'No source found for this Effect
         Else
@@ -277,7 +281,7 @@ Partial Public Class Effect
             result = System.IO.Directory.Exists(dir)
             Dim SaveStream As FileStream
             If result = True Then
-                SaveStream = File.Open(SaveToFile, FileMode.OpenOrCreate)
+                SaveStream = File.Open(SaveToFile, FileMode.Create)
             Else
                 Throw New IOException("Invalid Path: " & dir)
             End If
@@ -301,14 +305,14 @@ there:
         End Try
         FXCompiler.Dispose()
         FXCompiler = Nothing
-        If Not SaveToFile = "" Then
+        If Not SaveToFile = "" AndAlso Not Compiled Is Nothing Then
             Dim dir As String
             dir = Path.GetDirectoryName(SaveToFile)
             Dim result As Boolean
             result = System.IO.Directory.Exists(dir)
             Dim SaveStream As FileStream
             If result = True Then
-                SaveStream = File.Open(SaveToFile, FileMode.OpenOrCreate)
+                SaveStream = File.Open(SaveToFile, FileMode.Create)
             Else
                 Throw New IOException("Invalid Path: " & dir)
             End If
@@ -360,6 +364,7 @@ there:
 
                 End If
                 If Not streambackup Is Nothing Then
+                    streambackup.Position = 0
                     FXCompiler = Microsoft.DirectX.Direct3D.EffectCompiler.FromStream(streambackup, Nothing, CompileFlags)
                     GoTo there
                 Else
@@ -377,6 +382,10 @@ there:
             Catch e As IOException
                 Debugger.Log(10, "Effect", "File System Error")
                 Return "Could not find original file"
+            Catch ex As Exception
+                If Not StreamReader Is Nothing Then StreamReader.Dispose()
+                StreamReader = Nothing
+                Throw
             End Try
             Return "No source found for this effect." 'No source found for this Effect
         Else
@@ -387,22 +396,25 @@ there:
         End If
 there:
         ' Unlike the other overload, a compile exception here reaches the caller.
-        CompiledFile = FXCompiler.CompileEffect(CompileFlags, Warning)
-        FXCompiler.Dispose()
-        FXCompiler = Nothing
-        If Not StreamReader Is Nothing Then
-            Try
+        Try
+            CompiledFile = FXCompiler.CompileEffect(CompileFlags, Warning)
+        Finally
+            FXCompiler.Dispose()
+            FXCompiler = Nothing
+            If Not StreamReader Is Nothing Then
                 Try
+                    Try
+                    Catch ex As Exception
+                        StreamReader.Close()
+                    End Try
+                    StreamReader.Dispose()
                 Catch ex As Exception
-                    StreamReader.Close()
+                Finally
+                    StreamReader = Nothing
                 End Try
-                StreamReader.Dispose()
-            Catch ex As Exception
-            Finally
-                StreamReader = Nothing
-            End Try
-        Else
-        End If
+            Else
+            End If
+        End Try
         Return Warning
     End Function
     Public Overrides Function ToString() As String
