@@ -66,7 +66,7 @@ Partial Public Class Effect
                             ' Directional, Point], a PLight index of 1 selects y = 2.
                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                If CoreReference(y) Is Nothing Then Exit Sub
+                                If CoreReference(y) Is Nothing Then Continue For
                                 Try
                                     If CoreReference(y).LightType = LightType.Directional Then
                                         If DirctionalLightIndex = .SemanticLookUpIndex Then
@@ -157,10 +157,11 @@ Partial Public Class Effect
                                 Continue For
                             End If
                         ElseIf .BoundObject = ParameterObjectType.PLight Then
+                            PointLightIndex = 0
                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
 
-                                If CoreReference(y) Is Nothing Then Exit Sub
+                                If CoreReference(y) Is Nothing Then Continue For
                                 Try
                                     If CoreReference(y).LightType = LightType.Point Then
                                         If PointLightIndex = .SemanticLookUpIndex Then
@@ -194,9 +195,10 @@ Partial Public Class Effect
                             Next
                             Continue For
                         ElseIf .BoundObject = ParameterObjectType.SLight Then
+                            SpotLightIndex = 0
                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                If CoreReference(y) Is Nothing Then Exit Sub
+                                If CoreReference(y) Is Nothing Then Continue For
                                 Try
                                     If CoreReference(y).LightType = LightType.Spot Then
                                         If SpotLightIndex = .SemanticLookUpIndex Then
@@ -266,6 +268,9 @@ Partial Public Class Effect
                                     SetParameterFromHandle(.Handle, CoreReference.World, MatrixMethods.None)
                                     Exit Select
                                 Case 1 'View
+                                    ViewDirectionalLightIndex = 0
+                                    ViewPointLightIndex = 0
+                                    ViewSpotLightIndex = 0
                                     If .BoundObject = ParameterObjectType.None Then
                                         SetParameterFromHandle(.Handle, CoreReference.View, MatrixMethods.None)
                                         Exit Select
@@ -273,7 +278,7 @@ Partial Public Class Effect
                                     If .BoundObject = ParameterObjectType.DLight Then
                                         Try
                                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
-                                                If CoreReference(y) Is Nothing Then Exit Sub
+                                                If CoreReference(y) Is Nothing Then Continue For
                                                 Try
                                                     If CoreReference(y).LightType = LightType.Directional Then
                                                         If ViewDirectionalLightIndex = .SemanticLookUpIndex Then
@@ -300,7 +305,7 @@ Partial Public Class Effect
                                         Try
                                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                                If CoreReference(y) Is Nothing Then Exit Sub
+                                                If CoreReference(y) Is Nothing Then Continue For
                                                 Try
                                                     If CoreReference(y).LightType = LightType.Point Then
                                                         If ViewPointLightIndex = .SemanticLookUpIndex Then
@@ -321,7 +326,7 @@ Partial Public Class Effect
                                         Try
                                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                                If CoreReference(y) Is Nothing Then Exit Sub
+                                                If CoreReference(y) Is Nothing Then Continue For
                                                 Try
                                                     If CoreReference(y).LightType = LightType.Spot Then
                                                         If ViewSpotLightIndex = .SemanticLookUpIndex Then
@@ -342,6 +347,9 @@ Partial Public Class Effect
                                         Exit Select
                                     End If
                                 Case 2 'Projection
+                                    ProjectionDirectionalLightIndex = 0
+                                    ProjectionPointLightIndex = 0
+                                    ProjectionSpotLightIndex = 0
                                     If .BoundObject = ParameterObjectType.None Then
                                         SetParameterFromHandle(.Handle, CoreReference.Projection, MatrixMethods.None)
                                         Exit Select
@@ -350,7 +358,7 @@ Partial Public Class Effect
                                         Try
                                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                                If CoreReference(y) Is Nothing Then Exit Sub
+                                                If CoreReference(y) Is Nothing Then Continue For
                                                 Try
                                                     If CoreReference(y).LightType = LightType.Directional Then
                                                         If ProjectionDirectionalLightIndex = .SemanticLookUpIndex Then
@@ -371,7 +379,7 @@ Partial Public Class Effect
                                         Try
                                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                                If CoreReference(y) Is Nothing Then Exit Sub
+                                                If CoreReference(y) Is Nothing Then Continue For
                                                 Try
                                                     If CoreReference(y).LightType = LightType.Point Then
                                                         If ProjectionPointLightIndex = .SemanticLookUpIndex Then
@@ -392,7 +400,7 @@ Partial Public Class Effect
                                         Try
                                             For y As Integer = 0 To CoreReference.NumberOfLights - 1
 
-                                                If CoreReference(y) Is Nothing Then Exit Sub
+                                                If CoreReference(y) Is Nothing Then Continue For
                                                 Try
                                                     If CoreReference(y).LightType = LightType.Spot Then
                                                         If ProjectionSpotLightIndex = .SemanticLookUpIndex Then
