@@ -107,7 +107,7 @@ Partial Public Class MainForm
                     Exit Sub
                 End If
 
-                If BoneNode Is Nothing Then
+                If BoneNode Is Nothing OrElse BoneNode.Length = 0 Then
                     Exit Sub
                 End If
                 Try
@@ -117,14 +117,15 @@ Partial Public Class MainForm
                 End Try
 
                 RecordChange(Changes.ChangeType.Complete, Changes.ChangeAction.Restore, NimbusScene.SelectedObject, NimbusScene.ObjectType.DynamicGeometry, SelectedMaterialIndex, "", SelectedContainer, "Compile Effect")
+                BoneNode(0).Nodes(SelectedMaterialIndex).Nodes(0).Nodes.Clear()
                 For i As Integer = 0 To NimbusScene.AnimationLayer(NimbusScene.SelectedObject).Material(SelectedContainer, SelectedMaterialIndex).Effect.Parameters.Count - 1
                     With NimbusScene.AnimationLayer(NimbusScene.SelectedObject).Material(SelectedContainer, SelectedMaterialIndex).Effect.Parameters(i)
                         If .UIName Is Nothing Then
-                            MyScene.AddToObjectTree(BoneNode(0).Nodes(SelectedMaterialIndex), .Name, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
+                            MyScene.AddToObjectTree(BoneNode(0).Nodes(SelectedMaterialIndex).Nodes(0), .Name, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
                         ElseIf (.UIName = "") Then
-                            MyScene.AddToObjectTree(BoneNode(0).Nodes(SelectedMaterialIndex), .Name, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
+                            MyScene.AddToObjectTree(BoneNode(0).Nodes(SelectedMaterialIndex).Nodes(0), .Name, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
                         Else
-                            MyScene.AddToObjectTree(BoneNode(0).Nodes(SelectedMaterialIndex), .UIName, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
+                            MyScene.AddToObjectTree(BoneNode(0).Nodes(SelectedMaterialIndex).Nodes(0), .UIName, ObjectTreeNodeType.BoneGeometryMaterialEffectParameter)
                         End If
                     End With
                 Next
@@ -160,11 +161,9 @@ Partial Public Class MainForm
                 My.MySettings.Default.LastSceneFilePath = System.IO.Path.GetDirectoryName(DialogBox.FileName) & "\"
                 My.MySettings.Default.Save()
                 NimbusScene.SaveScene(DialogBox.FileName)
+                Modified = False
             Catch ex As Exception
                 UIMessageBox.MessageBox("Open File Method Exception: ", ex.ToString(), MessageType.OverCritical, "", "")
-            Finally
-                ' Runs in Finally, so Modified is cleared even when the save throws.
-                Modified = False
             End Try
         End If
 
@@ -359,12 +358,12 @@ Partial Public Class MainForm
                     My.MySettings.Default.LastSceneFilePath = System.IO.Path.GetDirectoryName(DialogBox.FileName) & "\"
                     My.MySettings.Default.Save()
                     NimbusScene.SaveScene(DialogBox.FileName)
+                    Modified = False
                 Catch ex As Exception
                     UIMessageBox.MessageBox("Open File Method Exception: ", ex.ToString(), MessageType.OverCritical, "", "")
                 Finally
                     Me.Enabled = True
                     Assistant.StopWorker()
-                    Modified = False
                 End Try
             Else
                 ' Cancel returns before Modified is reset, so the scene stays marked unsaved.
@@ -376,6 +375,7 @@ Partial Public Class MainForm
                 Assistant.StartWorker("Saving Scene...", System.Threading.ThreadPriority.Lowest)
                 NimbusScene.CompressTextures = My.Settings.SaveCompressed
                 NimbusScene.SaveScene(NimbusScene.SceneFileName)
+                Modified = False
                 ' Only saving over the existing file clears undo history; the dialog path keeps
                 ' it.
                 ChangesList.Clear()
@@ -388,8 +388,6 @@ Partial Public Class MainForm
                 Me.Enabled = True
             End Try
         End If
-        ' Reached after either save path; a cancelled dialog has already returned.
-        Modified = False
     End Sub
 
     Private Sub CreationPannel1_AddEffectScene(ByVal EffectName As String, ByVal Effect As String) Handles CreationPannel1.AddEffectScene
