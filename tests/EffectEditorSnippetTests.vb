@@ -49,7 +49,7 @@ Public Class EffectEditorSnippetTests
         Assert.Equal({"Effect Editor..."}, Answering(Sub() Editor.NewToolStripButton.PerformClick(), Yes))
         Assert.Equal("", Editor.EffectString)
         Assert.Equal("float A = 1; float B = 2;", File.ReadAllText(Fx).TrimEnd())
-        Assert.Equal({"Effect"}, Answering(Sub() Editor.Close(), No))
+        Assert.Empty(Answering(Sub() Editor.Close(), No))
     End Sub
 
     <Fact>
@@ -116,6 +116,20 @@ Public Class EffectEditorSnippetTests
         Assert.Contains("float Included = 1;", Compiled)
         Assert.DoesNotContain("#include", Compiled)
         Assert.Contains("gone.fxh ---> WAS NOT FOUND", Editor.TextBox1.Text)
+        Editor.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CompileReadsAQuotedIncludeAndKeepsTheCodeAfterIt()
+        Dim Folder As String = ScratchFolder()
+        File.WriteAllText(Path.Combine(Folder, "inc.fxh"), "float Included = 1;")
+        Dim Editor = NewEditor("#include ""inc.fxh""" & vbLf & "float4 PS() : COLOR { return Included > 0; }" & vbLf & "technique T { pass P { PixelShader = compile ps_2_0 PS(); } }")
+        Editor.EffectFileLoad = Path.Combine(Folder, "main.fx")
+        Dim Compiled As String = Nothing
+        AddHandler Editor.EffectCompiled, Sub(Text As String, Flags As Microsoft.DirectX.Direct3D.ShaderFlags) Compiled = Text
+        CloseMessageBoxes(Sub() Editor.CompileToolStripButton.PerformClick())
+        Assert.Contains("float Included = 1;", Compiled)
+        Assert.Contains("return Included > 0;", Compiled)
         Editor.Close()
     End Sub
 End Class

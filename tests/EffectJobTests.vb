@@ -81,6 +81,15 @@ Public Class EffectJobTests
     End Sub
 
     <Fact>
+    Public Sub SliderWithoutBoundsShowsItsValue()
+        Dim Main As MainForm = StartModeler()
+        Dim Node As TreeNode = NewEffect(Main, "float Gain <string UIWidget=""Slider"";> = 2;" & vbLf & Technique)
+        Main.SelectedObjectTree.SelectedNode = Node.Nodes(0)
+        Assert.True(Main.EffectParameterEditor1.TrackBar1.Visible)
+        Assert.Equal(2000, Main.EffectParameterEditor1.TrackBar1.Value)
+    End Sub
+
+    <Fact>
     Public Sub IntegerSliderKeepsTheValueItIsMovedTo()
         Dim Main As MainForm = StartModeler()
         Dim Node As TreeNode = NewEffect(Main, "int Steps <string UIWidget=""Slider""; int UIMin=0; int UIMax=20;> = 7;" & vbLf & Technique)

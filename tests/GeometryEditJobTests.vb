@@ -141,6 +141,16 @@ Public Class GeometryEditJobTests
         Assert.False(Main.DataGridView1.Visible)
     End Sub
 
+    <Fact>
+    Public Sub WeldSelectionMovesTheMarkerOfTheKeptVertexWithIt()
+        Dim G As Geometry = NewBox()
+        Click(Main.EditVerticesToolStripMenuItem)
+        SelectVertices(0, 2)
+        Click(Main.WeldSelectionToolStripMenuItem)
+        Assert.Equal(Vertices(G)(0).Position, Main.EditVertices(0).Position)
+        Click(Main.EditVerticesToolStripMenuItem)
+    End Sub
+
     ' What a drag rectangle in the viewer leaves in face mode (MainForm.20.vb): three corners and the face number each.
     Private Sub SelectFaces(ByVal G As Geometry, ByVal ParamArray Picked() As Integer)
         For Each Face As Integer In Picked
@@ -169,6 +179,15 @@ Public Class GeometryEditJobTests
         Assert.Equal(15, G.NumberOfFaces)
         Click(Main.EditViewFacesToolStripMenuItem)
         Assert.True(G.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondClickOnFaceNormalsHidesThem()
+        NewBox()
+        Click(Main.EditViewFacesToolStripMenuItem)
+        Click(Main.EditViewFaceNormalsToolStripMenuItem)
+        Click(Main.EditViewFaceNormalsToolStripMenuItem)
+        Assert.False(Main.ShowFaceNormals)
     End Sub
 
     ' The subset's material node under the geometry's node, selected as a click in the scene tree selects it.

@@ -123,6 +123,18 @@ Public Class SceneFileJobTests
     End Sub
 
     <Fact>
+    Public Sub NewSceneWithTheSaveDialogCancelledKeepsTheScene()
+        Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
+        Dim Scene As MyScene = Globals.NimbusScene
+        ' Save... on the question, then the file dialog closed.
+        Answering(Sub() Click(Main, "NewSceneToolStripMenuItem_Click"), Yes)
+        Assert.Same(Scene, Globals.NimbusScene)
+        Assert.Equal(2, Scene.GeometryCount)
+        Assert.True(Main.Modified)
+        Assert.True(Scene.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub OpenCancelledKeepsTheSceneAndTheWindowEnabled()
         Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
         Main.Modified = False
@@ -171,5 +183,24 @@ Public Class SceneFileJobTests
             Assert.Equal(Main.Viewer.Height, Shot.Height)
         End Using
         Assert.True(Globals.NimbusScene.DrawLight)
+    End Sub
+
+    <Fact>
+    Public Sub ScreenshotWithoutPostProcessingHoldsTheFrameDrawnForIt()
+        Dim Main As MainForm = NewSceneWithObjects(ScratchFolder())
+        Dim ShotPath As String = Path.Combine(ScratchFolder(), "shot.png")
+        Dim Own As Color = UIRender.Core.BackColor
+        ' The frame drawn for the shot is cleared with this colour; the view on screen was not.
+        UIRender.Core.BackColor = Color.FromArgb(0, 128, 255)
+        UIRender.Core.EnableScenePostProcessing = False
+        Try
+            Answering(Sub() Click(Main, "CaptureScreenshotToolStrip_Click"), PickFile(ShotPath))
+        Finally
+            UIRender.Core.EnableScenePostProcessing = Settings.Default.EnablePostProcessing
+            UIRender.Core.BackColor = Own
+        End Try
+        Using Shot As New Bitmap(ShotPath)
+            Assert.Equal(&H80FF, Shot.GetPixel(0, 0).ToArgb() And &HFFFFFF)
+        End Using
     End Sub
 End Class

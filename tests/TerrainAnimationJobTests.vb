@@ -127,6 +127,30 @@ Public Class TerrainAnimationJobTests
     End Sub
 
     <Fact>
+    Public Sub SculptToolAlongXOnFacingVerticesKeepsToTheDisplacement()
+        Dim Main As MainForm = Modeler()
+        Dim S As MyScene = Globals.NimbusScene
+        NewFractalTerrain(Main)
+        Dim Land As Nimbus.Terrain = S.Terrain(S.SelectedObject)
+        Dim Xs As Func(Of Single()) = Function()
+                                          Dim V = CType(Land.D3DMesh.LockVertexBuffer(GetType(Nimbus.Terrain.TerrainVertices), Microsoft.DirectX.Direct3D.LockFlags.ReadOnly, Land.D3DMesh.NumberVertices), Nimbus.Terrain.TerrainVertices())
+                                          Land.D3DMesh.UnlockVertexBuffer()
+                                          Return V.Select(Function(P) P.Position.X).ToArray()
+                                      End Function
+        Dim Before() As Single = Xs()
+        Main.ScoolpTerrainToolStripMenuItem.PerformClick()
+        Main.SculptTool.ToolSize.Value = 200
+        Main.SculptTool.BackVertices.Checked = True
+        Main.SculptTool.x.Checked = True
+        Main.SculptTool.Tolerance.Value = 1D
+        Main.SculptTool.Displacement.Value = 0.01D
+        Drag(Main)
+        Main.ScoolpTerrainToolStripMenuItem.PerformClick()
+        ' Five moves of the brush, each step at most the displacement.
+        Assert.InRange(Xs().Zip(Before, Function(A, B) A - B).Max(), 0.0F, 0.051F)
+    End Sub
+
+    <Fact>
     Public Sub SetAsReadOnlyMakesTheChosenTerrainReadOnly()
         Dim Main As MainForm = Modeler()
         Dim Nodes As TreeNodeCollection = NewFractalTerrain(Main)
@@ -328,6 +352,63 @@ Public Class TerrainAnimationJobTests
         Assert.Equal(Start.X + 3, CType(Root.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
     End Sub
 
+    <Fact>
+    Public Sub ZeroFramesPerSecondKeepsTheRateOfTheTrackBar()
+        Dim Main As MainForm = Modeler()
+        AtFrame(Main, 0)
+        Dim Bar As CustumTrackBar = Main.AnimationController
+        Dim Rate As Integer = Bar.FramsXSecond
+        Bar.FramesPerSecondInput.Text = "0"
+        Raise(Bar.FramesPerSecondInput, "OnValidating", New ComponentModel.CancelEventArgs())
+        Assert.Equal(Rate, Bar.FramsXSecond)
+        Assert.Equal(2.0, Bar.CurrentAnimationPeriod, 3)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelPastedAtTheEndOfAnEmptyChannelKeepsItsTimes()
+        Dim Main As MainForm = Modeler()
+        NewSkeleton(Main)
+        Dim Skeleton = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1), AnimationLayerRoot)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
+        Dim Bar As CustumTrackBar = Main.AnimationController
+        Answering(Sub() Bar.AddNewChannelToolStripMenuItem.PerformClick(),
+                  Sub(Box)
+                      Box.Controls.OfType(Of TextBox)().First().Text = "Run"
+                      Box.AcceptButton.PerformClick()
+                  End Sub)
+        ' Bone2's first channel copied and pasted at the end of its new, empty Run channel.
+        Dim BoneNode As TreeNode = Bar.AnimationSetView.Nodes(0).Nodes("Bone2")
+        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes(0)
+        Bar.CurrentBoneChannelToolStripMenuItem1.PerformClick()
+        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes("Run")
+        Bar.ToCurrentChannelEndToolStripMenuItem.PerformClick()
+        Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
+        Assert.Equal(Bone.Channel(0).Count, Bone.Channel("Run").Count)
+        Assert.Equal(0.0, Bone.Channel("Run")(0).Time)
+    End Sub
+
+    <Fact>
+    Public Sub WeightAndBoneIndexComeBackWhenTheWeightOptionsSwitchMode()
+        Dim Main As MainForm = Modeler()
+        NewSkeleton(Main)
+        Dim Nodes As TreeNodeCollection = Main.SelectedObjectTree.Nodes("Bones").Nodes
+        Main.SelectedObjectTree.SelectedNode = Nodes(Nodes.Count - 1)
+        Main.EditAnimationWeightsMenuItem.PerformClick()
+        Dim Options As EditVertexWeightsOptions = Main.EditVertexWeightsOptions1
+        Options.setvalue.PerformClick()
+        Options.NumericUpDown1.Value = 0.5D
+        Options.RadioButton1.PerformClick()
+        Assert.Equal(WeightOperation.Reassign, Options.EditMode)
+        Options.NumericUpDown1.Value = 3
+        ' Back to Set the weight entered comes back, and in Re-Assign again the bone index.
+        Options.setvalue.PerformClick()
+        Assert.Equal(0.5F, Options.Value)
+        Options.RadioButton1.PerformClick()
+        Assert.Equal(3.0F, Options.Value)
+        Options.setvalue.PerformClick()
+        Main.EditAnimationWeightsMenuItem.PerformClick()
+    End Sub
+
     ''' <summary>A skeleton of three bones, and the tree node of its bone Name chosen.</summary>
     Private Shared Function ChosenBone(ByVal Main As MainForm, ByVal Name As String) As AnimationEditor
         NewSkeleton(Main)
@@ -373,6 +454,21 @@ Public Class TerrainAnimationJobTests
         Assert.Equal(Count - 1, S.GeometryCount)
         Assert.Equal(1, Skeleton.NumberOfContainers)
         Assert.NotNull(Skeleton.ChildBone.Find("Bone2").MeshContainer)
+    End Sub
+
+    <Fact>
+    Public Sub SkeletonWithGeometrySavedInASceneOpensWithItsGeometryOnce()
+        Dim Main As MainForm = Modeler()
+        SphereOnBone(Main, "Bone2", Main.Viewer.ClientRectangle.Width \ 4)
+        Dim ScenePath As String = Path.Combine(ScratchFolder(), "bones.ns")
+        Globals.NimbusScene.SceneFileName = ScenePath
+        TestHost.Click(Main, "SaveToolStripMenuItem_Click")
+        Main.Modified = False
+        TestHost.Click(Main, "NewSceneToolStripMenuItem_Click")
+        Answering(Sub() TestHost.Click(Main, "OpenToolStripMenuItem_Click"), PickFile(ScenePath))
+        Dim Skeleton As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        Assert.Equal(1, Skeleton.NumberOfContainers)
+        Assert.Null(Skeleton.Container(0).NextContainer)
     End Sub
 
     <Fact>

@@ -73,4 +73,41 @@ Public Class UVEditorJobTests
             Assert.Equal(Before(i).Tv, After(i).Tv, 4)
         Next
     End Sub
+
+    <Fact>
+    Public Sub ABoxDraggedUpAndLeftInTwoStepsPicksThePointsItSpans()
+        Dim Main As MainForm = StartModeler()
+        Main.CreationType = CreationType.Box
+        Main.CreateBoxControl.Visible = True
+        Main.AddNewObject(200, 200)
+        Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
+        Main.SelectedObjectTree.SelectedNode = Geometries.Nodes(Geometries.Nodes.Count - 1)
+        Dim Count As Integer = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).NumberOfVertices
+
+        Dim Picked As String = Nothing
+        Dim Watch As New Timer With {.Interval = 100}
+        AddHandler Watch.Tick, Sub()
+                                   Dim Editor As UVEditor = Application.OpenForms.OfType(Of UVEditor)().FirstOrDefault(Function(F) F.Visible)
+                                   If Editor Is Nothing Then Return
+                                   Watch.Stop()
+                                   Try
+                                       Dim Panel As Control = Editor.RenderTarget
+                                       Editor.PaintAll()
+                                       ' From the bottom right corner to the top left one, through the middle.
+                                       Editor.Selector.Checked = True
+                                       Raise(Panel, "OnMouseDown", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                       Raise(Panel, "OnMouseMove", Panel.Width \ 2, Panel.Height \ 2, MouseButtons.Left)
+                                       Raise(Panel, "OnMouseMove", 0, 0, MouseButtons.Left)
+                                       Raise(Panel, "OnMouseUp", 0, 0, MouseButtons.Left)
+                                       Picked = Editor.Label2.Text
+                                   Finally
+                                       Editor.Close()
+                                   End Try
+                               End Sub
+        Watch.Start()
+        Main.EditViewUVToolStripMenuItem.PerformClick()
+        Watch.Dispose()
+
+        Assert.Equal(Count & "  Vertices Selected", Picked)
+    End Sub
 End Class
