@@ -108,28 +108,18 @@ Public Class EffectEditorSnippetTests
     Public Sub CompileReplacesIncludesFromTheEffectFolderAndNamesMissingOnes()
         Dim Folder As String = ScratchFolder()
         File.WriteAllText(Path.Combine(Folder, "inc.fxh"), "float Included = 1;")
-        Dim Editor = NewEditor("#include <inc.fxh>" & vbLf & "#include <gone.fxh>" & vbLf & "float4 PS() : COLOR { return Included; }" & vbLf & "technique T { pass P { PixelShader = compile ps_2_0 PS(); } }")
+        File.WriteAllText(Path.Combine(Folder, "quoted.fxh"), "float Quoted = 0;")
+        ' The quoted form is read to its closing quote, so the ">" later in the code stays.
+        Dim Editor = NewEditor("#include <inc.fxh>" & vbLf & "#include <gone.fxh>" & vbLf & "#include ""quoted.fxh""" & vbLf & "float4 PS() : COLOR { return Included > Quoted; }" & vbLf & "technique T { pass P { PixelShader = compile ps_2_0 PS(); } }")
         Editor.EffectFileLoad = Path.Combine(Folder, "main.fx")
         Dim Compiled As String = Nothing
         AddHandler Editor.EffectCompiled, Sub(Text As String, Flags As Microsoft.DirectX.Direct3D.ShaderFlags) Compiled = Text
         CloseMessageBoxes(Sub() Editor.CompileToolStripButton.PerformClick())
         Assert.Contains("float Included = 1;", Compiled)
+        Assert.Contains("float Quoted = 0;", Compiled)
+        Assert.Contains("return Included > Quoted;", Compiled)
         Assert.DoesNotContain("#include", Compiled)
         Assert.Contains("gone.fxh ---> WAS NOT FOUND", Editor.TextBox1.Text)
-        Editor.Close()
-    End Sub
-
-    <Fact>
-    Public Sub CompileReadsAQuotedIncludeAndKeepsTheCodeAfterIt()
-        Dim Folder As String = ScratchFolder()
-        File.WriteAllText(Path.Combine(Folder, "inc.fxh"), "float Included = 1;")
-        Dim Editor = NewEditor("#include ""inc.fxh""" & vbLf & "float4 PS() : COLOR { return Included > 0; }" & vbLf & "technique T { pass P { PixelShader = compile ps_2_0 PS(); } }")
-        Editor.EffectFileLoad = Path.Combine(Folder, "main.fx")
-        Dim Compiled As String = Nothing
-        AddHandler Editor.EffectCompiled, Sub(Text As String, Flags As Microsoft.DirectX.Direct3D.ShaderFlags) Compiled = Text
-        CloseMessageBoxes(Sub() Editor.CompileToolStripButton.PerformClick())
-        Assert.Contains("float Included = 1;", Compiled)
-        Assert.Contains("return Included > 0;", Compiled)
         Editor.Close()
     End Sub
 End Class

@@ -266,25 +266,36 @@ Public Class TerrainAnimationJobTests
         Assert.Equal(Start.X + 2, CType(Bone.TransformationMatrix, Nimbus.Matrix).Position.X, 3)
     End Sub
 
-    <Fact>
-    Public Sub PastedChannelIsACopyThatMovesWithoutItsSource()
-        Dim Main As MainForm = Modeler()
+    ' Answers the text input box with Value.
+    Private Shared Function Typing(ByVal Value As String) As Action(Of Form)
+        Return Sub(Box)
+                   Box.Controls.OfType(Of TextBox)().First().Text = Value
+                   Box.AcceptButton.PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>A skeleton with a new channel Name, Bone2's first channel copied and its channel Name chosen.</summary>
+    Private Shared Function Bone2ChannelCopiedBeside(ByVal Main As MainForm, ByVal Name As String) As AnimationLayerRoot
         NewSkeleton(Main)
         Dim Skeleton = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1), AnimationLayerRoot)
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
         Dim Bar As CustumTrackBar = Main.AnimationController
-        Dim Text As Func(Of String, Action(Of Form)) = Function(Value) Sub(Box)
-                                                                          Box.Controls.OfType(Of TextBox)().First().Text = Value
-                                                                          Box.AcceptButton.PerformClick()
-                                                                      End Sub
-        Answering(Sub() Bar.AddNewChannelToolStripMenuItem.PerformClick(), Text("Walk"))
-        ' Bone2's first channel copied, pasted into its Walk channel, and the pasted channel's time offset by 2.
+        Answering(Sub() Bar.AddNewChannelToolStripMenuItem.PerformClick(), Typing(Name))
         Dim BoneNode As TreeNode = Bar.AnimationSetView.Nodes(0).Nodes("Bone2")
         Bar.AnimationSetView.SelectedNode = BoneNode.Nodes(0)
         Bar.CurrentBoneChannelToolStripMenuItem1.PerformClick()
-        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes("Walk")
+        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes(Name)
+        Return Skeleton
+    End Function
+
+    <Fact>
+    Public Sub PastedChannelIsACopyThatMovesWithoutItsSource()
+        Dim Main As MainForm = Modeler()
+        Dim Bar As CustumTrackBar = Main.AnimationController
+        ' Bone2's first channel copied, pasted into its Walk channel, and the pasted channel's time offset by 2.
+        Dim Skeleton As AnimationLayerRoot = Bone2ChannelCopiedBeside(Main, "Walk")
         Bar.CurrentChannelToolStripMenuItem.PerformClick()
-        Answering(Sub() Bar.CurrentBoneChannelToolStripMenuItem.PerformClick(), Text("2"))
+        Answering(Sub() Bar.CurrentBoneChannelToolStripMenuItem.PerformClick(), Typing("2"))
         Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
         Assert.Equal(0.0, Bone.Channel(0)(0).Time)
         Assert.Equal(2.0, Bone.Channel("Walk")(0).Time)
@@ -367,21 +378,9 @@ Public Class TerrainAnimationJobTests
     <Fact>
     Public Sub ChannelPastedAtTheEndOfAnEmptyChannelKeepsItsTimes()
         Dim Main As MainForm = Modeler()
-        NewSkeleton(Main)
-        Dim Skeleton = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1), AnimationLayerRoot)
-        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name)
-        Dim Bar As CustumTrackBar = Main.AnimationController
-        Answering(Sub() Bar.AddNewChannelToolStripMenuItem.PerformClick(),
-                  Sub(Box)
-                      Box.Controls.OfType(Of TextBox)().First().Text = "Run"
-                      Box.AcceptButton.PerformClick()
-                  End Sub)
         ' Bone2's first channel copied and pasted at the end of its new, empty Run channel.
-        Dim BoneNode As TreeNode = Bar.AnimationSetView.Nodes(0).Nodes("Bone2")
-        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes(0)
-        Bar.CurrentBoneChannelToolStripMenuItem1.PerformClick()
-        Bar.AnimationSetView.SelectedNode = BoneNode.Nodes("Run")
-        Bar.ToCurrentChannelEndToolStripMenuItem.PerformClick()
+        Dim Skeleton As AnimationLayerRoot = Bone2ChannelCopiedBeside(Main, "Run")
+        Main.AnimationController.ToCurrentChannelEndToolStripMenuItem.PerformClick()
         Dim Bone As AnimationFrameLayer = Skeleton.ChildBone.Find("Bone2")
         Assert.Equal(Bone.Channel(0).Count, Bone.Channel("Run").Count)
         Assert.Equal(0.0, Bone.Channel("Run")(0).Time)

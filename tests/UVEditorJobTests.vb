@@ -19,41 +19,28 @@ Public Class UVEditorJobTests
         Return V
     End Function
 
-    <Fact>
-    Public Sub PointsBoxedAndDraggedInTheEditorMoveTheGeometrysTextureCoordinates()
-        Dim Main As MainForm = StartModeler()
-        ' A box from the creation panel's Box tool, chosen in the scene tree.
+    ' A box from the creation panel's Box tool, chosen in the scene tree.
+    Private Shared Function NewBox(ByVal Main As MainForm) As Geometry
         Main.CreationType = CreationType.Box
         Main.CreateBoxControl.Visible = True
         Main.AddNewObject(200, 200)
         Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
         Main.SelectedObjectTree.SelectedNode = Geometries.Nodes(Geometries.Nodes.Count - 1)
-        Dim G As Geometry = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
-        Dim Before() As FVFPositionNormalTextured = Vertices(G)
+        Return Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
+    End Function
 
-        Dim Picked As String = Nothing
+    ' Edit/View UV opened from the main window; Work runs in the shown editor, on its viewport with the selection
+    ' tool chosen, and the editor is closed after it.
+    Private Shared Sub InTheEditor(ByVal Main As MainForm, ByVal Work As Action(Of UVEditor, Control))
         Dim Watch As New Timer With {.Interval = 100}
         AddHandler Watch.Tick, Sub()
                                    Dim Editor As UVEditor = Application.OpenForms.OfType(Of UVEditor)().FirstOrDefault(Function(F) F.Visible)
                                    If Editor Is Nothing Then Return
                                    Watch.Stop()
                                    Try
-                                       Dim Panel As Control = Editor.RenderTarget
                                        Editor.PaintAll()
-                                       ' The selection tool boxes the whole viewport, twice: the second box gives the
-                                       ' first one's points back their material colour (issue 32)...
                                        Editor.Selector.Checked = True
-                                       For Box As Integer = 1 To 2
-                                           Raise(Panel, "OnMouseDown", 0, 0, MouseButtons.Left)
-                                           Raise(Panel, "OnMouseMove", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
-                                           Raise(Panel, "OnMouseUp", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
-                                       Next
-                                       Picked = Editor.Label2.Text
-                                       ' ...and the move tool drags what it picked 100 pixels to the right.
-                                       Editor.Translate.Checked = True
-                                       Raise(Panel, "OnMouseMove", 100, 100, MouseButtons.None)
-                                       Raise(Panel, "OnMouseMove", 200, 100, MouseButtons.Left)
-                                       Raise(Panel, "OnMouseUp", 200, 100, MouseButtons.Left)
+                                       Work(Editor, Editor.RenderTarget)
                                    Finally
                                        Editor.Close()
                                    End Try
@@ -61,6 +48,30 @@ Public Class UVEditorJobTests
         Watch.Start()
         Main.EditViewUVToolStripMenuItem.PerformClick()
         Watch.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub PointsBoxedAndDraggedInTheEditorMoveTheGeometrysTextureCoordinates()
+        Dim Main As MainForm = StartModeler()
+        Dim G As Geometry = NewBox(Main)
+        Dim Before() As FVFPositionNormalTextured = Vertices(G)
+
+        Dim Picked As String = Nothing
+        InTheEditor(Main, Sub(Editor, Panel)
+                              ' The selection tool boxes the whole viewport, twice: the second box gives the
+                              ' first one's points back their material colour (issue 32)...
+                              For Box As Integer = 1 To 2
+                                  Raise(Panel, "OnMouseDown", 0, 0, MouseButtons.Left)
+                                  Raise(Panel, "OnMouseMove", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                                  Raise(Panel, "OnMouseUp", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                              Next
+                              Picked = Editor.Label2.Text
+                              ' ...and the move tool drags what it picked 100 pixels to the right.
+                              Editor.Translate.Checked = True
+                              Raise(Panel, "OnMouseMove", 100, 100, MouseButtons.None)
+                              Raise(Panel, "OnMouseMove", 200, 100, MouseButtons.Left)
+                              Raise(Panel, "OnMouseUp", 200, 100, MouseButtons.Left)
+                          End Sub)
         ' The closed editor hands input back to the main window.
         Assert.True(Main.Enabled)
 
@@ -77,36 +88,17 @@ Public Class UVEditorJobTests
     <Fact>
     Public Sub ABoxDraggedUpAndLeftInTwoStepsPicksThePointsItSpans()
         Dim Main As MainForm = StartModeler()
-        Main.CreationType = CreationType.Box
-        Main.CreateBoxControl.Visible = True
-        Main.AddNewObject(200, 200)
-        Dim Geometries As TreeNode = Main.SelectedObjectTree.Nodes("Geometries")
-        Main.SelectedObjectTree.SelectedNode = Geometries.Nodes(Geometries.Nodes.Count - 1)
-        Dim Count As Integer = Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).NumberOfVertices
+        Dim Count As Integer = NewBox(Main).NumberOfVertices
 
         Dim Picked As String = Nothing
-        Dim Watch As New Timer With {.Interval = 100}
-        AddHandler Watch.Tick, Sub()
-                                   Dim Editor As UVEditor = Application.OpenForms.OfType(Of UVEditor)().FirstOrDefault(Function(F) F.Visible)
-                                   If Editor Is Nothing Then Return
-                                   Watch.Stop()
-                                   Try
-                                       Dim Panel As Control = Editor.RenderTarget
-                                       Editor.PaintAll()
-                                       ' From the bottom right corner to the top left one, through the middle.
-                                       Editor.Selector.Checked = True
-                                       Raise(Panel, "OnMouseDown", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
-                                       Raise(Panel, "OnMouseMove", Panel.Width \ 2, Panel.Height \ 2, MouseButtons.Left)
-                                       Raise(Panel, "OnMouseMove", 0, 0, MouseButtons.Left)
-                                       Raise(Panel, "OnMouseUp", 0, 0, MouseButtons.Left)
-                                       Picked = Editor.Label2.Text
-                                   Finally
-                                       Editor.Close()
-                                   End Try
-                               End Sub
-        Watch.Start()
-        Main.EditViewUVToolStripMenuItem.PerformClick()
-        Watch.Dispose()
+        InTheEditor(Main, Sub(Editor, Panel)
+                              ' From the bottom right corner to the top left one, through the middle.
+                              Raise(Panel, "OnMouseDown", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)
+                              Raise(Panel, "OnMouseMove", Panel.Width \ 2, Panel.Height \ 2, MouseButtons.Left)
+                              Raise(Panel, "OnMouseMove", 0, 0, MouseButtons.Left)
+                              Raise(Panel, "OnMouseUp", 0, 0, MouseButtons.Left)
+                              Picked = Editor.Label2.Text
+                          End Sub)
 
         Assert.Equal(Count & "  Vertices Selected", Picked)
     End Sub
