@@ -810,14 +810,16 @@ Partial Public Class Effect
                                     ' again.
                                     Compiled.Position = 0
                                     Dim vmc As EffectCompiler = EffectCompiler.FromStream(Compiled, Nothing, ShaderFlags.Debug)
+                                    Dim evmc As GraphicsStream = Nothing
+                                    Try
                                     Dim vsf As EffectHandle = vmc.GetFunction(funcn)
                                     ' tx_1_0 is the D3DX texture-shader profile. The compiled
                                     ' function is evaluated for each texel by
-                                    ' TextureLoader.FillTexture. No Try surrounds this, so any
+                                    ' TextureLoader.FillTexture. No Catch handles this, so any
                                     ' exception from compiling or filling leaves the method.
-                                    Dim evmc As GraphicsStream = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
+                                    evmc = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
                                     ts = New TextureShader(evmc)
-                                    If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
+                                    If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.D3DTEXTURE Then
                                         Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
                                         Dim CoreTextureCaps As GeneralTextureCapabilities = Capabilities.GeneralTextureCapabilities
                                         ' An unsupported format is reported and replaced by
@@ -860,9 +862,14 @@ Partial Public Class Effect
                                     ' Automatic is set for any ParameterType here, including one
                                     ' that matched none of the three kinds and received no value.
                                     param.Automatic = True
+                                    Finally
                                     ' The compiler, the compiled code and the shader are released
-                                    ' once the texture is filled; the texture keeps the result.
-                                    vmc.Dispose() : evmc.Dispose() : ts.Dispose()
+                                    ' when this block ends, whether or not the texture was filled;
+                                    ' the texture keeps the result.
+                                    vmc.Dispose()
+                                    If Not evmc Is Nothing Then evmc.Dispose()
+                                    If Not ts Is Nothing Then ts.Dispose()
+                                    End Try
                                 ElseIf FilePath1 <> "" Then
                                     ' The effect file is compiled again from disk, so the function
                                     ' must exist in that file.
@@ -870,6 +877,7 @@ Partial Public Class Effect
                                     Dim vsf As EffectHandle = VmCo.GetFunction(funcn)
                                     Dim err As String = ""
                                     Dim evmc As GraphicsStream = Nothing
+                                    Try
                                     evmc = VmCo.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug, err)
                                     ts = New TextureShader(evmc)
                                     If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
@@ -907,13 +915,19 @@ Partial Public Class Effect
                                         param.ParameterValue = cbt
                                     End If
                                     param.Automatic = True
-                                    VmCo.Dispose() : evmc.Dispose() : ts.Dispose()
+                                    Finally
+                                    VmCo.Dispose()
+                                    If Not evmc Is Nothing Then evmc.Dispose()
+                                    If Not ts Is Nothing Then ts.Dispose()
+                                    End Try
                                 ElseIf Not streambackup Is Nothing Then
                                     ' Rewound for the same reason as Compiled above.
                                     streambackup.Position = 0
                                     Dim vmc As EffectCompiler = EffectCompiler.FromStream(streambackup, Nothing, ShaderFlags.Debug)
                                     Dim vsf As EffectHandle = vmc.GetFunction(funcn)
-                                    Dim evmc As GraphicsStream = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
+                                    Dim evmc As GraphicsStream = Nothing
+                                    Try
+                                    evmc = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
                                     ts = New TextureShader(evmc)
                                     If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
                                         Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
@@ -922,7 +936,7 @@ Partial Public Class Effect
                                             ErrorMessage &= vbCrLf & param.Name & " Texture with format: " & textureFormat.ToString() & " is not supported by the current Graphic card. Defaulting to supported texture format A8R8G8B8."
                                             textureFormat = Format.A8R8G8B8
                                         End If
-                                        Dim tex As Texture = Texture.InitializeEmptyTexture(Format.A8R8G8B8, width, height, 1, Usage.None, Pool.Managed, "Unknamed")
+                                        Dim tex As Texture = Texture.InitializeEmptyTexture(textureFormat, width, height, 1, Usage.None, Pool.Managed, "Unknamed")
                                         TextureLoader.FillTexture(tex.D3DTexture, ts)
                                         param.ParameterValue = tex
                                     ElseIf param.ParameterType = EffectParameterType.Texture3D Then
@@ -950,7 +964,11 @@ Partial Public Class Effect
                                         param.ParameterValue = cbt
                                     End If
                                     param.Automatic = True
-                                    vmc.Dispose() : evmc.Dispose() : ts.Dispose()
+                                    Finally
+                                    vmc.Dispose()
+                                    If Not evmc Is Nothing Then evmc.Dispose()
+                                    If Not ts Is Nothing Then ts.Dispose()
+                                    End Try
                                 Else
                                     ' With no source available, the function annotation is ignored
                                     ' and no message is appended.
@@ -958,7 +976,9 @@ Partial Public Class Effect
                                         If stringbackup <> "" Then
                                             Dim VmCo As EffectCompiler = EffectCompiler.FromString(stringbackup, Nothing, ShaderFlags.Debug)
                                             Dim vsf As EffectHandle = VmCo.GetFunction(funcn)
-                                            Dim evmc As GraphicsStream = VmCo.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
+                                            Dim evmc As GraphicsStream = Nothing
+                                            Try
+                                            evmc = VmCo.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
                                             ts = New TextureShader(evmc)
                                             If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
                                                 Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
@@ -995,7 +1015,11 @@ Partial Public Class Effect
                                                 param.ParameterValue = cbt
                                             End If
                                             param.Automatic = True
-                                            VmCo.Dispose() : evmc.Dispose() : ts.Dispose()
+                                            Finally
+                                            VmCo.Dispose()
+                                            If Not evmc Is Nothing Then evmc.Dispose()
+                                            If Not ts Is Nothing Then ts.Dispose()
+                                            End Try
                                         End If
                                     End If
                                 End If
@@ -1258,8 +1282,8 @@ Partial Public Class Effect
                     param.Automatic = True
                 End If
 
-                ' All Case Else parameters collect their annotations here, converted by
-                ' FillAnnotation.
+                ' Case Else parameters collect their annotations here, converted by
+                ' FillAnnotation; Transformation parameters already stored theirs above.
                 For i As Integer = 0 To desc.Annotations - 1
                     Dim h As EffectHandle = FX.GetAnnotation(param.Handle, i)
                     Dim d As ParameterDescription = FX.GetParameterDescription(h)
@@ -1277,7 +1301,7 @@ Partial Public Class Effect
                             End If
                         End If
                     End If
-                    param.Annotat.Add(a)
+                    If param.SemanticType <> ParameterSemanticType.Transformation Then param.Annotat.Add(a)
                 Next
                 ' isTextureResource becomes True only for a LoadTextureResource annotation with
                 ' AnotationId below 6. With a non-string value it is True, but resourcePath stays
@@ -1531,9 +1555,11 @@ Partial Public Class Effect
                                     Compiled.Position = 0
                                     Dim vmc As EffectCompiler = EffectCompiler.FromStream(Compiled, Nothing, ShaderFlags.Debug)
                                     Dim vsf As EffectHandle = vmc.GetFunction(funcn)
-                                    Dim evmc As GraphicsStream = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
+                                    Dim evmc As GraphicsStream = Nothing
+                                    Try
+                                    evmc = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
                                     ts = New TextureShader(evmc)
-                                    If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
+                                    If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.D3DTEXTURE Then
                                         Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
                                         Dim CoreTextureCaps As GeneralTextureCapabilities = Capabilities.GeneralTextureCapabilities
                                         If CoreTextureCaps.IsTextureFormatSupported(textureFormat) = False Then
@@ -1543,7 +1569,7 @@ Partial Public Class Effect
                                         Dim tex As Texture = Texture.InitializeEmptyTexture(Format.A8R8G8B8, width, height, 1, Usage.None, Pool.Managed, "Unknamed")
                                         TextureLoader.FillTexture(tex.D3DTexture, ts)
                                         param.ParameterValue = tex
-                                    ElseIf param.ParameterType = EffectParameterType.Texture3D Then
+                                    ElseIf param.ParameterType = EffectParameterType.Texture3D Or param.ParameterType = EffectParameterType.D3DVOLUMENTEXTURE Then
                                         Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
                                         Dim CoreTextureCaps As GeneralTextureCapabilities = Capabilities.GeneralTextureCapabilities
                                         If CoreTextureCaps.IsVolumeTextureFormatSupported(textureFormat) = False Then
@@ -1554,7 +1580,7 @@ Partial Public Class Effect
                                         TextureLoader.FillTexture(vt.Texture1, ts)
                                         vt.Created1 = True
                                         param.ParameterValue = vt
-                                    ElseIf param.ParameterType = EffectParameterType.TextureCube Then
+                                    ElseIf param.ParameterType = EffectParameterType.TextureCube Or param.ParameterType = EffectParameterType.D3DCUBETEXTURE Then
                                         Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
                                         Dim CoreTextureCaps As GeneralTextureCapabilities = Capabilities.GeneralTextureCapabilities
                                         If CoreTextureCaps.IsCubeTextureFormatSupported(textureFormat) = False Then
@@ -1568,7 +1594,11 @@ Partial Public Class Effect
                                         param.ParameterValue = cbt
                                     End If
                                     param.Automatic = True
-                                    vmc.Dispose() : evmc.Dispose() : ts.Dispose()
+                                    Finally
+                                    vmc.Dispose()
+                                    If Not evmc Is Nothing Then evmc.Dispose()
+                                    If Not ts Is Nothing Then ts.Dispose()
+                                    End Try
                                 ElseIf FilePath1 <> "" Then
                                     ' The effect file is compiled again from disk, so the function
                                     ' must exist in that file.
@@ -1576,6 +1606,7 @@ Partial Public Class Effect
                                     Dim vsf As EffectHandle = VmCo.GetFunction(funcn)
                                     Dim err As String = ""
                                     Dim evmc As GraphicsStream = Nothing
+                                    Try
                                     evmc = VmCo.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug, err)
                                     ts = New TextureShader(evmc)
                                     If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
@@ -1613,13 +1644,19 @@ Partial Public Class Effect
                                         param.ParameterValue = cbt
                                     End If
                                     param.Automatic = True
-                                    VmCo.Dispose() : evmc.Dispose() : ts.Dispose()
+                                    Finally
+                                    VmCo.Dispose()
+                                    If Not evmc Is Nothing Then evmc.Dispose()
+                                    If Not ts Is Nothing Then ts.Dispose()
+                                    End Try
                                 ElseIf Not streambackup Is Nothing Then
                                     ' Rewound for the same reason as Compiled above.
                                     streambackup.Position = 0
                                     Dim vmc As EffectCompiler = EffectCompiler.FromStream(streambackup, Nothing, ShaderFlags.Debug)
                                     Dim vsf As EffectHandle = vmc.GetFunction(funcn)
-                                    Dim evmc As GraphicsStream = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
+                                    Dim evmc As GraphicsStream = Nothing
+                                    Try
+                                    evmc = vmc.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
                                     ts = New TextureShader(evmc)
                                     If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
                                         Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
@@ -1656,13 +1693,19 @@ Partial Public Class Effect
                                         param.ParameterValue = cbt
                                     End If
                                     param.Automatic = True
-                                    vmc.Dispose() : evmc.Dispose() : ts.Dispose()
+                                    Finally
+                                    vmc.Dispose()
+                                    If Not evmc Is Nothing Then evmc.Dispose()
+                                    If Not ts Is Nothing Then ts.Dispose()
+                                    End Try
                                 Else
                                     If Not stringbackup Is Nothing Then
                                         If stringbackup <> "" Then
                                             Dim VmCo As EffectCompiler = EffectCompiler.FromString(stringbackup, Nothing, ShaderFlags.Debug)
                                             Dim vsf As EffectHandle = VmCo.GetFunction(funcn)
-                                            Dim evmc As GraphicsStream = VmCo.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
+                                            Dim evmc As GraphicsStream = Nothing
+                                            Try
+                                            evmc = VmCo.CompileShader(vsf, "tx_1_0", ShaderFlags.Debug)
                                             ts = New TextureShader(evmc)
                                             If param.ParameterType = EffectParameterType.Texture Or param.ParameterType = EffectParameterType.Texture Then
                                                 Dim Capabilities As CoreCapabilities = StrongInternals.CoreReference.CoreCapabilities
@@ -1699,7 +1742,11 @@ Partial Public Class Effect
                                                 param.ParameterValue = cbt
                                             End If
                                             param.Automatic = True
-                                            VmCo.Dispose() : evmc.Dispose() : ts.Dispose()
+                                            Finally
+                                            VmCo.Dispose()
+                                            If Not evmc Is Nothing Then evmc.Dispose()
+                                            If Not ts Is Nothing Then ts.Dispose()
+                                            End Try
                                         End If
                                     End If
                                 End If
