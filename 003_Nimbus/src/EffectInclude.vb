@@ -10,8 +10,11 @@ Public Class EffectInclude
 
     Private fileload As String
 
+    Private baseDir As String
+
     Public Sub New(ByVal SharedFile As String, ByVal OriginalDir As String)
         'does the finding the file
+        baseDir = OriginalDir
 
         Dim dataset As String() = IO.File.ReadAllLines(SharedFile)
         'if the file contains the include methods then
@@ -26,7 +29,7 @@ Public Class EffectInclude
                 dataset(i) = dataset(i).Replace("#include", "")
                 dataset(i) = LTrim(RTrim(dataset(i)))
                 fileload = dataset(i).Replace("<", "")
-                fileload = fileload.Replace(">", "")
+                fileload = fileload.Replace(">", "").Replace("""", "")
                 fileload = RTrim(LTrim(fileload))
                 If fileload.Contains("//") Then
                     fileload = fileload.Replace("//", "\")
@@ -55,10 +58,14 @@ Public Class EffectInclude
     'include file implemantion
     Public Overrides Function Open(ByVal includeType As Microsoft.DirectX.Direct3D.IncludeType, ByVal filename As String) As System.IO.Stream
 
-        ' includeType and filename are ignored. Every Open opens the path built in the
-        ' constructor, or returns Nothing when that fails.
+        ' includeType is ignored. Each Open opens filename under the original directory, or the
+        ' path built in the constructor when filename is empty, or returns Nothing when that fails.
         Try
-            st = System.IO.File.OpenRead(fileload)
+            If String.IsNullOrEmpty(filename) Then
+                st = System.IO.File.OpenRead(fileload)
+            Else
+                st = System.IO.File.OpenRead(baseDir & filename)
+            End If
 
             Return st
         Catch ex As Exception
