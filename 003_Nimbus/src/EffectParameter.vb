@@ -222,9 +222,9 @@ Partial Public Class Effect
                 End If
             ElseIf Command.StartsWith("draw") Then
 
-                ' The text left after the keyword is compared to "buffer" with the ';' removed but
+                ' The text left after the '=' is compared to "buffer" with the ';' removed but
                 ' without trimming.
-                Command = Command.Remove(0, "draw".Length)
+                Command = Command.Remove(0, Command.IndexOf("=") + 1)
                 Command = Command.Replace(";", "")
                 If isloop = False Then
                     If Command.ToLower = "buffer" Then
