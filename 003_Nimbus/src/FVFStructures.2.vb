@@ -175,7 +175,7 @@ Public Structure FVFPositionNormalBlend4 'CustomVertex.PositionNormal
     ''' Constant that holds this FVF format.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Const Format As VertexFormats = (VertexFormats.Diffuse Or VertexFormats.PositionBlend4)
+    Public Const Format As VertexFormats = (VertexFormats.Normal Or VertexFormats.PositionBlend4)
 #End Region
 End Structure
 
