@@ -17,7 +17,7 @@ Partial Public Structure Quaternion
     ''' </summary>
     Public Property Yaw() As Single
         Get
-            Dim TempFloat As Single = System.Math.Tan(2 * (Quat.X * Quat.Y + Quat.W * Quat.Z) / (System.Math.Pow(Quat.W, 2) + System.Math.Pow(Quat.X, 2) - System.Math.Pow(Quat.Y, 2) - System.Math.Pow(Quat.Z, 2)))
+            Dim TempFloat As Single = System.Math.Atan2(2 * (Quat.X * Quat.Z + Quat.W * Quat.Y), System.Math.Pow(Quat.W, 2) - System.Math.Pow(Quat.X, 2) - System.Math.Pow(Quat.Y, 2) + System.Math.Pow(Quat.Z, 2))
 
             ' Somehow, some times over flow can occure, this counter that 
             ' overflow.
@@ -34,7 +34,7 @@ Partial Public Structure Quaternion
 
     Public Property Pitch() As Single
         Get
-            Dim TempFloat As Single = System.Math.Sin(-2.0F * (Me.Quat.X * Me.Quat.Z - Me.Quat.W * Me.Quat.Y))
+            Dim TempFloat As Single = System.Math.Asin(2.0F * (Me.Quat.W * Me.Quat.X - Me.Quat.Y * Me.Quat.Z))
             If Single.IsNaN(TempFloat) Then Return 0.0F
             Return TempFloat
         End Get
@@ -47,7 +47,7 @@ Partial Public Structure Quaternion
 
     Public Property Roll() As Single
         Get
-            Dim TempFloat As Single = System.Math.Tan(2 * (Me.Quat.W * Me.Quat.X + Me.Quat.Y * Me.Quat.Z) / (System.Math.Pow(Me.Quat.W, 2) - System.Math.Pow(Me.Quat.X, 2) - System.Math.Pow(Me.Quat.Y, 2) + System.Math.Pow(Me.Quat.Z, 2)))
+            Dim TempFloat As Single = System.Math.Atan2(2 * (Me.Quat.X * Me.Quat.Y + Me.Quat.W * Me.Quat.Z), System.Math.Pow(Me.Quat.W, 2) - System.Math.Pow(Me.Quat.X, 2) + System.Math.Pow(Me.Quat.Y, 2) - System.Math.Pow(Me.Quat.Z, 2))
             If Single.IsNaN(TempFloat) Then Return 0.0F
             Return TempFloat
         End Get
@@ -423,7 +423,7 @@ Public Structure FVFPositionNormal
             StrongInternals.CoreReference.Direct3DDevice, _
             New VertexElement() { _
                 New VertexElement(CShort(0), CShort(0), DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Position, CByte(0)), _
-                New VertexElement(CShort(0), CShort(12), DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, CByte(1)), _
+                New VertexElement(CShort(0), CShort(12), DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, CByte(0)), _
                  VertexElement.VertexDeclarationEnd})
     End Sub
 
@@ -741,8 +741,8 @@ Public Structure FVFPositionNormalColored
             StrongInternals.CoreReference.Direct3DDevice, _
             New VertexElement() { _
                 New VertexElement(CShort(0), CShort(0), DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Position, CByte(0)), _
-                New VertexElement(CShort(0), CShort(12), DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, CByte(1)), _
-                New VertexElement(CShort(0), CShort(24), DeclarationType.Color, DeclarationMethod.Default, DeclarationUsage.Color, CByte(2)), _
+                New VertexElement(CShort(0), CShort(12), DeclarationType.Float3, DeclarationMethod.Default, DeclarationUsage.Normal, CByte(0)), _
+                New VertexElement(CShort(0), CShort(24), DeclarationType.Color, DeclarationMethod.Default, DeclarationUsage.Color, CByte(0)), _
                  VertexElement.VertexDeclarationEnd})
     End Sub
 
