@@ -109,7 +109,7 @@ Public Class Fog
             ' keeps its old value.
             If Not CoreReference Is Nothing Then
                 If CoreReference.Created Then
-                    CoreReference.RenderManager.FogEnabled = False
+                    CoreReference.RenderManager.FogEnabled = Value
                     CoreReference.Direct3DDevice.RenderState.FogEnable = Value
                     FogEnabled = Value
                     Enabled1 = Value
