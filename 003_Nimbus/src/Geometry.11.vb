@@ -361,7 +361,9 @@ Partial Public Class Geometry : Implements IWorldObject
         ' Clean runs only when the validation text starts with the bowtie message. Other
         ' validation results are ignored.
         If VItems.StartsWith("D3DXValidMesh: A bowtie") Then
-            objMesh = Mesh.Clean(CleanType.BackFacing Or CleanType.Bowties, objMesh, AdjacencyB, AdjacencyB)
+            Dim OldMesh As Mesh = objMesh
+            objMesh = Mesh.Clean(CleanType.BackFacing Or CleanType.Bowties, OldMesh, AdjacencyB, AdjacencyB)
+            If OldMesh IsNot objMesh Then OldMesh.Dispose()
         End If
         ' This backup is taken before the Direct3DX weld. If that weld throws, the mesh is
         ' restored from it and the manual weld below runs with a fixed tolerance of 0.0001.
@@ -377,8 +379,11 @@ Partial Public Class Geometry : Implements IWorldObject
             RaiseEvent Progress("WeldVertices", 3, 2)
             Visible1 = VisibleCheck
         Catch excpt As Exception
+            objMesh.Dispose()
             objMesh = Nothing
             objMesh = Clone1.Clone(Clone1.Options.Value, Clone1.Declaration, StrongInternals.CoreReference.DeviceVar)
+            Clone1.Dispose()
+            Clone1 = Nothing
             GoTo WeldVerticesEmergency
         End Try
         Exit Sub
@@ -403,8 +408,9 @@ WeldVerticesEmergency:
                             Vertices1(indexB(f1)).Normal = (Vertices1(indexB(fv)).Normal + Vertices1(indexB(f1)).Normal) / 2
                             Vertices1(indexB(f1)).Tu = (Vertices1(indexB(fv)).Tu + Vertices1(indexB(f1)).Tu) / 2
                             Vertices1(indexB(f1)).Tv = (Vertices1(indexB(fv)).Tv + Vertices1(indexB(f1)).Tv) / 2
+                            Dim OldIndex As Integer = indexB(fv)
                             For x = 0 To indexB.Length - 1
-                                If indexB(x) = indexB(fv) Then
+                                If indexB(x) = OldIndex Then
                                     indexB(x) = indexB(f1)
                                 End If
                             Next
@@ -430,11 +436,11 @@ WeldVerticesEmergency:
         Try
             Dim AdjacencyB() As Integer
             Dim d1 As Integer
-            Dim data As GraphicsStream
+            Dim data As GraphicsStream = Nothing
             Dim data2() As Single
 
             Dim inSo As System.Type
-            Dim texs As Microsoft.DirectX.Direct3D.Texture
+            Dim texs As Microsoft.DirectX.Direct3D.Texture = Nothing
             Try
                 texs = New Microsoft.DirectX.Direct3D.Texture(StrongInternals.CoreReference.DeviceVar, 1024, 1024, 1, Usage.None, Format.A8R8G8B8, Pool.Managed)
                 ' The 1024x1024 texture is created only to supply the signal for the metric tensor
@@ -457,6 +463,9 @@ WeldVerticesEmergency:
                 objMesh = Nothing
                 objMesh = Output1.Mesh
             Catch excps As Exception
+            Finally
+                If data IsNot Nothing Then data.Dispose()
+                If texs IsNot Nothing Then texs.Dispose()
             End Try
         Finally
             Output1 = New UVAtlasOutput
@@ -505,8 +514,9 @@ WeldVerticesEmergency:
                             Vertices1(indexB(f2)).Normal = (Vertices1(indexB(f1 * 3 + x)).Normal + Vertices1(indexB(f2)).Normal) / 2
                             Vertices1(indexB(f2)).Tu = (Vertices1(indexB(f1 * 3 + x)).Tu + Vertices1(indexB(f2)).Tu) / 2
                             Vertices1(indexB(f2)).Tv = (Vertices1(indexB(f1 * 3 + x)).Tv + Vertices1(indexB(f2)).Tv) / 2
+                            Dim OldIndex As Integer = indexB(f1 * 3 + x)
                             For fv = 0 To indexB.Length - 1
-                                If indexB(fv) = indexB(f1 * 3 + x) Then
+                                If indexB(fv) = OldIndex Then
                                     indexB(fv) = indexB(f2)
                                 End If
                             Next
