@@ -18,7 +18,7 @@ Partial Public Class Geometry
     ''' <remarks></remarks>
     Public Function RemoveUnusedVertices() As Integer
         ' Hides the mesh while it is rebuilt so it is not drawn half-changed; this is set back to
-        ' True only on the success path at the end.
+        ' True on the success path at the end and when the wait below gives up.
         Visible1 = False
         If Drawing = True Then
             ' Lets the render loop finish its current draw. The counter keeps its value across
@@ -27,7 +27,10 @@ Partial Public Class Geometry
             Do While Drawing = True
                 Application.DoEvents()
                 Dim c As Integer
-                If c >= 20000 Then Exit Function
+                If c >= 20000 Then
+                    Visible1 = True
+                    Exit Function
+                End If
                 c += 1
             Loop
         End If
@@ -117,6 +120,7 @@ Partial Public Class Geometry
         Dim stri() As Integer = msh.ConvertPointRepsToAdjacency(New Integer() {})
         Dim err1 As String = ""
         msh.Validate(stri, err1)
+        msh.Dispose()
 
         ' Runs after SetVertices so the reordering is applied to the real vertex data.
         objMesh.OptimizeInPlace(MeshFlags.OptimizeVertexCache, stri)
@@ -309,8 +313,9 @@ Public Class ScreenSpaceLine
         End Get
         Set(ByVal Value As Boolean)
             DrawAntialiazed1 = Value
-            ' Needs Create first, since the line is set directly here.
-            Line1.Antialias = DrawAntialiazed1
+            ' Before Create there is no line yet, so the value is only stored and is applied in
+            ' Create.
+            If created1 = True Then Line1.Antialias = DrawAntialiazed1
         End Set
     End Property
 
@@ -372,9 +377,9 @@ Public Class ScreenSpaceLine
         If Indices Is Nothing = True Then Exit Sub
         Dim c3 As Integer
         Dim boo As Boolean
-        ' Removing more than Length - 3 indices collapses the line to two points: the first, kept
+        ' Removing more than Length - 2 indices collapses the line to two points: the first, kept
         ' by ReDim Preserve, and the old last point.
-        If Indices.Length > LinePoints.Length - 3 Then
+        If Indices.Length > LinePoints.Length - 2 Then
             Dim o As Microsoft.DirectX.Vector2 = LinePoints(LinePoints.Length - 1)
             ReDim Preserve LinePoints(1)
             LinePoints(1) = o
