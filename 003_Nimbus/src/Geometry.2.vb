@@ -480,6 +480,9 @@ Partial Public Class Geometry
             objMesh = Nothing
 
             objMesh = TempMesh.Clone(TempMesh.Options.Value, TempMesh.Declaration, CoreReference.Direct3DDevice)
+
+            TempMesh.Dispose()
+            TempMesh = Nothing
         End If
 
         Dim obj As Direct3D.VertexBuffer
