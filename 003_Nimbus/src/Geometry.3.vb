@@ -500,7 +500,11 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
         Workaround = objMesh.ConvertPointRepsToAdjacency(Workaround)
         ' Cleaning bowties needs the adjacency built from the current mesh. It returns a new mesh
         ' that replaces objMesh before the tangents are generated.
-        objMesh = Mesh.Clean(Direct3D.CleanType.Bowties, objMesh, Workaround, Workaround)
+        Dim DirtyMesh As Direct3D.Mesh = objMesh
+        objMesh = Mesh.Clean(Direct3D.CleanType.Bowties, DirtyMesh, Workaround, Workaround)
+        If Not DirtyMesh Is objMesh Then
+            DirtyMesh.Dispose()
+        End If
         GenerateTangents()
         UpdateRenderingMesh()
         Created1 = True

@@ -96,7 +96,9 @@ Partial Public Class Geometry
             objMesh.SetIndexBufferData(Faces, LockFlags.None)
             ' Clean needs adjacency, so it is built from the buffers just filled.
             Dim Adjacency() As Integer = objMesh.ConvertPointRepsToAdjacency(New Int32() {})
-            objMesh = Mesh.Clean(CleanType.BowTies, objMesh, Adjacency, Adjacency)
+            Dim OldMesh As Mesh = objMesh
+            objMesh = Mesh.Clean(CleanType.BowTies, OldMesh, Adjacency, Adjacency)
+            If OldMesh IsNot objMesh Then OldMesh.Dispose()
         End If
 
         ' Guarantees at least one material, because only Mat1(0) is filled below.
