@@ -10,6 +10,10 @@ Partial Public Class Geometry
     Public Sub Create(ByVal HistoryModel As TransitionMesh, Optional ByVal FromRightHanded As Boolean = False)
         ' The index count is three per face, and above Short.MaxValue (32767) the mesh uses 32-bit
         ' indices. Example: 10923 faces give 32769 indices, which selects 32-bit.
+        If Not objMesh Is Nothing Then
+            If Not objMesh.Disposed Then objMesh.Dispose()
+            objMesh = Nothing
+        End If
         If (HistoryModel.NumberOfFaces * 3 > Short.MaxValue) Then
             objMesh = New Mesh(HistoryModel.NumberOfFaces, HistoryModel.Numberofvertices, MeshFlags.Use32Bit Or MeshFlags.SystemMemory, HistoryModel.Format, StrongInternals.CoreReference.Direct3DDevice)
         Else
@@ -123,6 +127,7 @@ Partial Public Class Geometry
         Dim m_lstatic_bounding_volume As New BoundingSphere
         m_lstatic_bounding_volume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, m_lstatic_bounding_volume.CenterVar)
         m_lstatic_bounding_volume.centerback = m_lstatic_bounding_volume.CenterVar
+        Me.BoundingSphere = m_lstatic_bounding_volume
         Dim max As Microsoft.DirectX.Vector3
         Dim min As Microsoft.DirectX.Vector3
         Direct3D.Geometry.ComputeBoundingBox(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, min, max)
@@ -273,6 +278,8 @@ Partial Public Class Geometry
                     If IO.Path.HasExtension(FilePath) Then
                         If Not IO.File.Exists(FileName1) Then
                             Path1 = IO.Path.GetDirectoryName(FilePath) & "\"
+                        Else
+                            Path1 = ""
                         End If
                     End If
                     Mat1(atr).Texture1 = New Texture
@@ -399,7 +406,9 @@ Partial Public Class Geometry
             objMesh.Validate(Adjacency)
         Catch ex As InvalidMeshException
             Try
-                objMesh = Mesh.Clean(CleanType.BowTies, objMesh, Adjacency, Adjacency)
+                Dim cleanedMesh As Mesh = Mesh.Clean(CleanType.BowTies, objMesh, Adjacency, Adjacency)
+                If cleanedMesh IsNot objMesh Then objMesh.Dispose()
+                objMesh = cleanedMesh
             Catch ex2 As Exception
                 Throw New GeometryException("Invalid Mesh")
             End Try
