@@ -205,7 +205,9 @@ Partial Public Class Geometry
             NewMesh = objMesh.Clone(MeshFlags.SystemMemory Or MeshFlags.Use32Bit, objMesh.Declaration, StrongInternals.CoreReference.DeviceVar)
             RaiseEvent Progress("TessellateNPatches", 3, 1)
             Try
-                NewMesh = Mesh.TessellateNPatches(NewMesh, Adjacency, CSng(NumberOfSegments), UseQuadraticInterpolation)
+                Dim Tessellated As Mesh = Mesh.TessellateNPatches(NewMesh, Adjacency, CSng(NumberOfSegments), UseQuadraticInterpolation)
+                NewMesh.Dispose()
+                NewMesh = Tessellated
                 RaiseEvent Progress("TessellateNPatches", 3, 2)
                 ' If the final clone fails after this dispose, objMesh is Nothing and
                 ' UpdateRenderingMesh rebuilds it from the backup arrays.
@@ -224,6 +226,7 @@ Partial Public Class Geometry
             Created1 = True
             UpdateRenderingMesh()
         Catch ex As Microsoft.DirectX.Direct3D.Direct3DXException
+            Created1 = True
             If Debugger.IsAttached Then Debugger.Log(10, "Tessellation", "Unable to perform Direct3D Tessellation, Loop Subdivision variant will be used but this can take longer then regular tesselation")
         End Try
 
@@ -324,6 +327,7 @@ Partial Public Class Geometry
                     Try
                         WriteOnlyMesh = objMesh.Clone(MeshFlags.Managed Or MeshFlags.Use32Bit, objMesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
                     Catch ex2 As Exception
+                        Throw
                     End Try
                 End Try
             Else
@@ -412,10 +416,11 @@ Partial Public Class Geometry
                 End If
 
             Next
-            ' If anything above throws, the vertices are not written back, but the rendering copy
-            ' is still refreshed.
+            ' If anything above throws, the vertices are not written back and the error is passed
+            ' on to the caller.
             SetVertices(Vertices)
         Catch ex As Exception
+            Throw
         End Try
         UpdateRenderingMesh()
     End Sub
@@ -463,6 +468,7 @@ Partial Public Class Geometry
             Next i
             SetVertices(Vertices)
         Catch ex As Exception
+            Throw
         End Try
         UpdateRenderingMesh()
     End Sub
@@ -495,8 +501,9 @@ Partial Public Class Geometry
         'This function computes the bounding sphere for each subset and it store them on a list
         If VB Is Nothing = False Then
             Dim alpha As Integer
-            ' Results are appended and never cleared, so each call adds another full set. VB and
+            ' Earlier results are cleared first, so each call leaves one full set. VB and
             ' Ranges must have the same length and order.
+            SubsetsBoundingSpheres1.Clear()
             For alpha = 0 To VB.Length - 1
                 Dim strm As GraphicsStream = VB(alpha).Lock(0, 0, 0)
                 Dim boundingSp As BoundingSphere
