@@ -276,8 +276,8 @@ Partial Public Class Geometry
             If Me.objMesh.NumberAttributes > 0 Then 'We have attributes adjust accordingly
                 For Subset As Integer = 0 To Me.objMesh.NumberAttributes - 1
 
-                    CoreReference.Direct3DDevice.Material = CType(Mat1(Subset).i, Microsoft.DirectX.Direct3D.Material)
-                    If (Mat1(Subset).TextureReference > -1) Then
+                    CoreReference.Direct3DDevice.Material = CType(Mat1(Ranges(Subset).AttributeId).i, Microsoft.DirectX.Direct3D.Material)
+                    If (Mat1(Ranges(Subset).AttributeId).TextureReference > -1) Then
                         'Set Render Texture from Collection
                         If (Mat1(Mat1(Ranges(Subset).AttributeId).TextureReference).Texture1) Is Nothing Then
                             'Texture is Nothing so Unuse the stage
@@ -300,7 +300,7 @@ Partial Public Class Geometry
                     If (Mat1(Ranges(Subset).AttributeId).UseMaterialRenderState) Then
                         Mat1(Ranges(Subset).AttributeId).RenderState.ApplyStage()
                     End If
-                    Me.WriteOnlyMesh.DrawSubset(0)
+                    Me.WriteOnlyMesh.DrawSubset(Ranges(Subset).AttributeId)
                 Next
             Else 'This should never occur because  Keeping thgings organised means setting up everything possible
                 ' This branch requires Mat1 to have at least one element.
@@ -431,7 +431,7 @@ Partial Public Class Geometry
         TestVec2 = Microsoft.DirectX.Vector3.Unproject(TestVec2, v, DxProjection, DxView, LocalWorld)
         'Finally perform the test.
         If objMesh Is Nothing = False Then
-            Return Me.objMesh.Intersect(TestVec1, TestVec2, dx_d2d)
+            Return Me.objMesh.Intersect(TestVec1, Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1), dx_d2d)
         Else
             Return False
         End If
@@ -452,7 +452,7 @@ Partial Public Class Geometry
         TestVec2 = Microsoft.DirectX.Vector3.Unproject(TestVec2, v, DxProjection, DxView, World)
         'Finally perform the test.
         If objMesh Is Nothing = False Then
-            Return Me.objMesh.Intersect(TestVec1, TestVec2, dx_d2d)
+            Return Me.objMesh.Intersect(TestVec1, Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1), dx_d2d)
         Else
             Return False
         End If
@@ -539,6 +539,7 @@ Partial Public Class Geometry
         Dim DxProjection, DxView, LocalWorld As Microsoft.DirectX.Matrix
         DxProjection = Core.Projection
         DxView = Core.View
+        If IsNothing([Object]) Then Return False
         LocalWorld = [Object].World
         Dim TestBegin, TestEnd As Microsoft.DirectX.Vector3 'This is the real test.
 
@@ -557,7 +558,7 @@ Partial Public Class Geometry
                 'We Have to cannibalize this exception....
             End Try
         End If
-        Return [Object].objMesh.IntersectSubset(SubsetId, TestBegin, TestEnd, CloseHit, AllHits)
+        Return [Object].objMesh.IntersectSubset(SubsetId, TestBegin, Microsoft.DirectX.Vector3.Subtract(TestEnd, TestBegin), CloseHit, AllHits)
     End Function
     ''' <summary>
     ''' Returns a boolean value indicating if the specified vector sent from the mouse has intersected
@@ -725,7 +726,8 @@ Partial Public Class Geometry
         Dim ViewMatrix As Microsoft.DirectX.Matrix = CoreReference.View
 
         Dim count As Integer = Me.objMesh.NumberVertices
-        Dim Vertices() As CustomVertex.PositionOnly = CType(Me.objMesh.VertexBuffer.Lock(0, GetType(CustomVertex.PositionOnly), LockFlags.ReadOnly, New Integer() {count}), CustomVertex.PositionOnly())
+        Dim VBdata As GraphicsStream = Me.objMesh.VertexBuffer.Lock(0, 0, LockFlags.ReadOnly)
+        Dim Vertices() As CustomVertex.PositionOnly = ReadVertexPositions(VBdata, count, Me.objMesh.NumberBytesPerVertex)
         Dim i As Integer, v2d As Vector3
         Dim IsIntersecting As Boolean
         For i = 0 To Vertices.Length - 1
@@ -748,6 +750,14 @@ Partial Public Class Geometry
         Me.objMesh.VertexBuffer.Unlock()
         If IsIntersecting Then Return True
         Return False
+    End Function
+    Private Shared Function ReadVertexPositions(ByVal Data As GraphicsStream, ByVal Count As Integer, ByVal Stride As Integer) As CustomVertex.PositionOnly()
+        Dim Result(Count - 1) As CustomVertex.PositionOnly
+        For Index As Integer = 0 To Count - 1
+            Data.Seek(CLng(Index) * Stride, System.IO.SeekOrigin.Begin)
+            Result(Index) = New CustomVertex.PositionOnly(CType(Data.Read(GetType(Microsoft.DirectX.Vector3)), Microsoft.DirectX.Vector3))
+        Next
+        Return Result
     End Function
 
 End Class
