@@ -147,7 +147,7 @@ Partial Public Class Geometry : Implements IWorldObject
                     'Now we need to create the Attribute table, for Full functionality
                     AttributeBuffer = NewObject.LockAttributeBufferArray(LockFlags.Discard)
                     i = 0
-                    bVertices = clone1.NumberAttributes
+                    bVertices = Mat1.Length
 
                     AttribBuffer1 = clone1.LockAttributeBufferArray(LockFlags.ReadOnly)
                     AttribBuffer2 = clone2.LockAttributeBufferArray(LockFlags.ReadOnly)
@@ -158,12 +158,11 @@ Partial Public Class Geometry : Implements IWorldObject
                     Array.Copy(AttribBuffer1, AttributeBuffer, AttribBuffer1.Length)
                     Dim Counter3 As Integer
                     For Counter3 = 0 To AttribBuffer2.Length - 1
-                        ' Attribute IDs of the second mesh are shifted by the first clone's
-                        ' attribute count, so they point at the materials appended after this
-                        ' geometry's own. Example: with attributes 0 and 1 in the first mesh,
-                        ' attribute 0 of the second becomes 2. The shift uses NumberAttributes
-                        ' while materials are appended at Mat1.Length, so the two counts must
-                        ' agree for each face to reach its own material.
+                        ' Attribute IDs of the second mesh are shifted by this geometry's
+                        ' material count, so they point at the materials appended after this
+                        ' geometry's own. Example: with materials 0 and 1 in the first geometry,
+                        ' attribute 0 of the second becomes 2. The shift uses Mat1.Length,
+                        ' where the materials are appended, so each face reaches its own material.
                         AttributeBuffer(AttribBuffer1.Length + Counter3) = AttribBuffer2(Counter3) + bVertices
                     Next
 
@@ -244,6 +243,9 @@ Partial Public Class Geometry : Implements IWorldObject
                 Me.UpdateRenderingMesh()
                 Me.Created1 = True
             Catch ex As Exception
+                If clone1 IsNot Nothing Then clone1.Dispose()
+                If clone2 IsNot Nothing Then clone2.Dispose()
+                If NewObject IsNot Nothing Then NewObject.Dispose()
                 ' Any failure during the merge is rethrown as a GeometryException carrying the
                 ' full exception text.
                 If System.Diagnostics.Debugger.IsAttached = True Then
@@ -292,13 +294,16 @@ Partial Public Class Geometry : Implements IWorldObject
             ' The target face count is seven eighths of the current count, using integer
             ' division. Example: 800 faces give a target of 700, while 7 faces give a target
             ' of 7, so nothing is removed.
+            Dim oldMesh As Mesh = objMesh
             objMesh = Mesh.Simplify(objMesh, adj, objMesh.NumberFaces - objMesh.NumberFaces \ 8, Flag)
+            oldMesh.Dispose()
         Catch ex As Direct3DXException
             ' Errors carries the text filled in by Validate, so the message can be empty if
             ' the failure happened before validation wrote to it.
             Throw New GeometryException(Errors)
         End Try
         UpdateRenderingMesh()
+        Return True
     End Function
     ''' <summary>
     ''' This function reaches the same as SimplifyFaces Plus its considered for meshes with high amount of
@@ -311,11 +316,14 @@ Partial Public Class Geometry : Implements IWorldObject
             objMesh.Validate(adj)
             ' The target vertex count is seven eighths of the current count. Example: 1000
             ' vertices give a target of 875.
+            Dim oldMesh As Mesh = objMesh
             objMesh = Mesh.Simplify(objMesh, adj, objMesh.NumberVertices - objMesh.NumberVertices \ 8, MeshFlags.SimplifyVertex)
+            oldMesh.Dispose()
         Catch ex As Direct3DXException
             Throw New GeometryException(ex.ToString)
         End Try
         UpdateRenderingMesh()
+        Return True
     End Function
     ''' <summary>
     ''' Computes the Vertex Normals of the geometry.
@@ -417,7 +425,9 @@ Partial Public Class Geometry : Implements IWorldObject
             adj = objMesh.ConvertPointRepsToAdjacency()
             ' The same array is passed as input and output adjacency, so it holds the cleaned
             ' mesh's adjacency afterwards. The cleaned mesh replaces objMesh.
+            Dim oldMesh As Mesh = objMesh
             objMesh = Mesh.Clean(CleanType, objMesh, adj, adj)
+            If oldMesh IsNot objMesh Then oldMesh.Dispose()
             UpdateRenderingMesh()
         Catch ex As Direct3DXException
             Throw New GeometryException("Clean geometry call returned an invalid operation.", ex)
@@ -591,6 +601,7 @@ Partial Public Class Geometry : Implements IWorldObject
         buffer = VB(SubsetID).Lock(0, 0, LockFlags.ReadOnly)
         IndexArray = CType(IB(SubsetID).Lock(0, LockFlags.None), Integer())
         Subset1.objMesh.SetIndexBufferData(IndexArray, LockFlags.None)
+        IB(SubsetID).Unlock()
         buffer3 = Subset1.objMesh.LockVertexBuffer(LockFlags.None)
         ' The entire subset vertex buffer is copied as raw bytes. The new mesh was sized from
         ' SubsetNumberOfVertices and uses the same declaration.
@@ -610,7 +621,7 @@ Partial Public Class Geometry : Implements IWorldObject
         buffer.Dispose()
         buffer = Nothing
 
-        If Mat1(SubsetID).RenderState1 IsNot Nothing Then
+        If Mat1(AttributeBuffer1(SubsetID).AttributeId).RenderState1 IsNot Nothing Then
             Subset1.Mat1(0).RenderState1 = Mat1(AttributeBuffer1(SubsetID).AttributeId).RenderState1
         Else
             Subset1.Mat1(0).RenderState1 = New RenderState()
@@ -638,7 +649,7 @@ Partial Public Class Geometry : Implements IWorldObject
         Subset1.ComputeBoundingSphere()
         CalculateTransformation()
         Subset1.Created1 = True
-        Subset1.Name = Mat1(SubsetID).MaterialName
+        Subset1.Name = Mat1(AttributeBuffer1(SubsetID).AttributeId).MaterialName
         Return Subset1
     End Function
 
