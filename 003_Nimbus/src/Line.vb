@@ -61,20 +61,20 @@ Partial Public Class Line
     ''' even, because each step writes i and i+1.
     ''' </summary>
     Public Sub MakeLine(ByVal NumberOfVertices As Int32, ByVal Start As Vector3, ByVal [End] As Vector3)
-        Dim Minimum As New Vector3(Single.MinValue, Single.MinValue, Single.MinValue)
-        Dim Maximum As New Vector3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+        Dim Minimum As New Vector3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+        Dim Maximum As New Vector3(Single.MinValue, Single.MinValue, Single.MinValue)
         If Created1 Then
             ReDim Points(NumberOfVertices - 1)
             For i As Int32 = 0 To (Points.Length - 1) Step 2
-                Points(i).Position = Vector3.Lerp(Start, [End], Points.Length / i)
+                Points(i).Position = Vector3.Lerp(Start, [End], i / (Points.Length - 2))
                 Points(i + 1).Position = Points(i).Position
                 Points(i).Position += New DirectX.Vector3(W / 2, 0, 0)
                 Points(i + 1).Position -= New DirectX.Vector3(W / 2, 0, 0)
 
                 Minimum = Vector3.Min(Minimum, Points(i).Position)
                 Minimum = Vector3.Min(Minimum, Points(i + 1).Position)
-                Maximum = Vector3.Min(Maximum, Points(i).Position)
-                Maximum = Vector3.Min(Maximum, Points(i + 1).Position)
+                Maximum = Vector3.Max(Maximum, Points(i).Position)
+                Maximum = Vector3.Max(Maximum, Points(i + 1).Position)
             Next
             ' The Back copies keep the untransformed bounds; CalculateTransformation derives the
             ' live box and sphere centre from them.
@@ -82,7 +82,7 @@ Partial Public Class Line
             bbOX._Max = Maximum
             bbOX._MinBack = Minimum
             bbOX._MaxBack = Maximum
-            BBSPHERE.CenterVar = Minimum - Maximum
+            BBSPHERE.CenterVar = (Minimum + Maximum) * 0.5F
             BBSPHERE.centerback = BBSPHERE.CenterVar
             BBSPHERE.Radius = MathAide.Distance(Minimum, Maximum) / 2
         End If
@@ -92,26 +92,26 @@ Partial Public Class Line
     ''' End, shaped by the two outer control points.
     ''' </summary>
     Public Sub MakeCurve(ByVal NumberOfVertices As Int32, ByVal ControlPointStart As Vector3, ByVal Start As Vector3, ByVal [End] As Vector3, ByVal ControlPointEnd As Vector3)
-        Dim Minimum As New Vector3(Single.MinValue, Single.MinValue, Single.MinValue)
-        Dim Maximum As New Vector3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+        Dim Minimum As New Vector3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+        Dim Maximum As New Vector3(Single.MinValue, Single.MinValue, Single.MinValue)
         If Created1 Then
             ReDim Points(NumberOfVertices - 1)
             For i As Int32 = 0 To (Points.Length - 1) Step 2
-                Points(i).Position = Vector3.CatmullRom(ControlPointStart, Start, [End], ControlPointEnd, Points.Length / i)
+                Points(i).Position = Vector3.CatmullRom(ControlPointStart, Start, [End], ControlPointEnd, i / (Points.Length - 2))
                 Points(i + 1).Position = Points(i).Position
                 Points(i).Position += New DirectX.Vector3(W / 2, 0, 0)
                 Points(i + 1).Position -= New DirectX.Vector3(W / 2, 0, 0)
 
                 Minimum = Vector3.Min(Minimum, Points(i).Position)
                 Minimum = Vector3.Min(Minimum, Points(i + 1).Position)
-                Maximum = Vector3.Min(Maximum, Points(i).Position)
-                Maximum = Vector3.Min(Maximum, Points(i + 1).Position)
+                Maximum = Vector3.Max(Maximum, Points(i).Position)
+                Maximum = Vector3.Max(Maximum, Points(i + 1).Position)
             Next
             bbOX._Min = Minimum
             bbOX._Max = Maximum
             bbOX._MinBack = Minimum
             bbOX._MaxBack = Maximum
-            BBSPHERE.CenterVar = Minimum - Maximum
+            BBSPHERE.CenterVar = (Minimum + Maximum) * 0.5F
             BBSPHERE.centerback = BBSPHERE.CenterVar
             BBSPHERE.Radius = MathAide.Distance(Minimum, Maximum) / 2
         End If
@@ -159,45 +159,45 @@ Partial Public Class Line
     End Sub
     ''' <summary>
     ''' Odd indices form the outer ring and even indices from 2 form the inner ring, so the strip
-    ''' zigzags between them. Index 0 sits at angle 0. All points lie in the XZ plane.
+    ''' zigzags between them. Index 0 sits at angle 0. All points lie in a plane parallel to XZ through Center.
     ''' </summary>
     Public Sub MakeCircle(ByVal NumberOfVertices As Int32, ByVal Center As Vector3, ByVal Radius As Single, ByVal Axis As Vector3)
         Dim q As Int32
-        Dim Minimum As New Vector3(Single.MinValue, Single.MinValue, Single.MinValue)
-        Dim Maximum As New Vector3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+        Dim Minimum As New Vector3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+        Dim Maximum As New Vector3(Single.MinValue, Single.MinValue, Single.MinValue)
 
         If Created1 Then
             ReDim Points(NumberOfVertices - 1)
-            Dim theta As Single = 2 * Math.PI / Points.Length * Radius
+            Dim theta As Single = 2 * Math.PI / (Points.Length \ 2)
             Dim x As Single = Math.Sin(0)
             Dim z As Single = Math.Cos(0)
-            Points(0).Position = New DirectX.Vector3(x, 0, z)
+            Points(0).Position = New DirectX.Vector3(x * Radius + Center.X, Center.Y, z * Radius + Center.Z)
             q = 1
             'Disc
             For i As Int32 = 1 To Points.Length - 1 Step 2
                 x = Math.Sin(q * theta)
                 z = Math.Cos(q * theta)
-                Points(i).Position = New DirectX.Vector3(x, 0, z)
+                Points(i).Position = New DirectX.Vector3(x * Radius + Center.X, Center.Y, z * Radius + Center.Z)
                 q += 1
                 Minimum = Vector3.Min(Minimum, Points(i).Position)
-                Maximum = Vector3.Min(Maximum, Points(i).Position)
-                Minimum = Vector3.Min(Minimum, Points(i + 1).Position)
-                Maximum = Vector3.Min(Maximum, Points(i + 1).Position)
+                Maximum = Vector3.Max(Maximum, Points(i).Position)
             Next
             q = 1
-            theta = 2 * Math.PI / (Points.Length / 2) * (Radius - W)
+            theta = 2 * Math.PI / (Points.Length \ 2)
             'Inside
             For i As Int32 = 2 To (Points.Length - 1) Step 2
                 x = Math.Sin(q * theta)
                 z = Math.Cos(q * theta)
-                Points(i).Position = New DirectX.Vector3(x, 0, z)
+                Points(i).Position = New DirectX.Vector3(x * (Radius - W) + Center.X, Center.Y, z * (Radius - W) + Center.Z)
                 q += 1
+                Minimum = Vector3.Min(Minimum, Points(i).Position)
+                Maximum = Vector3.Max(Maximum, Points(i).Position)
             Next
             bbOX._Min = Minimum
             bbOX._Max = Maximum
             bbOX._MinBack = Minimum
             bbOX._MaxBack = Maximum
-            BBSPHERE.CenterVar = Minimum - Maximum
+            BBSPHERE.CenterVar = (Minimum + Maximum) * 0.5F
             BBSPHERE.centerback = BBSPHERE.CenterVar
             BBSPHERE.Radius = MathAide.Distance(Minimum, Maximum) / 2
         End If
