@@ -44,12 +44,12 @@ Public Class MathAide
         Return System.Runtime.InteropServices.Marshal.SizeOf(Value)
     End Function
     ''' <summary>
-    ''' AngleOfRotation goes straight to Matrix.RotationAxis, which takes radians.
+    ''' AngleOfRotation is converted to radians when InRadias is False, since Matrix.RotationAxis takes radians.
     ''' TransformCoordinate divides by w, which stays 1 for a pure rotation.
     ''' </summary>
     Public Shared Function RotateVector(ByVal Vector As Nimbus.Vector3, ByVal RotationAxis As Nimbus.Vector3, ByVal AngleOfRotation As Single, Optional ByVal InRadias As Boolean = True) As Nimbus.Vector3
         Dim Axis As New Microsoft.DirectX.Vector3(RotationAxis.X1, RotationAxis.Y1, RotationAxis.Z1)
-        Dim Rotation As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.RotationAxis(Axis, AngleOfRotation)
+        Dim Rotation As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.RotationAxis(Axis, If(InRadias, AngleOfRotation, DegreeToRadian(AngleOfRotation)))
         Dim Passed As New Microsoft.DirectX.Vector3(Vector.X1, Vector.Y1, Vector.Z1)
         Return Microsoft.DirectX.Vector3.TransformCoordinate(Passed, Rotation)
     End Function
@@ -130,7 +130,7 @@ Public Class MathAide
         Return (Point1 + Point2) / 2
     End Function
     ''' <summary>
-    ''' Angles are measured between the three vertex vectors as seen from the origin. Assigning them
+    ''' Angles are the interior angles at the three vertices. Assigning them
     ''' to Integer rounds them to whole degrees, so Right needs a rounded angle of exactly 90.
     ''' </summary>
     Public Shared Function ClassifyTriangle(ByVal V1 As Vector3, ByVal V2 As Vector3, ByVal V3 As Vector3) As TriangleType
@@ -145,10 +145,10 @@ Public Class MathAide
             Point1.X1 += 1 : Point2.X1 += 1 : Point3.X1 += 1
             dot1 = Nimbus.Vector3.Dot(Point1, Point2) : dot2 = Nimbus.Vector3.Dot(Point2, Point3) : dot3 = Nimbus.Vector3.Dot(Point3, Point1)
         End If
-        ' A vertex at the origin makes this divisor zero.
-        Angle1 = RadianToDegree(Math.Acos(dot1 / (Point1.Length * Point2.Length)))
-        Angle2 = RadianToDegree(Math.Acos(dot2 / (Point2.Length * Point3.Length)))
-        Angle3 = RadianToDegree(Math.Acos(dot3 / (Point3.Length * Point1.Length)))
+        ' Two coinciding vertices make the divisor zero.
+        Angle1 = RadianToDegree(AngleFromVectors(Point2 - Point1, Point3 - Point1))
+        Angle2 = RadianToDegree(AngleFromVectors(Point3 - Point2, Point1 - Point2))
+        Angle3 = RadianToDegree(AngleFromVectors(Point1 - Point3, Point2 - Point3))
         If Angle1 = 90 OrElse Angle2 = 90 OrElse Angle3 = 90 Then
             Result = TriangleType.Right
         ElseIf Angle1 > 90 OrElse Angle2 > 90 OrElse Angle3 > 90 Then
@@ -158,7 +158,7 @@ Public Class MathAide
         End If
         If Angle1 = Angle2 OrElse Angle2 = Angle3 OrElse Angle3 = Angle1 Then
             Result = Result Or TriangleType.Isosceles
-        ElseIf Angle1 <> Angle2 AndAlso Angle2 <> Angle3 AndAlso Angle3 <> Angle1 Then
+        ElseIf Result <> TriangleType.Acute AndAlso Angle1 <> Angle2 AndAlso Angle2 <> Angle3 AndAlso Angle3 <> Angle1 Then
             Result = Result Or TriangleType.Scalene
         ElseIf Angle1 = Angle2 AndAlso Angle2 = Angle3 Then
             Result = Result Or TriangleType.Acute
