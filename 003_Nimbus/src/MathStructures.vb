@@ -779,9 +779,9 @@ Public Structure Vector3Dbl
     Public Shared Function Lerp(ByVal Left As Vector3Dbl, ByVal Right As Vector3Dbl, _
                                     ByVal Interpolater As Double) As Vector3Dbl
 
-        Dim Vec As New Vector3Dbl(Right.X + Interpolater * (Left.X - Right.X), _
-                                    Right.Y + Interpolater * (Left.Y - Right.Y), _
-                                    Right.Z + Interpolater * (Left.Z - Right.Z))
+        Dim Vec As New Vector3Dbl(Left.X + Interpolater * (Right.X - Left.X), _
+                                    Left.Y + Interpolater * (Right.Y - Left.Y), _
+                                    Left.Z + Interpolater * (Right.Z - Left.Z))
         Return Vec
     End Function
 
