@@ -70,7 +70,7 @@ Public Class MatrixAide
         Dim Temp As Microsoft.DirectX.Quaternion = New Microsoft.DirectX.Quaternion(-RotationQuater.X, -RotationQuater.Y, -RotationQuater.Z, RotationQuater.W)
         Dim PlainMatrix As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.Multiply(Matrix, Microsoft.DirectX.Matrix.RotationQuaternion(Temp))
         Dim Scale As Microsoft.DirectX.Vector3 = New Microsoft.DirectX.Vector3(PlainMatrix.M11, PlainMatrix.M22, PlainMatrix.M33)
-        Dim Pos As Microsoft.DirectX.Vector3 = New Microsoft.DirectX.Vector3(PlainMatrix.M41, PlainMatrix.M42, PlainMatrix.M43)
+        Dim Pos As Microsoft.DirectX.Vector3 = New Microsoft.DirectX.Vector3(Matrix.M41, Matrix.M42, Matrix.M43)
         Translation = Pos : Rotation = RotationQuater : Scaling = Scale
     End Sub
     Public Shared Property Right(ByVal Matrix As Microsoft.DirectX.Matrix) As Microsoft.DirectX.Vector3
