@@ -202,6 +202,7 @@ Public Class AnimatedSprite
     ''' Needs the core device; builds the Direct3D sprite. Frames are added with AddTexture.
     ''' </summary>
     Public Sub Create()
+        If Not _sprite Is Nothing AndAlso Not _sprite.Disposed Then _sprite.Dispose()
         _sprite = New Microsoft.DirectX.Direct3D.Sprite(StrongInternals.CoreReference.Direct3DDevice)
         Created1 = True
     End Sub
@@ -222,7 +223,7 @@ Public Class AnimatedSprite
         FrameCounter = FrameCounter Mod _texture.Count
         If _texture(FrameCounter) Is Nothing Then Return
         _sprite.Begin(SpriteFlags1)
-        _sprite.Draw2D(_texture(FrameCounter).D3DTexture, Rectangle.Empty, New SizeF(Width1, Height1), New PointF(xrot, yrot), zrot, New PointF(xloc, yloc), TransparentColor1)
+        _sprite.Draw2D(_texture(FrameCounter).D3DTexture, Rectangle.Empty, New SizeF(Width1, Height1), New PointF(xrot, yrot), zrot, New PointF(xloc, yloc), Color.White)
         _sprite.End()
     End Sub
 

@@ -350,6 +350,7 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
     ''' only when it is not yet created.
     ''' </summary>
     Public Sub Create()
+        If Not _sprite Is Nothing AndAlso Not _sprite.Disposed Then _sprite.Dispose()
         _sprite = New Microsoft.DirectX.Direct3D.Sprite(StrongInternals.CoreReference.Direct3DDevice)
         If _texture Is Nothing Then _texture = New Texture()
         If Not _texture.Created Then
@@ -417,9 +418,9 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
 
             End If
         End If
-        ' Set even after a load error was reported above. Render checks only this flag and
+        ' Set only when the texture ended up created. Render checks only this flag and
         ' Visible1, not the texture's state.
-        Created1 = True
+        Created1 = _texture.Created
     End Sub
     'November 12 2004
     Public Sub Reload()
@@ -434,7 +435,7 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
             _sprite.Begin(SpriteFlags1)
             ' Draw2D takes RX and RY as the rotation centre, RZ as the angle and X, Y as the
             ' position. Z is not used, and Width1 and Height1 give the destination size.
-            _sprite.Draw2D(_texture.D3DTexture, Rectangle.Empty, New SizeF(Width1, Height1), New PointF(xrot, yrot), zrot, New PointF(xloc, yloc), TransparentColor)
+            _sprite.Draw2D(_texture.D3DTexture, Rectangle.Empty, New SizeF(Width1, Height1), New PointF(xrot, yrot), zrot, New PointF(xloc, yloc), Color.White)
             _sprite.End()
         End If
     End Sub
@@ -682,7 +683,7 @@ Public Class Text 'November 4 2004
             ' Free must run before disposedValue is set, because Free does nothing once it is
             ' True. MyFont is disposed here, so the Text owns whatever font was assigned last.
             Free()
-            MyFont.Dispose()
+            If Not MyFont Is Nothing Then MyFont.Dispose()
             Text1 = Nothing
             Position1 = Nothing
             ForeColor1 = Nothing
