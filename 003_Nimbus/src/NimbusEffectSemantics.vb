@@ -225,14 +225,14 @@ Public Class NimbusEffectSemantics
     ''' <remarks></remarks>
     Public Shared Function GetAnnotationIndex(ByVal AnnotationType As AnnotationType, ByVal Name As String) As Integer
         ' The name is lower-cased before the search, so only all-lower-case entries can be
-        ' found here. ValidateAnnotation upper-cases both sides and also matches mixed-case
-        ' entries.
+        ' found here, except in the texture creation list, which is searched ignoring case.
+        ' ValidateAnnotation upper-cases both sides and also matches mixed-case entries.
         If Name = "" Then Return -1
         If AnnotationType = AnnotationType.BoundToObject Then
 
             Return Array.IndexOf(Standard_And_Nimbus_ObjectsBoundingAnnotation, Name.ToLower)
         ElseIf AnnotationType = AnnotationType.HLSLVirtualMachineTextureCreationAnnotations Then
-            Return Array.IndexOf(HLSLVirtualMachineTextureCreationAnnotations, Name.ToLower)
+            Return Array.FindIndex(HLSLVirtualMachineTextureCreationAnnotations, Function(s) String.Equals(s, Name, StringComparison.OrdinalIgnoreCase))
         ElseIf AnnotationType = AnnotationType.LoadTextureResource Then
             Return Array.IndexOf(TextureLoadAnnotations, Name.ToLower)
         ElseIf AnnotationType = AnnotationType.UIAnnotations Then
@@ -320,7 +320,7 @@ Public Class NimbusEffectSemantics
         Dim i As Integer
         ' Surrounding spaces are trimmed and the value is upper-cased, so " world " matches
         ' WORLD.
-        Dim StrVal As String = LTrim(RTrim(Semantic.ToUpper))
+        Dim StrVal As String = UCase(LTrim(RTrim(Semantic)))
         If StrVal Is Nothing Then
             Return ParameterSemanticType.None
         ElseIf StrVal = "" Then
