@@ -44,6 +44,7 @@ Partial Public Class NimbusScene
                     End If
                 ElseIf Index1.ObjectType = ObjectType.ParticleSystem Then
                     If ParticleSystems(Index1.Index1).Enabled = False Then
+                        Index1.Enabled = False
                         Continue For
                     Else
                         Index1.Enabled = StrongInternals.CoreReference.FrustumPlanes.IsObjectInFustrum(ParticleSystems(Index1.Index1).BoundingSphere.Center, ParticleSystems(Index1.Index1).BoundingSphere.Radius)
@@ -78,8 +79,8 @@ Partial Public Class NimbusScene
                 If Value1 < Value2 Then
                     If Value1 < 0 And Value2 < 0 Then
                         If n1 < n2 Then
-                            Dim objectindex1 = ObjectIndexer(n1)
-                            Dim objectindex2 = ObjectIndexer(n2)
+                            Dim objectindex1 = ObjectIndexer(n2)
+                            Dim objectindex2 = ObjectIndexer(n1)
                             ObjectIndexer(n2) = objectindex2
                             ObjectIndexer(n1) = objectindex1
                         End If
@@ -268,7 +269,7 @@ Partial Public Class NimbusScene
             ' even if ObjectIndex is a value type.
             ObjectIndexer(n1) = ObjectIndex1
         Next
-        If NeedsToReorganize1 Then Organize(Cameras(CurrentCamera))
+        If NeedsToReorganize1 AndAlso CurrentCamera > -1 Then Organize(Cameras(CurrentCamera))
     End Sub
 #End Region
 
@@ -696,6 +697,14 @@ Partial Public Class NimbusScene
                 End If
             Next
             Animations.Clear()
+        End If
+        If BillBoards IsNot Nothing Then
+            For n1 As Integer = 0 To BillBoards.Count - 1
+                If BillBoards(n1) IsNot Nothing Then
+                    BillBoards(n1).Dispose()
+                End If
+            Next
+            BillBoards.Clear()
         End If
         If ExtraTextures IsNot Nothing Then
             For n1 As Integer = 0 To ExtraTextures.Count - 1
