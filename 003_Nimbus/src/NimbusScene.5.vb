@@ -165,7 +165,7 @@ Partial Public Class NimbusScene
 
         For i As Integer = 0 To ExtraTextures.Count - 1
             If ExtraTextures(i) Is Nothing Then
-                ExtraTextureCount -= 1
+                Continue For
             Else
                 ExtraTextureCount += 1
             End If
@@ -258,6 +258,8 @@ Partial Public Class NimbusScene
             Dim Surface2 As Microsoft.DirectX.Direct3D.Surface = Tex1.GetSurfaceLevel(0)
             Dim Rect As New Rectangle(0, 0, Desc1.Width, Desc1.Height)
             SurfaceLoader.FromSurface(Surface, Surface2, Rect, Filter.Linear, 0)
+            Surface.Dispose()
+            Surface2.Dispose()
 
         Else
             Temp2.D3DTexture = New Microsoft.DirectX.Direct3D.Texture(StrongInternals.CoreReference.Direct3DDevice, Desc1.Width, Desc1.Height, 1, Microsoft.DirectX.Direct3D.Usage.None, Desc1.Format, Microsoft.DirectX.Direct3D.Pool.Managed)
@@ -265,6 +267,8 @@ Partial Public Class NimbusScene
             Dim Surface2 As Microsoft.DirectX.Direct3D.Surface = Tex1.GetSurfaceLevel(0)
             Dim Rect As New Rectangle(0, 0, Desc1.Width, Desc1.Height)
             SurfaceLoader.FromSurface(Surface, Surface2, Rect, Filter.Linear, 0)
+            Surface.Dispose()
+            Surface2.Dispose()
         End If
         ' Format and TextureDataType come from the temporary copy. In compressed mode Format is
         ' therefore Dxt5, and the byte branch below handles it.
@@ -409,11 +413,13 @@ Partial Public Class NimbusScene
                 ' Unlike the byte formats, no automatic registration is tried here. An unnamed
                 ' texture throws after its pixels are already in the stream.
                 If Texture.Name Is Nothing = True Then
+                    Temp2.Dispose()
                     Throw New NimbusSceneException("Unable to find this resource in the resource manager list. In order to properly save a nimbusscene, all textures must be property registered with the resource manager.")
                 Else
                     If Not Texture.Name = "" Then
                         TextureAccessList.Add(Texture.Name)
                     Else
+                        Temp2.Dispose()
                         Throw New NimbusSceneException("Unable to find this resource in the resource manager list. In order to properly save a nimbusscene, all textures must be property registered with the resource manager.")
                     End If
                 End If
@@ -429,14 +435,18 @@ Partial Public Class NimbusScene
                     Next
                     StreamWriter.Flush()
                     If Texture.Name Is Nothing = True Then
+                        Temp2.Dispose()
                         Throw New NimbusSceneException("Unable to find this resource in the resource manager list. In order to properly save a nimbusscene, all textures must be property registered with the resource manager.")
                     Else
                         If Not Texture.Name = "" Then
                             TextureAccessList.Add(Texture.Name)
                         Else
+                            Temp2.Dispose()
                             Throw New NimbusSceneException("Unable to find this resource in the resource manager list. In order to properly save a nimbusscene, all textures must be property registered with the resource manager.")
                         End If
                     End If
+                Else
+                    TextureAccessList.Add(Texture.Name)
                 End If
             End If
         End If
