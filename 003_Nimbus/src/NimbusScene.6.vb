@@ -17,7 +17,7 @@ Partial Public Class NimbusScene
         If Not Sprites Is Nothing Then
             Dim amount As Integer
             amount = StreamReader.ReadInt32
-            ByteCountRead += 2 '2 for the version
+            ByteCountRead += 4 '4 for the count
             For i As Integer = 0 To amount - 1
                 StreamReader.ReadInt16()
                 ByteCountRead += 2 '2 Token
@@ -132,7 +132,7 @@ Partial Public Class NimbusScene
             End If
             Dim b As New Billboard
             b.Name = StreamReader.ReadString
-            ByteCountRead += b.Name.Length
+            ByteCountRead += b.Name.Length + 1
             b.Position = New Vector3(StreamReader.ReadSingle, StreamReader.ReadSingle, StreamReader.ReadSingle)
             ByteCountRead += 12
             b.Rotation1 = New Vector3(StreamReader.ReadSingle, StreamReader.ReadSingle, StreamReader.ReadSingle)
@@ -280,10 +280,10 @@ Partial Public Class NimbusScene
         If Not ParticleSystems Is Nothing Then
             Dim c As Integer
             c = StreamReader.ReadInt32
-            RBC += 2
+            RBC += 4
             For i As Integer = 0 To c - 1
                 StreamReader.ReadInt16() : RBC += 2 'Token
-                Dim Name As String = StreamReader.ReadString : RBC += Name.Length
+                Dim Name As String = StreamReader.ReadString : RBC += Name.Length + 1
                 Dim blendop As Integer = StreamReader.ReadInt32 : RBC += 4
                 Dim destBlend As Integer = StreamReader.ReadInt32 : RBC += 4
                 ' The stored Int32 is converted directly to the effect type, so the file must hold
@@ -555,12 +555,12 @@ Partial Public Class NimbusScene
         ByteCountRead += 1
         Dim cubename As String
         cubename = StreamReader.ReadString
-        ByteCountRead += cubename.Length
+        ByteCountRead += cubename.Length + 1
         ' "//" is the stored placeholder for an unnamed cube texture.
         If cubename <> "//" Then CubeTex.Name = cubename Else CubeTex.Name = "Automatic Cube Texture"
         If AutoGen Then
             CubeTex.FilePath = StreamReader.ReadString
-            ByteCountRead += CubeTex.FilePath.Length
+            ByteCountRead += CubeTex.FilePath.Length + 1
             ' "//" means no file, so nothing is created. A failed Create is swallowed and leaves
             ' the cube texture uncreated while loading continues.
             If CubeTex.FilePath <> "//" Then
@@ -617,6 +617,7 @@ Partial Public Class NimbusScene
         Dim format As Format
         Dim MipLevels As Integer
         Dim FilePath As String = StreamReader.ReadString
+        BytesRead += FilePath.Length + 1
         ' The format, array type, length, transparent colour and mip count are read even for
         ' shared textures, so the stream stays aligned with the next record.
         format = StreamReader.ReadInt32 : BytesRead += 4
@@ -734,7 +735,7 @@ Partial Public Class NimbusScene
         texture.Created1 = True
         ms.Dispose()
         ms = Nothing
-        Return 0
+        Return 2 + 4 * 12 + 1 + 8 + CInt(size)
     End Function
 
     ''' <summary>
@@ -763,7 +764,7 @@ Partial Public Class NimbusScene
                 ByteCountRead += 2 'Token
                 FogList(i).Create()
                 FogList(i).Name = StreamReader.ReadString
-                ByteCountRead += FogList(i).Name.Length - 1
+                ByteCountRead += FogList(i).Name.Length + 1
                 FogList(i).Dencity = StreamReader.ReadSingle
                 ByteCountRead += 4
                 FogList(i).Enabled = StreamReader.ReadBoolean
