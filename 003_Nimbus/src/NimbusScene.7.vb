@@ -174,7 +174,7 @@ Partial Public Class NimbusScene
                 Dim Tnext As Int16 = StreamReader.ReadInt16
                 shBytesRead += 2
                 Dim Name As String = StreamReader.ReadString
-                shBytesRead += Name.Length - 1
+                shBytesRead += Name.Length + 1
                 Dim Enabled As Boolean = StreamReader.ReadBoolean
                 shBytesRead += 1
                 Dim Pos As New Vector3(StreamReader.ReadSingle, StreamReader.ReadSingle, StreamReader.ReadSingle)
@@ -202,6 +202,7 @@ Partial Public Class NimbusScene
                 BlueSkyTechniqueParamters.SunPosition = StreamReader.ReadSingle
                 BlueSkyTechniqueParamters.SunSharpness = StreamReader.ReadSingle
                 BlueSkyTechniqueParamters.TimeVelocity = StreamReader.ReadSingle
+                shBytesRead += 56
                 Dim NewSky As New SkyDome
                 ' Each technique has its own trailing block. None has a texture,
                 ' DynamicSphericalClouds has an effect, and SkyBox has a cube texture and then an
@@ -354,23 +355,25 @@ Partial Public Class NimbusScene
             Throw New NimbusException("Unknown esception reading an effect from nimbus scene")
         End If
         Dim Name As String = StreamReader.ReadString
-        shBytesRead += Name.Length
+        shBytesRead += Name.Length + 1
 
         Dim bLoadFromFile As Boolean = StreamReader.ReadBoolean
         shBytesRead += 1
         ' The effect string is always present, on both branches. "//" means none, and then
         ' EffectString is left unchanged.
         Dim strEffectString As String = StreamReader.ReadString
+        shBytesRead += strEffectString.Length + 1
         If bLoadFromFile Then
             Dim FilePath As String = StreamReader.ReadString
             ' A path of "//" gives a named, empty Effect that is never created.
             If FilePath = "//" Then
                 Effect = New Effect
-                shBytesRead += 2
+                shBytesRead += FilePath.Length + 1
                 Effect.Name = Name
                 Return shBytesRead
             Else
                 Effect = New Effect(FilePath)
+                shBytesRead += FilePath.Length + 1
                 Effect.Name = Name
             End If
             ' Any exception from Create is swallowed, so a file-based effect can come back
@@ -417,11 +420,13 @@ Partial Public Class NimbusScene
                         Dim TextureType As Int16 = StreamReader.ReadInt16 'texture
                         shBytesRead += 2
                         Dim bIsFromFile As Boolean = StreamReader.ReadBoolean
+                        shBytesRead += 1
                         ' A texture parameter must carry marker 300. Any other value ends the read
-                        ' here, before the effect is built, so the caller gets the Effect it
-                        ' passed in.
+                        ' here with a NimbusException, after Effect is set to a new empty
+                        ' instance.
                         If Not TextureType = 300 Then
-                            Return shBytesRead
+                            Effect = New Effect
+                            Throw New NimbusException("Unknown texture marker reading an effect from nimbus scene")
                         End If
                         If bIsFromFile Then
                             Dim bIsFile As Boolean = StreamReader.ReadBoolean
@@ -429,6 +434,7 @@ Partial Public Class NimbusScene
                             Dim lBufferSize As Integer = StreamReader.ReadInt32
                             shBytesRead += 4
                             Dim FilePath As String = StreamReader.ReadString
+                            shBytesRead += FilePath.Length + 1
 
                             tex.FilePath = FilePath
                             If FilePath <> "''" Then
@@ -438,7 +444,7 @@ Partial Public Class NimbusScene
                                 End Try
                             End If
                         Else
-                            ReadTexture(tex)
+                            shBytesRead += ReadTexture(tex)
                         End If
                         DataParamersList.Add(tex)
                     Case ParameterType.Texture3D
