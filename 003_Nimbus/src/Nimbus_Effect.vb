@@ -152,7 +152,7 @@ Friend Class TechniqueScript
                 CType(Commands(currentIndex), LoopCommand).ResetCounters()
 
                 currentIndex += 1
-                Return Commands(currentIndex)
+                Return CurrentCommand()
             End If
             Return cmd
         Else
