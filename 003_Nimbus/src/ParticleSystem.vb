@@ -695,6 +695,7 @@ Public Class ParticleSystem
                 .PointScaleEnable = Scalepoint1
                 .PointSize = PartSize
 
+                Dim MinPointSize2 As Single = .MinPointSize
                 .MinPointSize = 0
                 .PointScaleA = ScaleA1
                 .PointScaleB = scaleb1
@@ -704,7 +705,7 @@ Public Class ParticleSystem
                     Texture.Render()
                 End If
 
-                If Vertex.Length > 1 Then
+                If Vertex.Length > 0 Then
 
 
                     CoreReference.Direct3DDevice.VertexFormat = VertexFormats.Position Or VertexFormats.Diffuse 'This must go before
@@ -715,7 +716,7 @@ Public Class ParticleSystem
                     CoreReference.World = LocalWorld
 
 
-                    CoreReference.Direct3DDevice.DrawPrimitives(PrimitiveType.PointList, 0, Vertices.Count - 1)
+                    CoreReference.Direct3DDevice.DrawPrimitives(PrimitiveType.PointList, 0, Vertices.Count)
 
                 End If
                 CoreReference.RenderManager.Wrap0 = MyWrapCoords
@@ -729,6 +730,7 @@ Public Class ParticleSystem
                 .PointSpriteEnable = pointspriteenable2
                 .PointScaleEnable = pointscaleenable2
                 .PointSize = pointsize2
+                .MinPointSize = MinPointSize2
                 .PointScaleA = POINTSCARE1
                 .PointScaleB = POINTSCALE2
                 .PointScaleC = POINTSCALE3
