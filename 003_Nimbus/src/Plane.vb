@@ -55,13 +55,15 @@ Public Structure Plane
     End Function
 
     ''' <summary>
-    ''' This returns False only when the point from IntersectLine has zero length. Any other
-    ''' returned point counts as an intersection.
+    ''' This returns False only when the point from IntersectLine has zero length and the line
+    ''' runs parallel to the plane. Any other returned point counts as an intersection.
     ''' </summary>
     Public Function LineIntersectsPlane(ByVal LineStart As Vector3, ByVal LineEnd As Vector3) As Boolean
         Dim LineVector As Microsoft.DirectX.Vector3 = Microsoft.DirectX.Plane.IntersectLine(h, LineStart, LineEnd)
         Dim Length As Single = LineVector.Length
-        If Length = 0 Then
+        Dim Direction As Microsoft.DirectX.Vector3 = Microsoft.DirectX.Vector3.Subtract(LineEnd, LineStart)
+        Dim Denominator As Single = h.A * Direction.X + h.B * Direction.Y + h.C * Direction.Z
+        If Length = 0 AndAlso Denominator = 0 Then
             Return False
         Else
             Return True
