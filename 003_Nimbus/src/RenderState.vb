@@ -662,8 +662,8 @@ Public Class RenderState
     ''' destination blend Zero.
     ''' </summary>
     Public Overridable Sub Restore()
-        ' Fields are written directly rather than through the properties, so the manager is not
-        ' told here. The ApplyStage call at the end does the comparing and pushing.
+        ' Most fields are written directly rather than through the properties, so the manager is
+        ' not told about them here. The ApplyStage call at the end does the comparing and pushing.
         _AmbientMaterialSource = ColorSource.Material
         _DiffuseMaterialSource = ColorSource.Color1
         _EmissiveMaterialSource = ColorSource.Material
@@ -681,8 +681,8 @@ Public Class RenderState
         _PatchEdgeStyle = PatchEdge.Discrete
         _SourceBlend = Blend.One
         _SpecularEnable = False
-        _TweenFactor = 0
-        _VertexBlend = VertexBlend.Disable
+        TweenFactor = 0
+        VertexBlend = VertexBlend.Disable
         _ZEnable = True
         ' Point size returns to PointSizeBackUp, not to the constant 1 used at construction.
         _PointSize = PointSizeBackUp
@@ -715,10 +715,11 @@ Public Class RenderState
                     ._AmbientMaterialSource = _AmbientMaterialSource
                     CoreReference.DeviceVar.SetRenderState(RenderStates.AmbientMaterialSource, _AmbientMaterialSource)
                 End If
-                ' Only the manager's cache changes for dither. No SetRenderState call is made for
-                ' it here.
+                ' Dither follows the same compare, cache and SetRenderState pattern as the other
+                ' states.
                 If ._DitherEnable <> _DitherEnable Then
                     ._DitherEnable = _DitherEnable
+                    CoreReference.DeviceVar.SetRenderState(RenderStates.DitherEnable, _DitherEnable)
                 End If
                 If ._AlphaBlendEnable <> _AlphaBlendEnable Then
                     ._AlphaBlendEnable = _AlphaBlendEnable
