@@ -249,12 +249,12 @@ Friend Class RenderStateManager
             Return _FogEnd
         End Get
         Set(ByVal Value As Single)
-            ' Only values from 0 through 1 inclusive are taken. Values such as 1.5 or -0.1, and
+            ' Only values of 0 or more are taken. Values such as -0.1, and
             ' NaN, are dropped without notice and the previous end value stays. Not applies to the
             ' whole comparison Value = _FogEnd, because comparison binds tighter than Not. AndAlso
             ' and And share one precedence level and are read left to right, so the three tests
             ' form a single conjunction.
-            If Not Value = _FogEnd AndAlso Value >= 0 And Value <= 1 Then
+            If Not Value = _FogEnd AndAlso Value >= 0 Then
                 _FogEnd = Value
                 StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.FogEnd, Value)
             End If
@@ -268,9 +268,9 @@ Friend Class RenderStateManager
             Return _FogStart
         End Get
         Set(ByVal Value As Single)
-            ' Same 0 through 1 rule as FogEnd. The two are checked independently, and no ordering
+            ' Same lower bound of 0 as FogEnd. The two are checked independently, and no ordering
             ' between FogStart and FogEnd is enforced here.
-            If Not Value = _FogStart AndAlso Value >= 0 And Value <= 1 Then
+            If Not Value = _FogStart AndAlso Value >= 0 Then
                 _FogStart = Value
                 StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.FogStart, Value)
             End If
@@ -1929,6 +1929,15 @@ Friend Class RenderStateManager
                 StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.Wrap13, CInt(_Wrap13))
                 StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.Wrap14, CInt(_Wrap14))
                 StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.Wrap15, CInt(_Wrap15))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.ZBufferFunction, CInt(_ZBufferFunction))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.CounterClockwiseStencilFail, CInt(_CounterClockwiseStencilFail))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.CounterClockwiseStencilFunction, CInt(_CounterClockwiseStencilFunction))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.CounterClockwiseStencilPass, CInt(_CounterClockwiseStencilPass))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.CounterClockwiseStencilZBufferFail, CInt(_CounterClockwiseStencilZBufferFail))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.ColorWriteEnable, CInt(_ColorWriteEnable))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.ColorWriteEnable1, CInt(_ColorWriteEnable1))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.ColorWriteEnable2, CInt(_ColorWriteEnable2))
+                StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.ColorWriteEnable3, CInt(_ColorWriteEnable3))
                 StrongInternals.CoreReference.DeviceVar.SetRenderState(RenderStates.Clipping, _Clipping)
             Else
                 ' Each state in this block is read back from the device and written only if it
@@ -2025,7 +2034,7 @@ Friend Class RenderStateManager
                     If .Wrap15 <> _Wrap15 Then .Wrap15 = _Wrap15
                 End With
             End If
-            StrongInternals.CoreReference.DeviceVar.RenderState.PointSize = 1.0F
+            StrongInternals.CoreReference.DeviceVar.RenderState.PointSize = _PointSize
         End If
     End Sub
 #Region "IDisposable Support"
