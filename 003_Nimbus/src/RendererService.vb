@@ -27,7 +27,7 @@ Public Class RendererService
 
         ' A live, initialized core is left untouched and reports False, the same result as a
         ' failed initialization.
-        If Not Core1 Is Nothing Then If Not Core1.Disposed And Core1.Initialized Then Return False
+        If Core1 Is Nothing OrElse (Not Core1.Disposed And Core1.Initialized) Then Return False
         If Not Core1.Initialize(False, UseStencilBuffer, FloatingPoint) Then
             MsgBox("Component Could Not Initialize")
             Return False
