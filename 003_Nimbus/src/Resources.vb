@@ -285,6 +285,11 @@ Partial Public Class Effect
         For i = 0 To Me.Techniques1.Count - 1
 
             For j = 0 To Techniques1.Item(i).Annotat.Count - 1
+                ann = Me.Techniques1.Item(i).Annotat.Item(j)
+                If ann.Disposed = False Then
+                    ann.Dispose()
+                End If
+                ann = Nothing
                 Me.Techniques1.Item(i).Annotat.Item(j) = ann
             Next
             If Not Techniques1.Item(i).Passesdesc Is Nothing Then
@@ -298,12 +303,12 @@ Partial Public Class Effect
                     Techniques1.Item(i).Passesdesc.Clear()
                 End If
                 Techniques1.Item(i).Passesdesc = Nothing
-                If Not Techniques1.Item(i).Script Is Nothing Then
-                    If Not Techniques1.Item(i).Script.Disposed Then
-                        Techniques1.Item(i).Script.Dispose()
-                    End If
-                    Techniques1.Item(i).Script = Nothing
+            End If
+            If Not Techniques1.Item(i).Script Is Nothing Then
+                If Not Techniques1.Item(i).Script.Disposed Then
+                    Techniques1.Item(i).Script.Dispose()
                 End If
+                Techniques1.Item(i).Script = Nothing
             End If
         Next
         If Not Me.FX Is Nothing Then
@@ -701,7 +706,7 @@ Public Class EffectParameter
         Me.Owner.SetParameterFromHandle(Handle, CType(CType(Me.Value1, Microsoft.DirectX.Vector3), Vector3))
     End Sub
     Private Sub CommitvalueD3DVector4()
-        Me.Owner.SetParameterFromHandle(Handle, CType(CType(Me.Value1, Microsoft.DirectX.Vector4), Vector3))
+        Me.Owner.SetParameterFromHandle(Handle, CType(CType(Me.Value1, Microsoft.DirectX.Vector4), Vector4))
     End Sub
     Private Sub CommitvalueTexture3D()
         Me.Owner.SetParameterFromHandle(Handle, CType(Me.Value1, VolumeTexture))
