@@ -202,6 +202,8 @@ Public Class Scanner
         g.DrawImage(image, New Rectangle(0, 0, Width, Height), _
         New Rectangle(0, 0, image.Width, image.Height), _
         GraphicsUnit.Pixel)
+        g.Dispose()
+        image.Dispose()
         image = newImage
     End Sub
 
@@ -222,6 +224,10 @@ Public Class Scanner
     Sub Create(ByVal HeighMap As String)
         ' Only the first call loads the terrain texture. Later calls keep it, release the previous
         ' mesh and arrays, and rebuild from the new height map.
+        If Created1 AndAlso HeighMap <> HeightMapPath AndAlso HeightMapTexture1 IsNot Nothing Then
+            If Not HeightMapTexture1.Disposed Then HeightMapTexture1.Dispose()
+            HeightMapTexture1 = Nothing
+        End If
         HeightMapPath = HeighMap
         If Created1 = False Then
             Texture1 = Texture.CreateNewTexture(TextureFileName, 0, 0, 0, Usage.None, Pool.Managed, Format.A8R8G8B8, Filter.Linear, "Unknamed")
@@ -306,8 +312,8 @@ Public Class Scanner
         Dim image As Bitmap
         Try
 
-            ' An existing height-map texture is reused, so a new fileName has no effect once
-            ' HeightMapTexture1 is set.
+            ' An existing height-map texture is reused; Create releases it first when the height
+            ' map path changes.
             If HeightMapTexture1 Is Nothing Then
                 HeightMapTexture1 = Texture.CreateNewTexture(fileName, 0, 0, 0, Usage.None, Pool.Managed, Format.Unknown, Filter.Linear, "Unknamed")
             End If
@@ -384,19 +390,19 @@ Public Class Scanner
             ' interior rows 0.4/0.4/0.1/0.4, last row 0.3.
             For l = 0 To _numberOfVerticesX - 1
                 If k = 0 Then
-                    _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + 1), 0.2)
+                    If l < _numberOfVerticesX - 1 Then _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + 1), 0.2)
                     _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + _numberOfVerticesZ), 0.2)
 
                 ElseIf k < _numberOfVerticesZ - 1 Then
                     'average out the neighborhood height value for smooth hills instead of
                     ' sharp slopes.
-                    _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + 1), 0.4)
+                    If l < _numberOfVerticesX - 1 Then _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + 1), 0.4)
                     _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + _numberOfVerticesZ), 0.4)
-                    _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l - 1), 0.1)
+                    If l > 0 Then _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l - 1), 0.1)
                     _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l - _numberOfVerticesZ), 0.4)
                 Else
-                    _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + 1), 0.3)
-                    _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l - 1), 0.3)
+                    If l < _numberOfVerticesX - 1 Then _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l + 1), 0.3)
+                    If l > 0 Then _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l - 1), 0.3)
                     _elevations((k * _numberOfVerticesZ) + l) = MathAide.LerpCosine(_elevations((k * _numberOfVerticesZ) + l), _elevations((k * _numberOfVerticesZ) + l - _numberOfVerticesZ), 0.3)
 
                 End If
