@@ -40,7 +40,7 @@ Public Class ScreenAlignedQuad
         End Get
         Set(ByVal value As Vector3)
             Quad(0).Position = value
-            Quad2(0).Position = New Vector4(value.X, value.Y, value.Z, Quad2(0).Position.Z)
+            Quad2(0).Position = New Vector4(value.X, value.Y, value.Z, Quad2(0).Position.W)
         End Set
     End Property
     Public Property TopRight() As Vector3
@@ -49,7 +49,7 @@ Public Class ScreenAlignedQuad
         End Get
         Set(ByVal value As Vector3)
             Quad(1).Position = value
-            Quad2(1).Position = New Vector4(value.X, value.Y, value.Z, Quad2(1).Position.Z)
+            Quad2(1).Position = New Vector4(value.X, value.Y, value.Z, Quad2(1).Position.W)
         End Set
     End Property
     Public Property BottomLeft() As Vector3
@@ -58,7 +58,7 @@ Public Class ScreenAlignedQuad
         End Get
         Set(ByVal value As Vector3)
             Quad(2).Position = value
-            Quad2(2).Position = New Vector4(value.X, value.Y, value.Z, Quad2(2).Position.Z)
+            Quad2(2).Position = New Vector4(value.X, value.Y, value.Z, Quad2(2).Position.W)
         End Set
     End Property
     Public Property BottomRight() As Vector3
@@ -67,7 +67,7 @@ Public Class ScreenAlignedQuad
         End Get
         Set(ByVal value As Vector3)
             Quad(3).Position = value
-            Quad2(3).Position = New Vector4(value.X, value.Y, value.Z, Quad2(3).Position.Z)
+            Quad2(3).Position = New Vector4(value.X, value.Y, value.Z, Quad2(3).Position.W)
         End Set
     End Property
 
@@ -95,10 +95,10 @@ Public Class ScreenAlignedQuad
             ' Pretransformed vertices skip the device's transform and lighting, so Quad2 lands on
             ' exact pixels whatever the current matrices are.
             StrongInternals.CoreReference.DeviceVar.VertexFormat = VertexFormats.Transformed Or VertexFormats.Texture1
-            StrongInternals.CoreReference.DeviceVar.DrawIndexedUserPrimitives(PrimitiveType.TriangleList, 0, QuadIndices.Length, 2, QuadIndices, True, Quad2)
+            StrongInternals.CoreReference.DeviceVar.DrawIndexedUserPrimitives(PrimitiveType.TriangleList, 0, Quad2.Length, 2, QuadIndices2, True, Quad2)
         Else
             StrongInternals.CoreReference.DeviceVar.VertexFormat = VertexFormats.Position Or VertexFormats.Texture8
-            StrongInternals.CoreReference.DeviceVar.DrawIndexedUserPrimitives(PrimitiveType.TriangleList, 0, QuadIndices.Length, 2, QuadIndices, True, Quad)
+            StrongInternals.CoreReference.DeviceVar.DrawIndexedUserPrimitives(PrimitiveType.TriangleList, 0, Quad.Length, 2, QuadIndices, True, Quad)
         End If
         StrongInternals.CoreReference.RenderManager.ZWriteEnable = zw
         StrongInternals.CoreReference.RenderManager.Clipping = clip
@@ -117,6 +117,9 @@ Public Class ScreenAlignedQuad
     ''' declares them as 16-bit, matching Short.
     ''' </summary>
     Private QuadIndices() As Short = {0, 1, 2, 3, 0, 2}
+    ' Quad2 is ordered top-left, top-right, bottom-left, bottom-right, so its triangles
+    ' share the top-right to bottom-left diagonal.
+    Private QuadIndices2() As Short = {0, 1, 2, 2, 1, 3}
     Private TransformedVertices As Boolean
 
     ' IDisposable
