@@ -251,6 +251,9 @@ Public Class SkyDome
             ' that the value is just stored for the next Create.
             If Value <> RenderTechnique And Created1 Then
                 RenderTechnique = Value
+                ' The effect belongs to the old technique, so it is released before the rebuild
+                If Not SkyShader Is Nothing AndAlso Not SkyShader.Disposed Then SkyShader.Dispose()
+                SkyShader = Nothing
                 ' Re-Create with the new value
                 Create()
             Else
@@ -567,12 +570,13 @@ Public Class SkyDome
                                 Throw ex
                             End Try
                         Catch ex As Exception
+                            Throw
                         End Try
                     End If
                 Else
                     If Path <> "" Then
                         Try
-                            IO.File.Exists(Me.Path)
+                            If IO.File.Exists(Me.Path) = False Then Exit Sub
                         Catch ex As Exception
                             Throw ex
                         End Try
@@ -619,6 +623,7 @@ Public Class SkyDome
             Me.TextureStage.AlphaOperation = Direct3D.TextureOperation.SelectArgument1
             Me.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
             Me.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArgument1
+            Created1 = True
         ElseIf RenderTechnique = SkyTechnique.None AndAlso Texture1 Is Nothing AndAlso Me.Path <> "" Then
             ' A textured dome: the picture at Path, unless a texture was handed in (as a scene file
             ' hands in its own).
@@ -680,6 +685,7 @@ Public Class SkyDome
             SkyShader.EndPass()
             SkyShader.End()
             CoreReference.CullMode = OldCulling
+            CoreReference.RenderManager.FogEnabled = StrongInternals.FogEnabled
 
         End If
     End Sub
@@ -712,6 +718,14 @@ Public Class SkyDome
                     Catch ex As Exception
                     Finally
                         Me.Texture1 = Nothing
+                    End Try
+                End If
+                If Not Me.SkyBoxCubeTexture Is Nothing Then
+                    Try
+                        Me.SkyBoxCubeTexture.Free()
+                    Catch ex As Exception
+                    Finally
+                        Me.SkyBoxCubeTexture = Nothing
                     End Try
                 End If
                 If Not Me.SkyShader Is Nothing Then
