@@ -26,8 +26,12 @@ Public Class TextureBroser
         Set(ByVal value As Texture)
             Tex = value
             ' The preview is cleared first, so Nothing or a texture that is not yet created
-            ' leaves it empty instead of showing the previous image.
+            ' leaves it empty instead of showing the previous image, which is disposed.
+            Dim OldImage As System.Drawing.Image = PictureBox1.BackgroundImage
             Me.PictureBox1.BackgroundImage = Nothing
+            If Not OldImage Is Nothing Then
+                OldImage.Dispose()
+            End If
             If (Not Tex Is Nothing) AndAlso Tex.Created Then
                 Me.PictureBox1.BackgroundImage = Tex.ToBitmap
             End If
@@ -49,15 +53,21 @@ Public Class TextureBroser
                     ' supplied through the Texture property.
                     If Not Tex Is Nothing Then
                         Tex.Dispose()
+                        Tex = Nothing
                     End If
                     ' The texture is named from the file name without its extension; for
                     ' example, "C:\maps\grass.dds" gives "grass".
                     Tex = Nimbus.Texture.CreateNewTexture(TexFile, 0, 0, 0, Usage.None, Pool.Managed, Format.Unknown, Filter.Linear, System.IO.Path.GetFileNameWithoutExtension(TexFile))
+                    Dim OldImage As System.Drawing.Image = PictureBox1.BackgroundImage
                     PictureBox1.BackgroundImage = Tex.ToBitmap
+                    If Not OldImage Is Nothing Then
+                        OldImage.Dispose()
+                    End If
 
                 End If
             Catch ex As Exception
                 Me.PictureBox1.BackgroundImage = Nothing
+                Throw
             End Try
         End Set
     End Property
