@@ -261,6 +261,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
+                    noise.SetValue(Direct3D.EffectHandle.FromString("SPOT_TEX_SIZE"), Ancho)
                     ' The colours are pushed only when both are set. Otherwise the shader runs
                     ' with whatever values its own source gives color1 and color2.
                     If NoiseColor1 <> Color.Empty And NoiseColor2 <> Color.Empty Then
@@ -289,10 +290,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    If NoiseColor1 <> Color.Empty And NoiseColor1 <> Color.Empty Then
-
-                        noise.SetValue(Direct3D.EffectHandle.FromString("SPOT_TEX_SIZE"), Ancho)
-                    End If
+                    noise.SetValue(Direct3D.EffectHandle.FromString("SPOT_TEX_SIZE"), Ancho)
                     Direct3D.TextureLoader.FillTexture(CType(tex3.D3DTexture, Direct3D.Texture), noise)
                     compiler.Dispose()
                     compiler = Nothing
