@@ -74,11 +74,12 @@ Partial Public Class Texture
     Public ReadOnly Property FileDirectory() As String Implements ITextureResource.FileDirectory
         Get
             ' VB's <> treats Nothing as "", so a null path also returns "". GetFullPath
-            ' resolves a relative path against the current directory. Invalid characters raise
-            ' ArgumentException and give ""; other exceptions pass through.
+            ' resolves a relative path against the current directory, and the folder that holds
+            ' the file is returned. Invalid characters raise ArgumentException and give "";
+            ' other exceptions pass through.
             If FilePathCopy <> "" Then
                 Try
-                    Return Path.GetFullPath(FilePathCopy)
+                    Return Path.GetDirectoryName(Path.GetFullPath(FilePathCopy))
                 Catch ex As ArgumentException
                     Return ""
                 End Try
@@ -635,6 +636,7 @@ Partial Public Class Texture
                                           tempSurface, _
                                           New System.Drawing.Rectangle(0, 0, Desc.Width, Desc.Height), _
                                           FilterCopy, 0)
+                tempSurface.Dispose()
 
                 If Not backUp Is Nothing Then
                     backUp.Close()
@@ -839,9 +841,9 @@ Partial Public Class Texture
                     Dim textureStream As Microsoft.DirectX.GraphicsStream = Texture1.LockRectangle(0, Direct3D.LockFlags.ReadOnly)
                     ' create a byte array
                     Data = Nothing
-                    Dim tempData(description.Height * description.Width - 1) As Byte
+                    Dim tempData(description.Height * description.Width * 4 - 1) As Byte
                     ' read the graphStream directly to the byte array
-                    tempData = textureStream.Read(GetType(Byte), New Integer() {description.Height * description.Width})
+                    tempData = textureStream.Read(GetType(Byte), New Integer() {description.Height * description.Width * 4})
                     ' return the data read from the texture
                     Data = tempData
                     Texture1.UnlockRectangle(0)
@@ -1044,9 +1046,9 @@ Partial Public Class Texture
         If Not usage1 = 0 And Texture1.LevelCount > 1 Then
             Description.Usage = Description.Usage Or Direct3D.Usage.AutoGenerateMipMap
         ElseIf usage1 = 0 And Texture1.LevelCount > 1 Then
-            ' This assigns rather than ORs, so other usage flags such as Dynamic or
-            ' RenderTarget are dropped from the new texture.
-            Description.Usage = Direct3D.Usage.AutoGenerateMipMap
+            ' The flag is ORed in, so other usage flags such as Dynamic or
+            ' RenderTarget are kept on the new texture.
+            Description.Usage = Description.Usage Or Direct3D.Usage.AutoGenerateMipMap
         End If
         If ReturnFormat > 1 Then
             ReturnFormat = 0
@@ -1160,7 +1162,7 @@ Partial Public Class Texture
                         ' BEGIN DXT CODE
                         FileExtension = Path.GetExtension(FilePath)
                         ' set the right extension if it's not correct
-                        If FileExtension.ToLower <> ".dds" Then FilePath = Path.GetDirectoryName(FilePath) & "\" & Path.GetFileNameWithoutExtension(FilePath) & ".dds"
+                        If FileExtension.ToLower <> ".dds" Then FilePath = Path.ChangeExtension(FilePath, ".dds")
 
                         ' Create the empty Compress destination texture
                         C_Texture = New Direct3D.Texture(StrongInternals.CoreReference.Direct3DDevice, Width, Height, Texture1.LevelCount, _
@@ -1214,8 +1216,8 @@ Partial Public Class Texture
                     ' verify the file format extension
                     Try
                         FileExtension = Path.GetExtension(FilePath)
-                        If FileExtension.ToLower <> "." & ImageFileFormat.ToString Then
-                            FilePath = Path.GetDirectoryName(FilePath) & "/" & Path.GetFileNameWithoutExtension(FilePath) & "." & ImageFileFormat.ToString()
+                        If FileExtension.ToLower <> "." & ImageFileFormat.ToString.ToLower Then
+                            FilePath = Path.ChangeExtension(FilePath, "." & ImageFileFormat.ToString())
                         End If
                     Catch ex As IO.IOException
                     End Try
@@ -1419,7 +1421,8 @@ Partial Public Class Texture
     ''' <returns>A New Texture Object</returns>
     Public Shared Function FromTexture(ByVal SrcTexture As Texture, ByVal Width As Integer, ByVal Height As Integer, Optional ByVal MipLevels As Integer = 0, Optional ByVal Format As Direct3D.Format = Direct3D.Format.Unknown, Optional ByVal Pool As Direct3D.Pool = Direct3D.Pool.Managed, Optional ByVal Filter As Direct3D.Filter = Direct3D.Filter.Linear) As Texture
         ' Returns Nothing when SrcTexture is Nothing; otherwise SrcTexture.Texture1 must
-        ' exist. The new texture is created in the source's device format.
+        ' exist. The new texture is created in Format, or in the source's device format when
+        ' Format is Unknown.
         Dim NewTexture As Texture = Nothing
         If Not SrcTexture Is Nothing Then
             NewTexture = New Texture
@@ -1446,8 +1449,9 @@ Partial Public Class Texture
             desc = SrcTexture.Texture1.GetLevelDescription(0)
 
             ' Create the new texture
+            If Format = Direct3D.Format.Unknown Then Format = desc.Format
             NewTexture.Texture1 = New Direct3D.Texture(StrongInternals.CoreReference.Direct3DDevice, Width, Height, MipLevels, Usage1, _
-                                                        desc.Format, Pool)
+                                                        Format, Pool)
 
             NewTexture.Created1 = True
 
@@ -1506,7 +1510,9 @@ Partial Public Class Texture
 
             ' Level 0 goes through an in-memory PNG so GDI+ can decode it into a Bitmap.
             bitmapBuffer = SurfaceLoader.SaveToStream(Direct3D.ImageFileFormat.Png, Texture1.GetSurfaceLevel(0))
-            bitmap = DirectCast(Image.FromStream(bitmapBuffer), Bitmap)
+            Dim decoded As Image = Image.FromStream(bitmapBuffer)
+            bitmap = New Bitmap(decoded)
+            decoded.Dispose()
             bitmapBuffer.Close()
             bitmapBuffer.Dispose()
             bitmapBuffer = Nothing
@@ -1744,6 +1750,7 @@ Partial Public Class Texture
         ' resize, convert and build mips in one call. A Width or Height of 0 takes the image's
         ' size, and MipLevels of 0 builds a full chain.
         Dim DSS As Microsoft.DirectX.GraphicsStream = TextureLoader.SaveToStream(FileFormat, C_Texture)
+        C_Texture.Dispose()
         C_Texture = TextureLoader.FromStream(StrongInternals.CoreReference.Direct3DDevice, DSS, Width, Height, MipLevels, Usage, Format, Pool, Filter, Filter, 0)
         DSS.Dispose()
         Return C_Texture
@@ -1753,6 +1760,7 @@ Partial Public Class Texture
         ' when this runs.
         Dim C_Texture As New Direct3D.Texture(StrongInternals.CoreReference.Direct3DDevice, Bitmap, Direct3D.Usage.Dynamic, Direct3D.Pool.Default)
         Dim DSS As Microsoft.DirectX.GraphicsStream = TextureLoader.SaveToStream(FileFormat, C_Texture)
+        C_Texture.Dispose()
         ' The colour key is applied during this load: pixels equal to TransparentColor become
         ' transparent black.
         C_Texture = TextureLoader.FromStream(StrongInternals.CoreReference.Direct3DDevice, DSS, Width, Height, MipLevels, Usage, Format, Pool, Filter, Filter, TransparentColor.ToArgb)
@@ -1790,10 +1798,15 @@ Partial Public Class Texture
         End If
         ' Rebuilds the texture from the DDS snapshot in backUp using Description's size,
         ' usage, format and pool, so the Format, Pool and Usage setters only take effect here.
-        ' backUp must already hold a snapshot, which is why every method that writes pixels
-        ' refreshes it. FilterCopy serves as both the image and the mip filter, and a
-        ' TransparentColorCopy of zero loads without a colour key.
-        Texture1 = TextureLoader.FromStream(StrongInternals.CoreReference.Direct3DDevice, backUp, Description.Width, Description.Height, MipLevelsCopy, Description.Usage, Description.Format, Description.Pool, FilterCopy, FilterCopy, TransparentColorCopy)
+        ' backUp normally holds a snapshot, refreshed by every method that writes pixels;
+        ' without one an empty texture of that description is created. FilterCopy serves as
+        ' both the image and the mip filter, and a TransparentColorCopy of zero loads without
+        ' a colour key.
+        If backUp Is Nothing Then
+            Texture1 = New Direct3D.Texture(StrongInternals.CoreReference.Direct3DDevice, Description.Width, Description.Height, MipLevelsCopy, Description.Usage, Description.Format, Description.Pool)
+        Else
+            Texture1 = TextureLoader.FromStream(StrongInternals.CoreReference.Direct3DDevice, backUp, Description.Width, Description.Height, MipLevelsCopy, Description.Usage, Description.Format, Description.Pool, FilterCopy, FilterCopy, TransparentColorCopy)
+        End If
         Created1 = True
     End Sub
 
@@ -1818,9 +1831,8 @@ Partial Public Class Texture
         ' spherical maps for shaders or balls with reflect or reflect-blur 
         ' procedures.
         Dim Data1(,) As Integer = GetData()
-        ' NewData refers to the same array as Data1; assigning an array copies the reference,
-        ' not the pixels.
-        Dim NewData(,) As Integer = Data1
+        ' NewData is a separate copy of Data1, so reads always see the original pixels.
+        Dim NewData(,) As Integer = DirectCast(Data1.Clone(), Integer(,))
         ' PI holds 2π, one full turn across the width.
         Dim PI As Double = (Math.PI * 2)
         ' Height must be greater than 1, because Phiangle divides by Height - 1.
@@ -1839,9 +1851,9 @@ Partial Public Class Texture
                 ' The following makes sure we carry colors from the original source 
                 ' without having to throw some type of error.
                 If NewX < 0 Or NewX > Description.Width - 1 Then
-                    NewData(y, NewX) = Color.Red.ToArgb
+                    NewData(x, y) = Color.Red.ToArgb
                 Else
-                    NewData(y, x) = Data1(NewX, y)
+                    NewData(x, y) = Data1(NewX, y)
                 End If
             Next x
         Next y
@@ -1907,10 +1919,17 @@ Partial Public Class Texture
 
         ' generate MipLevels if neccessary
         Try
-            ' GenerateMipSubLevels is called only when the usage lacks AutoGenerateMipMap. A
-            ' failure is logged, not thrown.
+            ' Without AutoGenerateMipMap each lower level is copied from the matching source
+            ' level; otherwise GenerateMipSubLevels is called. A failure is logged, not thrown.
             Dim usage1 As Integer = Description.Usage And Direct3D.Usage.AutoGenerateMipMap
-            If usage1 = 0 Then Texture.Texture1.GenerateMipSubLevels()
+            If usage1 = 0 Then
+                For lvl As Integer = 1 To Math.Min(Texture.Texture1.LevelCount, Texture1.LevelCount) - 1
+                    SurfaceLoader.FromSurface(Texture.Texture1.GetSurfaceLevel(lvl), Texture1.GetSurfaceLevel(lvl), _
+                                              Direct3D.Filter.Linear, 0)
+                Next
+            Else
+                Texture.Texture1.GenerateMipSubLevels()
+            End If
         Catch ex As Exception
             Debugger.Log(5, "Texture Clone", "Warnings: MipMaps could not be generated.")
         End Try
