@@ -701,7 +701,7 @@ Public Class TextureStage
     Public Sub ApplyTransparencyBlending()
         StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaOperation, CInt(TextureOperation.Add))
         StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument0, CInt(TextureArgument.Texture))
-        StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument1, CInt(TextureArgument.Diffuse))
+        StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument1, CInt(TextureArgument.Diffuse))
 
     End Sub
     ''' <summary>
