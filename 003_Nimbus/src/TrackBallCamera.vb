@@ -155,6 +155,7 @@ Public Class TrackBallCamera
     Public Sub Orbit(ByVal Horizontal As Boolean, ByVal Vertical As Boolean, ByVal Speed As Single)
         ' With both directions off, any current orbit settings are kept.
         If Not Horizontal AndAlso Not Vertical Then Return
+        If Not Orbit1 Then Timer.GetElapsedTime()
         Orbit1 = True
         OrbitH = Horizontal
         OrbitV = Vertical
