@@ -19,7 +19,7 @@ Public Class TransformedScreenQuad
     ''' <summary>
     ''' Indicates that the Pipeline goes through Nimbus PostProcessor before presenting the Texture
     ''' </summary>
-    UserDefined = 0
+    UserDefined = 1
   End Enum
 #End Region 'Enums
 #Region "Private Members"
@@ -164,7 +164,7 @@ Public Class TransformedScreenQuad
       StrongInternals.CoreReference.Direct3DDevice.VertexDeclaration = Declaration
       ' Draws two triangles from the Short index array. The True flag marks the indices as
       ' 16-bit and must match that array type.
-      StrongInternals.CoreReference.Direct3DDevice.DrawIndexedUserPrimitives(Microsoft.DirectX.Direct3D.PrimitiveType.TriangleList, 0, Me.RenderTargetIndices.Length, 2, Me.RenderTargetIndices, True, Me.Quad)
+      StrongInternals.CoreReference.Direct3DDevice.DrawIndexedUserPrimitives(Microsoft.DirectX.Direct3D.PrimitiveType.TriangleList, 0, Me.Quad.Length, 2, Me.RenderTargetIndices, True, Me.Quad)
       StrongInternals.CoreReference.RenderManager.ZWriteEnable = PreviousZWrite
       StrongInternals.CoreReference.RenderManager.Clipping = PreviousClipping
       StrongInternals.CoreReference.RenderManager.Lighting = PreviousLighting
@@ -178,7 +178,7 @@ Public Class TransformedScreenQuad
       ' Only the vertex declaration is set here. All other states, and the texture binding, are
       ' left as the caller set them.
       StrongInternals.CoreReference.Direct3DDevice.VertexDeclaration = Declaration
-      StrongInternals.CoreReference.Direct3DDevice.DrawIndexedUserPrimitives(Microsoft.DirectX.Direct3D.PrimitiveType.TriangleList, 0, Me.RenderTargetIndices.Length, 2, Me.RenderTargetIndices, True, Me.Quad)
+      StrongInternals.CoreReference.Direct3DDevice.DrawIndexedUserPrimitives(Microsoft.DirectX.Direct3D.PrimitiveType.TriangleList, 0, Me.Quad.Length, 2, Me.RenderTargetIndices, True, Me.Quad)
 
     End If
 
