@@ -356,7 +356,7 @@ Public Structure FVFPositionColored
         0, 0, Direct3D.DeclarationType.Float3, Direct3D.DeclarationMethod.Default, _
         Direct3D.DeclarationUsage.Position, 0), New Direct3D.VertexElement( _
         0, 12, Direct3D.DeclarationType.Color, Direct3D.DeclarationMethod.Default, _
-        Direct3D.DeclarationUsage.Color, &H1), Microsoft.DirectX.Direct3D.VertexElement.VertexDeclarationEnd})
+        Direct3D.DeclarationUsage.Color, 0), Microsoft.DirectX.Direct3D.VertexElement.VertexDeclarationEnd})
 
     ' Initialize the custom vertex.
     Sub New(ByVal Pos As Vector3, ByVal Color As Drawing.Color)
@@ -739,7 +739,7 @@ Public Structure FVFPositionNormalTexturedBinormalTangent
         Dim MissingTextures As Boolean = True
         Dim HasNormalData As Boolean = True
         Dim verts() As FVFPositionNormalTexturedBinormalTangent = _
-            CType(objmesh.LockVertexBuffer(GetType(FVFPositionNormalTexturedBinormalTangent), Direct3D.LockFlags.None, objmesh.NumberVertices - 1), FVFPositionNormalTexturedBinormalTangent())
+            CType(objmesh.LockVertexBuffer(GetType(FVFPositionNormalTexturedBinormalTangent), Direct3D.LockFlags.None, objmesh.NumberVertices), FVFPositionNormalTexturedBinormalTangent())
 
         For i = 0 To verts.Length - 1
             ' Vector3.Empty has length 0, so a single vertex with a zero-length normal makes
@@ -776,7 +776,7 @@ Public Structure FVFPositionNormalTexturedBinormalTangent
             objmesh.ComputeTangent(0, 0, -1, 0)
 
             ' compute binormals
-            verts = CType(objmesh.LockVertexBuffer(GetType(FVFPositionNormalTexturedBinormalTangent), Direct3D.LockFlags.None, objmesh.NumberVertices - 1), FVFPositionNormalTexturedBinormalTangent())
+            verts = CType(objmesh.LockVertexBuffer(GetType(FVFPositionNormalTexturedBinormalTangent), Direct3D.LockFlags.None, objmesh.NumberVertices), FVFPositionNormalTexturedBinormalTangent())
 
             For i = 0 To verts.Length - 1
                 ' Binormal is Tangent cross Normal, and swapping the operands flips its direction.
