@@ -67,10 +67,11 @@ Partial Public Class CubeTexture
     Public ReadOnly Property FileDirectory() As String Implements ITextureResource.FileDirectory
         Get
             ' Nothing and "" both compare equal to "" here, so either gives "". A relative
-            ' path is resolved against the current directory.
+            ' path is resolved against the current directory, and the folder that holds the
+            ' file is returned.
             If FilePathCopy <> "" Then
                 Try
-                    Return Path.GetFullPath(FilePathCopy)
+                    Return Path.GetDirectoryName(Path.GetFullPath(FilePathCopy))
                 Catch ex As ArgumentException
                     Return ""
                 End Try

@@ -75,7 +75,7 @@ Partial Public Class VolumeTexture
             ' with ArgumentException. Other path exceptions still propagate.
             If FilePathCopy <> "" Then
                 Try
-                    FileDirectory = System.IO.Path.GetFullPath(FilePathCopy)
+                    FileDirectory = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(FilePathCopy))
                 Catch pArgumentException As System.ArgumentException
                     FileDirectory = ""
                 End Try
@@ -144,6 +144,7 @@ Partial Public Class VolumeTexture
                 ' texture registered under name1.
                 If ResourceManager.IsRegistered(Me) = False Then StrongInternals.CoreReference.ResourceManager1.RegisterTexture(Me, name1)
                 If System.IO.File.Exists(FilePathCopy) Then
+                    Free()
                     ' FilterCopy is used as both the image filter and the mip filter.
                     Texture1 = Direct3D.TextureLoader.FromVolumeFile(StrongInternals.CoreReference.Direct3DDevice, FilePathCopy, WidthCopy, HeightCopy, DepthCopy, MipLevelsCopy, UsageCopy, FormatCopy, PoolCopy, FilterCopy, FilterCopy, TransparentColorCopy, Info)
                     desc = Texture1.GetLevelDescription(0)
@@ -501,7 +502,10 @@ Partial Public Class VolumeTexture
             End Try
             Try
                 If Not D3D Is Nothing Then
-                    D3D.UnlockBox(0)
+                    Try
+                        D3D.UnlockBox(0)
+                    Catch pUnlockException As Exception
+                    End Try
                     intaa = Nothing
                     D3D.Dispose()
                     D3D = Nothing
