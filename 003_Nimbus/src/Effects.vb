@@ -304,6 +304,14 @@ Partial Public Class Effect
         End If
 
         ' Set after the teardown, so the teardown disposes the previous stream and not this one.
+        ' A stream kept by a failed compile had no teardown, so it is released here.
+        If Not streambackup Is Nothing AndAlso Not streambackup Is Stream Then
+            Try
+                streambackup.Dispose()
+            Catch ex As Exception
+
+            End Try
+        End If
         streambackup = Stream
        
         CompilationErrors = ""
@@ -440,6 +448,7 @@ Partial Public Class Effect
     Public Sub Create() Implements IResource.Create
 
         Dim OutputErrors As String
+        Dim IncludeErrors As String = ""
 
         If Created1 Then
             If Not FX Is Nothing Then
@@ -509,7 +518,7 @@ Partial Public Class Effect
                 Dim CopyString As String = stringbackup
                 ' The directory gets a trailing "\" because include names are appended to it
                 ' directly. For example, "fx\water.fx" gives "fx\".
-                PerformInclude(CopyString, System.IO.Path.GetDirectoryName(FilePath1) & "\", OutputErrors)
+                PerformInclude(CopyString, System.IO.Path.GetDirectoryName(FilePath1) & "\", IncludeErrors)
 
                 ' This overload always compiles with no shader flags.
                 FX = Direct3D.Effect.FromString(StrongInternals.CoreReference.Direct3DDevice, CopyString, Nothing, Nothing, Nothing, Nothing, OutputErrors)
@@ -522,6 +531,8 @@ Partial Public Class Effect
         Catch ex As Exception
 
         End Try
+        ' The compiler writes its own errors over OutputErrors, so the include errors go first.
+        OutputErrors = IncludeErrors & OutputErrors
 
         If FX Is Nothing Then
             Debugger.Log(1, "Effect", "Errors: " & OutputErrors)
@@ -602,13 +613,19 @@ Partial Public Class Effect
 
             If searchInt >= 0 Then
                 ' The name runs from the first "<" or quote after the directive to its closing ">"
-                ' or quote.
-                Dim searchIntOpen As Integer = EffectFile.IndexOfAny(New Char() {"<"c, """"c}, searchInt)
+                ' or quote, on the directive's line; a directive without them is left as it is.
+                Dim lineEnd As Integer = EffectFile.IndexOf(vbLf, searchInt)
+                If lineEnd < 0 Then lineEnd = EffectFile.Length
+                Dim searchIntOpen As Integer = EffectFile.IndexOfAny(New Char() {"<"c, """"c}, searchInt, lineEnd - searchInt)
                 Dim searchIntEnd As Integer = -1
                 If searchIntOpen >= 0 AndAlso EffectFile.Chars(searchIntOpen) = """"c Then
-                    searchIntEnd = EffectFile.IndexOf(""""c, searchIntOpen + 1)
+                    searchIntEnd = EffectFile.IndexOf(""""c, searchIntOpen + 1, lineEnd - searchIntOpen - 1)
                 ElseIf searchIntOpen >= 0 Then
-                    searchIntEnd = EffectFile.IndexOf(">"c, searchIntOpen + 1)
+                    searchIntEnd = EffectFile.IndexOf(">"c, searchIntOpen + 1, lineEnd - searchIntOpen - 1)
+                End If
+                If searchIntEnd < 0 Then
+                    searchInt += "#include".Length
+                    Continue Do
                 End If
 
                 Dim IncludeName As String = EffectFile.Substring(searchInt, searchIntEnd - searchInt + 1)
