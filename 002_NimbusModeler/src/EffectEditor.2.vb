@@ -96,12 +96,19 @@ Partial Public Class EffectEditor
 
             If IncludeCounter >= 0 Then
                 'We must seperate the name of the include file
-                Dim IncludeOpen As Integer = EffectFile.IndexOfAny(New Char() {"<"c, """"c}, IncludeCounter)
+                ' The name stands on the directive's line; a directive without one is left as it is.
+                Dim IncludeLineEnd As Integer = EffectFile.IndexOf(vbLf, IncludeCounter)
+                If IncludeLineEnd < 0 Then IncludeLineEnd = EffectFile.Length
+                Dim IncludeOpen As Integer = EffectFile.IndexOfAny(New Char() {"<"c, """"c}, IncludeCounter, IncludeLineEnd - IncludeCounter)
                 Dim IncludeIndexEnd As Integer = -1
                 If IncludeOpen >= 0 AndAlso EffectFile.Chars(IncludeOpen) = """"c Then
-                    IncludeIndexEnd = EffectFile.IndexOf(""""c, IncludeOpen + 1)
+                    IncludeIndexEnd = EffectFile.IndexOf(""""c, IncludeOpen + 1, IncludeLineEnd - IncludeOpen - 1)
                 ElseIf IncludeOpen >= 0 Then
-                    IncludeIndexEnd = EffectFile.IndexOf(">"c, IncludeOpen + 1)
+                    IncludeIndexEnd = EffectFile.IndexOf(">"c, IncludeOpen + 1, IncludeLineEnd - IncludeOpen - 1)
+                End If
+                If IncludeIndexEnd < 0 Then
+                    IncludeCounter += "#include".Length
+                    Continue Do
                 End If
                 ' Takes the text from "#include" through the closing ">" or quote. For "#include
                 ' <lib//n.fxh>" the name becomes "lib\n.fxh".
