@@ -127,12 +127,15 @@ Public Class EffectJobTests
         Dim Folder As String = ScratchFolder()
         File.WriteAllText(Path.Combine(Folder, "good.fx"), "float Gain = 1;" & vbLf & Technique)
         File.WriteAllText(Path.Combine(Folder, "bad.fx"), "#endif" & vbLf & Technique)
+        File.WriteAllText(Path.Combine(Folder, "partial.fx"), "#include <missing.fxh>" & vbLf & Technique)
         Dim Effects As Integer = Globals.NimbusScene.EffectCount
         Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), Sub(Box) Box.Close())
         Assert.Equal(Effects, Globals.NimbusScene.EffectCount)
-        Dim Seen = Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), PickFile(Folder, """good.fx"" ""bad.fx"""), Sub(Box) Box.Close())
+        Dim Seen = Answering(Sub() Main.LoadEffectFromFileToolStripMenuItem.PerformClick(), PickFile(Folder, """good.fx"" ""bad.fx"" ""partial.fx"""), Sub(Box) Box.Close())
         Assert.Equal("FX Compiler Error", Seen(1))
-        Assert.Equal(Effects + 1, Globals.NimbusScene.EffectCount)
+        ' The file whose include is missing is added, with the missing include named as a warning.
+        Assert.Equal("Warnings", Seen(2))
+        Assert.Equal(Effects + 2, Globals.NimbusScene.EffectCount)
         Assert.Equal("good", Main.SelectedObjectTree.Nodes("Effects").Nodes("HLSL").Nodes(Effects).Text)
     End Sub
 End Class

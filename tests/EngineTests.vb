@@ -43,4 +43,63 @@ Public Class EngineTests
         Assert.True(Geom.MouseIntersectsGeometry(New Vector3(Core.BackBufferWidth / 2.0F, Core.BackBufferHeight / 2.0F, 0), Core))
         Assert.False(Geom.MouseIntersectsGeometry(New Vector3(1, 1, 0), Core))
     End Sub
+
+    <Fact>
+    Public Sub GeneratedTangentsGiveTheLastVertexItsBinormal()
+        Dim Core As Core = StartCore()
+        Dim Plain As Microsoft.DirectX.Direct3D.Mesh = MakeQuad().D3DMesh.Clone(Microsoft.DirectX.Direct3D.MeshFlags.SystemMemory, Microsoft.DirectX.Direct3D.VertexFormats.Position Or Microsoft.DirectX.Direct3D.VertexFormats.Normal Or Microsoft.DirectX.Direct3D.VertexFormats.Texture1, Core.Direct3DDevice)
+        FVFPositionNormalTexturedBinormalTangent.GenerateTangents(Plain)
+        Dim Vertices() As FVFPositionNormalTexturedBinormalTangent = CType(Plain.LockVertexBuffer(GetType(FVFPositionNormalTexturedBinormalTangent), Microsoft.DirectX.Direct3D.LockFlags.ReadOnly, Plain.NumberVertices), FVFPositionNormalTexturedBinormalTangent())
+        Plain.UnlockVertexBuffer()
+        ' Every vertex of the quad, the last one too, gets Tangent x Normal as its binormal.
+        For Each Vertex As FVFPositionNormalTexturedBinormalTangent In Vertices
+            Assert.Equal(1.0F, Vertex.Binormal.Length(), 3)
+        Next
+    End Sub
+
+    ' Two passes of one pixel shader, run by the technique's Script annotation.
+    Private Shared Function ScriptedEffect(ByVal Script As String) As Effect
+        Dim Made As New Effect
+        Made.Create("int N = 1;" & vbLf & "float4 PS() : COLOR { return 1; }" & vbLf &
+                    "technique T <string Script = """ & Script & """;> { pass P0 { PixelShader = compile ps_2_0 PS(); } pass P1 { PixelShader = compile ps_2_0 PS(); } }")
+        Made.Begin()
+        Return Made
+    End Function
+
+    <Fact>
+    Public Sub DrawBufferInATechniqueScriptDrawsTheQuad()
+        StartCore()
+        Dim Made As Effect = ScriptedEffect("Draw=Buffer; Pass=P0;")
+        Assert.Equal(-2, Made.BeginPass(0))
+        Made.EndPass()
+        Made.End()
+    End Sub
+
+    <Fact>
+    Public Sub TechniqueScriptRunsTheLoopThatFollowsAnother()
+        StartCore()
+        Dim Made As Effect = ScriptedEffect("LoopByCount=N; Pass=P0; LoopEnd; LoopByCount=N; Pass=P1; LoopEnd;")
+        Assert.Equal(-1, Made.BeginPass(0))
+        Made.EndPass()
+        Assert.Equal(-1, Made.BeginPass(1))
+        Made.EndPass()
+        Made.End()
+    End Sub
+
+    <Fact>
+    Public Sub FogStaysOnAfterACloudSkyIsDrawn()
+        Dim Core As Core = StartCore()
+        Dim Haze As New Fog
+        Haze.Create()
+        Haze.Enabled = True
+        Dim Sky As New SkyDome
+        Sky.Technique = SkyDome.SkyTechnique.DynamicSphericalClouds
+        Sky.Create()
+        Sky.Render(0.1)
+        Dim FogOn As Boolean = Core.Direct3DDevice.RenderState.FogEnable
+        Haze.Enabled = False
+        Sky.Dispose()
+        ' The sky turns fog off for itself only; the objects drawn after it are fogged again.
+        Assert.True(FogOn)
+    End Sub
 End Class

@@ -33,4 +33,38 @@ Public Class SceneTests
         Assert.Equal(-2.0F, Geom.BoundingBox.Min.Y, 3)
         Assert.Equal(3.0F, Geom.BoundingBox.Max.Z, 3)
     End Sub
+
+    <Fact>
+    Public Sub OpeningASceneFileInTheSameSceneKeepsOnlyTheFilesBillboards()
+        Dim Core As Core = StartCore()
+        Dim Scene As New NimbusScene(Core, False)
+        Dim Sign As New Billboard
+        Sign.Name = "Sign"
+        Sign.Create()
+        Scene.AddBillboard(Sign)
+        Dim ScenePath As String = IO.Path.Combine(ScratchFolder(), "sign.ns")
+        Scene.SaveScene(ScenePath)
+        Scene.LoadScene(ScenePath)
+        Assert.Equal(1, Scene.BillboardCount)
+        Assert.Equal("Sign", Scene.Billboard(0).Name)
+    End Sub
+
+    <Fact>
+    Public Sub AFrameWithACameraAddedAfterTheLastOneWasRemovedMovesTheObjects()
+        Dim Core As Core = StartCore()
+        Dim Scene As New NimbusScene(Core, False)
+        Scene.AddCamera(New TrackBallCamera)
+        Scene.RemoveObject(0, NimbusScene.ObjectType.Camera)
+        Scene.AddCamera(New TrackBallCamera)
+        Dim Shape As New Box
+        Shape.Width = 2 : Shape.Height = 2 : Shape.Depth = 2
+        Shape.Subdivisions = 1 : Shape.TextureTile = 1 : Shape.Color = Color.Green
+        Dim Made As New Geometry
+        Made.Create(Shape)
+        Scene.AddGeometry(Made)
+        Made.Position = New Vector3(1, 2, 3)
+        ' The scene's frame step, as the Core's FrameMove runs it.
+        Scene.GetType().GetMethod("OnFrameMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Scene, New Object() {0.0})
+        Assert.Equal(3.0F, Made.World.M43, 3)
+    End Sub
 End Class

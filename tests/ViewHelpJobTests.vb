@@ -203,6 +203,20 @@ Public Class ViewHelpJobTests
     End Sub
 
     <Fact>
+    Public Sub PreviewOrbitStartsFromTheSetAngle()
+        Dim Main As MainForm = StartModeler()
+        Dim Eye As Nimbus.Vector3
+        Answering(Sub() Click(Main, "PreviewSceneToolStripMenuItem_Click"),
+                  Sub(Box)
+                      Eye = CType(Box.GetType().GetField("camera", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box), TrackBallCamera).Position
+                      Box.Close()
+                  End Sub)
+        ' The preview sets the camera 20 away at -89.9 degrees round and 5.7 up, then orbits 0.9 degrees a second.
+        Assert.Equal(CSng(20 * Math.Sin(Math.PI * 5.7 / 180)), Eye.Y, 2)
+        Assert.True(Eye.Z < -19.8F, "Eye.Z = " & Eye.Z)
+    End Sub
+
+    <Fact>
     Public Sub ToolsAndHelpWindowsOpen()
         Dim Main As MainForm = StartModeler()
         Main.RadianToDegreeConverterToolStripMenuItem.PerformClick()
