@@ -725,9 +725,8 @@ Partial Public Class Geometry
         Dim ProjectionMatrix As Microsoft.DirectX.Matrix = CoreReference.Projection
         Dim ViewMatrix As Microsoft.DirectX.Matrix = CoreReference.View
 
-        Dim count As Integer = Me.objMesh.NumberVertices
-        Dim VBdata As GraphicsStream = Me.objMesh.VertexBuffer.Lock(0, 0, LockFlags.ReadOnly)
-        Dim Vertices() As CustomVertex.PositionOnly = ReadVertexPositions(VBdata, count, Me.objMesh.NumberBytesPerVertex)
+        Dim Vertices() As FVFPosition = Nothing
+        GetVertices(Vertices)
         Dim i As Integer, v2d As Vector3
         Dim IsIntersecting As Boolean
         For i = 0 To Vertices.Length - 1
@@ -745,19 +744,8 @@ Partial Public Class Geometry
                 IntersectedVertices.Add(Vertices(i).Position)
             End If
         Next
-        ' The unlock must come after the loop, since the vertices are read while the buffer is
-        ' locked.
-        Me.objMesh.VertexBuffer.Unlock()
         If IsIntersecting Then Return True
         Return False
-    End Function
-    Private Shared Function ReadVertexPositions(ByVal Data As GraphicsStream, ByVal Count As Integer, ByVal Stride As Integer) As CustomVertex.PositionOnly()
-        Dim Result(Count - 1) As CustomVertex.PositionOnly
-        For Index As Integer = 0 To Count - 1
-            Data.Seek(CLng(Index) * Stride, System.IO.SeekOrigin.Begin)
-            Result(Index) = New CustomVertex.PositionOnly(CType(Data.Read(GetType(Microsoft.DirectX.Vector3)), Microsoft.DirectX.Vector3))
-        Next
-        Return Result
     End Function
 
 End Class
