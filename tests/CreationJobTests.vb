@@ -3,7 +3,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issue 10: the creation panel's tools, driven as a user drives them: the panel's button, the
+''' The creation panel's tools, driven as a user drives them: the panel's button, the
 ''' values set in its controls, then the viewer click (AddNewObject, what Viewer_MouseUp calls) or
 ''' the tool's own button.
 ''' </summary>

@@ -3,7 +3,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issue 11: the Edit menu (Undo, Redo, Clear History, Copy, Paste, Delete, Clone), the tool strip's
+''' The Edit menu (Undo, Redo, Clear History, Copy, Paste, Delete, Clone), the tool strip's
 ''' transform tools driven by mouse drags in the viewer, and the geometry context menu, each through
 ''' the handlers MainForm joins.
 ''' </summary>

@@ -4,7 +4,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issue 15: effects added, edited and tuned through MainForm's own handlers.
+''' Effects added, edited and tuned through MainForm's own handlers.
 ''' </summary>
 Public Class EffectJobTests
     Private Const Technique As String = "float4 PS() : COLOR { return Gain; }" & vbLf & "technique Plain { pass P0 { PixelShader = compile ps_2_0 PS(); } }" & vbLf

@@ -3,7 +3,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Geometry editing from a geometry's context menus (issue 12) and its texture coordinates (issue 13):
+''' Geometry editing from a geometry's context menus and its texture coordinates:
 ''' a box made by the creation panel's Box tool, selected in the scene tree, and the menu items clicked.
 ''' </summary>
 Public Class GeometryEditJobTests
@@ -226,7 +226,7 @@ Public Class GeometryEditJobTests
         Click(Main.DeleteSubsetToolStripMenuItem)
         Assert.Equal(10, G.NumberOfFaces)
         Assert.Equal(1, G.SubsetCount)
-        ' The last subset takes its geometry with it: Direct3D makes no mesh of no faces (issue 32).
+        ' The last subset takes its geometry with it: Direct3D makes no mesh of no faces.
         Count = Globals.NimbusScene.GeometryCount
         SelectSubset(0)
         Click(Main.DeleteSubsetToolStripMenuItem)

@@ -4,7 +4,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issues 14 and 15: materials, textures, sprites and effects, run through MainForm's own handlers.
+''' Materials, textures, sprites and effects, run through MainForm's own handlers.
 ''' </summary>
 Public Class MaterialEffectJobTests
     Private Const EffectText As String =

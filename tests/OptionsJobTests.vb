@@ -3,7 +3,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issue 18: Tools > Options edits the stored settings; MainForm keeps and applies them on OK and
+''' Tools > Options edits the stored settings; MainForm keeps and applies them on OK and
 ''' reloads the stored ones on Cancel.
 ''' </summary>
 Public Class OptionsJobTests

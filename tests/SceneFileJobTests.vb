@@ -5,7 +5,7 @@ Imports NimbusModeler
 Imports Settings = NimbusModeler.My.MySettings
 
 ''' <summary>
-''' Issue 8: the File menu's scene jobs, run through MainForm's own handlers.
+''' The File menu's scene jobs, run through MainForm's own handlers.
 ''' </summary>
 Public Class SceneFileJobTests
 

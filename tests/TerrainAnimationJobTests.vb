@@ -4,7 +4,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issues 16 and 17 through MainForm's handlers: sculpting, Deform, the bone tool and its skeleton menu, keys and
+''' Terrain and animation through MainForm's handlers: sculpting, Deform, the bone tool and its skeleton menu, keys and
 ''' the track bar, the track mixer, and the animation recorded to a video file.
 ''' </summary>
 Public Class TerrainAnimationJobTests

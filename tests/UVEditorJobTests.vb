@@ -3,7 +3,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issue 13: the UV editor that a geometry's Edit/View UV opens, its points boxed and dragged with the
+''' The UV editor that a geometry's Edit/View UV opens, its points boxed and dragged with the
 ''' mouse in the editor's viewport, as the user does it.
 ''' </summary>
 Public Class UVEditorJobTests
@@ -59,7 +59,7 @@ Public Class UVEditorJobTests
         Dim Picked As String = Nothing
         InTheEditor(Main, Sub(Editor, Panel)
                               ' The selection tool boxes the whole viewport, twice: the second box gives the
-                              ' first one's points back their material colour (issue 32)...
+                              ' first one's points back their material colour...
                               For Box As Integer = 1 To 2
                                   Raise(Panel, "OnMouseDown", 0, 0, MouseButtons.Left)
                                   Raise(Panel, "OnMouseMove", Panel.Width - 1, Panel.Height - 1, MouseButtons.Left)

@@ -6,7 +6,7 @@ Imports Nimbus
 Imports NimbusModeler
 
 ''' <summary>
-''' Issue 18: cameras and their menu, Camera_Assistant and viewport navigation, the View menu's
+''' Cameras and their menu, Camera_Assistant and viewport navigation, the View menu's
 ''' shading and cull modes, the Tools menu and the Help menu, each run through MainForm's items.
 ''' </summary>
 Public Class ViewHelpJobTests
