@@ -254,7 +254,7 @@ Public Class MaterialEffectJobTests
                             CType(Tool, TextureTool).Bump.PerformClick()
                             Tool.Close()
                         End Sub))
-        Dim Map As Bitmap = CType(G.Material(0).Texture, Nimbus.Texture).ToBitmap
+        Dim Map As Bitmap = G.Material(0).Texture.ToBitmap
         For X As Integer = 0 To 7
             Assert.Equal(128, CInt(Map.GetPixel(X, 1).R))
         Next
@@ -267,14 +267,14 @@ Public Class MaterialEffectJobTests
         Dim Png As String = NewPng(ScratchFolder(), "a.png")
         Dim G As Geometry = NewBoxMaterial(Main)
         Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(Png))
-        Assert.Equal(8, CType(G.Material(0).Texture, Nimbus.Texture).Description.Width)
+        Assert.Equal(8, G.Material(0).Texture.Description.Width)
         Main.CopyToolStripMenuItem2.PerformClick()
         Main.CopyToolStripMenuItem3.PerformClick()
         Dim G2 As Geometry = NewBoxMaterial(Main)
         Main.PasteToolStripMenuItem1.PerformClick()
         Main.PasteToolStripMenuItem2.PerformClick()
         Assert.Equal(G.Material(0).BaseMaterial.DiffuseColor.ToArgb, G2.Material(0).BaseMaterial.DiffuseColor.ToArgb)
-        Assert.Equal(8, CType(G2.Material(0).Texture, Nimbus.Texture).Description.Width)
+        Assert.Equal(8, G2.Material(0).Texture.Description.Width)
         Assert.Equal({"Material Information"}, Answering(Sub() Main.IsInUseToolStripMenuItem.PerformClick()))
     End Sub
 
@@ -310,7 +310,7 @@ Public Class MaterialEffectJobTests
         Using Loaded As Image = Image.FromFile(Saved)
             Assert.Equal(256, Loaded.Width)
         End Using
-        Assert.Equal(256, CType(G.Material(0).Texture, Nimbus.Texture).Description.Width)
+        Assert.Equal(256, G.Material(0).Texture.Description.Width)
     End Sub
 
     <Fact>

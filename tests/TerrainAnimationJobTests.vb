@@ -411,7 +411,7 @@ Public Class TerrainAnimationJobTests
     ''' <summary>A skeleton of three bones, and the tree node of its bone Name chosen.</summary>
     Private Shared Function ChosenBone(ByVal Main As MainForm, ByVal Name As String) As AnimationEditor
         NewSkeleton(Main)
-        Dim Skeleton = CType(Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1), AnimationEditor)
+        Dim Skeleton = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Skeleton.Name).Nodes.Find(Name, True)(0)
         Return Skeleton
     End Function
@@ -479,7 +479,7 @@ Public Class TerrainAnimationJobTests
         Main.MapBonesToSkin1.Controls.OfType(Of Button)().First(Function(B) B.Text = "Bind").PerformClick()
         AfterWorker()
         Assert.False(Main.MapBonesToSkin1.Visible)
-        Dim Container = CType(Skeleton.ChildBone.Find("Bone1").MeshContainer, GeometryContainerLayer)
+        Dim Container = Skeleton.ChildBone.Find("Bone1").MeshContainer
         Dim Skin = Container.SkinInformation
         Assert.Equal(2, Skin.NumberBones)
         Assert.True(Skin.GetNumBoneInfluences(0) + Skin.GetNumBoneInfluences(1) >= Container.GetOriginalMesh.NumberVertices)
