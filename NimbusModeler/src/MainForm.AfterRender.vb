@@ -830,7 +830,7 @@ Partial Public Class MainForm
 
                         ' The handle sits at the particle system's World position rather than at
                         ' its sphere centre.
-                        transFact = CType(NimbusScene.ParticleSystem(NimbusScene.SelectedObject).World.Position, Vector3)
+                        transFact = NimbusScene.ParticleSystem(NimbusScene.SelectedObject).World.Position
 
                         Dim _c = Matrix.Invert(NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView)
                         scaleFact = New Vector3(1, 1, 1) * MathAide.Distance(_c.Position, transFact) * 0.2

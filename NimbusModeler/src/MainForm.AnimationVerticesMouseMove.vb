@@ -54,7 +54,7 @@ Partial Public Class MainForm
                         If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
                             ' Flag 0 locks the buffer for reading and writing. Each mesh must be
                             ' unlocked before the loop moves on to the next one.
-                            Dim OriginalGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(0)
+                            Dim OriginalGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(0)
                             ' The sign of the step depends on whether the mesh has SkinInfo. The Z
                             ' and XYZ cases follow the same rule, and the Y case does not flip.
                             If VertexWeightModifyMeches(iMeshIndex).SkinInfo Is Nothing Then
@@ -64,7 +64,7 @@ Partial Public Class MainForm
                             End If
                             ' Vertices is indexed in the same order as the vertex buffer and needs
                             ' at least NumberVertices entries.
-                            For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                            For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                                 If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                     Dim TDPoint As New Nimbus.Vector3(OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType))
                                     ' Far vertices move more than near ones. At 50 units from the
@@ -83,15 +83,15 @@ Partial Public Class MainForm
 
                                     ' Skip the rest of this vertex so the stream lands on the next
                                     ' one. For a 32-byte vertex that is 20 more bytes.
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                                 Else
                                     ' Unselected vertices are skipped whole. The stream must stay
                                     ' aligned to the stride, or later reads would start inside
                                     ' another vertex.
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                                 End If
                             Next
-                            CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                            VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                             OriginalGS.Dispose()
                             OriginalGS = Nothing
                         End If
@@ -107,9 +107,9 @@ Partial Public Class MainForm
                     For iMeshIndex As Integer = 0 To VertexWeightModifyMeches.Length - 1 Step 1
                         '动画时选择的面片 
                         If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
-                            Dim OriginalGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(0)
+                            Dim OriginalGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(0)
 
-                            For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                            For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                                 If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                     Dim TDPoint As New Nimbus.Vector3(OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType))
                                     Dim Distance As Single = MathAide.Distance(TDPoint, CurCameraPos) * 0.1F
@@ -122,12 +122,12 @@ Partial Public Class MainForm
 
                                     Modified = True
 
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                                 Else
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                                 End If
                             Next
-                            CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                            VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                             OriginalGS.Dispose()
                             OriginalGS = Nothing
                         End If
@@ -140,13 +140,13 @@ Partial Public Class MainForm
                     For iMeshIndex As Integer = 0 To VertexWeightModifyMeches.Length - 1 Step 1
                         '动画时选择的面片
                         If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
-                            Dim OriginalGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(0)
+                            Dim OriginalGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(0)
                             If VertexWeightModifyMeches(iMeshIndex).SkinInfo Is Nothing Then
                                 ZRatio = -TDPointNew.Z
                             Else
                                 ZRatio = TDPointNew.Z
                             End If
-                            For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                            For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                                 If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                     Dim TDPoint As New Nimbus.Vector3(OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType))
                                     Dim Distance As Single = MathAide.Distance(TDPoint, CurCameraPos) * 0.1F
@@ -159,12 +159,12 @@ Partial Public Class MainForm
 
                                     Modified = True
 
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                                 Else
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                                 End If
                             Next
-                            CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                            VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                             OriginalGS.Dispose()
                             OriginalGS = Nothing
                         End If
@@ -175,7 +175,7 @@ Partial Public Class MainForm
                     For iMeshIndex As Integer = 0 To VertexWeightModifyMeches.Length - 1 Step 1
                         '动画时选择的面片
                         If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
-                            Dim OriginalGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(0)
+                            Dim OriginalGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(0)
                             If VertexWeightModifyMeches(iMeshIndex).SkinInfo Is Nothing Then
                                 ' XYZ moves the vertex in the camera plane instead of along one
                                 ' world axis. Vertical drag has the same sign for both mesh kinds.
@@ -185,7 +185,7 @@ Partial Public Class MainForm
                                 YRatio = Dify * 0.005F
                                 XRatio = Difx * 0.005F
                             End If
-                            For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                            For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                                 If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                     Dim TDPoint As New Nimbus.Vector3(OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType))
                                     Dim Distance As Single = MathAide.Distance(TDPoint, CurCameraPos) * 0.1F
@@ -199,12 +199,12 @@ Partial Public Class MainForm
 
                                     Modified = True
 
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                                 Else
-                                    OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                    OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                                 End If
                             Next
-                            CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                            VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                             OriginalGS.Dispose()
                             OriginalGS = Nothing
                         End If
@@ -254,8 +254,8 @@ Partial Public Class MainForm
                 For iMeshIndex As Integer = 0 To VertexWeightModifyMeches.Length - 1 Step 1
                     '动画时选择的面片
                     If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
-                        Dim OriginalGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(0)
-                        For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                        Dim OriginalGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(0)
+                        For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                             If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                 Dim TDPoint As New Microsoft.DirectX.Vector3(OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType))
                                 ' The order is translate to the pivot, rotate, then translate
@@ -272,12 +272,12 @@ Partial Public Class MainForm
 
                                 Modified = True
 
-                                OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                             Else
-                                OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                             End If
                         Next
-                        CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                        VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                         OriginalGS.Dispose()
                         OriginalGS = Nothing
                     End If
@@ -299,17 +299,17 @@ Partial Public Class MainForm
                     If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
                         ' This lock is read-only, so positions are only read. The stream is moved
                         ' forward and never rewound.
-                        Dim ImmediateGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(LockFlags.ReadOnly)
-                        For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                        Dim ImmediateGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(LockFlags.ReadOnly)
+                        For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                             If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                 Dim CV As New Microsoft.DirectX.Vector3(ImmediateGS.Read(ReturnType), ImmediateGS.Read(ReturnType), ImmediateGS.Read(ReturnType))
                                 VertexList.Add(New CustomVertex.PositionOnly(CV))
-                                ImmediateGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                ImmediateGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                             Else
-                                ImmediateGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                ImmediateGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                             End If
                         Next
-                        CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                        VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                         ImmediateGS.Dispose()
                         ImmediateGS = Nothing
                     End If
@@ -349,8 +349,8 @@ Partial Public Class MainForm
                 For iMeshIndex As Integer = 0 To VertexWeightModifyMeches.Length - 1 Step 1
                     '动画时选择的面片
                     If VertexWeightModifyMeches(iMeshIndex).Enabled = True AndAlso VertexWeightModifyMeches(iMeshIndex).Selected = True Then
-                        Dim OriginalGS As GraphicsStream = CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).LockVertexBuffer(0)
-                        For iVertexIndex As Integer = 0 To CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberVertices - 1 Step 1
+                        Dim OriginalGS As GraphicsStream = VertexWeightModifyMeches(iMeshIndex).Original.LockVertexBuffer(0)
+                        For iVertexIndex As Integer = 0 To VertexWeightModifyMeches(iMeshIndex).Original.NumberVertices - 1 Step 1
                             If VertexWeightModifyMeches(iMeshIndex).Vertices(iVertexIndex).Selected = True Then
                                 Dim TDPoint As New Nimbus.Vector3(OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType), OriginalGS.Read(ReturnType))
                                 TDPoint = Nimbus.Vector3.TransformCoordinate(TDPoint, MatrixScale)
@@ -362,12 +362,12 @@ Partial Public Class MainForm
 
                                 Modified = True
 
-                                OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex - 12
+                                OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex - 12
                             Else
-                                OriginalGS.Position += CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).NumberBytesPerVertex
+                                OriginalGS.Position += VertexWeightModifyMeches(iMeshIndex).Original.NumberBytesPerVertex
                             End If
                         Next
-                        CType(VertexWeightModifyMeches(iMeshIndex).Original, BaseMesh).UnlockVertexBuffer()
+                        VertexWeightModifyMeches(iMeshIndex).Original.UnlockVertexBuffer()
                         OriginalGS.Dispose()
                         OriginalGS = Nothing
                     End If

@@ -206,15 +206,15 @@ Partial Public Class MainForm
                 ' distance-based mapping.
                 If (selectedBoneName <> "") Then
                     If (CloserInHierarchy = True) Then
-                        CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).MapBonesCloserInHierarchy(CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).ChildBone.Find(selectedBoneName), MapBonesToSkin1.NumberOfBones)
+                        NimbusScene.AnimationLayer(NimbusScene.SelectedObject).MapBonesCloserInHierarchy(NimbusScene.AnimationLayer(NimbusScene.SelectedObject).ChildBone.Find(selectedBoneName), MapBonesToSkin1.NumberOfBones)
                     Else
-                        CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).MapBoneCloserInDistance(CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).ChildBone.Find(selectedBoneName), MapBonesToSkin1.NumberOfBones)
+                        NimbusScene.AnimationLayer(NimbusScene.SelectedObject).MapBoneCloserInDistance(NimbusScene.AnimationLayer(NimbusScene.SelectedObject).ChildBone.Find(selectedBoneName), MapBonesToSkin1.NumberOfBones)
                     End If
                 Else
                     If (CloserInHierarchy = True) Then
-                        CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).MapBonesCloserInHierarchy(CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).ChildBone, MapBonesToSkin1.NumberOfBones)
+                        NimbusScene.AnimationLayer(NimbusScene.SelectedObject).MapBonesCloserInHierarchy(NimbusScene.AnimationLayer(NimbusScene.SelectedObject).ChildBone, MapBonesToSkin1.NumberOfBones)
                     Else
-                        CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).MapBoneCloserInDistance(CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).ChildBone, MapBonesToSkin1.NumberOfBones)
+                        NimbusScene.AnimationLayer(NimbusScene.SelectedObject).MapBoneCloserInDistance(NimbusScene.AnimationLayer(NimbusScene.SelectedObject).ChildBone, MapBonesToSkin1.NumberOfBones)
                     End If
                 End If
 
@@ -246,13 +246,13 @@ Partial Public Class MainForm
         ' Applies the layer's own World matrix to its vertices; only animation layers are
         ' handled.
         If (NimbusScene.SelectedObjectType = Nimbus.NimbusScene.ObjectType.AnimationLayer) Then
-            CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).TransformVertices(CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).World)
+            NimbusScene.AnimationLayer(NimbusScene.SelectedObject).TransformVertices(NimbusScene.AnimationLayer(NimbusScene.SelectedObject).World)
         End If
     End Sub
 
     Private Sub ComputeAnimationNormalsMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComputeAnimationNormalsMenuItem.Click
         If (NimbusScene.SelectedObjectType = Nimbus.NimbusScene.ObjectType.AnimationLayer) Then
-            CType(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), Nimbus.AnimationEditor).ComputeNormals()
+            NimbusScene.AnimationLayer(NimbusScene.SelectedObject).ComputeNormals()
         End If
     End Sub
 

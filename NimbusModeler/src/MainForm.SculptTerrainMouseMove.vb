@@ -40,7 +40,7 @@ Partial Public Class MainForm
             Dim displacement As Single = Convert.ToSingle(SculptTool.Displacement.Value)
             ' The buffer stays locked for writing until it is unlocked after all branches. Every
             ' path through the branches must reach that unlock.
-            verticesdata = CType(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockVertexBuffer(GetType(Nimbus.Terrain.TerrainVertices), LockFlags.None, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberVertices)), Nimbus.Terrain.TerrainVertices())
+            verticesdata = CType(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockVertexBuffer(GetType(Nimbus.Terrain.TerrainVertices), LockFlags.None, NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberVertices), Nimbus.Terrain.TerrainVertices())
 
             If SculptTool.PullOption.Checked Then
                 If SculptTool.BackVertices.Checked Then
@@ -220,7 +220,7 @@ Partial Public Class MainForm
                         Dim indices As New List(Of Integer)
                         ' The buffer holds NumberFaces * 3 entries, three per triangle, so slot /
                         ' 3 is the triangle and slot Mod 3 is the corner.
-                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3))
                         NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
 
@@ -333,7 +333,7 @@ Partial Public Class MainForm
                         ' This is the 16-bit twin of the block above, using SearchIndices16 on
                         ' Short entries. The weights and branches are the same.
                         Dim indices As New List(Of Short)
-                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Short), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Short), LockFlags.ReadOnly, NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3))
                         NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
 
@@ -399,9 +399,9 @@ Partial Public Class MainForm
                                 Else
                                     Dim actualpos As New Nimbus.Vector3
                                     For k = 1 To vIndices.Count - 1
-                                        actualpos += Nimbus.Vector3.LerpCosine(verticesdata(CInt(indices(vIndices(k)))).Position, verticesdata(CInt(indicesofpoint(i))).Position, 0.5)
+                                        actualpos += Nimbus.Vector3.LerpCosine(verticesdata(CInt(indices(vIndices(k)))).Position, verticesdata(indicesofpoint(i)).Position, 0.5)
                                     Next
-                                    verticesdata(CInt(indicesofpoint(i))).Position = CType(actualpos / (vIndices.Count - 1), Microsoft.DirectX.Vector3)
+                                    verticesdata(indicesofpoint(i)).Position = CType(actualpos / (vIndices.Count - 1), Microsoft.DirectX.Vector3)
                                 End If
                                 vIndices.Clear()
                                 vIndex = Nothing
@@ -414,7 +414,7 @@ Partial Public Class MainForm
                 Else
                     If NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.Options.Use32Bit Then
                         Dim indices As New List(Of Integer)
-                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3))
                         NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
                             ' Without BackVertices, every vertex in the rectangle is smoothed,
@@ -490,7 +490,7 @@ Partial Public Class MainForm
                         indices = Nothing
                     Else
                         Dim indices As New List(Of Short)
-                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Short), LockFlags.ReadOnly, CInt(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3)))
+                        indices.AddRange(NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockIndexBuffer(GetType(Short), LockFlags.ReadOnly, NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.NumberFaces * 3))
                         NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
                             indextoFind = indicesofpoint(i)

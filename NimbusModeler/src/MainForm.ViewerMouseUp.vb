@@ -78,7 +78,7 @@ Partial Public Class MainForm
                         For i As Integer = 0 To EditVertices.Count - 1
                             Dim c = EditVertices(i)
                             c.Color = Color.Blue
-                            EditVertices(i) = CType(c, Nimbus.FVFPositionColored)
+                            EditVertices(i) = c
                         Next
                         If My.Settings.EnableBackFacesVerticesSelection Then
 
@@ -87,7 +87,7 @@ Partial Public Class MainForm
 
                                     Dim c = EditVertices(VerticesInside(i))
                                     c.Color = Color.Red
-                                    EditVertices(VerticesInside(i)) = CType(c, Nimbus.FVFPositionColored)
+                                    EditVertices(VerticesInside(i)) = c
                                     SelectedVertices.Add(VerticesInside(i))
                                 Else
                                     Dim c = EditVertices(VerticesInside(i))
@@ -163,7 +163,7 @@ Partial Public Class MainForm
                     For i As Integer = 0 To EditVertices.Count - 1
                         Dim c = EditVertices(i)
                         c.Color = Color.Blue
-                        EditVertices(i) = CType(c, Nimbus.FVFPositionColored)
+                        EditVertices(i) = c
 
                     Next
 
