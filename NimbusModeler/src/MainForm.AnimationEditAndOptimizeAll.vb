@@ -52,10 +52,10 @@ Partial Public Class MainForm
                         ' There is one matrix per bone: the bone's offset matrix followed by its
                         ' frame's combined transform. A bind-pose vertex is first moved into bone
                         ' space and then posed.
-                        Dim Elyy(VertexWeightModifyMeches(x).SkinInfo.NumberBones - 1) As Microsoft.DirectX.Matrix
+                        Dim BoneMatrices(VertexWeightModifyMeches(x).SkinInfo.NumberBones - 1) As Microsoft.DirectX.Matrix
 
                         For y As Integer = 0 To VertexWeightModifyMeches(x).SkinInfo.NumberBones - 1
-                            Elyy(y) = Microsoft.DirectX.Matrix.Multiply(GeometryContainer1.GetOffsetMatrices(y), GeometryContainer1.GetFrames(y).CombinedTransformationMatrix)
+                            BoneMatrices(y) = Microsoft.DirectX.Matrix.Multiply(GeometryContainer1.GetOffsetMatrices(y), GeometryContainer1.GetFrames(y).CombinedTransformationMatrix)
                         Next
 
                         ' The original is locked read-only as the bind-pose source and MeshRep as
@@ -67,8 +67,8 @@ Partial Public Class MainForm
                         PositionBufferStream.Position = 0
                         PositionStream.Position = 0
 
-                        VertexWeightModifyMeches(x).Matrices = Elyy
-                        VertexWeightModifyMeches(x).SkinInfo.UpdateSkinnedMesh(Elyy, Nothing, PositionBufferStream, PositionStream)
+                        VertexWeightModifyMeches(x).Matrices = BoneMatrices
+                        VertexWeightModifyMeches(x).SkinInfo.UpdateSkinnedMesh(BoneMatrices, Nothing, PositionBufferStream, PositionStream)
 
                         VertexWeightModifyMeches(x).MeshRep.UnlockVertexBuffer()
                         VertexWeightModifyMeches(x).Original.UnlockVertexBuffer()
@@ -112,49 +112,49 @@ Partial Public Class MainForm
                         Dim FrameBone As Nimbus.AnimationFrameLayer = DirectCast(NimbusScene.AnimationLayer(NimbusScene.SelectedObject), AnimationLayerRoot).ChildBone.Find(GeometryContainer1.ParentFrameName)
 
                         If FrameBone Is Nothing = False Then
-                            Dim Pi As GraphicsStream = VertexWeightModifyMeches(x).MeshRep.LockVertexBuffer(LockFlags.None)
+                            Dim VertexStream As GraphicsStream = VertexWeightModifyMeches(x).MeshRep.LockVertexBuffer(LockFlags.None)
 
                             ' In this branch Matrices holds exactly one entry, the parent frame's
                             ' combined transform.
                             VertexWeightModifyMeches(x).Matrices = New Microsoft.DirectX.Matrix() {CType(FrameBone.CombinedTransformationMatrix, Microsoft.DirectX.Matrix)}
-                            Pi.Position = 0
+                            VertexStream.Position = 0
 
                             For i As Integer = 0 To VertexWeightModifyMeches(x).MeshRep.NumberVertices - 1
                                 ' Position is taken as the first three singles of each vertex.
                                 ' After reading those 12 bytes the stream steps back to overwrite
                                 ' them in place, then skips the rest of the vertex. With a 32-byte
                                 ' vertex that skip is 20 bytes.
-                                Dim poo As New Nimbus.Vector3(CSng(Pi.Read(GetType(Single))), CSng(Pi.Read(GetType(Single))), CSng(Pi.Read(GetType(Single))))
-                                poo = Nimbus.Vector3.TransformCoordinate(poo, VertexWeightModifyMeches(x).Matrices(0))
+                                Dim VertexPosition As New Nimbus.Vector3(CSng(VertexStream.Read(GetType(Single))), CSng(VertexStream.Read(GetType(Single))), CSng(VertexStream.Read(GetType(Single))))
+                                VertexPosition = Nimbus.Vector3.TransformCoordinate(VertexPosition, VertexWeightModifyMeches(x).Matrices(0))
 
-                                Pi.Position -= 12
-                                Pi.Write(poo.X)
-                                Pi.Write(poo.Y)
-                                Pi.Write(poo.Z)
-                                Pi.Position += VertexWeightModifyMeches(x).MeshRep.NumberBytesPerVertex - 12
+                                VertexStream.Position -= 12
+                                VertexStream.Write(VertexPosition.X)
+                                VertexStream.Write(VertexPosition.Y)
+                                VertexStream.Write(VertexPosition.Z)
+                                VertexStream.Position += VertexWeightModifyMeches(x).MeshRep.NumberBytesPerVertex - 12
                             Next
 
                             VertexWeightModifyMeches(x).MeshRep.UnlockVertexBuffer()
-                            Pi.Dispose()
-                            Pi = Nothing
+                            VertexStream.Dispose()
+                            VertexStream = Nothing
 
 
                             VertexWeightModifyMeches(x).MeshPointRep = VertexWeightModifyMeches(x).MeshRep.Clone(VertexWeightModifyMeches(x).MeshRep.Options.Value, VertexFormats.Diffuse Or VertexFormats.Position, UIRender.Core.Direct3DDevice)
                             VertexWeightModifyMeches(x).Vertices = Nothing
                             ReDim VertexWeightModifyMeches(x).Vertices(VertexWeightModifyMeches(x).Original.NumberVertices - 1)
-                            Pi = VertexWeightModifyMeches(x).MeshPointRep.LockVertexBuffer(LockFlags.None)
+                            VertexStream = VertexWeightModifyMeches(x).MeshPointRep.LockVertexBuffer(LockFlags.None)
 
-                            Pi.Position = 0
+                            VertexStream.Position = 0
                             Col = Color.Blue.ToArgb
                             For y As Integer = 0 To VertexWeightModifyMeches(x).Original.NumberVertices - 1
                                 VertexWeightModifyMeches(x).Vertices(y).VertexIndex = y
-                                Pi.Position += 12
-                                Pi.Write(Col)
+                                VertexStream.Position += 12
+                                VertexStream.Write(Col)
 
                             Next
                             VertexWeightModifyMeches(x).MeshPointRep.UnlockVertexBuffer()
-                            Pi.Dispose()
-                            Pi = Nothing
+                            VertexStream.Dispose()
+                            VertexStream = Nothing
                         End If
 
                     End If
@@ -213,10 +213,10 @@ Partial Public Class MainForm
                         VertexWeightModifyMeches(X).SkinInfo.Declaration = VertexWeightModifyMeches(X).Original.Declaration
                         VertexWeightModifyMeches(X).IsSkinned = True
 
-                        Dim Elyy(VertexWeightModifyMeches(X).SkinInfo.NumberBones - 1) As Microsoft.DirectX.Matrix
+                        Dim BoneMatrices(VertexWeightModifyMeches(X).SkinInfo.NumberBones - 1) As Microsoft.DirectX.Matrix
 
                         For Y As Integer = 0 To VertexWeightModifyMeches(X).SkinInfo.NumberBones - 1
-                            Elyy(Y) = Microsoft.DirectX.Matrix.Multiply(GeometryContainer1.GetOffsetMatrices(Y), GeometryContainer1.GetFrames(Y).CombinedTransformationMatrix)
+                            BoneMatrices(Y) = Microsoft.DirectX.Matrix.Multiply(GeometryContainer1.GetOffsetMatrices(Y), GeometryContainer1.GetFrames(Y).CombinedTransformationMatrix)
                         Next
 
 
@@ -226,8 +226,8 @@ Partial Public Class MainForm
                         PositionBufferStream.Position = 0
                         PositionStream.Position = 0
 
-                        VertexWeightModifyMeches(X).Matrices = Elyy
-                        VertexWeightModifyMeches(X).SkinInfo.UpdateSkinnedMesh(Elyy, Nothing, PositionBufferStream, PositionStream)
+                        VertexWeightModifyMeches(X).Matrices = BoneMatrices
+                        VertexWeightModifyMeches(X).SkinInfo.UpdateSkinnedMesh(BoneMatrices, Nothing, PositionBufferStream, PositionStream)
 
                         VertexWeightModifyMeches(X).MeshRep.UnlockVertexBuffer()
                         VertexWeightModifyMeches(X).Original.UnlockVertexBuffer()
@@ -326,10 +326,10 @@ Partial Public Class MainForm
             If Not I Is Nothing Then
                 If I.StartsWith("D3DXValidMesh: A bowtie") = True Then
                     ' The Fix button is expected to return DialogResult.OK.
-                    Dim oJ As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
+                    Dim Answer As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
                     ' Cancel stops the whole pass. Meshes already processed stay changed, but
                     ' Modified is not set and no repaint happens.
-                    If oJ <> DialogResult.OK Then Exit Sub
+                    If Answer <> DialogResult.OK Then Exit Sub
                     NimbusScene.Geometry(O).Clean(CleanType.Bowties)
                 Else
                     ' Stops at the first other warning and leaves later meshes untouched.
@@ -352,8 +352,8 @@ Partial Public Class MainForm
             Dim I As String = NimbusScene.Geometry(O).Validate
             If Not I Is Nothing Then
                 If I.StartsWith("D3DXValidMesh: A bowtie") = True Then
-                    Dim oJ As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
-                    If oJ <> DialogResult.OK Then Exit Sub
+                    Dim Answer As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
+                    If Answer <> DialogResult.OK Then Exit Sub
                     NimbusScene.Geometry(O).Clean(CleanType.Bowties)
                 Else
                     If I <> "" Then UIMessageBox.MessageBox("Direct3D Warning", I, MessageType.Exclamation, "", "") : Exit Sub
@@ -376,9 +376,9 @@ Partial Public Class MainForm
             Dim I As String = NimbusScene.Geometry(O).Validate
             If Not I Is Nothing Then
                 If I.StartsWith("D3DXValidMesh: A bowtie") = True Then
-                    Dim oJ As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
+                    Dim Answer As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
 
-                    If oJ <> DialogResult.OK Then Exit Sub
+                    If Answer <> DialogResult.OK Then Exit Sub
                     NimbusScene.Geometry(O).Clean(CleanType.Bowties)
                 Else
                     If I <> "" Then UIMessageBox.MessageBox("Direct3D Warning", I, MessageType.Exclamation, "", "") : Exit Sub
@@ -398,9 +398,9 @@ Partial Public Class MainForm
             Dim I As String = NimbusScene.Geometry(O).Validate
             If Not I Is Nothing Then
                 If I.StartsWith("D3DXValidMesh: A bowtie") = True Then
-                    Dim oJ As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
+                    Dim Answer As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
 
-                    If oJ <> DialogResult.OK Then Exit Sub
+                    If Answer <> DialogResult.OK Then Exit Sub
                     NimbusScene.Geometry(O).Clean(CleanType.Bowties)
                 Else
                     If I <> "" Then UIMessageBox.MessageBox("Direct3D Warning", I, MessageType.Exclamation, "", "") : Exit Sub
@@ -420,12 +420,12 @@ Partial Public Class MainForm
             Dim I As String = NimbusScene.Geometry(O).Validate
             If Not I Is Nothing Then
                 If I.StartsWith("D3DXValidMesh: A bowtie") = True Then
-                    Dim oJ As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
+                    Dim Answer As DialogResult = UIMessageBox.MessageBox("Mesh Validation", "Bowties where found in this mesh. A bowtie is the usage of a single vertex by two separate fans of triangles. Will you like to fix this and duplicate the vertex so that each fan has its own vertex.", MessageType.Critical, "Fix", "Cancel")
 
 
                     ' Unlike the other passes, cancelling here skips only this mesh and the loop
                     ' continues.
-                    If oJ = DialogResult.OK Then
+                    If Answer = DialogResult.OK Then
                         NimbusScene.Geometry(O).Clean(CleanType.Bowties)
                     End If
                 Else

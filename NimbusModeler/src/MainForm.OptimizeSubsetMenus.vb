@@ -33,7 +33,7 @@ Partial Public Class MainForm
         ' then this issue can be resolved by useing the 'Optimisation for vertex declaraations'.
 #End Region
 
-        Dim tary() As Integer
+        Dim attributes() As Integer
 
         ' With no selected faces nothing is appended, so no unused material is left on the
         ' geometry.
@@ -82,11 +82,11 @@ Partial Public Class MainForm
         ' The cached attribute, vertex and index lists are refilled from the optimized mesh before
         ' any further face editing.
         OriginalAttributes.Clear()
-        tary = Nothing
+        attributes = Nothing
         ' Re-copy attributes buffer.
         NimbusScene.Geometry(NimbusScene.SelectedObject).
-            GetAttributeBuffer(tary)
-        OriginalAttributes.AddRange(tary)
+            GetAttributeBuffer(attributes)
+        OriginalAttributes.AddRange(attributes)
         ' Re-copy vertices
         NimbusScene.Geometry(NimbusScene.SelectedObject).
             GetVertices(SelectedFaces)
@@ -98,11 +98,11 @@ Partial Public Class MainForm
         indices.Clear()
         indices.AddRange(bf)
         ' Resume normal rendering operation of the geometry.
-        Dim cuk As Integer
+        Dim VertexIndex As Integer
         ' Vertices return to half-transparent light gray, the same color EditViewSubset uses for
         ' faces that are not highlighted.
-        For cuk = 0 To SelectedFaces.Length - 1
-            SelectedFaces(cuk).Color = Color.FromArgb(128, Color.LightGray)
+        For VertexIndex = 0 To SelectedFaces.Length - 1
+            SelectedFaces(VertexIndex).Color = Color.FromArgb(128, Color.LightGray)
         Next
         NimbusScene.Organize(NimbusScene.SelectedObject, NimbusScene.ObjectType.Geometry)
 
@@ -244,9 +244,9 @@ Partial Public Class MainForm
                 indices.AddRange(bf)
 
                 ' Resets vertex colors.
-                Dim cuk As Integer
-                For cuk = 0 To SelectedFaces.Length - 1
-                    SelectedFaces(cuk).Color = Color.FromArgb(128, Color.LightGray)
+                Dim VertexIndex As Integer
+                For VertexIndex = 0 To SelectedFaces.Length - 1
+                    SelectedFaces(VertexIndex).Color = Color.FromArgb(128, Color.LightGray)
                 Next
 
                 SelectedObjectTree.ContextMenuStrip = EditFacesMenuStrip

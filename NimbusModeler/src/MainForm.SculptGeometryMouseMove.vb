@@ -399,9 +399,9 @@ Partial Public Class MainForm
                                     ' sum to 6/16 + 10/16 = 1.
                                     If (ListOfLigatedVertices.Count - 1 = 6) Then
                                         Dim sum As Vector3 = New Vector3
-                                        Dim any As Integer
-                                        For any = 1 To ListOfLigatedVertices.Count - 1 Step 1
-                                            sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(any))).Position / 16)
+                                        Dim Neighbour As Integer
+                                        For Neighbour = 1 To ListOfLigatedVertices.Count - 1 Step 1
+                                            sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(Neighbour))).Position / 16)
                                         Next
                                         sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(0))).Position / 16) * 10
                                         ' The new position is stored at once, so vertices smoothed
@@ -416,9 +416,9 @@ Partial Public Class MainForm
                                         ' 24/64 + 40/64 = 1.
                                         If (ListOfLigatedVertices.Count - 1 > 6) Then
                                             Dim sum As Vector3 = New Vector3
-                                            Dim any As Integer
-                                            For any = 1 To ListOfLigatedVertices.Count - 1 Step 1
-                                                sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(any))).Position / (8 * (ListOfLigatedVertices.Count - 1)) * 3)
+                                            Dim Neighbour As Integer
+                                            For Neighbour = 1 To ListOfLigatedVertices.Count - 1 Step 1
+                                                sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(Neighbour))).Position / (8 * (ListOfLigatedVertices.Count - 1)) * 3)
                                             Next
                                             sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(0))).Position / 16) * 10
                                             Vertices(IndicesOfOccult.Item(ix)).Position = sum
@@ -436,9 +436,9 @@ Partial Public Class MainForm
                                                 ' position. The results are then averaged over the
                                                 ' neighbour count.
                                                 Dim sum As Vector3 = New Vector3
-                                                Dim any As Integer
-                                                For any = 1 To ListOfLigatedVertices.Count - 1 Step 1
-                                                    sum = sum + Vector3.LerpCosine(Vertices(IndicesList.Item(ListOfLigatedVertices.Item(any))).Position, Vertices(IndicesOfOccult.Item(ix)).Position, 0.5F)
+                                                Dim Neighbour As Integer
+                                                For Neighbour = 1 To ListOfLigatedVertices.Count - 1 Step 1
+                                                    sum = sum + Vector3.LerpCosine(Vertices(IndicesList.Item(ListOfLigatedVertices.Item(Neighbour))).Position, Vertices(IndicesOfOccult.Item(ix)).Position, 0.5F)
                                                 Next
                                                 Vertices(IndicesOfOccult.Item(ix)).Position = sum / (ListOfLigatedVertices.Count - 1)
                                             End If
@@ -515,18 +515,18 @@ Partial Public Class MainForm
                                 End While
                                 If (ListOfLigatedVertices.Count - 1 = 6) Then
                                     Dim sum As Vector3 = New Vector3
-                                    Dim any As Integer
-                                    For any = 1 To ListOfLigatedVertices.Count - 1 Step 1
-                                        sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(any))).Position / 16)
+                                    Dim Neighbour As Integer
+                                    For Neighbour = 1 To ListOfLigatedVertices.Count - 1 Step 1
+                                        sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(Neighbour))).Position / 16)
                                     Next
                                     sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(0))).Position / 16) * 10
                                     Vertices(IndicesOfOccult.Item(ix)).Position = sum
                                 Else
                                     If (ListOfLigatedVertices.Count - 1 > 6) Then
                                         Dim sum As Vector3 = New Vector3
-                                        Dim any As Integer
-                                        For any = 1 To ListOfLigatedVertices.Count - 1 Step 1
-                                            sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(any))).Position / (8 * (ListOfLigatedVertices.Count - 1)) * 3)
+                                        Dim Neighbour As Integer
+                                        For Neighbour = 1 To ListOfLigatedVertices.Count - 1 Step 1
+                                            sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(Neighbour))).Position / (8 * (ListOfLigatedVertices.Count - 1)) * 3)
                                         Next
                                         sum = sum + (Vertices(IndicesList.Item(ListOfLigatedVertices.Item(0))).Position / 16) * 10
                                         Vertices(IndicesOfOccult.Item(ix)).Position = sum
@@ -537,9 +537,9 @@ Partial Public Class MainForm
                                             Vertices(IndicesOfOccult.Item(ix)).Position = Sum2
                                         Else
                                             Dim sum As Vector3 = New Vector3
-                                            Dim any As Integer
-                                            For any = 1 To ListOfLigatedVertices.Count - 1 Step 1
-                                                sum = sum + Vector3.LerpCosine(Vertices(IndicesList.Item(ListOfLigatedVertices.Item(any))).Position, Vertices(IndicesOfOccult.Item(ix)).Position, 0.5F)
+                                            Dim Neighbour As Integer
+                                            For Neighbour = 1 To ListOfLigatedVertices.Count - 1 Step 1
+                                                sum = sum + Vector3.LerpCosine(Vertices(IndicesList.Item(ListOfLigatedVertices.Item(Neighbour))).Position, Vertices(IndicesOfOccult.Item(ix)).Position, 0.5F)
                                             Next
                                             Vertices(IndicesOfOccult.Item(ix)).Position = sum / (ListOfLigatedVertices.Count - 1)
                                         End If
