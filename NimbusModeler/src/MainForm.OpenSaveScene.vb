@@ -17,7 +17,7 @@ Partial Public Class MainForm
         Dim okButton As Button = New Button()
         Dim cancelButton As Button = New Button()
         Dim TextureSize As New Label()
-        Dim NumberOfSpots As New NumericUpDown
+        Dim TextureSizeBox As New NumericUpDown
 
         Dim ColorPicker As New ColorDialog
 
@@ -29,15 +29,15 @@ Partial Public Class MainForm
 
         ' The control goes right of the label, using the label's width at this point, which is
         ' before any layout has run.
-        NumberOfSpots.Left = TextureSize.Left + TextureSize.Width + 1
-        NumberOfSpots.Top = TextureSize.Top
-        ' Despite its name, this value sets both the width and the height of the generated
+        TextureSizeBox.Left = TextureSize.Left + TextureSize.Width + 1
+        TextureSizeBox.Top = TextureSize.Top
+        ' This value sets both the width and the height of the generated
         ' texture. It ranges from 2 to 512, starts at 64 and moves in steps of 32.
-        NumberOfSpots.Minimum = 2
-        NumberOfSpots.DecimalPlaces = 0
-        NumberOfSpots.Maximum = 512
-        NumberOfSpots.Increment = 32
-        NumberOfSpots.Value = 64
+        TextureSizeBox.Minimum = 2
+        TextureSizeBox.DecimalPlaces = 0
+        TextureSizeBox.Maximum = 512
+        TextureSizeBox.Increment = 32
+        TextureSizeBox.Value = 64
 
         ' Both buttons share one handler, which tells them apart only by the text "Generate". If
         ' okButton.Text changes, the handler must change with it, or Generate acts as Cancel.
@@ -63,7 +63,7 @@ Partial Public Class MainForm
         cancelButton.Text = "Cancel"
 
         Picker.Controls.Add(TextureSize)
-        Picker.Controls.Add(NumberOfSpots)
+        Picker.Controls.Add(TextureSizeBox)
         Picker.Controls.Add(okButton)
         Picker.Controls.Add(cancelButton)
 
@@ -95,8 +95,8 @@ Partial Public Class MainForm
             Assistant.StartWorker("Generating Spot Texture", ThreadPriority.Lowest)
 
             ' Both sides come from the same value, so the texture is always square.
-            Generator.Height = CInt(NumberOfSpots.Value)
-            Generator.Width = CInt(NumberOfSpots.Value)
+            Generator.Height = CInt(TextureSizeBox.Value)
+            Generator.Width = CInt(TextureSizeBox.Value)
 
             FinalTexture = Generator.GenerateTexture(TextureGeneratorAttributes.EncludeSinAndPerlin, GradientDirection.CenterToOuter)
 
@@ -120,13 +120,13 @@ Partial Public Class MainForm
         Try
             Dim Buttom As Button = CType(sender, Button)
             If Not Buttom.Parent Is Nothing Then
-                Dim MainForm As Form = CType(Buttom.Parent, Form)
+                Dim PickerForm As Form = CType(Buttom.Parent, Form)
                 If Buttom.Text = "Generate" Then
-                    MainForm.DialogResult = DialogResult.OK
-                    MainForm.Close()
+                    PickerForm.DialogResult = DialogResult.OK
+                    PickerForm.Close()
                 Else
-                    MainForm.DialogResult = DialogResult.Cancel
-                    MainForm.Close()
+                    PickerForm.DialogResult = DialogResult.Cancel
+                    PickerForm.Close()
                 End If
             End If
         Catch ex As InvalidCastException

@@ -12,15 +12,15 @@ Partial Public Class MainForm
     ''' BackVertices restricts every mode to vertices not facing away from the camera.
     ''' </summary>
     Private Sub ModifySculpTerrainOnMouseMove(ByVal difx As Single, ByVal dify As Single)
-        Dim vertices As Microsoft.DirectX.Vector3
+        Dim ViewForward As Microsoft.DirectX.Vector3
         Dim verticesstream As GraphicsStream
         ' The first lock is read-only and only serves the rectangle test. It must be released
         ' before the buffer is locked again for writing.
         verticesstream = NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.LockVertexBuffer(LockFlags.ReadOnly)
         Dim indicesofpoint As New List(Of Integer)
-        ' The camera's forward vector, not vertex data, despite the name. A dot product <= 0 with
+        ' The camera's forward vector. A dot product <= 0 with
         ' a normal keeps only vertices whose normal points against or across the view direction.
-        vertices = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Forward
+        ViewForward = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Forward
 
         ' The loops below work only on the vertex indices this call collects in indicesofpoint.
         ' When it returns False, no vertex is touched, but the mesh is still refreshed and marked
@@ -47,7 +47,7 @@ Partial Public Class MainForm
                     If SculptTool.Normal.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then
                                 Dim newdisp As Vector3 = verticesdata(j).Normal * tolerance
                                 verticesdata(j).Position += New Vector3(Math.Min(newdisp.X, displacement), Math.Min(newdisp.Y, displacement), Math.Min(newdisp.Z, displacement))
                             End If
@@ -65,7 +65,7 @@ Partial Public Class MainForm
                         Dim newydisp As Vector3 = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Forward * tolerance * normdisp.Y
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then
                                 verticesdata(j).Position += New Vector3(Math.Min(newxdisp.X, displacement), Math.Min(newxdisp.Y, displacement), Math.Min(newxdisp.Z, displacement))
                                 ' The forward part is subtracted, so a drag with positive dify
                                 ' moves vertices against the camera's forward axis. Push reverses
@@ -78,19 +78,19 @@ Partial Public Class MainForm
                             Dim j As Integer = indicesofpoint(i)
                             ' Only the X component of the normal drives the step, capped by
                             ' displacement as in the other axis branches.
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position += New Vector3(Math.Min(verticesdata(j).Normal.X * tolerance, displacement), 0.0, 0.0)
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then verticesdata(j).Position += New Vector3(Math.Min(verticesdata(j).Normal.X * tolerance, displacement), 0.0, 0.0)
                         Next
                     ElseIf SculptTool.y.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
                             ' Only the Y component of the normal drives the step, so vertices with
                             ' a horizontal normal do not move.
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position += New Vector3(0.0, System.Math.Min(verticesdata(j).Normal.Y * tolerance, displacement), 0.0)
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then verticesdata(j).Position += New Vector3(0.0, System.Math.Min(verticesdata(j).Normal.Y * tolerance, displacement), 0.0)
                         Next
                     ElseIf SculptTool.z.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position += New Vector3(0.0, 0.0, System.Math.Min(verticesdata(j).Normal.Z * tolerance, displacement))
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then verticesdata(j).Position += New Vector3(0.0, 0.0, System.Math.Min(verticesdata(j).Normal.Z * tolerance, displacement))
                         Next
                     End If
                 Else
@@ -134,7 +134,7 @@ Partial Public Class MainForm
                     If SculptTool.Normal.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then
                                 Dim newdisp As Vector3 = verticesdata(j).Normal * tolerance
                                 verticesdata(j).Position -= New Vector3(Math.Min(newdisp.X, displacement), Math.Min(newdisp.Y, displacement), Math.Min(newdisp.Z, displacement))
                             End If
@@ -147,7 +147,7 @@ Partial Public Class MainForm
                         Dim newydisp As Vector3 = NimbusScene.Camera(NimbusScene.SelectedCamera).CameraView.Forward * tolerance * normdisp.Y
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then
                                 verticesdata(j).Position -= New Vector3(Math.Min(newxdisp.X, displacement), Math.Min(newxdisp.Y, displacement), Math.Min(newxdisp.Z, displacement))
                                 ' Push mirrors pull: the right-axis part is subtracted and the
                                 ' forward-axis part is added.
@@ -157,7 +157,7 @@ Partial Public Class MainForm
                     ElseIf SculptTool.x.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position -= New Vector3(Math.Min(verticesdata(j).Normal.X * tolerance, displacement), 0.0, 0.0)
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then verticesdata(j).Position -= New Vector3(Math.Min(verticesdata(j).Normal.X * tolerance, displacement), 0.0, 0.0)
                         Next
                     ElseIf SculptTool.y.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
@@ -165,7 +165,7 @@ Partial Public Class MainForm
                             ' This branch tests the vertex normal against the camera forward
                             ' vector, like the other branches.
                             Dim pointposition As Vector3 = verticesdata(j).Normal
-                            Dim dotproduct = Vector3.Dot(pointposition, vertices)
+                            Dim dotproduct = Vector3.Dot(pointposition, ViewForward)
                             If dotproduct <= 0 Then
                                 verticesdata(j).Position -= New Vector3(0.0, Math.Min(verticesdata(j).Normal.Y * tolerance, displacement), 0.0)
                             End If
@@ -174,7 +174,7 @@ Partial Public Class MainForm
                     ElseIf SculptTool.z.Checked Then
                         For i = 0 To indicesofpoint.Count - 1
                             Dim j As Integer = indicesofpoint(i)
-                            If Vector3.Dot(verticesdata(j).Normal, vertices) <= 0.0 Then verticesdata(j).Position -= New Vector3(0.0, 0.0, Math.Min(verticesdata(j).Normal.Z * tolerance, displacement))
+                            If Vector3.Dot(verticesdata(j).Normal, ViewForward) <= 0.0 Then verticesdata(j).Position -= New Vector3(0.0, 0.0, Math.Min(verticesdata(j).Normal.Z * tolerance, displacement))
                         Next
                     End If
                 Else
@@ -227,7 +227,7 @@ Partial Public Class MainForm
                             ' The smoothing filter uses a strict < 0, unlike the <= 0 of pull and
                             ' push. Vertices whose normal is exactly perpendicular to the view are
                             ' left out here.
-                            If Vector3.Dot(verticesdata(indicesofpoint(i)).Normal, vertices) < 0.0 Then
+                            If Vector3.Dot(verticesdata(indicesofpoint(i)).Normal, ViewForward) < 0.0 Then
                                 ' indextoFind must be set before each FindIndex call, because the
                                 ' SearchIndices predicate compares buffer entries against it.
                                 indextoFind = indicesofpoint(i)
@@ -337,7 +337,7 @@ Partial Public Class MainForm
                         NimbusScene.Terrain(NimbusScene.SelectedObject).D3DMesh.UnlockIndexBuffer()
                         For i = 0 To indicesofpoint.Count - 1
 
-                            If Vector3.Dot(verticesdata(indicesofpoint(i)).Normal, vertices) < 0.0 Then
+                            If Vector3.Dot(verticesdata(indicesofpoint(i)).Normal, ViewForward) < 0.0 Then
 
                                 indextoFind = indicesofpoint(i)
                                 Dim vIndices As New List(Of Integer)
