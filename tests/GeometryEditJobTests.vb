@@ -113,7 +113,7 @@ Public Class GeometryEditJobTests
         Assert.Equal(Geometries - 1, Globals.NimbusScene.GeometryCount)
     End Sub
 
-    ' What a drag rectangle in the viewer leaves in vertex mode (MainForm.21.vb): the vertices listed, the items enabled.
+    ' What a drag rectangle in the viewer leaves in vertex mode (MainForm.ViewerMouseUp.vb): the vertices listed, the items enabled.
     Private Sub SelectVertices(ByVal ParamArray Picked() As Integer)
         Main.SelectedVertices.AddRange(Picked)
         Main.JoinVerticesToolStripMenuItem.Enabled = True
@@ -151,7 +151,7 @@ Public Class GeometryEditJobTests
         Click(Main.EditVerticesToolStripMenuItem)
     End Sub
 
-    ' What a drag rectangle in the viewer leaves in face mode (MainForm.20.vb): three corners and the face number each.
+    ' What a drag rectangle in the viewer leaves in face mode (MainForm.FacesMouseMoveAndUp.vb): three corners and the face number each.
     Private Sub SelectFaces(ByVal G As Geometry, ByVal ParamArray Picked() As Integer)
         For Each Face As Integer In Picked
             Main.EditFaces.AddRange(Indices(G).Skip(Face * 3).Take(3))

@@ -5,7 +5,7 @@ Imports Nimbus
 Imports NimbusOBJLoader
 
 ''' <summary>
-''' The modeler's Import Geometry (MainForm.25.vb): a file through its loader into Geometry.Create.
+''' The modeler's Import Geometry (MainForm.LoadFile.vb): a file through its loader into Geometry.Create.
 ''' </summary>
 Public Class LoaderTests
 

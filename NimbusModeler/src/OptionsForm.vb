@@ -11,7 +11,7 @@ Public Class OptionsForm
     Friend WithEvents OK_Button As New Button
     Friend WithEvents Cancel_Button As New Button
 
-    ' Read once when the Core starts (MainForm.4.vb Initialize, MainForm.28.vb Core_ScreenSelected).
+    ' Read once when the Core starts (MainForm.Initialization.vb Initialize, MainForm.FormEventsAndNewScene.vb Core_ScreenSelected).
     Private Shared ReadOnly StartSettings() As String = {"CoreType", "UseStencilBuffer", "FloatingPoint", "UseFullSceneAntialiasing", "MultipleWindows", "UseWindowVisualStiles", "BackBufferWidth", "BackBufferHeight"}
     Private StartSettingChanged As Boolean
 
