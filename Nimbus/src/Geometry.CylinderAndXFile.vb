@@ -127,7 +127,7 @@ Partial Public Class Geometry
         If tTempo.DiffuseColor.B < 255 AndAlso tTempo.DiffuseColor.B + 10 < 255 Then blue += 10
 
         tTempo.AmbientColor = Color.FromArgb(red, green, blue)
-        Mat1(0).i = tTempo
+        Mat1(0).BaseMaterial1 = tTempo
         ' A fully opaque diffuse color switches alpha blending off.
         If tTempo.DiffuseColor.A = 255 Then Mat1(0).RenderState1.AlphaBlendEnable = False
         ' Texture load failures are reported through TextureNotFound and do not stop mesh
@@ -270,22 +270,22 @@ Partial Public Class Geometry
 
 
                             Mat1(i) = New Material
-                            Mat1(i).i.DiffuseColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.DiffuseColor.ToArgb)
+                            Mat1(i).BaseMaterial1.DiffuseColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.DiffuseColor.ToArgb)
 
                             ' Ambient is taken from the file's diffuse color, not its ambient
                             ' color.
-                            Mat1(i).i.AmbientColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.DiffuseColor.ToArgb)
+                            Mat1(i).BaseMaterial1.AmbientColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.DiffuseColor.ToArgb)
 
-                            Mat1(i).i.EmissiveColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.EmissiveColor.ToArgb())
+                            Mat1(i).BaseMaterial1.EmissiveColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.EmissiveColor.ToArgb())
                             ' Specular color and sharpness are copied only when the file gives a
                             ' nonzero sharpness.
                             If _Materials(i).Material3D.SpecularSharpness <> 0 Then
-                                Mat1(i).i.SpecularColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.SpecularColor.ToArgb)
+                                Mat1(i).BaseMaterial1.SpecularColor = System.Drawing.Color.FromArgb(_Materials(i).Material3D.SpecularColor.ToArgb)
 
-                                Mat1(i).i.SpecularSharpness = _Materials(i).Material3D.SpecularSharpness
+                                Mat1(i).BaseMaterial1.SpecularSharpness = _Materials(i).Material3D.SpecularSharpness
                             End If
 
-                            If Mat1(i).i.DiffuseColor.A = 255 Then Mat1(i).RenderState1.AlphaBlendEnable = False
+                            If Mat1(i).BaseMaterial1.DiffuseColor.A = 255 Then Mat1(i).RenderState1.AlphaBlendEnable = False
 
 
                             Mat1(i).Texture1 = New Texture

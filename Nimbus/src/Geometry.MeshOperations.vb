@@ -209,7 +209,7 @@ Partial Public Class Geometry : Implements IWorldObject
                 For i = MaterialOffset To Mat1.Length - 1
                     Mat1(i) = New Material(Geometry.Mat1(j).MaterialName)
                     Mat1(i).RenderState1 = Geometry.Mat1(j).RenderState1
-                    Mat1(i).i = Geometry.Mat1(j).BaseMaterial
+                    Mat1(i).BaseMaterial1 = Geometry.Mat1(j).BaseMaterial
                     If Geometry.Mat1(j).Texture1 IsNot Nothing Then
                         Geometry.Mat1(j).Texture1.CopyTo(Mat1(i).Texture1)
                     Else
@@ -614,7 +614,7 @@ Partial Public Class Geometry : Implements IWorldObject
         ' SubsetID directly, because a subset's position in the table need not equal its
         ' material index.
         Subset1.Mat1(0) = New Material(Mat1(AttributeBuffer1(SubsetID).AttributeId).MaterialName)
-        Subset1.Mat1(0).i = Mat1(AttributeBuffer1(SubsetID).AttributeId).i
+        Subset1.Mat1(0).BaseMaterial1 = Mat1(AttributeBuffer1(SubsetID).AttributeId).BaseMaterial1
         Subset1.Mat1(0).MaterialEffect = Mat1(AttributeBuffer1(SubsetID).AttributeId).MaterialEffect
         buffer3.Dispose()
         buffer3 = Nothing

@@ -110,14 +110,14 @@ Partial Public Class Geometry
                 End If
                 ' Color equality also compares how the color was made, so only Color.Empty itself
                 ' matches; a transparent black from FromArgb(0) keeps its value.
-                If Mat1(i).i.DiffuseColor = System.Drawing.Color.Empty Then
-                    Mat1(i).i.DiffuseColor = System.Drawing.Color.Gray
+                If Mat1(i).BaseMaterial1.DiffuseColor = System.Drawing.Color.Empty Then
+                    Mat1(i).BaseMaterial1.DiffuseColor = System.Drawing.Color.Gray
                 End If
                 ' An opaque diffuse color turns blending off; any other alpha leaves the existing
                 ' render state alone.
-                If Mat1(i).i.DiffuseColor.A = 255 Then Mat1(i).RenderState1.AlphaBlendEnable = False
+                If Mat1(i).BaseMaterial1.DiffuseColor.A = 255 Then Mat1(i).RenderState1.AlphaBlendEnable = False
                 ' A sharpness of zero clears the specular color.
-                If Mat1(i).i.SpecularSharpness = 0 Then Mat1(i).i.SpecularColor = System.Drawing.Color.Empty
+                If Mat1(i).BaseMaterial1.SpecularSharpness = 0 Then Mat1(i).BaseMaterial1.SpecularColor = System.Drawing.Color.Empty
             Next
         End If
         RaiseEvent Loading(8)
@@ -191,12 +191,12 @@ Partial Public Class Geometry
 
             For atr As Integer = 0 To mas.Length - 1
                 Mat1(atr) = New Material
-                Mat1(atr).i.DiffuseColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.DiffuseColor.ToArgb())
-                Mat1(atr).i.AmbientColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.DiffuseColor.ToArgb())
-                Mat1(atr).i.EmissiveColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.EmissiveColor.ToArgb())
-                Mat1(atr).i.SpecularColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.SpecularColor.ToArgb())
-                Mat1(atr).i.SpecularSharpness = mas(atr).Material3D.SpecularSharpness
-                If Mat1(atr).i.DiffuseColor.A = 255 Then Mat1(atr).RenderState1.AlphaBlendEnable = False
+                Mat1(atr).BaseMaterial1.DiffuseColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.DiffuseColor.ToArgb())
+                Mat1(atr).BaseMaterial1.AmbientColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.DiffuseColor.ToArgb())
+                Mat1(atr).BaseMaterial1.EmissiveColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.EmissiveColor.ToArgb())
+                Mat1(atr).BaseMaterial1.SpecularColor = System.Drawing.Color.FromArgb(mas(atr).Material3D.SpecularColor.ToArgb())
+                Mat1(atr).BaseMaterial1.SpecularSharpness = mas(atr).Material3D.SpecularSharpness
+                If Mat1(atr).BaseMaterial1.DiffuseColor.A = 255 Then Mat1(atr).RenderState1.AlphaBlendEnable = False
                 Mat1(atr).Texture1 = New Texture
                 Dim Path1 As String = FilePath
                 ' Texture lookup order: the file's name as given, then FileName1, then FileName1

@@ -176,7 +176,7 @@ Partial Public Class Geometry
 
         ' This three-argument overload gives an opaque ambient colour, whatever the diffuse alpha.
         CLR.AmbientColor = Color.FromArgb(Color1, Color2, Color3)
-        Mat1(0).i = CLR
+        Mat1(0).BaseMaterial1 = CLR
 
         ' Only a fully opaque diffuse colour turns blending off. Any other alpha leaves the render
         ' state as it was.
@@ -417,7 +417,7 @@ Partial Public Class Geometry
         End If
 
         CLR.AmbientColor = Color.FromArgb(Color1, Color2, Color3)
-        Mat1(0).i = CLR
+        Mat1(0).BaseMaterial1 = CLR
 
         If CLR.DiffuseColor.A = 255 Then
             Mat1(0).RenderState1.AlphaBlendEnable = False

@@ -114,7 +114,7 @@ Partial Public Class Geometry
                         Else : CoreReference.Texture(0) = Nothing
                         End If
                     End If
-                    CoreReference.Material = .i
+                    CoreReference.Material = .BaseMaterial1
                     Try
                         Dim iPass, MaxPass As Integer
                         'Start drawing.
@@ -150,7 +150,7 @@ Partial Public Class Geometry
                             'Apply the Material's RS
                             .RenderState.ApplyStage()
                             'Set this material properties
-                            CoreReference.Direct3DDevice.Material = CType(.i, Direct3D.Material)
+                            CoreReference.Direct3DDevice.Material = CType(.BaseMaterial1, Direct3D.Material)
                             If (.TextureReference > -1) Then
                                 'Set Render Texture from Collection
                                 If Not (Mat1(.TextureReference).Texture Is Nothing) Then
@@ -182,7 +182,7 @@ Partial Public Class Geometry
                             CoreReference.RenderManager.AlphaBlendEnable = True
                             CoreReference.RenderManager.SourceBlend = Blend.SourceAlpha
                             CoreReference.RenderManager.DestinationBlend = Blend.InvSourceAlpha
-                            CoreReference.Material = .i
+                            CoreReference.Material = .BaseMaterial1
                             If (.TextureReference > -1) Then
                                 'Set Render Texture from Collection
                                 If Not (Mat1(.TextureReference).Texture1 Is Nothing) Then
@@ -221,7 +221,7 @@ Partial Public Class Geometry
                         End If
 
                         'Set this material's properties
-                        CoreReference.Direct3DDevice.Material = CType(.i, Direct3D.Material)
+                        CoreReference.Direct3DDevice.Material = CType(.BaseMaterial1, Direct3D.Material)
                         If (.TextureReference > -1) Then
                             'Set Render Texture from Collection
                             If Not (Mat1(.TextureReference).Texture1 Is Nothing) Then
@@ -276,7 +276,7 @@ Partial Public Class Geometry
             If Me.objMesh.NumberAttributes > 0 Then 'We have attributes adjust accordingly
                 For Subset As Integer = 0 To Me.objMesh.NumberAttributes - 1
 
-                    CoreReference.Direct3DDevice.Material = CType(Mat1(Ranges(Subset).AttributeId).i, Microsoft.DirectX.Direct3D.Material)
+                    CoreReference.Direct3DDevice.Material = CType(Mat1(Ranges(Subset).AttributeId).BaseMaterial1, Microsoft.DirectX.Direct3D.Material)
                     If (Mat1(Ranges(Subset).AttributeId).TextureReference > -1) Then
                         'Set Render Texture from Collection
                         If (Mat1(Mat1(Ranges(Subset).AttributeId).TextureReference).Texture1) Is Nothing Then
@@ -304,7 +304,7 @@ Partial Public Class Geometry
                 Next
             Else 'This should never occur because  Keeping thgings organised means setting up everything possible
                 ' This branch requires Mat1 to have at least one element.
-                CoreReference.Direct3DDevice.Material = CType(Mat1(0).i, Microsoft.DirectX.Direct3D.Material)
+                CoreReference.Direct3DDevice.Material = CType(Mat1(0).BaseMaterial1, Microsoft.DirectX.Direct3D.Material)
                 If (Mat1(0).UseMaterialRenderState) Then
                     Mat1(0).RenderState.ApplyStage()
                 End If

@@ -80,7 +80,7 @@ Partial Public Class Geometry : Implements IWorldObject
             geo.Mat1(i).MaterialName = Materials(i).MaterialName
             ' A fully opaque diffuse color (alpha 255) turns alpha blending off. Any other alpha
             ' keeps the new material's default render state.
-            If geo.Mat1(i).i.DiffuseColor.A = Byte.MaxValue Then
+            If geo.Mat1(i).BaseMaterial1.DiffuseColor.A = Byte.MaxValue Then
                 geo.Mat1(i).RenderState.AlphaBlendEnable = False
             End If
 

@@ -815,7 +815,7 @@ Partial Public Class Geometry
         TexMat.AmbientColor = Color.FromArgb(R1, G1, B1)
         '#############################################
 
-        Mat1(0).i = TexMat
+        Mat1(0).BaseMaterial1 = TexMat
 
         ' Blending is switched off only for a fully opaque diffuse colour. Otherwise the material
         ' keeps its existing setting.
@@ -998,7 +998,7 @@ Partial Public Class Geometry
         TexMat.AmbientColor = Color.FromArgb(R1, G1, B1)
         '#############################################
 
-        Mat1(0).i = TexMat
+        Mat1(0).BaseMaterial1 = TexMat
 
         ' Blending is switched off only when the text colour is fully opaque.
         If TexMat.DiffuseColor.A = 255 Then

@@ -5,7 +5,7 @@ Imports Microsoft.DirectX.Direct3D
 ''' </summary>
 Public Class Material
 
-    Friend i As BaseMaterial
+    Friend BaseMaterial1 As BaseMaterial
     Friend Texture1 As New Texture
     Friend MaterialNameVar As String
     Friend MaterialEffect As Effect
@@ -20,7 +20,7 @@ Public Class Material
     ''' </summary>
     Public ReadOnly Property ContainsTransparency() As Boolean
         Get
-            If i.DiffuseColor.A < 255 Then Return True
+            If BaseMaterial1.DiffuseColor.A < 255 Then Return True
             If Me.RenderState IsNot Nothing AndAlso Me.RenderState.AlphaBlendEnable = True Then Return True
             If Texture1 IsNot Nothing AndAlso Texture1.Created = True Then
                 Return Texture1.ContainsTransparency
@@ -82,14 +82,14 @@ Public Class Material
             Catch ex As TextureException
             End Try
         End If
-        i = New BaseMaterial
-        i = Material.Material3D
+        BaseMaterial1 = New BaseMaterial
+        BaseMaterial1 = Material.Material3D
         ' Ambient is copied from diffuse, so both colours start the same.
-        i.AmbientColor = i.DiffuseColor
+        BaseMaterial1.AmbientColor = BaseMaterial1.DiffuseColor
         RenderState1 = New RenderState
     End Sub
     Public Sub SetBaseMaterial(ByVal BaseMaterial As BaseMaterial)
-        i = BaseMaterial
+        BaseMaterial1 = BaseMaterial
     End Sub
     Public Sub SetTexture(ByVal _texture As Texture)
         Texture1 = _texture
@@ -153,10 +153,10 @@ Public Class Material
     End Sub
     Public Property BaseMaterial() As BaseMaterial
         Get
-            Return i
+            Return BaseMaterial1
         End Get
         Set(ByVal Value As BaseMaterial)
-            i = Value
+            BaseMaterial1 = Value
         End Set
     End Property
     Public Property MaterialName() As String
@@ -202,7 +202,7 @@ Public Class Material
         Set(ByVal Color As Drawing.Color)
             ' The colour's alpha is copied into the diffuse alpha and RGB is kept, so an alpha
             ' below 255 makes ContainsTransparency true.
-            i.DiffuseColor = Drawing.Color.FromArgb(Color.A, i.DiffuseColor.R, i.DiffuseColor.G, i.DiffuseColor.B)
+            BaseMaterial1.DiffuseColor = Drawing.Color.FromArgb(Color.A, BaseMaterial1.DiffuseColor.R, BaseMaterial1.DiffuseColor.G, BaseMaterial1.DiffuseColor.B)
             If Texture1 IsNot Nothing Then
                 Texture1.TransparentColorCopy = Color.ToArgb
             Else
