@@ -42,7 +42,7 @@ Partial Public Class Geometry
 
         ' Recovers the division count from the index count: Divisions 4 gives 96 indices, 96 / 6 =
         ' 16, and Sqrt(16) = 4.
-        Dim sqrtVertices As Integer = CInt(Math.Sqrt(CDbl(Quad.NumIndices / 6)))
+        Dim sqrtVertices As Integer = CInt(Math.Sqrt(Quad.NumIndices / 6))
 
         ' Cell size along each side. For example, width 10 with 4 divisions gives 2.5.
         Dim Wid As Single = Quad.Width / sqrtVertices
@@ -189,7 +189,7 @@ Partial Public Class Geometry
         ' data and building carries on.
         If Mat1(0).Texture1 IsNot Nothing Then
             If Mat1(0).Texture1.FileName <> "" Then
-                If CBool(Mat1(0).Texture1.Created) = False Then
+                If Mat1(0).Texture1.Created = False Then
                     Try
                         Mat1(0).Texture1.Create()
                     Catch ex As Exception
@@ -425,7 +425,7 @@ Partial Public Class Geometry
 
         If Mat1(0).Texture1 IsNot Nothing Then
             If Mat1(0).Texture1.FileName <> "" Then
-                If CBool(Mat1(0).Texture1.Created) = False Then
+                If Mat1(0).Texture1.Created = False Then
                     Try
                         Mat1(0).Texture1.Create()
                     Catch ex As Exception

@@ -371,18 +371,18 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
                     ' Stacks * (Slices + 1) indices allocated above. Stacks is the write position
                     ' in IList.
                     If StackCount <> Stacks1 - 1 Then
-                        IList(Stacks) = CInt(stackStart + (Slices1 + 1))
+                        IList(Stacks) = stackStart + (Slices1 + 1)
                         Stacks += 1
-                        IList(Stacks) = CInt(stackStart + 1)
+                        IList(Stacks) = stackStart + 1
                         Stacks += 1
-                        IList(Stacks) = CInt(stackStart)
+                        IList(Stacks) = stackStart
                         Stacks += 1
-                        IList(Stacks) = CInt(stackStart + Slices1)
+                        IList(Stacks) = stackStart + Slices1
                         Stacks += 1
 
-                        IList(Stacks) = CInt(stackStart + (Slices1 + 1))
+                        IList(Stacks) = stackStart + (Slices1 + 1)
                         Stacks += 1
-                        IList(Stacks) = CInt(stackStart)
+                        IList(Stacks) = stackStart
                         Stacks += 1
                         stackStart += 1
                     End If

@@ -233,9 +233,9 @@ Partial Public Class Geometry : Implements IWorldObject
             ' to 1 (6/16 + 10/16).
             If ConnectedVertices.Count = 6 Then
                 For index As Integer = 0 To ConnectedVertices.Count - 1
-                    averagePosition = averagePosition + CType(VerticesData(ConnectedVertices(index)).Position / 16.0F, Vector3)
+                    averagePosition = averagePosition + VerticesData(ConnectedVertices(index)).Position / 16.0F
                 Next index
-                averagePosition = averagePosition + CType(VerticesData(IndexBytes(ArrayPosition)).Position / 16.0F * 10.0F, Vector3)
+                averagePosition = averagePosition + VerticesData(IndexBytes(ArrayPosition)).Position / 16.0F * 10.0F
                 VerticesData(IndexBytes(ArrayPosition)).Position = averagePosition
             ElseIf ConnectedVertices.Count > 6 Then
                 For index As Integer = 0 To ConnectedVertices.Count - 1
