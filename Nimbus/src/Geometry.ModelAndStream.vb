@@ -204,8 +204,7 @@ Partial Public Class Geometry
                 ' of FilePath.
                 If mas(atr).TextureFilename <> "" Then
                     Try
-                        Dim myBool As Boolean = IO.File.Exists(mas(atr).TextureFilename)
-                        If myBool Then
+                        If IO.File.Exists(mas(atr).TextureFilename) Then
                             Mat1(atr).Texture1 = New Texture
                             Try
                                 Mat1(atr).TexturePath = mas(atr).TextureFilename
@@ -311,8 +310,7 @@ Partial Public Class Geometry
         RaiseEvent Loading(4)
         ' The mesh is rebuilt in RestructuredVertexFormat, and the 32-bit flag is carried over so
         ' large index buffers are not narrowed to 16 bits.
-        Dim Options As MeshOptions = objMesh.Options
-        If Options.Use32Bit Then
+        If objMesh.Options.Use32Bit Then
             Dim mesh2 As Mesh = objMesh.Clone(MeshFlags.Use32Bit Or MeshFlags.SystemMemory, RestructuredVertexFormat, StrongInternals.CoreReference.Direct3DDevice)
             RaiseEvent Loading(5)
             objMesh.Dispose()

@@ -62,10 +62,9 @@ Partial Public Class Geometry : Implements IWorldObject
     ''' <summary>Converts a Microsoft.DirectX.Direct3D.Mesh and Array of materials to a Geometry.</summary>
     Public Shared Function FromD3DMesh(ByVal Mesh As Mesh, ByVal Materials As Material()) As Geometry
         Dim geo As New Geometry
-        Dim Is32Bit As Boolean = Mesh.Options.Use32Bit
         ' Both branches use the same flags, so the result always has 32-bit indices in system
         ' memory whatever the source used.
-        If Is32Bit Then
+        If Mesh.Options.Use32Bit Then
             geo.objMesh = Mesh.Clone(MeshFlags.SystemMemory Or MeshFlags.Use32Bit, Mesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
         Else
             geo.objMesh = Mesh.Clone(Microsoft.DirectX.Direct3D.MeshFlags.SystemMemory Or Microsoft.DirectX.Direct3D.MeshFlags.Use32Bit, Mesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
@@ -101,8 +100,7 @@ Partial Public Class Geometry : Implements IWorldObject
     Public Shared Function ToD3DMesh(ByVal Geometry As Geometry, Optional ByVal MeshOptions As MeshFlags = MeshFlags.Managed) As Mesh
         ' This returns a separate clone that the caller owns and must dispose. The geometry keeps
         ' its own mesh.
-        Dim Mesh1 As Mesh = Geometry.objMesh.Clone(MeshOptions, Geometry.objMesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
-        Return Mesh1
+        Return Geometry.objMesh.Clone(MeshOptions, Geometry.objMesh.Declaration, StrongInternals.CoreReference.Direct3DDevice)
     End Function
     ''' <summary>Gets the internal materials table.</summary>
     Public Function GetMaterials() As Material()

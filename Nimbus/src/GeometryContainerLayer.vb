@@ -822,8 +822,7 @@ Public Class GeometryContainerLayer
     ''' </summary>
     Public Sub GetIndices(ByRef Indices() As Integer)
 
-        Dim mfOpt As MeshOptions = Original.Options
-        If Not mfOpt.Use32Bit Then
+        If Not Original.Options.Use32Bit Then
             Dim m32 As Direct3D.Mesh = Original.Clone(MeshFlags.Use32Bit Or MeshFlags.SystemMemory, Original.Declaration, StrongInternals.CoreReference.DeviceVar)
             Original.Dispose()
             Original = Nothing
