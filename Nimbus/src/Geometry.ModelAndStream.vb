@@ -338,13 +338,11 @@ Partial Public Class Geometry
             RaiseEvent Loading(8)
             .centerback = .CenterVar
             BoundingBox1 = New BoundingBox
-            Dim max As Microsoft.DirectX.Vector3
             Dim min As Microsoft.DirectX.Vector3
-            ' The local named max receives the minimum corner and min the maximum, so the two
-            ' assignments below swap them back and _Min ends up below _Max.
-            Direct3D.Geometry.ComputeBoundingBox(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, max, min)
-            BoundingBox1._Min = max
-            BoundingBox1._Max = min
+            Dim max As Microsoft.DirectX.Vector3
+            Direct3D.Geometry.ComputeBoundingBox(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, min, max)
+            BoundingBox1._Min = min
+            BoundingBox1._Max = max
             RaiseEvent Loading(9)
             BoundingBox1._MaxBack = BoundingBox1._Max
             BoundingBox1._MinBack = BoundingBox1._Min

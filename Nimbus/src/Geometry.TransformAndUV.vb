@@ -474,10 +474,10 @@ Partial Public Class Geometry
     End Sub
 
     Public Sub SetConeUV()
-        Dim Max As Vector3 = Me.BoundingBox1.Min
-        Dim Min As Vector3 = Me.BoundingBox1.Max
-        ' The midpoint is the same whichever corner each name holds. It comes from the stored box,
-        ' so run ComputeBoundingBox after editing vertices.
+        Dim Min As Vector3 = Me.BoundingBox1.Min
+        Dim Max As Vector3 = Me.BoundingBox1.Max
+        ' The midpoint comes from the stored box, so run ComputeBoundingBox after editing
+        ' vertices.
         Dim center As Vector3 = (Max + Min) * 0.5F
         Dim Myverts() As FVFPositionNormalTextured
         GetVertices(Myverts)
