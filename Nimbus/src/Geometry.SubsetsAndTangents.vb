@@ -563,9 +563,9 @@ Partial Public Class Geometry
         tempMesh.Dispose()
         tempMesh = Nothing
 
-        Dim genNormals As Boolean = False
-        Dim generateNormals As Boolean = True
-        Dim generateTangents As Boolean = True
+        Dim hasMapping As Boolean = False
+        Dim allNormalsSet As Boolean = True
+        Dim allTangentsSet As Boolean = True
 
         Dim vertices() As FVFPositionNormalTexturedBinormalTangent = DirectCast(Me.objMesh.LockVertexBuffer(GetType(FVFPositionNormalTexturedBinormalTangent), LockFlags.None, Me.objMesh.NumberVertices), FVFPositionNormalTexturedBinormalTangent())
 
@@ -573,33 +573,33 @@ Partial Public Class Geometry
         For k = 0 To vertices.Length - 1
             ' Any non-zero texture coordinate on any vertex counts as existing mapping.
             If vertices(k).Tu <> 0 OrElse vertices(k).Tv <> 0 Then
-                genNormals = True
+                hasMapping = True
             End If
 
             ' A single zero-length normal or tangent marks the whole mesh for recomputation.
             If vertices(k).Normal.Length = Vector3.Empty.Length Then
-                generateNormals = False
+                allNormalsSet = False
             End If
 
             If vertices(k).Tangent.Length = Vector3.Empty.Length Then
-                generateTangents = False
+                allTangentsSet = False
             End If
 
             ' Stops early once mapping is found and both recomputations are already required.
-            If genNormals And Not generateNormals And Not generateTangents Then
+            If hasMapping And Not allNormalsSet And Not allTangentsSet Then
                 Exit For
             End If
         Next
 
-        If generateNormals = False Then
+        If allNormalsSet = False Then
             hasNormals = False
         End If
 
-        If generateTangents = False Then
+        If allTangentsSet = False Then
             hasTangents = False
         End If
 
-        If genNormals = False Then
+        If hasMapping = False Then
             For k = 0 To vertices.Length - 1
                 ' Without texture coordinates, a planar X/Y mapping is generated, because the
                 ' tangents computed below are derived from texture coordinates. Example: X = 1.5,
