@@ -376,7 +376,7 @@ Public Class ScreenSpaceLine
     Public Sub RemovePoints(ByVal Indices() As Integer)
         If Indices Is Nothing = True Then Exit Sub
         Dim c3 As Integer
-        Dim boo As Boolean
+        Dim IsRemoved As Boolean
         ' Removing more than Length - 2 indices collapses the line to two points: the first, kept
         ' by ReDim Preserve, and the old last point.
         If Indices.Length > LinePoints.Length - 2 Then
@@ -394,14 +394,14 @@ Public Class ScreenSpaceLine
         c3 = 0
         Dim c1, c2 As Integer
         For c1 = 0 To r.Length - 1
-            boo = False
+            IsRemoved = False
             For c2 = 0 To Indices.Length - 1
                 If c1 = Indices(c2) Then
-                    boo = True
+                    IsRemoved = True
                     Exit For
                 End If
             Next
-            If boo = True Then Continue For
+            If IsRemoved = True Then Continue For
             LinePoints(c3) = r(c1)
             c3 += 1
         Next

@@ -469,19 +469,19 @@ Partial Public Class Geometry : Implements IWorldObject
     ''' <remarks>The most commom use of this function is for skin animation or vertex animation where all the vertices are
     ''' updated base on custom formulaes.</remarks>
     Public Function ModifyPositionNormal(ByVal Vertices() As FVFPositionNormal, ByVal VertexIndices() As Integer) As Boolean
-        Dim Faces128() As FVFPositionNormal
+        Dim MeshVertices() As FVFPositionNormal
         Try
-            Faces128 = Nothing
-            GetVertices(Faces128)
+            MeshVertices = Nothing
+            GetVertices(MeshVertices)
             Dim i As Integer
             ' Vertices(i) is written to the vertex at VertexIndices(i), so Vertices needs at
             ' least as many entries as VertexIndices. Only position and normal change. Index
             ' errors are not Direct3DXException and reach the caller.
             For i = 0 To VertexIndices.Length - 1
-                Faces128(VertexIndices(i)).Position = Vertices(i).Position
-                Faces128(VertexIndices(i)).Normal = Vertices(i).Normal
+                MeshVertices(VertexIndices(i)).Position = Vertices(i).Position
+                MeshVertices(VertexIndices(i)).Normal = Vertices(i).Normal
             Next
-            SetVertices(Faces128)
+            SetVertices(MeshVertices)
             UpdateRenderingMesh()
             Return True
         Catch ex As Direct3DXException
@@ -492,15 +492,15 @@ Partial Public Class Geometry : Implements IWorldObject
     ''' Normalize the Normal of every vertex
     ''' </summary>
     Public Function NormalizeNormals() As Boolean
-        Dim Faces128() As FVFPositionNormal
+        Dim MeshVertices() As FVFPositionNormal
         Dim i As Integer
         Try
-            Faces128 = Nothing
-            GetVertices(Faces128)
-            For i = 0 To Faces128.Length - 1
-                Faces128(i).Normal = CType(Microsoft.DirectX.Vector3.Normalize(CType(Faces128(i).Normal, Microsoft.DirectX.Vector3)), Vector3)
+            MeshVertices = Nothing
+            GetVertices(MeshVertices)
+            For i = 0 To MeshVertices.Length - 1
+                MeshVertices(i).Normal = CType(Microsoft.DirectX.Vector3.Normalize(CType(MeshVertices(i).Normal, Microsoft.DirectX.Vector3)), Vector3)
             Next
-            SetVertices(Faces128)
+            SetVertices(MeshVertices)
             UpdateRenderingMesh()
             Return True
         Catch ex As Direct3DXException
@@ -511,16 +511,16 @@ Partial Public Class Geometry : Implements IWorldObject
     ''' Negates the Normals of every vertex
     ''' </summary>
     Public Function NegateNormals() As Boolean
-        Dim Faces128() As FVFPositionNormal
+        Dim MeshVertices() As FVFPositionNormal
         Dim i As Integer
         Try
-            Faces128 = Nothing
-            GetVertices(Faces128)
-            For i = 0 To Faces128.Length - 1
+            MeshVertices = Nothing
+            GetVertices(MeshVertices)
+            For i = 0 To MeshVertices.Length - 1
                 ' Flipping every normal twice restores the original data.
-                Faces128(i).Normal = -Faces128(i).Normal
+                MeshVertices(i).Normal = -MeshVertices(i).Normal
             Next
-            SetVertices(Faces128)
+            SetVertices(MeshVertices)
             UpdateRenderingMesh()
             Return True
         Catch ex As Direct3DXException

@@ -86,16 +86,16 @@ Partial Public Class Geometry
                 ' having no texture.
                 If Mat1(i).Texture1.FilePathCopy Is Nothing Then Mat1(i).Texture1.FilePathCopy = ""
                 If Mat1(i).Texture1.FilePathCopy <> "" Then
-                    Dim tempForFilicp As String = Mat1(i).Texture1.FilePathCopy
+                    Dim tempFilePathCopy As String = Mat1(i).Texture1.FilePathCopy
                     Mat1(i).Texture1.FilePathCopy = ""
                     ' Only letters, digits, punctuation, white space and symbols are kept, so
                     ' control, format and combining characters are dropped from the texture name.
-                    For character As Integer = 0 To tempForFilicp.Length - 1
-                        If Char.IsLetterOrDigit(tempForFilicp(character)) _
-                        OrElse Char.IsPunctuation(tempForFilicp(character)) _
-                        OrElse Char.IsWhiteSpace(tempForFilicp(character)) _
-                        OrElse Char.IsSymbol(tempForFilicp(character)) Then
-                            Mat1(i).Texture1.FilePathCopy &= tempForFilicp(character)
+                    For character As Integer = 0 To tempFilePathCopy.Length - 1
+                        If Char.IsLetterOrDigit(tempFilePathCopy(character)) _
+                        OrElse Char.IsPunctuation(tempFilePathCopy(character)) _
+                        OrElse Char.IsWhiteSpace(tempFilePathCopy(character)) _
+                        OrElse Char.IsSymbol(tempFilePathCopy(character)) Then
+                            Mat1(i).Texture1.FilePathCopy &= tempFilePathCopy(character)
                         End If
                     Next
                     ' The cleaned name is taken as relative to the folder of FilePath.
@@ -124,10 +124,10 @@ Partial Public Class Geometry
         ' Offset 0 with size 0 locks the whole vertex buffer.
         Dim gs As GraphicsStream = objMesh.VertexBuffer.Lock(0, 0, LockFlags.None)
         BoundingBox1 = New BoundingBox
-        Dim m_lstatic_bounding_volume As New BoundingSphere
-        m_lstatic_bounding_volume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, m_lstatic_bounding_volume.CenterVar)
-        m_lstatic_bounding_volume.centerback = m_lstatic_bounding_volume.CenterVar
-        Me.BoundingSphere = m_lstatic_bounding_volume
+        Dim BoundingVolume As New BoundingSphere
+        BoundingVolume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, BoundingVolume.CenterVar)
+        BoundingVolume.centerback = BoundingVolume.CenterVar
+        Me.BoundingSphere = BoundingVolume
         Dim max As Microsoft.DirectX.Vector3
         Dim min As Microsoft.DirectX.Vector3
         Direct3D.Geometry.ComputeBoundingBox(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, min, max)
@@ -379,10 +379,10 @@ Partial Public Class Geometry
         Dim gs As GraphicsStream = objMesh.LockVertexBuffer(LockFlags.ReadOnly)
         RaiseEvent Loading(6)
 
-        Dim m_lstatic_bounding_volume As New BoundingSphere
-        m_lstatic_bounding_volume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, m_lstatic_bounding_volume.CenterVar)
+        Dim BoundingVolume As New BoundingSphere
+        BoundingVolume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, BoundingVolume.CenterVar)
         RaiseEvent Loading(7)
-        Me.BoundingSphere = m_lstatic_bounding_volume
+        Me.BoundingSphere = BoundingVolume
         BoundingSphere1.centerback = BoundingSphere1.CenterVar
         Dim max As Microsoft.DirectX.Vector3
         Dim min As Microsoft.DirectX.Vector3
@@ -436,10 +436,10 @@ Partial Public Class Geometry
         Dim gs As GraphicsStream = objMesh.VertexBuffer.Lock(0, 0, LockFlags.ReadOnly)
         RaiseEvent Loading(6)
 
-        Dim m_lstatic_bounding_volume As New BoundingSphere
-        m_lstatic_bounding_volume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, m_lstatic_bounding_volume.CenterVar)
+        Dim BoundingVolume As New BoundingSphere
+        BoundingVolume.RadiusVar = Direct3D.Geometry.ComputeBoundingSphere(gs, objMesh.NumberVertices, objMesh.NumberBytesPerVertex, BoundingVolume.CenterVar)
         RaiseEvent Loading(7)
-        Me.BoundingSphere = m_lstatic_bounding_volume
+        Me.BoundingSphere = BoundingVolume
         BoundingSphere1.centerback = BoundingSphere1.CenterVar
         Dim max As Microsoft.DirectX.Vector3
         Dim min As Microsoft.DirectX.Vector3

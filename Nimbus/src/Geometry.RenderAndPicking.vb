@@ -414,7 +414,7 @@ Partial Public Class Geometry
     ''' <param name="MousePos">2D value of the coordinates of the mouses pointer along the screen.</param>
     ''' <param name="core">Object containing a render target and view/world/projection matrices.</param>
     Public Function MouseIntersectsGeometry(ByVal MousePos As Vector3, ByVal core As Core) As Boolean
-        Dim dx_d2d As New IntersectInformation
+        Dim IntersectInfo As New IntersectInformation
         Dim v As Direct3D.Viewport = CoreReference.Direct3DDevice.Viewport
         Dim DxProjection, DxView As Microsoft.DirectX.Matrix
         Dim TestVec1, TestVec2 As Microsoft.DirectX.Vector3 'This is the real test.
@@ -431,13 +431,13 @@ Partial Public Class Geometry
         TestVec2 = Microsoft.DirectX.Vector3.Unproject(TestVec2, v, DxProjection, DxView, LocalWorld)
         'Finally perform the test.
         If objMesh Is Nothing = False Then
-            Return Me.objMesh.Intersect(TestVec1, Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1), dx_d2d)
+            Return Me.objMesh.Intersect(TestVec1, Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1), IntersectInfo)
         Else
             Return False
         End If
     End Function
     Public Function MouseIntersectsGeometry(ByVal MousePos As Vector3, ByVal World As Matrix, ByVal core As Core) As Boolean
-        Dim dx_d2d As New IntersectInformation
+        Dim IntersectInfo As New IntersectInformation
         Dim v As Direct3D.Viewport = CoreReference.Direct3DDevice.Viewport
         Dim DxProjection, DxView As Matrix
         Dim TestVec1, TestVec2 As Vector3 'This is the real test.
@@ -452,7 +452,7 @@ Partial Public Class Geometry
         TestVec2 = Microsoft.DirectX.Vector3.Unproject(TestVec2, v, DxProjection, DxView, World)
         'Finally perform the test.
         If objMesh Is Nothing = False Then
-            Return Me.objMesh.Intersect(TestVec1, Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1), dx_d2d)
+            Return Me.objMesh.Intersect(TestVec1, Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1), IntersectInfo)
         Else
             Return False
         End If
@@ -465,7 +465,7 @@ Partial Public Class Geometry
     Public Shared Function MouseIntersectsGeometry( _
                            ByVal [Object] As Geometry, _
                            ByVal MousePos As Vector3) As Boolean
-        Dim dx_d2d As IntersectInformation
+        Dim IntersectInfo As IntersectInformation
         Dim v As Direct3D.Viewport = CoreReference.Direct3DDevice.Viewport
         Dim DxWorld, DxProjection, DxView As Matrix
         ' This uses the device's current world matrix. Render sets it to the drawn geometry's
@@ -486,7 +486,7 @@ Partial Public Class Geometry
         LookAtVec = Microsoft.DirectX.Vector3.Subtract(TestVec2, TestVec1)
         'Finally perform the test.
         If IsNothing([Object]) Then Return False
-        Return [Object].objMesh.Intersect(TestVec1, LookAtVec, dx_d2d)
+        Return [Object].objMesh.Intersect(TestVec1, LookAtVec, IntersectInfo)
     End Function
     ''' <summary>
     ''' Returns a boolean value indicating if the Geometry supplied has collided with the one specified.

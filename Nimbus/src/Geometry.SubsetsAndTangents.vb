@@ -462,35 +462,35 @@ Partial Public Class Geometry
                 End If
             End If
 
-            Dim s1, s2, s3 As Int32
-            Dim s4, s5 As Int32
+            Dim FaceCount, FaceStart, IndexStart As Int32
+            Dim VertexCount, VertexStart As Int32
 
             ReDim IB(Ranges.Length - 1)
             ReDim VB(Ranges.Length - 1)
 
             For Counter = 0 To Ranges.Length - 1
-                s5 = Ranges(Counter).VertexStart
-                s4 = Ranges(Counter).VertexCount
+                VertexStart = Ranges(Counter).VertexStart
+                VertexCount = Ranges(Counter).VertexCount
 
-                s2 = Ranges(Counter).FaceStart
-                s1 = Ranges(Counter).FaceCount
+                FaceStart = Ranges(Counter).FaceStart
+                FaceCount = Ranges(Counter).FaceCount
 
-                s3 = 3 * s2
-                Dim s6 As Integer = 3 * s1
+                IndexStart = 3 * FaceStart
+                Dim IndexCount As Integer = 3 * FaceCount
 
                 Dim IBLocked() As Integer = Nothing
                 Dim IBLocked2() As Int32
 
                 ' The offset is in bytes: 3 indices per face, 4 bytes each. Example: FaceStart 10
                 ' and FaceCount 5 lock 15 indices at byte 120.
-                IBLocked = .objMesh.IndexBuffer.Lock(s3 * Marshal.SizeOf(GetType(Integer)), GetType(Integer), LockFlags.ReadOnly, New Integer() {s6})
+                IBLocked = .objMesh.IndexBuffer.Lock(IndexStart * Marshal.SizeOf(GetType(Integer)), GetType(Integer), LockFlags.ReadOnly, New Integer() {IndexCount})
 
                 ReDim IBLocked2(IBLocked.Length - 1)
                 For i = 0 To IBLocked.Length - 1
                     ' Indices are rebased to the subset's first vertex, because each subset gets
                     ' its own vertex buffer starting at 0. Example: VertexStart 100 turns index
                     ' 105 into 5.
-                    IBLocked2(i) = IBLocked(i) - s5
+                    IBLocked2(i) = IBLocked(i) - VertexStart
                 Next
 
                 IB(Counter) = New IndexBuffer(GetType(Integer), IBLocked.Length, StrongInternals.CoreReference.Direct3DDevice, Usage.None, Pool.SystemMemory)
@@ -505,8 +505,8 @@ Partial Public Class Geometry
                 Try
                     ' Only this subset's vertices are copied: VertexCount * stride bytes starting
                     ' at VertexStart * stride.
-                    GC = .objMesh.VertexBuffer.Lock(s5 * .objMesh.NumberBytesPerVertex, s4 * .objMesh.NumberBytesPerVertex, LockFlags.None)
-                    VB(Counter) = New VertexBuffer(StrongInternals.CoreReference.Direct3DDevice, s4 * .objMesh.NumberBytesPerVertex, Usage.None, VertexFormats.None, Pool.SystemMemory)
+                    GC = .objMesh.VertexBuffer.Lock(VertexStart * .objMesh.NumberBytesPerVertex, VertexCount * .objMesh.NumberBytesPerVertex, LockFlags.None)
+                    VB(Counter) = New VertexBuffer(StrongInternals.CoreReference.Direct3DDevice, VertexCount * .objMesh.NumberBytesPerVertex, Usage.None, VertexFormats.None, Pool.SystemMemory)
 
                     GC.Position = 0
                     VB(Counter).SetData(GC.Read(GetType(System.Byte), CInt(GC.Length)), 0, LockFlags.None)

@@ -285,20 +285,20 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
         BoundingBox1 = New BoundingBox
         BoundingBox1.Min = Min
         BoundingBox1.Max = Max
-        ' Workaround starts as an empty array and is replaced by the returned adjacency, which has
+        ' Adjacency starts as an empty array and is replaced by the returned adjacency, which has
         ' three entries per face.
-        Dim Workaround() As Integer
+        Dim Adjacency() As Integer
         BoundingBox1.ParentMatrix = World
         BoundingBox1._MaxBack = Max
         BoundingBox1._MinBack = Min
         objMesh.VertexBuffer.Unlock()
         TempDat.Dispose()
         'Adjacency array
-        ReDim Workaround(-1)
-        Workaround = objMesh.ConvertPointRepsToAdjacency(Workaround)
+        ReDim Adjacency(-1)
+        Adjacency = objMesh.ConvertPointRepsToAdjacency(Adjacency)
         ' Attribute sorting reorders faces using the adjacency. It runs before SetConeUV and
         ' GenerateTangents, so both work on the final face order.
-        objMesh.OptimizeInPlace(MeshFlags.OptimizeAttributeSort, Workaround)
+        objMesh.OptimizeInPlace(MeshFlags.OptimizeAttributeSort, Adjacency)
         SetConeUV()
         GenerateTangents()
         UpdateRenderingMesh()
@@ -495,13 +495,13 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
         TempDat.Dispose()
         TempDat = Nothing
 
-        Dim Workaround() As Integer
-        ReDim Workaround(-1)
-        Workaround = objMesh.ConvertPointRepsToAdjacency(Workaround)
+        Dim Adjacency() As Integer
+        ReDim Adjacency(-1)
+        Adjacency = objMesh.ConvertPointRepsToAdjacency(Adjacency)
         ' Cleaning bowties needs the adjacency built from the current mesh. It returns a new mesh
         ' that replaces objMesh before the tangents are generated.
         Dim DirtyMesh As Direct3D.Mesh = objMesh
-        objMesh = Mesh.Clean(Direct3D.CleanType.Bowties, DirtyMesh, Workaround, Workaround)
+        objMesh = Mesh.Clean(Direct3D.CleanType.Bowties, DirtyMesh, Adjacency, Adjacency)
         If Not DirtyMesh Is objMesh Then
             DirtyMesh.Dispose()
         End If

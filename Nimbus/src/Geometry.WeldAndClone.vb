@@ -179,48 +179,48 @@ Partial Public Class Geometry : Implements IWorldObject
 
 
         ' The read-only index lock stays held until the vertices have been written back below.
-        Dim IndexBytes As Integer() = CType(objMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, objMesh.NumberFaces * 3), Integer())
+        Dim Indices As Integer() = CType(objMesh.LockIndexBuffer(GetType(Integer), LockFlags.ReadOnly, objMesh.NumberFaces * 3), Integer())
 
         Dim ConnectedVertices As Collection(Of Integer) = New Collection(Of Integer)
         Dim averagePosition As Vector3
 
-        Dim FVertexa1, FVertexa5, FVertexa6 As Integer
+        Dim Corner2, Corner0, Corner1 As Integer
         ' Only the first corner of each face is moved. Its neighbours are the other two corners
         ' plus the other corners of every face that shares it. Positions are updated in place, so
         ' faces processed later read already-moved neighbours and the result depends on face
         ' order.
         For i As Integer = 0 To objMesh.NumberFaces - 1
             ConnectedVertices.Clear()
-            ConnectedVertices.Add(IndexBytes(ArrayPosition + 1)) '2 and 3 on the 0 to 2 position selection
-            ConnectedVertices.Add(IndexBytes(ArrayPosition + 2)) '3 on the 0 to 2 position selection
+            ConnectedVertices.Add(Indices(ArrayPosition + 1)) '2 and 3 on the 0 to 2 position selection
+            ConnectedVertices.Add(Indices(ArrayPosition + 2)) '3 on the 0 to 2 position selection
             'Next Position
             For FLoop1 As Integer = 0 To objMesh.NumberFaces - 1
                 If FLoop1 <> i Then
-                    FVertexa5 = FLoop1 * 3
-                    FVertexa6 = FLoop1 * 3 + 1
-                    FVertexa1 = FLoop1 * 3 + 2
-                    If IndexBytes(FVertexa5) = IndexBytes(ArrayPosition) Then
-                        If Not ConnectedVertices.Contains(IndexBytes(FVertexa6)) Then
-                            ConnectedVertices.Add(IndexBytes(FVertexa6))
+                    Corner0 = FLoop1 * 3
+                    Corner1 = FLoop1 * 3 + 1
+                    Corner2 = FLoop1 * 3 + 2
+                    If Indices(Corner0) = Indices(ArrayPosition) Then
+                        If Not ConnectedVertices.Contains(Indices(Corner1)) Then
+                            ConnectedVertices.Add(Indices(Corner1))
                         End If
-                        If Not ConnectedVertices.Contains(IndexBytes(FVertexa1)) Then
-                            ConnectedVertices.Add(IndexBytes(FVertexa1))
-                        End If
-
-                    ElseIf IndexBytes(FVertexa6) = IndexBytes(ArrayPosition) Then
-                        If Not ConnectedVertices.Contains(IndexBytes(FVertexa5)) Then
-                            ConnectedVertices.Add(IndexBytes(FVertexa5))
-                        End If
-                        If Not ConnectedVertices.Contains(IndexBytes(FVertexa1)) Then
-                            ConnectedVertices.Add(IndexBytes(FVertexa1))
+                        If Not ConnectedVertices.Contains(Indices(Corner2)) Then
+                            ConnectedVertices.Add(Indices(Corner2))
                         End If
 
-                    ElseIf IndexBytes(FVertexa1) = IndexBytes(ArrayPosition) Then
-                        If Not ConnectedVertices.Contains(IndexBytes(FVertexa6)) Then
-                            ConnectedVertices.Add(IndexBytes(FVertexa6))
+                    ElseIf Indices(Corner1) = Indices(ArrayPosition) Then
+                        If Not ConnectedVertices.Contains(Indices(Corner0)) Then
+                            ConnectedVertices.Add(Indices(Corner0))
                         End If
-                        If Not ConnectedVertices.Contains(IndexBytes(FVertexa5)) Then
-                            ConnectedVertices.Add(IndexBytes(FVertexa5))
+                        If Not ConnectedVertices.Contains(Indices(Corner2)) Then
+                            ConnectedVertices.Add(Indices(Corner2))
+                        End If
+
+                    ElseIf Indices(Corner2) = Indices(ArrayPosition) Then
+                        If Not ConnectedVertices.Contains(Indices(Corner1)) Then
+                            ConnectedVertices.Add(Indices(Corner1))
+                        End If
+                        If Not ConnectedVertices.Contains(Indices(Corner0)) Then
+                            ConnectedVertices.Add(Indices(Corner0))
                         End If
 
                     End If
@@ -233,13 +233,13 @@ Partial Public Class Geometry : Implements IWorldObject
                 For index As Integer = 0 To ConnectedVertices.Count - 1
                     averagePosition = averagePosition + VerticesData(ConnectedVertices(index)).Position / 16.0F
                 Next index
-                averagePosition = averagePosition + VerticesData(IndexBytes(ArrayPosition)).Position / 16.0F * 10.0F
-                VerticesData(IndexBytes(ArrayPosition)).Position = averagePosition
+                averagePosition = averagePosition + VerticesData(Indices(ArrayPosition)).Position / 16.0F * 10.0F
+                VerticesData(Indices(ArrayPosition)).Position = averagePosition
             ElseIf ConnectedVertices.Count > 6 Then
                 For index As Integer = 0 To ConnectedVertices.Count - 1
                     averagePosition = averagePosition + VerticesData(ConnectedVertices(index)).Position / (8.0F * ConnectedVertices.Count) * 3.0F
                 Next index
-                VerticesData(IndexBytes(ArrayPosition)).Position = VerticesData(IndexBytes(ArrayPosition)).Position / 16.0F * 10.0F + averagePosition
+                VerticesData(Indices(ArrayPosition)).Position = VerticesData(Indices(ArrayPosition)).Position / 16.0F * 10.0F + averagePosition
             End If
             ArrayPosition += 3
             VertexProcessed += 1
@@ -306,10 +306,10 @@ Partial Public Class Geometry : Implements IWorldObject
 
         Dim AttributeB1() As Integer = New Integer(objMesh.NumberFaces) {}
         AttributeB1 = objMesh.LockAttributeBufferArray(LockFlags.ReadOnly)
-        Dim indexB As Integer() = New Integer(objMesh.NumberFaces) {}
-        indexB = NGeo.objMesh.LockAttributeBufferArray(LockFlags.Discard)
-        indexB = AttributeB1
-        NGeo.objMesh.UnlockAttributeBuffer(indexB)
+        Dim AttributeB2 As Integer() = New Integer(objMesh.NumberFaces) {}
+        AttributeB2 = NGeo.objMesh.LockAttributeBufferArray(LockFlags.Discard)
+        AttributeB2 = AttributeB1
+        NGeo.objMesh.UnlockAttributeBuffer(AttributeB2)
         objMesh.UnlockAttributeBuffer()
 
         ' Adjacency is computed from the source mesh. It still applies to the new one because the
