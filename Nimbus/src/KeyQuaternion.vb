@@ -5,16 +5,16 @@ Public Structure KeyQuaternion
     ''' Mirrors KeyVector for rotations. Both widening conversions copy time and value, so either
     ''' key type can be passed where the other is expected.
     ''' </summary>
-    Public Shared Widening Operator CType(ByVal KeyVector As KeyQuaternion) As Microsoft.DirectX.Direct3D.KeyQuaternion
+    Public Shared Widening Operator CType(ByVal KeyQuaternion As KeyQuaternion) As Microsoft.DirectX.Direct3D.KeyQuaternion
         Dim Return_ As New Microsoft.DirectX.Direct3D.KeyQuaternion
-        Return_.Time = KeyVector.Time
-        Return_.Value = CType(KeyVector.Value, Microsoft.DirectX.Quaternion)
+        Return_.Time = KeyQuaternion.Time
+        Return_.Value = CType(KeyQuaternion.Value, Microsoft.DirectX.Quaternion)
         Return Return_
     End Operator
-    Public Shared Widening Operator CType(ByVal KeyVector As Microsoft.DirectX.Direct3D.KeyQuaternion) As KeyQuaternion
+    Public Shared Widening Operator CType(ByVal KeyQuaternion As Microsoft.DirectX.Direct3D.KeyQuaternion) As KeyQuaternion
         Dim Return_ As New KeyQuaternion
-        Return_.Time = KeyVector.Time
-        Return_.Value = CType(KeyVector.Value, Quaternion)
+        Return_.Time = KeyQuaternion.Time
+        Return_.Value = CType(KeyQuaternion.Value, Quaternion)
         Return Return_
     End Operator
 End Structure
