@@ -118,28 +118,28 @@ Public Class Light
     ''' <remarks></remarks>
     Public ReadOnly Property LightView() As Matrix
         Get
-            Dim Target, Up As Vector3
+            Dim Eye, Target As Vector3
             ' When the core is missing or not created, no Return runs, so the property yields the
             ' default Matrix structure with every element zero.
             If (Not CoreReference Is Nothing) AndAlso CoreReference.Created Then
                 ' LookAtLH takes eye, target and up in that order. A directional light uses the
                 ' negated direction as eye and looks toward the direction vector itself.
                 If Me.Type = LightType.Directional Then
-                    Target = -Me.DirectionVar
-                    Up = Me.DirectionVar
+                    Eye = -Me.DirectionVar
+                    Target = Me.DirectionVar
                 ElseIf Me.Type = LightType.Point Then
                     ' A point light's eye is its position, and it looks toward the normalized
                     ' world position of the core.
-                    Target = Me.PositionVar
-                    Up = Vector3.Normalize(CoreReference.World.Position)
+                    Eye = Me.PositionVar
+                    Target = Vector3.Normalize(CoreReference.World.Position)
                 Else
                     ' A spot light's eye is its position, and DirectionVar is used as the point to
                     ' look at.
-                    Target = Me.PositionVar
-                    Up = Me.DirectionVar
+                    Eye = Me.PositionVar
+                    Target = Me.DirectionVar
                 End If
                 Dim VectorUp As New Vector3(0, 1.0!, 0)
-                Return Matrix.LookAtLH(Target, Up, VectorUp)
+                Return Matrix.LookAtLH(Eye, Target, VectorUp)
             End If
         End Get
     End Property
