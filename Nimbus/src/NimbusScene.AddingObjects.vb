@@ -448,7 +448,7 @@ Partial Public Class NimbusScene
         For Z = 0 To Effect.Parameters.Count - 1
 
 
-            LParameter = DirectCast(Effect.Parameters(Z), EffectParameter)
+            LParameter = Effect.Parameters(Z)
 
             If LParameter.ParameterValue Is Nothing = False And LParameter.SemanticID = -1 Then
                 LParameter.Automatic = True

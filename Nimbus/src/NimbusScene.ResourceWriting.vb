@@ -32,7 +32,7 @@ Partial Public Class NimbusScene
         StreamWriter.Write(CType(Geometries(GeometryID)(MaterialID).BaseMaterial.SpecularSharpness, Single))
 
         StreamWriter.Write(Geometries(GeometryID)(MaterialID).UseMaterialRenderState)
-        StreamWriter.Write(CInt(Geometries(GeometryID)(MaterialID).TextureReference))
+        StreamWriter.Write(Geometries(GeometryID)(MaterialID).TextureReference)
 
         WriteRenderState(GeometryID, MaterialID)
 
@@ -42,9 +42,9 @@ Partial Public Class NimbusScene
             ' Hand-written texture headers follow the order WriteTexture uses: tag 300, reference
             ' flag, reuse flag, reuse index -1, then a string.
             StreamWriter.Write(CType(300, Short))
-            StreamWriter.Write(CType(True, Boolean))
+            StreamWriter.Write(True)
             StreamWriter.Write(False)
-            StreamWriter.Write(CInt(-1))
+            StreamWriter.Write(-1)
             StreamWriter.Write("''")
             WriteTextureStage(New TextureStage(0))
         Else
@@ -55,20 +55,20 @@ Partial Public Class NimbusScene
                     StreamWriter.Write(CType(300, Short))
                     If Geometries(GeometryID)(MaterialID).TexturePath IsNot Nothing Then
                         If Geometries(GeometryID)(MaterialID).TexturePath <> "" Then
-                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(True)
                             StreamWriter.Write(False)
-                            StreamWriter.Write(CInt(-1))
+                            StreamWriter.Write(-1)
                             StreamWriter.Write(Geometries(GeometryID)(MaterialID).TexturePath)
                         Else
-                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(True)
                             StreamWriter.Write(False)
-                            StreamWriter.Write(CInt(-1))
+                            StreamWriter.Write(-1)
                             StreamWriter.Write("''")
                         End If
                     Else
-                        StreamWriter.Write(CType(True, Boolean))
+                        StreamWriter.Write(True)
                         StreamWriter.Write(False)
-                        StreamWriter.Write(CInt(-1))
+                        StreamWriter.Write(-1)
                         StreamWriter.Write("''")
                     End If
                     If Geometries(GeometryID)(MaterialID).Texture.TextureStage IsNot Nothing Then
@@ -91,9 +91,9 @@ Partial Public Class NimbusScene
                         ' A texture that was never created is saved by path, even outside
                         ' reference mode.
                         StreamWriter.Write(CType(300, Short))
-                        StreamWriter.Write(CType(True, Boolean))
+                        StreamWriter.Write(True)
                         StreamWriter.Write(False)
-                        StreamWriter.Write(CInt(-1))
+                        StreamWriter.Write(-1)
                         If Geometries(GeometryID)(MaterialID).TexturePath IsNot Nothing Then
                             If Geometries(GeometryID)(MaterialID).TexturePath <> "" Then
                                 StreamWriter.Write(Geometries(GeometryID)(MaterialID).TexturePath)
@@ -110,9 +110,9 @@ Partial Public Class NimbusScene
                 End If
             Else
                 StreamWriter.Write(CType(300, Short))
-                StreamWriter.Write(CType(True, Boolean))
+                StreamWriter.Write(True)
                 StreamWriter.Write(False)
-                StreamWriter.Write(CInt(-1))
+                StreamWriter.Write(-1)
                 If Geometries(GeometryID)(MaterialID).TexturePath IsNot Nothing Then
                     If Geometries(GeometryID)(MaterialID).TexturePath <> "" Then
                         StreamWriter.Write(Geometries(GeometryID)(MaterialID).TexturePath)
@@ -131,15 +131,15 @@ Partial Public Class NimbusScene
         ' record. False stands alone when there is no created effect.
         If Not Geometries(GeometryID)(MaterialID).Effect Is Nothing Then
             If Geometries(GeometryID)(MaterialID).Effect.Created1 = True Then
-                StreamWriter.Write(CType(True, Boolean))
+                StreamWriter.Write(True)
 
                 StreamWriter.Write(Geometries(GeometryID)(MaterialID).EffectEnabled)
                 WriteEffect(Geometries(GeometryID)(MaterialID).Effect)
             Else
-                StreamWriter.Write(CType(False, Boolean))
+                StreamWriter.Write(False)
             End If
         Else
-            StreamWriter.Write(CType(False, Boolean))
+            StreamWriter.Write(False)
         End If
 
         StreamWriter.Flush()
@@ -194,7 +194,7 @@ Partial Public Class NimbusScene
         Else
             StreamWriter.Write(CubeTexture.Name)
         End If
-        If SaveReferenceOnly1 = CType(True, Boolean) Then
+        If SaveReferenceOnly1 = True Then
             If CubeTexture.FilePath Is Nothing Then
                 StreamWriter.Write("//")
             ElseIf CubeTexture.FilePath = "" Then
@@ -203,8 +203,8 @@ Partial Public Class NimbusScene
                 StreamWriter.Write(CubeTexture.FilePath)
             End If
         Else
-            StreamWriter.Write(CType(CubeTexture.Description.Width, Int32))
-            StreamWriter.Write(CType(CubeTexture.Description.Height, Int32))
+            StreamWriter.Write(CubeTexture.Description.Width)
+            StreamWriter.Write(CubeTexture.Description.Height)
             StreamWriter.Write(CInt(CubeTexture.Description.Format))
             StreamWriter.Write(CInt(CubeTexture.Description.Usage))
             StreamWriter.Write(CInt(CubeTexture.Description.Pool))
@@ -309,14 +309,14 @@ Partial Public Class NimbusScene
         ' A reuse record is header only. It holds flag True, the list index of the earlier
         ' texture, the name, format, type, length and size, and no pixel data.
         If SmallerTexture = True Then
-            StreamWriter.Write(CType(True, Boolean))
-            StreamWriter.Write(CInt(TextureAccessList.IndexOf(Texture.Name)))
-            StreamWriter.Write(CStr(Texture.Name))
+            StreamWriter.Write(True)
+            StreamWriter.Write(TextureAccessList.IndexOf(Texture.Name))
+            StreamWriter.Write(Texture.Name)
             StreamWriter.Write(CInt(Format))
             StreamWriter.Write(CInt(TextureDataType))
-            StreamWriter.Write(CType(TextureData.Length, Int32))
-            StreamWriter.Write(CType(Desc1.Width, Int32))
-            StreamWriter.Write(CType(Desc1.Height, Int32))
+            StreamWriter.Write(TextureData.Length)
+            StreamWriter.Write(Desc1.Width)
+            StreamWriter.Write(Desc1.Height)
 
             Temp2.Dispose()
             Temp2 = Nothing
@@ -326,9 +326,9 @@ Partial Public Class NimbusScene
 
         If SmallerTexture = False Then
 
-            StreamWriter.Write(CType(False, Boolean))
+            StreamWriter.Write(False)
             ' An index of -1 marks a full record that carries its own pixel data.
-            StreamWriter.Write(CInt(-1))
+            StreamWriter.Write(-1)
             If Not Texture.Name Is Nothing = True Then
 
                 StreamWriter.Write(Texture.Name)
@@ -338,9 +338,9 @@ Partial Public Class NimbusScene
 
             StreamWriter.Write(CInt(Format))
             StreamWriter.Write(CInt(TextureDataType))
-            StreamWriter.Write(CType(TextureData.Length, Int32))
-            StreamWriter.Write(CType(Desc1.Width, Int32))
-            StreamWriter.Write(CType(Desc1.Height, Int32))
+            StreamWriter.Write(TextureData.Length)
+            StreamWriter.Write(Desc1.Width)
+            StreamWriter.Write(Desc1.Height)
 
             ' The reuse check looks up TextureCreatedData by the index of the name in
             ' TextureAccessList, so both lists have to grow in step. Cube faces store a
@@ -407,7 +407,7 @@ Partial Public Class NimbusScene
                 ' For example, a 65,536-element array takes 131,072 bytes.
                 Dim Data() As Int16 = CType(TextureData, Int16())
                 For i As Integer = 0 To Data.Length - 1
-                    StreamWriter.Write(CType(Data(i), Short))
+                    StreamWriter.Write(Data(i))
                     StreamWriter.Flush()
                 Next
                 ' Unlike the byte formats, no automatic registration is tried here. An unnamed
@@ -431,7 +431,7 @@ Partial Public Class NimbusScene
                     ' 16,384 bytes.
                     Dim Data() As Int32 = CType(TextureData, Int32())
                     For i As Integer = 0 To Data.Length - 1
-                        StreamWriter.Write(CType(Data(i), Int32))
+                        StreamWriter.Write(Data(i))
                     Next
                     StreamWriter.Flush()
                     If Texture.Name Is Nothing = True Then
@@ -465,7 +465,7 @@ Partial Public Class NimbusScene
         ' The field order here is the file layout: 18 values follow the tag, in exactly this
         ' order.
         StreamWriter.Write(CType(301, Short))
-        StreamWriter.Write(CType(Stage.Stage, Int32))
+        StreamWriter.Write(Stage.Stage)
         StreamWriter.Write(CInt(Stage.AlphaArgument0))
         StreamWriter.Write(CInt(Stage.AlphaArgument1))
         StreamWriter.Write(CInt(Stage.AlphaArgument2))
@@ -480,7 +480,7 @@ Partial Public Class NimbusScene
         StreamWriter.Write(CInt(Stage.ColorArgument1))
         StreamWriter.Write(CInt(Stage.ColorArgument2))
         StreamWriter.Write(CInt(Stage.ColorOperation))
-        StreamWriter.Write(CInt(Stage.ConstantColor.ToArgb))
+        StreamWriter.Write(Stage.ConstantColor.ToArgb)
         StreamWriter.Write(CInt(Stage.ResultArgument))
         StreamWriter.Write(CInt(Stage.TextureTransform))
     End Sub
@@ -499,10 +499,10 @@ Partial Public Class NimbusScene
                 ' An empty string from Compile is taken as success. Only those effects are counted
                 ' and written.
                 If Effects.Item(i).Compile("", Microsoft.DirectX.Direct3D.ShaderFlags.None) = "" Then
-                    Exists.Add(CType(True, Boolean))
+                    Exists.Add(True)
                     CanSaveEffectCount += 1
                 Else
-                    Exists.Add(CType(False, Boolean))
+                    Exists.Add(False)
                 End If
             Next
         Catch ex As Exception
@@ -543,7 +543,7 @@ Partial Public Class NimbusScene
 
         ' A reference record ends after the path, with no source, parameters or compiled bytes.
         If SaveEffectAsReference = True Or CompileFailed = True Then
-            StreamWriter.Write(CType(True, Boolean))
+            StreamWriter.Write(True)
             If Effect.FilePath1 <> "" Then
                 StreamWriter.Write(Effect.FilePath1)
             Else
@@ -731,7 +731,7 @@ Partial Public Class NimbusScene
             ' gives an empty array.
             Dim EffectData(CInt(Effect.Compiled.Length - 1)) As Byte
             Effect.Compiled.Read(EffectData, 0, CType(Effect.Compiled.Length, Integer))
-            StreamWriter.Write(CInt(EffectData.Length))
+            StreamWriter.Write(EffectData.Length)
             StreamWriter.Write(EffectData)
             StreamWriter.Flush()
 
@@ -746,15 +746,15 @@ Partial Public Class NimbusScene
 #Region "VolumeTexture"
     Private Sub WriteVolumeTexture(ByVal Texture As VolumeTexture)
         StreamWriter.Write(CType(5102, Short))
-        StreamWriter.Write(CInt(Texture.WidthCopy))
-        StreamWriter.Write(CInt(Texture.HeightCopy))
-        StreamWriter.Write(CInt(Texture.DepthCopy))
+        StreamWriter.Write(Texture.WidthCopy)
+        StreamWriter.Write(Texture.HeightCopy)
+        StreamWriter.Write(Texture.DepthCopy)
         StreamWriter.Write(CInt(Texture.UsageCopy))
         StreamWriter.Write(CInt(Texture.PoolCopy))
-        StreamWriter.Write(CInt(Texture.TransparentColorCopy))
-        StreamWriter.Write(CInt(Texture.Stage))
+        StreamWriter.Write(Texture.TransparentColorCopy)
+        StreamWriter.Write(Texture.Stage)
 
-        StreamWriter.Write(CInt(Texture.MipLevelsCopy))
+        StreamWriter.Write(Texture.MipLevelsCopy)
 
         ' Only the recorded format changes. With compression on, A8R8G8B8 and X8B8G8R8 are listed
         ' as Dxt5, while the DDS payload below is saved from Texture1 as it is.
@@ -773,11 +773,11 @@ Partial Public Class NimbusScene
 
         StreamWriter.Write(CInt(Texture.FileFormatCopy))
         StreamWriter.Write(CInt(Texture.FilterCopy))
-        StreamWriter.Write(CBool(Texture.LoadFromBmp))
+        StreamWriter.Write(Texture.LoadFromBmp)
         ' Both the stored MipLevelsCopy and the actual LevelCount of Texture1 are written.
         StreamWriter.Write(CType(Texture.Texture1, Microsoft.DirectX.Direct3D.BaseTexture).LevelCount)
 
-        Dim Stream1 As GraphicsStream = CType(Microsoft.DirectX.Direct3D.TextureLoader.SaveToStream(ImageFileFormat.Dds, CType(Texture.Texture1, Microsoft.DirectX.Direct3D.BaseTexture)), GraphicsStream)
+        Dim Stream1 As GraphicsStream = Microsoft.DirectX.Direct3D.TextureLoader.SaveToStream(ImageFileFormat.Dds, CType(Texture.Texture1, Microsoft.DirectX.Direct3D.BaseTexture))
 
         ' VB array bounds are inclusive, so an upper bound of Length - 1 gives exactly Length
         ' bytes. For example, a 2,048-byte stream fills indices 0 to 2,047.

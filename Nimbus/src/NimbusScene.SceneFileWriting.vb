@@ -219,23 +219,23 @@ Partial Public Class NimbusScene
         StreamWriter.Write(CType(State.DiffuseMaterialSource, Byte))
         StreamWriter.Write(CType(State.EmissiveMaterialSource, Byte))
         StreamWriter.Write(CType(State.SpecularMaterialSource, Byte))
-        StreamWriter.Write(CType(State.AlphaBlendEnable, Boolean))
+        StreamWriter.Write(State.AlphaBlendEnable)
         StreamWriter.Write(CType(State.AlphaFunction, Byte))
-        StreamWriter.Write(CType(State.AlphaTestEnable, Boolean))
+        StreamWriter.Write(State.AlphaTestEnable)
         ' The colour is packed into one 32-bit ARGB Integer. For example, opaque white is stored
         ' as -1 (all bits set).
-        StreamWriter.Write(CType(State.BlendFactor.ToArgb, Integer))
+        StreamWriter.Write(State.BlendFactor.ToArgb)
         StreamWriter.Write(CType(State.BlendOperation, Byte))
-        StreamWriter.Write(CType(State.ColorVertex, Boolean))
+        StreamWriter.Write(State.ColorVertex)
         StreamWriter.Write(CType(State.DestinationBlend, Byte))
-        StreamWriter.Write(CType(State.Lighting, Boolean))
+        StreamWriter.Write(State.Lighting)
         StreamWriter.Write(CType(State.PatchEdgeStyle, Byte))
         StreamWriter.Write(CType(State.SourceBlend, Byte))
-        StreamWriter.Write(CType(State.SpecularEnable, Boolean))
+        StreamWriter.Write(State.SpecularEnable)
         StreamWriter.Write(CType(State.TweenFactor, Single))
         ' Unlike the other enums, VertexBlend is stored as a full 4-byte Integer.
         StreamWriter.Write(CType(State.VertexBlend, Integer))
-        StreamWriter.Write(CType(State.ZEnable, Boolean))
+        StreamWriter.Write(State.ZEnable)
         StreamWriter.Write(CType(State.PointSize, Single))
         StreamWriter.Write(CType(State.DepthBias, Single))
         StreamWriter.Write(CType(State.SlopeScaleDepthBias, Single))
@@ -336,10 +336,10 @@ Partial Public Class NimbusScene
             End If
 
             'Write Aninimation Informatin
-            StreamWriter.Write(CType(Cameras(LoopCount).Animated, Boolean))
+            StreamWriter.Write(Cameras(LoopCount).Animated)
             ' This flag is separate from Animated. It tells the reader whether a bone hierarchy
             ' and animation controller follow. The Animated value alone does not decide that.
-            StreamWriter.Write(CType(Cameras(LoopCount).Animation IsNot Nothing, Boolean))
+            StreamWriter.Write(Cameras(LoopCount).Animation IsNot Nothing)
             If Not Cameras(LoopCount).Animation Is Nothing Then
                 Me.WriteAnimationFrameLayerHierarchy(Me.Camera(LoopCount).Animation.ChildBone)
                 Me.WriteAnimationController(Me.Camera(LoopCount).Animation.AnimationMixer)
@@ -355,7 +355,7 @@ Partial Public Class NimbusScene
     Private Sub WriteFog()
         If FogList Is Nothing Then Exit Sub
         StreamWriter.Write(CType(5000, Short))
-        StreamWriter.Write(CType(FogList.Count, Integer))
+        StreamWriter.Write(FogList.Count)
         Dim aux As Integer
         For aux = 0 To FogList.Count - 1
             StreamWriter.Write(CType(5001, Short))
@@ -363,13 +363,13 @@ Partial Public Class NimbusScene
             ' not come back on load.
             StreamWriter.Write(CStr(IIf(FogList(aux).Name = "", "Fog", FogList(aux).Name)))
             StreamWriter.Write(CType(FogList(aux).Dencity, Single))
-            StreamWriter.Write(CType(FogList(aux).Enabled, Boolean))
-            StreamWriter.Write(CType(FogList(aux).Color.ToArgb, Integer))
+            StreamWriter.Write(FogList(aux).Enabled)
+            StreamWriter.Write(FogList(aux).Color.ToArgb)
             StreamWriter.Write(CType(FogList(aux).FogStart, Single))
             StreamWriter.Write(CType(FogList(aux).FogEnd, Single))
             StreamWriter.Write(CType(FogList(aux).FogMode, Integer))
             StreamWriter.Write(CType(FogList(aux).FogType, Integer))
-            StreamWriter.Write(CType(FogList(aux).UseRangeFog, Boolean))
+            StreamWriter.Write(FogList(aux).UseRangeFog)
         Next
 
     End Sub
@@ -382,15 +382,15 @@ Partial Public Class NimbusScene
     Private Sub WriteSkyDomes()
         If Me.SkyLists Is Nothing Then Exit Sub
         StreamWriter.Write(CType(5100, Short))
-        StreamWriter.Write(CType(Me.SkyLists.Count, Integer))
-        StreamWriter.Write(CType(Me.CurrentSky, Integer))
+        StreamWriter.Write(Me.SkyLists.Count)
+        StreamWriter.Write(Me.CurrentSky)
         Dim LoopCount As Integer
         For LoopCount = 0 To SkyLists.Count - 1
             StreamWriter.Write(CType(5101, Short))
             ' An empty name becomes "Sky Dome " plus its index, for example "Sky Dome 2" for the
             ' third dome.
             StreamWriter.Write(CStr(IIf(Me.SkyLists(LoopCount).Name = "", "Sky Dome " + LoopCount.ToString, Me.SkyLists(LoopCount).Name)))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Enabled, Boolean))
+            StreamWriter.Write(Me.SkyLists(LoopCount).Enabled)
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).X, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).Y, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).Z, Single))
@@ -401,16 +401,16 @@ Partial Public Class NimbusScene
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).SY, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).SZ, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).Technique, Integer))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudColor.ToArgb, Integer))
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudColor.ToArgb)
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudDensity, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudFormSpeed, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudScale, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudShade.ToArgb, Integer))
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudShade.ToArgb)
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudSpeed, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.Scale, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyBias, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyColor.ToArgb, Integer))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunColor.ToArgb, Integer))
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyColor.ToArgb)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunColor.ToArgb)
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunPosition, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunSharpness, Single))
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.TimeVelocity, Single))
@@ -427,15 +427,15 @@ Partial Public Class NimbusScene
                         ' the path. The sprite form holds one Boolean then the path. A reader must
                         ' use the matching form for each section.
                         If Me.SkyLists(LoopCount).TexturePath <> "" Then
-                            StreamWriter.Write(CType(True, Boolean))
-                            StreamWriter.Write(CType(False, Boolean))
-                            StreamWriter.Write(CType(-1, Integer))
-                            StreamWriter.Write(CType(Me.SkyLists(LoopCount).TexturePath, String))
+                            StreamWriter.Write(True)
+                            StreamWriter.Write(False)
+                            StreamWriter.Write(-1)
+                            StreamWriter.Write(Me.SkyLists(LoopCount).TexturePath)
 
                         Else
-                            StreamWriter.Write(CType(True, Boolean))
-                            StreamWriter.Write(CType(False, Boolean))
-                            StreamWriter.Write(CType(-1, Integer))
+                            StreamWriter.Write(True)
+                            StreamWriter.Write(False)
+                            StreamWriter.Write(-1)
                             ' With no path, the two-character string '' is stored rather than an
                             ' empty string.
                             StreamWriter.Write("''")
@@ -455,9 +455,9 @@ Partial Public Class NimbusScene
                             WriteTextureStage(Me.SkyLists(LoopCount).Texture.TextureStage)
                         Else
                             StreamWriter.Write(CType(300, Short))
-                            StreamWriter.Write(CType(True, Boolean))
-                            StreamWriter.Write(CType(False, Boolean))
-                            StreamWriter.Write(CType(-1, Integer))
+                            StreamWriter.Write(True)
+                            StreamWriter.Write(False)
+                            StreamWriter.Write(-1)
                             If Me.SkyLists(LoopCount).TexturePath <> "" Then
                                 StreamWriter.Write(Me.SkyLists(LoopCount).TexturePath)
                             Else
@@ -468,9 +468,9 @@ Partial Public Class NimbusScene
                     End If
                 Else
                     StreamWriter.Write(CType(300, Short))
-                    StreamWriter.Write(CType(True, Boolean))
-                    StreamWriter.Write(CType(False, Boolean))
-                    StreamWriter.Write(CType(-1, Integer))
+                    StreamWriter.Write(True)
+                    StreamWriter.Write(False)
+                    StreamWriter.Write(-1)
                     If Me.SkyLists(LoopCount).TexturePath <> "" Then
                         StreamWriter.Write(Me.SkyLists(LoopCount).TexturePath)
                     Else
@@ -504,7 +504,7 @@ Partial Public Class NimbusScene
         Dim LoopCount As Integer
         For LoopCount = 0 To Me.Lights.Count - 1
             StreamWriter.Write(CType(Me.Lights(LoopCount).LightType, Byte))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Enabled, Boolean))
+            StreamWriter.Write(Me.Lights(LoopCount).Enabled)
             '4-12-2007 Bug Fix UnKnown Coded Stupid me I forgot to change the text on a
             'loop from Camera to Lights. Now the data can be saved correctly. Problem was that
             'there is no way for the lights to load because when it pulls data from the string
@@ -514,9 +514,9 @@ Partial Public Class NimbusScene
             'and fails to find a match throwing a exception error. Needs a break
             'point between different data structures that can be read easyer.
             'I did that.
-            StreamWriter.Write(CType(Me.Lights(LoopCount).AmbientColor.ToArgb, Integer))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).DiffuseColor.ToArgb, Integer))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).SpecularColor.ToArgb, Integer))
+            StreamWriter.Write(Me.Lights(LoopCount).AmbientColor.ToArgb)
+            StreamWriter.Write(Me.Lights(LoopCount).DiffuseColor.ToArgb)
+            StreamWriter.Write(Me.Lights(LoopCount).SpecularColor.ToArgb)
 
             StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.X, Single))
             StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.Y, Single))
@@ -549,7 +549,7 @@ Partial Public Class NimbusScene
         If Me.Sprites Is Nothing Then Exit Sub
 
         StreamWriter.Write(CType(3000, Short))
-        StreamWriter.Write(CType(Me.Sprites.Count, Integer))
+        StreamWriter.Write(Me.Sprites.Count)
         Dim LoopCount As Integer
         For LoopCount = 0 To Me.Sprites.Count - 1
             StreamWriter.Write(CType(3001, Short)) 'Header
@@ -567,9 +567,9 @@ Partial Public Class NimbusScene
             StreamWriter.Write(CType(Me.Sprites(LoopCount).Width, Single)) 'Width
             StreamWriter.Write(CType(Me.Sprites(LoopCount).Height, Single)) 'Height
 
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).TransparentColor.ToArgb, Integer)) 'Transparent Color
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).LowRess, Boolean)) 'LowRess Flag
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).Visible1, Boolean)) 'Visible Flag
+            StreamWriter.Write(Me.Sprites(LoopCount).TransparentColor.ToArgb) 'Transparent Color
+            StreamWriter.Write(Me.Sprites(LoopCount).LowRess) 'LowRess Flag
+            StreamWriter.Write(Me.Sprites(LoopCount).Visible1) 'Visible Flag
             StreamWriter.Write(CType(Me.Sprites(LoopCount).SpriteFlags1, Integer)) 'Flags
 
             If Me.Sprites(LoopCount).Texture IsNot Nothing Then
@@ -578,10 +578,10 @@ Partial Public Class NimbusScene
                     'Texture
                     StreamWriter.Write(CType(300, Short))
                     If Me.Sprites(LoopCount).FilePath <> "" Then
-                        StreamWriter.Write(CType(True, Boolean))
-                        StreamWriter.Write(CType(Me.Sprites(LoopCount).FilePath, String))
+                        StreamWriter.Write(True)
+                        StreamWriter.Write(Me.Sprites(LoopCount).FilePath)
                     Else
-                        StreamWriter.Write(CType(True, Boolean))
+                        StreamWriter.Write(True)
                         StreamWriter.Write("''")
                     End If
                     If Me.Sprites(LoopCount).Texture.TextureStage Is Nothing Then
@@ -597,9 +597,9 @@ Partial Public Class NimbusScene
                         WriteTexture(Me.Sprites(LoopCount).Texture, False)
                     Else
                         StreamWriter.Write(CType(300, Short))
-                        StreamWriter.Write(CType(True, Boolean))
+                        StreamWriter.Write(True)
                         If Me.Sprites(LoopCount).FilePath <> "" Then
-                            StreamWriter.Write(CType(Me.Sprites(LoopCount).FilePath, String))
+                            StreamWriter.Write(Me.Sprites(LoopCount).FilePath)
                         Else
                             StreamWriter.Write("''")
                         End If
@@ -612,9 +612,9 @@ Partial Public Class NimbusScene
                 End If
             Else
                 StreamWriter.Write(CType(300, Short))
-                StreamWriter.Write(CType(True, Boolean))
+                StreamWriter.Write(True)
                 If Me.Sprites(LoopCount).FilePath <> "" Then
-                    StreamWriter.Write(CType(Me.Sprites(LoopCount).FilePath, String))
+                    StreamWriter.Write(Me.Sprites(LoopCount).FilePath)
                 Else
                     StreamWriter.Write("''")
                 End If
@@ -633,7 +633,7 @@ Partial Public Class NimbusScene
     ''' </summary>
     Private Sub WriteAnimatedSprites()
         StreamWriter.Write(CType(3010, Short))
-        StreamWriter.Write(CType(Me.AnimatedSprites.Count, Integer))
+        StreamWriter.Write(Me.AnimatedSprites.Count)
         Dim LoopCount As Integer
         Dim LoopCount2 As Integer
 
@@ -652,22 +652,22 @@ Partial Public Class NimbusScene
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Width1, Single)) 'Width
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Height1, Single)) 'Height
 
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).TransparentColor1.ToArgb, Integer)) 'Transparent Color
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).TransparentColor1.ToArgb) 'Transparent Color
 
             StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).SpriteFlags1, Integer)) 'Flags
             ' FrameRate is written without a conversion, so its stored width follows its declared
             ' type. The reader must match that type.
             StreamWriter.Write(Me.AnimatedSprites(LoopCount).FrameRate) 'FrameRate
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FrameCounter, Integer)) 'FrameCounter
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).FrameCounter) 'FrameCounter
 
 
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).LowRess, Boolean)) 'LowRess Flag
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Paused, Boolean)) 'Paused
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Visible1, Boolean)) 'Visible Flag
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).LowRess) 'LowRess Flag
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).Paused) 'Paused
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).Visible1) 'Visible Flag
 
             ' The frame count comes from _texture. FilePath1 is indexed with the same position, so
             ' it must hold at least as many entries as _texture.
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount)._texture.Count, Integer)) 'Texture List
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount)._texture.Count) 'Texture List
 
             For LoopCount2 = 0 To Me.AnimatedSprites(LoopCount)._texture.Count - 1
                 If Me.AnimatedSprites(LoopCount)._texture(LoopCount2) IsNot Nothing Then
@@ -676,10 +676,10 @@ Partial Public Class NimbusScene
                         'Texture
                         StreamWriter.Write(CType(300, Short))
                         If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
-                            StreamWriter.Write(CType(True, Boolean))
-                            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2), String))
+                            StreamWriter.Write(True)
+                            StreamWriter.Write(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2))
                         Else
-                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(True)
                             StreamWriter.Write("''")
                         End If
 
@@ -695,9 +695,9 @@ Partial Public Class NimbusScene
                             WriteTexture(Me.AnimatedSprites(LoopCount)._texture(LoopCount2), False)
                         Else
                             StreamWriter.Write(CType(300, Short))
-                            StreamWriter.Write(CType(True, Boolean))
+                            StreamWriter.Write(True)
                             If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
-                                StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2), String))
+                                StreamWriter.Write(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2))
                             Else
                                 StreamWriter.Write("''")
                             End If
@@ -709,9 +709,9 @@ Partial Public Class NimbusScene
                     End If
                 Else
                     StreamWriter.Write(CType(300, Short))
-                    StreamWriter.Write(CType(True, Boolean))
+                    StreamWriter.Write(True)
                     If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
-                        StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2), String))
+                        StreamWriter.Write(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2))
                     Else
                         StreamWriter.Write("''")
                     End If
@@ -740,10 +740,10 @@ Partial Public Class NimbusScene
         For LoopCount = 0 To Me.Geometries.Count - 1
 
             StreamWriter.Write(CType(2001, Short))
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Enabled, Boolean))
+            StreamWriter.Write(Me.Geometries(LoopCount).Enabled)
 
             If Me.Geometries(LoopCount).Name <> "" Then
-                StreamWriter.Write(CType(Me.Geometries(LoopCount).Name, String))
+                StreamWriter.Write(Me.Geometries(LoopCount).Name)
             Else
                 ' An empty name is stored as the placeholder '' rather than an empty string.
                 StreamWriter.Write("''")
@@ -764,9 +764,9 @@ Partial Public Class NimbusScene
 
             ' These are constants, but the reader must still consume them: an Integer, a Boolean
             ' and an Integer, 9 bytes in all.
-            StreamWriter.Write(CType(0, Integer))
-            StreamWriter.Write(CType(False, Boolean))
-            StreamWriter.Write(CType(0, Integer))
+            StreamWriter.Write(0)
+            StreamWriter.Write(False)
+            StreamWriter.Write(0)
             WriteGeometryIndices32(LoopCount)
             WriteAttributes(LoopCount)
             WriteGeometryVertices(LoopCount)
@@ -787,16 +787,16 @@ Partial Public Class NimbusScene
     ''' </summary>
     Private Sub WriteGeometryIndices32(ByVal GeometryID As Integer)
         StreamWriter.Write(CType(2002, Short)) 'Header
-        StreamWriter.Write(CType(True, Boolean)) 'TrueMeshData
+        StreamWriter.Write(True) 'TrueMeshData
         Dim indicess() As Integer = Nothing
         ' GetIndices fills the array by reference. If it is left as Nothing, reading Length throws
         ' and the whole save goes to the Catch block.
         Me.Geometries(GeometryID).GetIndices(indicess)
-        StreamWriter.Write(CType(indicess.Length, Integer))
+        StreamWriter.Write(indicess.Length)
         Dim LoopCount As Integer
         For LoopCount = 0 To indicess.Length - 1
 
-            StreamWriter.Write(CType(indicess(LoopCount), Integer))
+            StreamWriter.Write(indicess(LoopCount))
             StreamWriter.Flush()
         Next
         StreamWriter.Flush()
@@ -813,10 +813,10 @@ Partial Public Class NimbusScene
         Dim LoopCount As Integer
 
         If Not attribts Is Nothing Then
-            StreamWriter.Write(CType(attribts.Length, Integer))
+            StreamWriter.Write(attribts.Length)
             For LoopCount = 0 To attribts.Length - 1
 
-                StreamWriter.Write(CType(attribts(LoopCount), Integer))
+                StreamWriter.Write(attribts(LoopCount))
                 StreamWriter.Flush()
             Next
         Else
@@ -842,7 +842,7 @@ Partial Public Class NimbusScene
 
         ' When GetVertices returns Nothing, only tag 2005 is written, with no count after it.
         If Not vertices Is Nothing Then
-            StreamWriter.Write(CType(vertices.Length, Integer))
+            StreamWriter.Write(vertices.Length)
 
             For LoopCount = 0 To vertices.Length - 1
                 StreamWriter.Write(CType(vertices(LoopCount).Position.X, Single))
