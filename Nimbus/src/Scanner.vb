@@ -271,7 +271,7 @@ Public Class Scanner
         ''Calculate the bounding box for the mesh.
         Dim Max, Min As Microsoft.DirectX.Vector3
         Microsoft.DirectX.Direct3D.Geometry.ComputeBoundingBox(vertexData, _
-        objMesh.NumberVertices, CInt(objMesh.NumberBytesPerVertex), Min, Max)
+        objMesh.NumberVertices, objMesh.NumberBytesPerVertex, Min, Max)
         BoundingBox1._Min = Min
         BoundingBox1._Max = Max
 
