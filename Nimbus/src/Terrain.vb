@@ -1236,7 +1236,7 @@ Partial Public Class Terrain
             ' With no effect or no bound detail textures, only the base texture is set and
             ' each subset is drawn with fixed-function state; a terrain made without a base
             ' texture is drawn untextured.
-            If TerrainEffect Is Nothing Or detailcount = CInt(0) Then
+            If TerrainEffect Is Nothing Or detailcount = 0 Then
                 If Texture1 IsNot Nothing Then Texture1.Render()
 
                 Dim i As Integer
