@@ -326,7 +326,7 @@ Public Class TextureGenerator
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
                     ' Scale1 is sent as an Integer to the shader's NOISE_SCALE.
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
                     If NoiseColor1 <> Color.Empty And NoiseColor2 <> Color.Empty Then
 
                         noise.SetValue(Direct3D.EffectHandle.FromString("color1"), Direct3D.ColorValue.FromColor(NoiseColor1))
@@ -356,7 +356,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
 
                     Direct3D.TextureLoader.FillTexture(CType(tex3.D3DTexture, Direct3D.Texture), noise)
                     compiler.Dispose()
@@ -392,7 +392,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
                     If NoiseColor1 <> Color.Empty And NoiseColor2 <> Color.Empty Then
 
                         noise.SetValue(Direct3D.EffectHandle.FromString("color1"), Direct3D.ColorValue.FromColor(NoiseColor1))
@@ -425,7 +425,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
 
                     noise.SetValue(Direct3D.EffectHandle.FromString("lacunarity"), Persistence)
                     noise.SetValue(Direct3D.EffectHandle.FromString("gain"), Frequency)
@@ -460,7 +460,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
                     If NoiseColor1 <> Color.Empty And NoiseColor2 <> Color.Empty Then
 
                         noise.SetValue(Direct3D.EffectHandle.FromString("color1"), Direct3D.ColorValue.FromColor(NoiseColor1))
@@ -488,7 +488,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
 
                     Direct3D.TextureLoader.FillTexture(CType(tex3.D3DTexture, Direct3D.Texture), noise)
                     compiler.Dispose()
@@ -521,7 +521,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
                     If NoiseColor1 <> Color.Empty And NoiseColor2 <> Color.Empty Then
                         noise.SetValue(Direct3D.EffectHandle.FromString("color1"), Direct3D.ColorValue.FromColor(NoiseColor1))
                         noise.SetValue(Direct3D.EffectHandle.FromString("color2"), Direct3D.ColorValue.FromColor(NoiseColor2))
@@ -548,7 +548,7 @@ Public Class TextureGenerator
 
                     Dim noise As New Direct3D.TextureShader(compiledShader)
                     tex3 = Texture.InitializeEmptyTexture(Texture2DFormat, Ancho, Alto, 1, Direct3D.Usage.None, Direct3D.Pool.Managed, "Unknamed")
-                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                    noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
 
                     Direct3D.TextureLoader.FillTexture(CType(tex3.D3DTexture, Direct3D.Texture), noise)
                     compiler.Dispose()
@@ -635,7 +635,7 @@ Public Class TextureGenerator
                 compiledShader = compiler.CompileShader(functionHandle, "tx_1_0", Direct3D.ShaderFlags.Debug, errors)
 
                 Dim noise As New Direct3D.TextureShader(compiledShader)
-                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
 
                 Dim final As New VolumeTexture(noise, Ancho, Alto, Profundidad, 0, Direct3D.Usage.None, Texture3DFormat, Direct3D.Pool.Managed, "")
                 compiler.Dispose()
@@ -659,7 +659,7 @@ Public Class TextureGenerator
                 compiledShader = compiler.CompileShader(functionHandle, "tx_1_0", Direct3D.ShaderFlags.Debug, errors)
 
                 Dim noise As New Direct3D.TextureShader(compiledShader)
-                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
                 noise.SetValue(Direct3D.EffectHandle.FromString("lacunarity"), Persistence)
                 noise.SetValue(Direct3D.EffectHandle.FromString("gain"), Frequency)
                 Dim final As New VolumeTexture(noise, Ancho, Alto, Profundidad, 1, Direct3D.Usage.None, Texture3DFormat, Direct3D.Pool.Managed, "")
@@ -684,7 +684,7 @@ Public Class TextureGenerator
                 compiledShader = compiler.CompileShader(functionHandle, "tx_1_0", Direct3D.ShaderFlags.Debug, errors)
 
                 Dim noise As New Direct3D.TextureShader(compiledShader)
-                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
 
                 Dim final As New VolumeTexture(noise, Ancho, Alto, Profundidad, 1, Direct3D.Usage.None, Texture3DFormat, Direct3D.Pool.Managed, "")
                 compiler.Dispose()
@@ -708,7 +708,7 @@ Public Class TextureGenerator
                 compiledShader = compiler.CompileShader(functionHandle, "tx_1_0", Direct3D.ShaderFlags.Debug, errors)
 
                 Dim noise As New Direct3D.TextureShader(compiledShader)
-                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), CInt(Scale1))
+                noise.SetValue(Direct3D.EffectHandle.FromString("NOISE_SCALE"), Scale1)
                 noise.SetValue(Direct3D.EffectHandle.FromString("lacunarity"), Persistence)
                 noise.SetValue(Direct3D.EffectHandle.FromString("gain"), Frequency)
                 Dim final As New VolumeTexture(noise, Ancho, Alto, Profundidad, 1, Direct3D.Usage.None, Texture3DFormat, Direct3D.Pool.Managed, "")
