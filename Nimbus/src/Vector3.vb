@@ -392,7 +392,7 @@ Public Structure Vector3
         Return CType(Microsoft.DirectX.Vector3.Hermite(position, tangent, position2, tangent2, weightingFactor), Vector3)
     End Function
     Public Function Length() As Single
-        Return CType(New Microsoft.DirectX.Vector3(X1, Y1, Z1), Microsoft.DirectX.Vector3).Length()
+        Return New Microsoft.DirectX.Vector3(X1, Y1, Z1).Length()
     End Function
     Public Shared Function Length(ByVal source As Vector3) As Single
         Return CType(source, Microsoft.DirectX.Vector3).Length()
