@@ -105,7 +105,7 @@ Public Structure FVFTransformedColoredTextured8
         Get
             ' Marshal.SizeOf gives the unmanaged size: 4 × 4 position + 4 colour + 16 × 4 texture
             ' = 84 bytes.
-            Return CType(Marshal.SizeOf(GetType(FVFTransformedColoredTextured8)), Integer)
+            Return Marshal.SizeOf(GetType(FVFTransformedColoredTextured8))
         End Get
     End Property
 
@@ -201,7 +201,7 @@ Public Structure FVFTransformedTextured8
     Public Shared ReadOnly Property StrideSize() As Integer
         Get
             ' 4 × 4 position + 16 × 4 texture = 80 bytes.
-            Return CType(Marshal.SizeOf(GetType(FVFTransformedTextured8)), Integer)
+            Return Marshal.SizeOf(GetType(FVFTransformedTextured8))
         End Get
     End Property
 
@@ -316,7 +316,7 @@ Public Structure FVFTransformedTextured8AllComponents
 
     Public Shared ReadOnly Property StrideSize() As Integer
         Get
-            Return CType(Marshal.SizeOf(GetType(FVFTransformedTextured8AllComponents)), Integer)
+            Return Marshal.SizeOf(GetType(FVFTransformedTextured8AllComponents))
         End Get
     End Property
 
@@ -381,7 +381,7 @@ Public Structure FVFPositionColored
     ''' </summary>
     Public ReadOnly Property StrideSize() As Integer
         Get
-            Return CType(DXHelp.GetTypeSize(GetType(FVFPositionColored)), Integer)
+            Return DXHelp.GetTypeSize(GetType(FVFPositionColored))
         End Get
     End Property
 
@@ -559,19 +559,19 @@ Public Structure FVFPositionNormalTexturedBinormalTangent
 
     Public Property Position() As Vector3
         Get
-            Return CType(P, Vector3)
+            Return P
         End Get
         Set(ByVal Value As Vector3)
-            P = CType(Value, Vector3)
+            P = Value
         End Set
     End Property
 
     Public Property Normal() As Vector3
         Get
-            Return CType(N, Vector3)
+            Return N
         End Get
         Set(ByVal Value As Vector3)
-            N = CType(Value, Vector3)
+            N = Value
         End Set
     End Property
 
@@ -845,7 +845,7 @@ Public Structure FVFPositionNormalTextured2
 
     Public ReadOnly Property StrideSize() As Integer
         Get
-            Return CType(DXHelp.GetTypeSize(GetType(FVFPositionNormalTextured2)), Integer)
+            Return DXHelp.GetTypeSize(GetType(FVFPositionNormalTextured2))
         End Get
     End Property
 
