@@ -29,7 +29,7 @@ Partial Public Class NimbusScene
         StreamWriter.Write(Geometries(GeometryID)(MaterialID).BaseMaterial.DiffuseColor.ToArgb)
         StreamWriter.Write(Geometries(GeometryID)(MaterialID).BaseMaterial.EmissiveColor.ToArgb)
         StreamWriter.Write(Geometries(GeometryID)(MaterialID).BaseMaterial.SpecularColor.ToArgb)
-        StreamWriter.Write(CType(Geometries(GeometryID)(MaterialID).BaseMaterial.SpecularSharpness, Single))
+        StreamWriter.Write(Geometries(GeometryID)(MaterialID).BaseMaterial.SpecularSharpness)
 
         StreamWriter.Write(Geometries(GeometryID)(MaterialID).UseMaterialRenderState)
         StreamWriter.Write(Geometries(GeometryID)(MaterialID).TextureReference)
@@ -470,12 +470,12 @@ Partial Public Class NimbusScene
         StreamWriter.Write(CInt(Stage.AlphaArgument1))
         StreamWriter.Write(CInt(Stage.AlphaArgument2))
         StreamWriter.Write(CInt(Stage.AlphaOperation))
-        StreamWriter.Write(CType(Stage.BumpEnvironmentLuminanceOffset, Single))
-        StreamWriter.Write(CType(Stage.BumpEnvironmentLuminanceScale, Single))
-        StreamWriter.Write(CType(Stage.BumpEnvironmentMaterial00, Single))
-        StreamWriter.Write(CType(Stage.BumpEnvironmentMaterial01, Single))
-        StreamWriter.Write(CType(Stage.BumpEnvironmentMaterial10, Single))
-        StreamWriter.Write(CType(Stage.BumpEnvironmentMaterial11, Single))
+        StreamWriter.Write(Stage.BumpEnvironmentLuminanceOffset)
+        StreamWriter.Write(Stage.BumpEnvironmentLuminanceScale)
+        StreamWriter.Write(Stage.BumpEnvironmentMaterial00)
+        StreamWriter.Write(Stage.BumpEnvironmentMaterial01)
+        StreamWriter.Write(Stage.BumpEnvironmentMaterial10)
+        StreamWriter.Write(Stage.BumpEnvironmentMaterial11)
         StreamWriter.Write(CInt(Stage.ColorArgument0))
         StreamWriter.Write(CInt(Stage.ColorArgument1))
         StreamWriter.Write(CInt(Stage.ColorArgument2))
@@ -641,8 +641,8 @@ Partial Public Class NimbusScene
                             StreamWriter.Write(.Name)
                             StreamWriter.Write(CInt(.ParameterType))
                             Dim Value2 As Vector2 = CType(.ParameterValue, Vector2)
-                            StreamWriter.Write(CType(Value2.X, Single))
-                            StreamWriter.Write(CType(Value2.Y, Single))
+                            StreamWriter.Write(Value2.X)
+                            StreamWriter.Write(Value2.Y)
 
                         Case EffectParameterType.Vector3
                             StreamWriter.Write(.Name)
@@ -650,15 +650,15 @@ Partial Public Class NimbusScene
                             If TypeOf (.ParameterValue) Is ColorValue Then
                                 Dim Vector As Vector3 = CType(CType(.ParameterValue, ColorValue), Vector3)
 
-                                StreamWriter.Write(CType(Vector.X1, Single))
-                                StreamWriter.Write(CType(Vector.Y1, Single))
-                                StreamWriter.Write(CType(Vector.Z1, Single))
+                                StreamWriter.Write(Vector.X1)
+                                StreamWriter.Write(Vector.Y1)
+                                StreamWriter.Write(Vector.Z1)
                             Else
                                 Dim Vector As Vector3 = CType(.ParameterValue, Vector3)
 
-                                StreamWriter.Write(CType(Vector.X1, Single))
-                                StreamWriter.Write(CType(Vector.Y1, Single))
-                                StreamWriter.Write(CType(Vector.Z1, Single))
+                                StreamWriter.Write(Vector.X1)
+                                StreamWriter.Write(Vector.Y1)
+                                StreamWriter.Write(Vector.Z1)
                             End If
 
                         Case EffectParameterType.Vector4
@@ -666,24 +666,24 @@ Partial Public Class NimbusScene
                             StreamWriter.Write(CInt(.ParameterType))
                             If TypeOf (.ParameterValue) Is ColorValue Then
                                 Dim Vector As Vector4 = CType(CType(.ParameterValue, ColorValue), Vector4)
-                                StreamWriter.Write(CType(Vector.X, Single))
-                                StreamWriter.Write(CType(Vector.Y, Single))
-                                StreamWriter.Write(CType(Vector.Z, Single))
-                                StreamWriter.Write(CType(Vector.W, Single))
+                                StreamWriter.Write(Vector.X)
+                                StreamWriter.Write(Vector.Y)
+                                StreamWriter.Write(Vector.Z)
+                                StreamWriter.Write(Vector.W)
                             ElseIf TypeOf (.ParameterValue) Is Color Then
                                 ' ColorValue.FromColor scales each 0–255 channel to 0–1. For
                                 ' example, alpha 255 is saved as 1.0.
                                 Dim Vector As Vector4 = CType(ColorValue.FromColor(CType(.ParameterValue, Color)), Vector4)
-                                StreamWriter.Write(CType(Vector.X, Single))
-                                StreamWriter.Write(CType(Vector.Y, Single))
-                                StreamWriter.Write(CType(Vector.Z, Single))
-                                StreamWriter.Write(CType(Vector.W, Single))
+                                StreamWriter.Write(Vector.X)
+                                StreamWriter.Write(Vector.Y)
+                                StreamWriter.Write(Vector.Z)
+                                StreamWriter.Write(Vector.W)
                             Else
                                 Dim Vector As Vector4 = CType(.ParameterValue, Vector4)
-                                StreamWriter.Write(CType(Vector.X, Single))
-                                StreamWriter.Write(CType(Vector.Y, Single))
-                                StreamWriter.Write(CType(Vector.Z, Single))
-                                StreamWriter.Write(CType(Vector.W, Single))
+                                StreamWriter.Write(Vector.X)
+                                StreamWriter.Write(Vector.Y)
+                                StreamWriter.Write(Vector.Z)
+                                StreamWriter.Write(Vector.W)
                             End If
 
                         Case EffectParameterType.Texture

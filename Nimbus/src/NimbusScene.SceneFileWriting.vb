@@ -232,15 +232,15 @@ Partial Public Class NimbusScene
         StreamWriter.Write(CType(State.PatchEdgeStyle, Byte))
         StreamWriter.Write(CType(State.SourceBlend, Byte))
         StreamWriter.Write(State.SpecularEnable)
-        StreamWriter.Write(CType(State.TweenFactor, Single))
+        StreamWriter.Write(State.TweenFactor)
         ' Unlike the other enums, VertexBlend is stored as a full 4-byte Integer.
         StreamWriter.Write(CType(State.VertexBlend, Integer))
         StreamWriter.Write(State.ZEnable)
-        StreamWriter.Write(CType(State.PointSize, Single))
-        StreamWriter.Write(CType(State.DepthBias, Single))
-        StreamWriter.Write(CType(State.SlopeScaleDepthBias, Single))
-        StreamWriter.Write(CType(State.MaxTessellationLevel, Single))
-        StreamWriter.Write(CType(State.MinTessellationLevel, Single))
+        StreamWriter.Write(State.PointSize)
+        StreamWriter.Write(State.DepthBias)
+        StreamWriter.Write(State.SlopeScaleDepthBias)
+        StreamWriter.Write(State.MaxTessellationLevel)
+        StreamWriter.Write(State.MinTessellationLevel)
 
     End Sub
 
@@ -264,17 +264,17 @@ Partial Public Class NimbusScene
             'allow for continous code.
             StreamWriter.Write(CType(Cameras(LoopCount).CameraType, Short))
 
-            StreamWriter.Write(CType(Cameras(LoopCount).Position.X, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).Position.Y, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).Position.Z, Single))
+            StreamWriter.Write(Cameras(LoopCount).Position.X)
+            StreamWriter.Write(Cameras(LoopCount).Position.Y)
+            StreamWriter.Write(Cameras(LoopCount).Position.Z)
 
-            StreamWriter.Write(CType(Cameras(LoopCount).Target.X, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).Target.Y, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).Target.Z, Single))
+            StreamWriter.Write(Cameras(LoopCount).Target.X)
+            StreamWriter.Write(Cameras(LoopCount).Target.Y)
+            StreamWriter.Write(Cameras(LoopCount).Target.Z)
 
-            StreamWriter.Write(CType(Cameras(LoopCount).Up.X, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).Up.Y, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).Up.Z, Single))
+            StreamWriter.Write(Cameras(LoopCount).Up.X)
+            StreamWriter.Write(Cameras(LoopCount).Up.Y)
+            StreamWriter.Write(Cameras(LoopCount).Up.Z)
 
             Dim aux1 As Vector3
             Dim aux As Vector3
@@ -285,52 +285,52 @@ Partial Public Class NimbusScene
             aux1.Normalize()
             aux = Cameras(LoopCount).CameraView.Forward
             aux.Normalize()
-            StreamWriter.Write(CType(aux1.X, Single))
-            StreamWriter.Write(CType(aux1.Y, Single))
-            StreamWriter.Write(CType(aux1.Z, Single))
+            StreamWriter.Write(aux1.X)
+            StreamWriter.Write(aux1.Y)
+            StreamWriter.Write(aux1.Z)
 
-            StreamWriter.Write(CType(aux.X, Single))
-            StreamWriter.Write(CType(aux.Y, Single))
-            StreamWriter.Write(CType(aux.Z, Single))
+            StreamWriter.Write(aux.X)
+            StreamWriter.Write(aux.Y)
+            StreamWriter.Write(aux.Z)
 
-            StreamWriter.Write(CType(Cameras(LoopCount).AspectRatio, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).FarView, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).FieldOfView, Single))
-            StreamWriter.Write(CType(Cameras(LoopCount).NearView, Single))
+            StreamWriter.Write(Cameras(LoopCount).AspectRatio)
+            StreamWriter.Write(Cameras(LoopCount).FarView)
+            StreamWriter.Write(Cameras(LoopCount).FieldOfView)
+            StreamWriter.Write(Cameras(LoopCount).NearView)
 
             'If the cam is TrackBall Write Radians.
             If Cameras(LoopCount).CameraType = CameraType.TrackBall Then
                 With CType(Cameras(LoopCount), TrackBallCamera)
-                    StreamWriter.Write(CType(.vRadians, Single))
-                    StreamWriter.Write(CType(.hRadians, Single))
-                    StreamWriter.Write(CType(.TrackBallRadius, Single))
+                    StreamWriter.Write(.vRadians)
+                    StreamWriter.Write(.hRadians)
+                    StreamWriter.Write(.TrackBallRadius)
                 End With
             ElseIf Cameras(LoopCount).CameraType = CameraType.ConstrainedCamera Then
                 With CType(Cameras(LoopCount), ConstrainedCamera)
-                    StreamWriter.Write(CType(.GetZoomValue, Single))
+                    StreamWriter.Write(.GetZoomValue)
 
                     StreamWriter.Write(CType(.Restriction.RestrictionTemplate, Integer))
-                    StreamWriter.Write(CType(.Restriction.RestrictX.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictX.Max, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictY.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictY.Max, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictZ.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictZ.Max, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictTX.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictTX.Max, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictTY.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictTY.Max, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictTZ.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictTZ.Max, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeX, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeY, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeZ, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeTX, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeTY, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeTZ, Single))
-                    StreamWriter.Write(CType(.Restriction.MaxChangeZoom, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictZoom.Min, Single))
-                    StreamWriter.Write(CType(.Restriction.RestrictZoom.Max, Single))
+                    StreamWriter.Write(.Restriction.RestrictX.Min)
+                    StreamWriter.Write(.Restriction.RestrictX.Max)
+                    StreamWriter.Write(.Restriction.RestrictY.Min)
+                    StreamWriter.Write(.Restriction.RestrictY.Max)
+                    StreamWriter.Write(.Restriction.RestrictZ.Min)
+                    StreamWriter.Write(.Restriction.RestrictZ.Max)
+                    StreamWriter.Write(.Restriction.RestrictTX.Min)
+                    StreamWriter.Write(.Restriction.RestrictTX.Max)
+                    StreamWriter.Write(.Restriction.RestrictTY.Min)
+                    StreamWriter.Write(.Restriction.RestrictTY.Max)
+                    StreamWriter.Write(.Restriction.RestrictTZ.Min)
+                    StreamWriter.Write(.Restriction.RestrictTZ.Max)
+                    StreamWriter.Write(.Restriction.MaxChangeX)
+                    StreamWriter.Write(.Restriction.MaxChangeY)
+                    StreamWriter.Write(.Restriction.MaxChangeZ)
+                    StreamWriter.Write(.Restriction.MaxChangeTX)
+                    StreamWriter.Write(.Restriction.MaxChangeTY)
+                    StreamWriter.Write(.Restriction.MaxChangeTZ)
+                    StreamWriter.Write(.Restriction.MaxChangeZoom)
+                    StreamWriter.Write(.Restriction.RestrictZoom.Min)
+                    StreamWriter.Write(.Restriction.RestrictZoom.Max)
                     StreamWriter.Write(CType(.Restriction.RotationRestrictions, Byte))
                 End With
             End If
@@ -362,11 +362,11 @@ Partial Public Class NimbusScene
             ' An empty name is saved as "Fog", so an empty name never reaches the file and does
             ' not come back on load.
             StreamWriter.Write(CStr(IIf(FogList(aux).Name = "", "Fog", FogList(aux).Name)))
-            StreamWriter.Write(CType(FogList(aux).Dencity, Single))
+            StreamWriter.Write(FogList(aux).Dencity)
             StreamWriter.Write(FogList(aux).Enabled)
             StreamWriter.Write(FogList(aux).Color.ToArgb)
-            StreamWriter.Write(CType(FogList(aux).FogStart, Single))
-            StreamWriter.Write(CType(FogList(aux).FogEnd, Single))
+            StreamWriter.Write(FogList(aux).FogStart)
+            StreamWriter.Write(FogList(aux).FogEnd)
             StreamWriter.Write(CType(FogList(aux).FogMode, Integer))
             StreamWriter.Write(CType(FogList(aux).FogType, Integer))
             StreamWriter.Write(FogList(aux).UseRangeFog)
@@ -391,29 +391,29 @@ Partial Public Class NimbusScene
             ' third dome.
             StreamWriter.Write(CStr(IIf(Me.SkyLists(LoopCount).Name = "", "Sky Dome " + LoopCount.ToString, Me.SkyLists(LoopCount).Name)))
             StreamWriter.Write(Me.SkyLists(LoopCount).Enabled)
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).X, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Y, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).Z, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).RX, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).RY, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).RZ, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).SX, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).SY, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).SZ, Single))
+            StreamWriter.Write(Me.SkyLists(LoopCount).X)
+            StreamWriter.Write(Me.SkyLists(LoopCount).Y)
+            StreamWriter.Write(Me.SkyLists(LoopCount).Z)
+            StreamWriter.Write(Me.SkyLists(LoopCount).RX)
+            StreamWriter.Write(Me.SkyLists(LoopCount).RY)
+            StreamWriter.Write(Me.SkyLists(LoopCount).RZ)
+            StreamWriter.Write(Me.SkyLists(LoopCount).SX)
+            StreamWriter.Write(Me.SkyLists(LoopCount).SY)
+            StreamWriter.Write(Me.SkyLists(LoopCount).SZ)
             StreamWriter.Write(CType(Me.SkyLists(LoopCount).Technique, Integer))
             StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudColor.ToArgb)
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudDensity, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudFormSpeed, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudScale, Single))
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudDensity)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudFormSpeed)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudScale)
             StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudShade.ToArgb)
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudSpeed, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.Scale, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyBias, Single))
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.CloudSpeed)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.Scale)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyBias)
             StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SkyColor.ToArgb)
             StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunColor.ToArgb)
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunPosition, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunSharpness, Single))
-            StreamWriter.Write(CType(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.TimeVelocity, Single))
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunPosition)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.SunSharpness)
+            StreamWriter.Write(Me.SkyLists(LoopCount).BlueSkyTechniqueParamters.TimeVelocity)
 
             ' Only the None technique writes a tag 300 texture record and a texture stage. SkyBox
             ' writes a cube texture and an effect, DynamicSphericalClouds writes only an effect,
@@ -518,22 +518,22 @@ Partial Public Class NimbusScene
             StreamWriter.Write(Me.Lights(LoopCount).DiffuseColor.ToArgb)
             StreamWriter.Write(Me.Lights(LoopCount).SpecularColor.ToArgb)
 
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.X, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.Y, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Direction.Z, Single))
+            StreamWriter.Write(Me.Lights(LoopCount).Direction.X)
+            StreamWriter.Write(Me.Lights(LoopCount).Direction.Y)
+            StreamWriter.Write(Me.Lights(LoopCount).Direction.Z)
 
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Position.X, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Position.Y, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Position.Z, Single))
+            StreamWriter.Write(Me.Lights(LoopCount).Position.X)
+            StreamWriter.Write(Me.Lights(LoopCount).Position.Y)
+            StreamWriter.Write(Me.Lights(LoopCount).Position.Z)
 
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Range, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).FallOff, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).InnerConeAngle, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).OuterConeAngle, Single))
+            StreamWriter.Write(Me.Lights(LoopCount).Range)
+            StreamWriter.Write(Me.Lights(LoopCount).FallOff)
+            StreamWriter.Write(Me.Lights(LoopCount).InnerConeAngle)
+            StreamWriter.Write(Me.Lights(LoopCount).OuterConeAngle)
 
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Attenuation0, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Attenuation1, Single))
-            StreamWriter.Write(CType(Me.Lights(LoopCount).Attenuation2, Single))
+            StreamWriter.Write(Me.Lights(LoopCount).Attenuation0)
+            StreamWriter.Write(Me.Lights(LoopCount).Attenuation1)
+            StreamWriter.Write(Me.Lights(LoopCount).Attenuation2)
         Next
 
     End Sub
@@ -556,16 +556,16 @@ Partial Public Class NimbusScene
 
             ' An empty name becomes "Sprite " plus its index, for example "Sprite 0".
             StreamWriter.Write(CType(IIf(Me.Sprites(LoopCount).Name <> "", Me.Sprites(LoopCount).Name, "Sprite " + LoopCount.ToString), String)) 'Name
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).X, Single)) 'Location X
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).Y, Single)) 'Location Y
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).Z, Single)) 'Location Z
+            StreamWriter.Write(Me.Sprites(LoopCount).X) 'Location X
+            StreamWriter.Write(Me.Sprites(LoopCount).Y) 'Location Y
+            StreamWriter.Write(Me.Sprites(LoopCount).Z) 'Location Z
 
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).xrot, Single)) 'Rotation X
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).yrot, Single)) 'Rotation Y
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).zrot, Single)) 'Rotation z
+            StreamWriter.Write(Me.Sprites(LoopCount).xrot) 'Rotation X
+            StreamWriter.Write(Me.Sprites(LoopCount).yrot) 'Rotation Y
+            StreamWriter.Write(Me.Sprites(LoopCount).zrot) 'Rotation z
 
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).Width, Single)) 'Width
-            StreamWriter.Write(CType(Me.Sprites(LoopCount).Height, Single)) 'Height
+            StreamWriter.Write(Me.Sprites(LoopCount).Width) 'Width
+            StreamWriter.Write(Me.Sprites(LoopCount).Height) 'Height
 
             StreamWriter.Write(Me.Sprites(LoopCount).TransparentColor.ToArgb) 'Transparent Color
             StreamWriter.Write(Me.Sprites(LoopCount).LowRess) 'LowRess Flag
@@ -641,16 +641,16 @@ Partial Public Class NimbusScene
 
             StreamWriter.Write(CType(3011, Short))
             StreamWriter.Write(CType(IIf(Me.AnimatedSprites(LoopCount).Name <> "", Me.AnimatedSprites(LoopCount).Name, "Animated Sprite " + LoopCount.ToString), String))
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).xloc, Single)) 'Location X
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).yloc, Single)) 'Location Y
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).zloc, Single)) 'Location Z
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).xloc) 'Location X
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).yloc) 'Location Y
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).zloc) 'Location Z
 
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).xrot, Single)) 'Rotation X
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).yrot, Single)) 'Rotation Y
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).zrot, Single)) 'Rotation z
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).xrot) 'Rotation X
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).yrot) 'Rotation Y
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).zrot) 'Rotation z
 
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Width1, Single)) 'Width
-            StreamWriter.Write(CType(Me.AnimatedSprites(LoopCount).Height1, Single)) 'Height
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).Width1) 'Width
+            StreamWriter.Write(Me.AnimatedSprites(LoopCount).Height1) 'Height
 
             StreamWriter.Write(Me.AnimatedSprites(LoopCount).TransparentColor1.ToArgb) 'Transparent Color
 
@@ -749,18 +749,18 @@ Partial Public Class NimbusScene
                 StreamWriter.Write("''")
             End If
 
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Position.X, Single))
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Position.Y, Single))
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Position.Z, Single))
+            StreamWriter.Write(Me.Geometries(LoopCount).Position.X)
+            StreamWriter.Write(Me.Geometries(LoopCount).Position.Y)
+            StreamWriter.Write(Me.Geometries(LoopCount).Position.Z)
 
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Rotation.X, Single))
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Rotation.Y, Single))
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Rotation.Z, Single))
+            StreamWriter.Write(Me.Geometries(LoopCount).Rotation.X)
+            StreamWriter.Write(Me.Geometries(LoopCount).Rotation.Y)
+            StreamWriter.Write(Me.Geometries(LoopCount).Rotation.Z)
 
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Scale.X, Single))
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Scale.Y, Single))
+            StreamWriter.Write(Me.Geometries(LoopCount).Scale.X)
+            StreamWriter.Write(Me.Geometries(LoopCount).Scale.Y)
 
-            StreamWriter.Write(CType(Me.Geometries(LoopCount).Scale.Z, Single))
+            StreamWriter.Write(Me.Geometries(LoopCount).Scale.Z)
 
             ' These are constants, but the reader must still consume them: an Integer, a Boolean
             ' and an Integer, 9 bytes in all.
@@ -845,16 +845,16 @@ Partial Public Class NimbusScene
             StreamWriter.Write(vertices.Length)
 
             For LoopCount = 0 To vertices.Length - 1
-                StreamWriter.Write(CType(vertices(LoopCount).Position.X, Single))
-                StreamWriter.Write(CType(vertices(LoopCount).Position.Y, Single))
-                StreamWriter.Write(CType(vertices(LoopCount).Position.Z, Single))
+                StreamWriter.Write(vertices(LoopCount).Position.X)
+                StreamWriter.Write(vertices(LoopCount).Position.Y)
+                StreamWriter.Write(vertices(LoopCount).Position.Z)
 
-                StreamWriter.Write(CType(vertices(LoopCount).Normal.X, Single))
-                StreamWriter.Write(CType(vertices(LoopCount).Normal.Y, Single))
-                StreamWriter.Write(CType(vertices(LoopCount).Normal.Z, Single))
+                StreamWriter.Write(vertices(LoopCount).Normal.X)
+                StreamWriter.Write(vertices(LoopCount).Normal.Y)
+                StreamWriter.Write(vertices(LoopCount).Normal.Z)
 
-                StreamWriter.Write(CType(vertices(LoopCount).Tu, Single))
-                StreamWriter.Write(CType(vertices(LoopCount).Tv, Single))
+                StreamWriter.Write(vertices(LoopCount).Tu)
+                StreamWriter.Write(vertices(LoopCount).Tv)
                 StreamWriter.Flush()
             Next
         End If
