@@ -409,8 +409,8 @@ Public Class Scanner
 
                 ' Get the maximum and minimum height data value from all
                 ' the elevation data for the terrain.
-                maxHeight = CSng(System.Math.Max(maxHeight, _elevations((k * _numberOfVerticesZ) + l)))
-                minHeight = CSng(System.Math.Min(minHeight, _elevations((k * _numberOfVerticesZ) + l)))
+                maxHeight = System.Math.Max(maxHeight, _elevations((k * _numberOfVerticesZ) + l))
+                minHeight = System.Math.Min(minHeight, _elevations((k * _numberOfVerticesZ) + l))
             Next l
         Next k
 
@@ -465,9 +465,9 @@ Public Class Scanner
                 j = 0
 
                 For j = 0 To _numberOfVerticesX - 1
-                    buildvertex.X = CType((j - (_numberOfVerticesX / 2.0F)), Single)
-                    buildvertex.Z = CType((i - (_numberOfVerticesZ / 2.0F)), Single)
-                    buildvertex.Y = CType(_elevations((i * _numberOfVerticesZ) + j) - center, Single)
+                    buildvertex.X = j - (_numberOfVerticesX / 2.0F)
+                    buildvertex.Z = i - (_numberOfVerticesZ / 2.0F)
+                    buildvertex.Y = _elevations((i * _numberOfVerticesZ) + j) - center
                     buildvertex.Tu = 1.0F / _numberOfVerticesX * j * Tile.X
                     buildvertex.Tv = 1.0F / _numberOfVerticesZ * i * Tile.Y
                     _vertices((i * _numberOfVerticesZ) + j) = buildvertex
@@ -499,9 +499,9 @@ Public Class Scanner
                 p = 0
 
                 For p = 0 To _numberOfVerticesX - 1
-                    buildvertex.X = CType((p - (_numberOfVerticesX / 2.0F)), Single)
-                    buildvertex.Z = CType((i - (_numberOfVerticesZ / 2.0F)), Single)
-                    buildvertex.Y = CType(_elevations((i * _numberOfVerticesZ) + p) - center, Single)
+                    buildvertex.X = p - (_numberOfVerticesX / 2.0F)
+                    buildvertex.Z = i - (_numberOfVerticesZ / 2.0F)
+                    buildvertex.Y = _elevations((i * _numberOfVerticesZ) + p) - center
                     buildvertex.Tu = 1.0F / _numberOfVerticesX * p * Tile.X
                     buildvertex.Tv = 1.0F / _numberOfVerticesZ * i * Tile.Y
                     _vertices((i * _numberOfVerticesZ) + p) = buildvertex

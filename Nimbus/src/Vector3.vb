@@ -378,7 +378,7 @@ Public Structure Vector3
         FromMouseCoordinates = Vector
     End Function
     Public Shared Function Dot(ByVal left As Vector3, ByVal right As Vector3) As Single
-        Return CSng(Microsoft.DirectX.Vector3.Dot(left, right))
+        Return Microsoft.DirectX.Vector3.Dot(left, right)
     End Function
     Public Overrides Function Equals(ByVal compare As Object) As Boolean
         If TypeOf compare Is Vector3 Then
