@@ -350,7 +350,7 @@ Partial Public Class NimbusScene
         shBytesRead += 2
         ' The record must start with marker 8001. Before throwing, Effect is set to a new empty
         ' instance, so the caller's variable is not left Nothing.
-        If Not Tnext = 8001 Then
+        If Not Tnext = EffectToken Then
             Effect = New Effect
             Throw New NimbusException("Unknown esception reading an effect from nimbus scene")
         End If
@@ -424,7 +424,7 @@ Partial Public Class NimbusScene
                         ' A texture parameter must carry marker 300. Any other value ends the read
                         ' here with a NimbusException, after Effect is set to a new empty
                         ' instance.
-                        If Not TextureType = 300 Then
+                        If Not TextureType = TextureToken Then
                             Effect = New Effect
                             Throw New NimbusException("Unknown texture marker reading an effect from nimbus scene")
                         End If

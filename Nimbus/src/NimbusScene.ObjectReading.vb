@@ -127,7 +127,7 @@ Partial Public Class NimbusScene
             Dim Token As Int16 = StreamReader.ReadInt16()
             ByteCountRead += 2
             ' A wrong token only shows a message. Reading continues with the same layout.
-            If Token <> 3012 Then
+            If Token <> BillboardToken Then
                 MsgBox("Incorrect Billboard Token")
             End If
             Dim b As New Billboard
@@ -484,7 +484,7 @@ Partial Public Class NimbusScene
         t = StreamReader.ReadInt16
         ' 300 opens the material's texture section. Any other value means the preceding fields
         ' were read with the wrong layout.
-        If t <> 300 Then Throw New Microsoft.DirectX.Direct3D.InvalidDataException("Reading outside of Material Context")
+        If t <> TextureToken Then Throw New Microsoft.DirectX.Direct3D.InvalidDataException("Reading outside of Material Context")
         ByteCountRead += 2
         Dim HasTexture As Boolean
         HasTexture = StreamReader.ReadBoolean
@@ -549,7 +549,7 @@ Partial Public Class NimbusScene
         CubeCheck = StreamReader.ReadInt16
         ByteCountRead += 2
         ' 310 marks a cube texture record. A mismatch means the stream is misaligned.
-        If CubeCheck <> 310 Then Throw New Microsoft.DirectX.Direct3D.InvalidDataException("Trying to read cube texture outside of cube context.")
+        If CubeCheck <> CubeTextureToken Then Throw New Microsoft.DirectX.Direct3D.InvalidDataException("Trying to read cube texture outside of cube context.")
         Dim AutoGen As Boolean
         AutoGen = StreamReader.ReadBoolean
         ByteCountRead += 1
@@ -592,7 +592,7 @@ Partial Public Class NimbusScene
                 Dim Cfacemark As Int16 = StreamReader.ReadInt16
                 StreamReader.ReadBoolean()
                 ByteCountRead += 1
-                If Cfacemark <> 300 Then
+                If Cfacemark <> TextureToken Then
                     Throw New Microsoft.DirectX.Direct3D.InvalidDataException("Reading outside of Cube Map Face Context")
                 End If
                 ByteCountRead += ReadTexture(texturess(i))

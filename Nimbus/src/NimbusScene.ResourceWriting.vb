@@ -15,7 +15,7 @@ Partial Public Class NimbusScene
 
     Private Sub WriteMaterial(ByVal GeometryID As Integer, ByVal MaterialID As Integer)
 
-        StreamWriter.Write(CType(2006, Short))
+        StreamWriter.Write(GeometryMaterialToken)
         StreamWriter.Write(MaterialID)
         If Geometries(GeometryID)(MaterialID).MaterialName <> "" Then
             StreamWriter.Write(Geometries(GeometryID)(MaterialID).MaterialName)
@@ -41,7 +41,7 @@ Partial Public Class NimbusScene
         If Geometries(GeometryID)(MaterialID).TextureReference > -1 Then
             ' Hand-written texture headers follow the order WriteTexture uses: tag 300, reference
             ' flag, reuse flag, reuse index -1, then a string.
-            StreamWriter.Write(CType(300, Short))
+            StreamWriter.Write(TextureToken)
             StreamWriter.Write(True)
             StreamWriter.Write(False)
             StreamWriter.Write(-1)
@@ -52,7 +52,7 @@ Partial Public Class NimbusScene
                 ' In reference mode no pixels are saved. Only the path is written, or '' when it
                 ' is empty or Nothing.
                 If SaveReferenceOnly1 = True Then
-                    StreamWriter.Write(CType(300, Short))
+                    StreamWriter.Write(TextureToken)
                     If Geometries(GeometryID)(MaterialID).TexturePath IsNot Nothing Then
                         If Geometries(GeometryID)(MaterialID).TexturePath <> "" Then
                             StreamWriter.Write(True)
@@ -90,7 +90,7 @@ Partial Public Class NimbusScene
                     Else
                         ' A texture that was never created is saved by path, even outside
                         ' reference mode.
-                        StreamWriter.Write(CType(300, Short))
+                        StreamWriter.Write(TextureToken)
                         StreamWriter.Write(True)
                         StreamWriter.Write(False)
                         StreamWriter.Write(-1)
@@ -109,7 +109,7 @@ Partial Public Class NimbusScene
                     End If
                 End If
             Else
-                StreamWriter.Write(CType(300, Short))
+                StreamWriter.Write(TextureToken)
                 StreamWriter.Write(True)
                 StreamWriter.Write(False)
                 StreamWriter.Write(-1)
@@ -161,7 +161,7 @@ Partial Public Class NimbusScene
         End If
         Dim ExtraTextureCount As Integer
 
-        StreamWriter.Write(CType(299, Short))
+        StreamWriter.Write(ExtraTexturesToken)
 
         For i As Integer = 0 To ExtraTextures.Count - 1
             If ExtraTextures(i) Is Nothing Then
@@ -183,7 +183,7 @@ Partial Public Class NimbusScene
 
     End Sub
     Private Sub WriteCubeTexture(ByVal CubeTexture As CubeTexture)
-        StreamWriter.Write(CType(310, Short))
+        StreamWriter.Write(CubeTextureToken)
         ' This flag decides what follows the name. When True, a path follows. Otherwise size,
         ' format, usage, pool and six face records follow.
         StreamWriter.Write(SaveReferenceOnly1)
@@ -230,7 +230,7 @@ Partial Public Class NimbusScene
         If Texture.Created = False Then Exit Sub
 
 
-        StreamWriter.Write(CType(300, Short))
+        StreamWriter.Write(TextureToken)
 
 
         If OverrideWritingToFile = True Then
@@ -464,7 +464,7 @@ Partial Public Class NimbusScene
         If Stage Is Nothing Then Stage = New TextureStage(0)
         ' The field order here is the file layout: 18 values follow the tag, in exactly this
         ' order.
-        StreamWriter.Write(CType(301, Short))
+        StreamWriter.Write(TextureStageToken)
         StreamWriter.Write(Stage.Stage)
         StreamWriter.Write(CInt(Stage.AlphaArgument0))
         StreamWriter.Write(CInt(Stage.AlphaArgument1))
@@ -488,7 +488,7 @@ Partial Public Class NimbusScene
 
 #Region "Effect"
     Private Sub WriteExtraEffects()
-        StreamWriter.Write(CType(8000, Short))
+        StreamWriter.Write(EffectCollectionToken)
 
         Dim CanSaveEffectCount As Integer
         Dim Exists As New List(Of Boolean)
@@ -517,7 +517,7 @@ Partial Public Class NimbusScene
 
     Private Sub WriteEffect(ByVal Effect As Effect)
         Dim CompileFailed As Boolean
-        StreamWriter.Write(CType(8001, Short))
+        StreamWriter.Write(EffectToken)
         If SaveEffectAsReference = False Then
             ' Compilation is only attempted when embedding. An exception is swallowed, and if
             ' Compiled is still missing afterwards, this effect switches to a reference record.

@@ -111,7 +111,7 @@ Partial Public Class NimbusScene
             StreamWriter.Flush()
 
             'Scene Render States
-            StreamWriter.Write(CType(200, Short))
+            StreamWriter.Write(SceneEnviromentMap)
 
             'Save Environment Map
             If EnvironmentMap Is Nothing Then
@@ -158,7 +158,7 @@ Partial Public Class NimbusScene
             StreamWriter.Flush()
 
             ' This Short marks the end of the scene data. Nothing else is written after it.
-            StreamWriter.Write(CType(10000, Short))
+            StreamWriter.Write(EOS)
             StreamWriter.Flush()
 
             TextureAccessList.Clear()
@@ -203,7 +203,7 @@ Partial Public Class NimbusScene
     ''' by position, so adding, removing or reordering a line changes the file format.
     ''' </summary>
     Private Sub WriteGlobalRenderState()
-        StreamWriter.Write(CType(201, Short))
+        StreamWriter.Write(GlobalRenderStatteToken)
         WriteRenderStateValues(GlobalRenderState)
     End Sub
 
@@ -246,7 +246,7 @@ Partial Public Class NimbusScene
 
     Private Sub WriteCamera()
         If Cameras Is Nothing Then Exit Sub
-        StreamWriter.Write(CType(1001, Short))
+        StreamWriter.Write(CameraToken)
         Dim LoopCount As Integer
         ' The camera count is a Short, while fog, sky, sprite and animated sprite counts are
         ' Integers. The reader must use the same widths: 2 bytes here, 4 bytes there. More than
@@ -354,11 +354,11 @@ Partial Public Class NimbusScene
     ''' </summary>
     Private Sub WriteFog()
         If FogList Is Nothing Then Exit Sub
-        StreamWriter.Write(CType(5000, Short))
+        StreamWriter.Write(FogsToken)
         StreamWriter.Write(FogList.Count)
         Dim aux As Integer
         For aux = 0 To FogList.Count - 1
-            StreamWriter.Write(CType(5001, Short))
+            StreamWriter.Write(FogToken)
             ' An empty name is saved as "Fog", so an empty name never reaches the file and does
             ' not come back on load.
             StreamWriter.Write(CStr(IIf(FogList(aux).Name = "", "Fog", FogList(aux).Name)))
@@ -381,12 +381,12 @@ Partial Public Class NimbusScene
     ''' </summary>
     Private Sub WriteSkyDomes()
         If Me.SkyLists Is Nothing Then Exit Sub
-        StreamWriter.Write(CType(5100, Short))
+        StreamWriter.Write(SkysToken)
         StreamWriter.Write(Me.SkyLists.Count)
         StreamWriter.Write(Me.CurrentSky)
         Dim LoopCount As Integer
         For LoopCount = 0 To SkyLists.Count - 1
-            StreamWriter.Write(CType(5101, Short))
+            StreamWriter.Write(SkyToken)
             ' An empty name becomes "Sky Dome " plus its index, for example "Sky Dome 2" for the
             ' third dome.
             StreamWriter.Write(CStr(IIf(Me.SkyLists(LoopCount).Name = "", "Sky Dome " + LoopCount.ToString, Me.SkyLists(LoopCount).Name)))
@@ -422,7 +422,7 @@ Partial Public Class NimbusScene
                 If Me.SkyLists(LoopCount).Texture IsNot Nothing Then
                     If SaveReferenceOnly1 = True Then
                         'Texture
-                        StreamWriter.Write(CType(300, Short))
+                        StreamWriter.Write(TextureToken)
                         ' The sky form of the 300 record holds two Booleans and an Integer before
                         ' the path. The sprite form holds one Boolean then the path. A reader must
                         ' use the matching form for each section.
@@ -454,7 +454,7 @@ Partial Public Class NimbusScene
                             StreamWriter.Flush()
                             WriteTextureStage(Me.SkyLists(LoopCount).Texture.TextureStage)
                         Else
-                            StreamWriter.Write(CType(300, Short))
+                            StreamWriter.Write(TextureToken)
                             StreamWriter.Write(True)
                             StreamWriter.Write(False)
                             StreamWriter.Write(-1)
@@ -467,7 +467,7 @@ Partial Public Class NimbusScene
                         End If
                     End If
                 Else
-                    StreamWriter.Write(CType(300, Short))
+                    StreamWriter.Write(TextureToken)
                     StreamWriter.Write(True)
                     StreamWriter.Write(False)
                     StreamWriter.Write(-1)
@@ -499,7 +499,7 @@ Partial Public Class NimbusScene
     Private Sub WriteLight()
 
         If Me.Lights Is Nothing Then Exit Sub
-        StreamWriter.Write(CType(1002, Short))
+        StreamWriter.Write(LightToken)
         StreamWriter.Write(CType(Me.Lights.Count, Short))
         Dim LoopCount As Integer
         For LoopCount = 0 To Me.Lights.Count - 1
@@ -548,11 +548,11 @@ Partial Public Class NimbusScene
     Private Sub WriteSprite()
         If Me.Sprites Is Nothing Then Exit Sub
 
-        StreamWriter.Write(CType(3000, Short))
+        StreamWriter.Write(SpritesToken)
         StreamWriter.Write(Me.Sprites.Count)
         Dim LoopCount As Integer
         For LoopCount = 0 To Me.Sprites.Count - 1
-            StreamWriter.Write(CType(3001, Short)) 'Header
+            StreamWriter.Write(SpriteToken) 'Header
 
             ' An empty name becomes "Sprite " plus its index, for example "Sprite 0".
             StreamWriter.Write(CType(IIf(Me.Sprites(LoopCount).Name <> "", Me.Sprites(LoopCount).Name, "Sprite " + LoopCount.ToString), String)) 'Name
@@ -576,7 +576,7 @@ Partial Public Class NimbusScene
 
                 If Me.SaveReferenceOnly1 = True Then
                     'Texture
-                    StreamWriter.Write(CType(300, Short))
+                    StreamWriter.Write(TextureToken)
                     If Me.Sprites(LoopCount).FilePath <> "" Then
                         StreamWriter.Write(True)
                         StreamWriter.Write(Me.Sprites(LoopCount).FilePath)
@@ -596,7 +596,7 @@ Partial Public Class NimbusScene
                     If Me.Sprites(LoopCount).Texture.Created = True Then
                         WriteTexture(Me.Sprites(LoopCount).Texture, False)
                     Else
-                        StreamWriter.Write(CType(300, Short))
+                        StreamWriter.Write(TextureToken)
                         StreamWriter.Write(True)
                         If Me.Sprites(LoopCount).FilePath <> "" Then
                             StreamWriter.Write(Me.Sprites(LoopCount).FilePath)
@@ -611,7 +611,7 @@ Partial Public Class NimbusScene
                     WriteTextureStage(Me.Sprites(LoopCount).Texture.TextureStage)
                 End If
             Else
-                StreamWriter.Write(CType(300, Short))
+                StreamWriter.Write(TextureToken)
                 StreamWriter.Write(True)
                 If Me.Sprites(LoopCount).FilePath <> "" Then
                     StreamWriter.Write(Me.Sprites(LoopCount).FilePath)
@@ -632,7 +632,7 @@ Partial Public Class NimbusScene
     ''' record ends with a per-frame texture list.
     ''' </summary>
     Private Sub WriteAnimatedSprites()
-        StreamWriter.Write(CType(3010, Short))
+        StreamWriter.Write(AnimatedSpritesToken)
         StreamWriter.Write(Me.AnimatedSprites.Count)
         Dim LoopCount As Integer
         Dim LoopCount2 As Integer
@@ -674,7 +674,7 @@ Partial Public Class NimbusScene
 
                     If Me.SaveReferenceOnly1 = True Then
                         'Texture
-                        StreamWriter.Write(CType(300, Short))
+                        StreamWriter.Write(TextureToken)
                         If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
                             StreamWriter.Write(True)
                             StreamWriter.Write(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2))
@@ -694,7 +694,7 @@ Partial Public Class NimbusScene
                         If Me.AnimatedSprites(LoopCount)._texture(LoopCount2).Created = True Then
                             WriteTexture(Me.AnimatedSprites(LoopCount)._texture(LoopCount2), False)
                         Else
-                            StreamWriter.Write(CType(300, Short))
+                            StreamWriter.Write(TextureToken)
                             StreamWriter.Write(True)
                             If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
                                 StreamWriter.Write(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2))
@@ -708,7 +708,7 @@ Partial Public Class NimbusScene
                         WriteTextureStage(Me.AnimatedSprites(LoopCount)._texture(LoopCount2).TextureStage)
                     End If
                 Else
-                    StreamWriter.Write(CType(300, Short))
+                    StreamWriter.Write(TextureToken)
                     StreamWriter.Write(True)
                     If Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2) <> "" Then
                         StreamWriter.Write(Me.AnimatedSprites(LoopCount).FilePath1(LoopCount2))
@@ -731,7 +731,7 @@ Partial Public Class NimbusScene
     Private Sub WriteGeometry()
         If Me.Geometries Is Nothing Then Exit Sub
         'Write Geometry Header
-        StreamWriter.Write(CType(2000, Short))
+        StreamWriter.Write(GeometryInfo)
         StreamWriter.Write(CType(Me.Geometries.Count, Short))
 
         Dim LoopCount As Integer
@@ -739,7 +739,7 @@ Partial Public Class NimbusScene
 
         For LoopCount = 0 To Me.Geometries.Count - 1
 
-            StreamWriter.Write(CType(2001, Short))
+            StreamWriter.Write(GeometryToken)
             StreamWriter.Write(Me.Geometries(LoopCount).Enabled)
 
             If Me.Geometries(LoopCount).Name <> "" Then
@@ -776,7 +776,7 @@ Partial Public Class NimbusScene
             For LoopCount2 = 0 To Me.Geometries(LoopCount).NumberOfMaterials - 1
                 Me.WriteMaterial(LoopCount, LoopCount2)
             Next
-            StreamWriter.Write(CType(2010, Short))
+            StreamWriter.Write(GeometryEnd)
             StreamWriter.Flush()
         Next
     End Sub
@@ -786,7 +786,7 @@ Partial Public Class NimbusScene
     ''' example, 12 triangles give 36 indices, stored as 4 + 144 bytes.
     ''' </summary>
     Private Sub WriteGeometryIndices32(ByVal GeometryID As Integer)
-        StreamWriter.Write(CType(2002, Short)) 'Header
+        StreamWriter.Write(GeometryIndicesToken) 'Header
         StreamWriter.Write(True) 'TrueMeshData
         Dim indicess() As Integer = Nothing
         ' GetIndices fills the array by reference. If it is left as Nothing, reading Length throws
@@ -807,7 +807,7 @@ Partial Public Class NimbusScene
     ''' This writes tag 2003 followed by an Integer count and one Integer per attribute entry.
     ''' </summary>
     Private Sub WriteAttributes(ByVal GeometryID As Integer)
-        StreamWriter.Write(CType(2003, Short)) 'Header
+        StreamWriter.Write(GeometryAttributesToken) 'Header
         Dim attribts() As Integer = Nothing
         Me.Geometries(GeometryID).GetAttributeBuffer(attribts)
         Dim LoopCount As Integer
@@ -833,7 +833,7 @@ Partial Public Class NimbusScene
     ''' 100 vertices take 4 + 3200 bytes.
     ''' </summary>
     Private Sub WriteGeometryVertices(ByVal GeometryID As Integer)
-        StreamWriter.Write(CType(2005, Short)) 'Header
+        StreamWriter.Write(GeometryVerticesToken) 'Header
         Dim vertices() As FVFPositionNormalTextured = Nothing 'Vertex Coords Normals, Texture
 
         Me.Geometries(GeometryID).GetVertices(vertices)
