@@ -8,7 +8,7 @@ Friend Module StrongInternals
     ''' </summary>
     Friend CoreReference As Core
     Friend BatchSprite As Microsoft.DirectX.Direct3D.Sprite
-    Friend bATCHsTARTED As Boolean
+    Friend BatchStarted As Boolean
     ''' <summary>
     ''' The fog state that Fog.Enabled last set.
     ''' </summary>

@@ -441,11 +441,11 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
     End Sub
     'October 14 2005
     Public Shared Sub BeginBatchRender(ByVal Flags As Microsoft.DirectX.Direct3D.SpriteFlags)
-        If StrongInternals.bATCHsTARTED Then
+        If StrongInternals.BatchStarted Then
             Exit Sub
         Else
             StrongInternals.BatchSprite.Begin(Flags)
-            StrongInternals.bATCHsTARTED = True
+            StrongInternals.BatchStarted = True
         End If
     End Sub
     ''' <summary>
@@ -454,7 +454,7 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
     ''' Enabled and Created are not checked.
     ''' </summary>
     Public Shared Sub RenderToBatch(ByVal Sprite As Sprite)
-        If Not StrongInternals.bATCHsTARTED Then
+        If Not StrongInternals.BatchStarted Then
             Debugger.Log(10, "Batch Render Fail", "Calls to batch render should be made only when Sprite.BatchRender Has Being called.")
             Exit Sub
         End If
@@ -464,11 +464,11 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
     ''' Does nothing when no batch is open, so an extra call has no effect.
     ''' </summary>
     Public Shared Sub EndBatchRender()
-        If Not StrongInternals.bATCHsTARTED Then
+        If Not StrongInternals.BatchStarted Then
             Exit Sub
         Else
             StrongInternals.BatchSprite.End()
-            StrongInternals.bATCHsTARTED = False
+            StrongInternals.BatchStarted = False
         End If
 
     End Sub
