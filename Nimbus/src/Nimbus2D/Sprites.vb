@@ -169,10 +169,7 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
 
     <System.ComponentModel.Browsable(False)> Public Property Position() As Vector3
         Get
-            Dim Dim1 As Single = xloc
-            Dim Dim2 As Single = yloc
-            Dim Dim3 As Single = zloc
-            Return New Vector3(Dim1, Dim2, Dim3)
+            Return New Vector3(xloc, yloc, zloc)
         End Get
         Set(ByVal Value As Vector3)
             xloc = Value.X
@@ -200,10 +197,7 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
     End Property
     <System.ComponentModel.Browsable(False)> Public Property Rotation() As Vector3
         Get
-            Dim Dim1 As Single = xrot
-            Dim Dim2 As Single = yrot
-            Dim Dim3 As Single = zrot
-            Return New Vector3(Dim1, Dim2, Dim3)
+            Return New Vector3(xrot, yrot, zrot)
         End Get
         Set(ByVal Value As Vector3)
             xrot = Value.X
