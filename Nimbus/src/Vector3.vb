@@ -126,14 +126,11 @@ Public Structure Vector3
             Return Vector3.Empty
         End If
         If Source.Length > 2 Then
-            Dim Vector As New Vector3(Source(0), Source(1), Source(2))
-            Return Vector
+            Return New Vector3(Source(0), Source(1), Source(2))
         ElseIf Source.Length = 2 Then
-            Dim Vector As New Vector3(Source(0), Source(1), 0)
-            Return Vector
+            Return New Vector3(Source(0), Source(1), 0)
         ElseIf Source.Length = 1 Then
-            Dim Vector As New Vector3(Source(0), 0, 0)
-            Return Vector
+            Return New Vector3(Source(0), 0, 0)
         End If
         ' Only a zero-length array reaches here. Nothing for a structure is the default instance,
         ' with every component 0.
@@ -147,14 +144,11 @@ Public Structure Vector3
             Return Vector3.Empty
         End If
         If Source.Length > 2 Then
-            Dim Vector As New Vector3(Source(0), Source(1), Source(2))
-            Return Vector
+            Return New Vector3(Source(0), Source(1), Source(2))
         ElseIf Source.Length = 2 Then
-            Dim Vector As New Vector3(Source(0), Source(1), 0)
-            Return Vector
+            Return New Vector3(Source(0), Source(1), 0)
         ElseIf Source.Length = 1 Then
-            Dim Vector As New Vector3(Source(0), 0, 0)
-            Return Vector
+            Return New Vector3(Source(0), 0, 0)
         End If
         Return Nothing
     End Operator
@@ -211,8 +205,7 @@ Public Structure Vector3
     Public Overloads Shared Widening Operator CType(ByVal Color As System.Drawing.Color) As Vector3
         ' FromColor scales each 0..255 byte into 0..1, and the alpha channel is discarded.
         Dim ColorValue As Microsoft.DirectX.Direct3D.ColorValue = Microsoft.DirectX.Direct3D.ColorValue.FromColor(Color)
-        Dim Vector As New Vector3(ColorValue.Red, ColorValue.Green, ColorValue.Blue)
-        Return Vector
+        Return New Vector3(ColorValue.Red, ColorValue.Green, ColorValue.Blue)
     End Operator
     Public Overloads Shared Widening Operator CType(ByVal value As Vector3) As System.Drawing.Color
         Return System.Drawing.Color.FromArgb(New Microsoft.DirectX.Direct3D.ColorValue(value.X, value.Y, value.Z).ToArgb)
