@@ -464,7 +464,7 @@ Partial Public Class VolumeTexture
         VolumeRect.Top = 0
         Dim L As New LockedBox
         Dim thistex As Texture = Nothing
-        Dim intaa() As Integer = Nothing
+        Dim Texels() As Integer = Nothing
         Dim SrcS As GraphicsStream = Nothing
         Dim D3D As Direct3D.VolumeTexture = Nothing
         Try
@@ -482,12 +482,12 @@ Partial Public Class VolumeTexture
             ' texels without scaling. Any format conversion to X8R8G8B8 happens here.
             Direct3D.VolumeLoader.FromVolume(D3D.GetVolumeLevel(0), SrcV, Me.Texture1.GetVolumeLevel(0), VolumeRect, Direct3D.Filter.None, 0)
             ' One Integer per texel, for example 256 by 256 gives 65536 elements.
-            intaa = CType(D3D.LockBox(GetType(Integer), 0, SrcV, Direct3D.LockFlags.ReadOnly, VolumeDesc.Width * VolumeDesc.Height), Integer())
+            Texels = CType(D3D.LockBox(GetType(Integer), 0, SrcV, Direct3D.LockFlags.ReadOnly, VolumeDesc.Width * VolumeDesc.Height), Integer())
             ' The flat texture takes its Usage and Pool from the source volume.
             thistex = Texture.InitializeEmptyTexture(Direct3D.Format.X8R8G8B8, VolumeDesc.Width, VolumeDesc.Height, 1, VolumeDesc.Usage, VolumeDesc.Pool, "Unknamed")
             SrcS = CType(thistex.D3DTexture, Direct3D.Texture).LockRectangle(0, Direct3D.LockFlags.None)
             SrcS.Position = 0
-            SrcS.Write(intaa)
+            SrcS.Write(Texels)
             SrcV = New Microsoft.DirectX.Direct3D.Box()
             VolumeDesc = New Microsoft.DirectX.Direct3D.VolumeDescription()
         Catch ex As Exception
@@ -506,7 +506,7 @@ Partial Public Class VolumeTexture
                         D3D.UnlockBox(0)
                     Catch pUnlockException As Exception
                     End Try
-                    intaa = Nothing
+                    Texels = Nothing
                     D3D.Dispose()
                     D3D = Nothing
                 End If
