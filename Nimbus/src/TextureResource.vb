@@ -1833,20 +1833,20 @@ Partial Public Class Texture
         Dim Data1(,) As Integer = GetData()
         ' NewData is a separate copy of Data1, so reads always see the original pixels.
         Dim NewData(,) As Integer = DirectCast(Data1.Clone(), Integer(,))
-        ' PI holds 2π, one full turn across the width.
-        Dim PI As Double = (Math.PI * 2)
+        ' TwoPI holds 2π, one full turn across the width.
+        Dim TwoPI As Double = (Math.PI * 2)
         ' Height must be greater than 1, because Phiangle divides by Height - 1.
         For y As Integer = 0 To Description.Height - 1
             ' Phiangle runs from -π/2 on the top row to π/2 on the bottom. With Height 257 it
             ' is -π/2 at row 0, 0 at row 128 and π/2 at row 256.
             Dim Phiangle As Double = (Math.PI * ((y) - (((Description.Height - 1) / 2)))) / (Description.Height - 1)
             For x As Integer = 0 To Description.Width - 1
-                Dim ThetaAngle As Double = (PI * (x - (Description.Width / 2))) / Description.Width
+                Dim ThetaAngle As Double = (TwoPI * (x - (Description.Width / 2))) / Description.Width
                 Dim dSinAngle As Double = (ThetaAngle * Math.Cos(Phiangle))
                 ' This works out to (x - Width/2)·cos(Phiangle) + Width/2, so columns pull
                 ' toward the centre as rows near the poles. With Width 256, x = 0 maps to 0 on
                 ' the middle row and to about 128 on the top row. CInt rounds halves to even.
-                Dim NewX As Integer = CInt((((dSinAngle * Description.Width) / (PI)) + (Description.Width / 2)))
+                Dim NewX As Integer = CInt((((dSinAngle * Description.Width) / (TwoPI)) + (Description.Width / 2)))
 
                 ' The following makes sure we carry colors from the original source 
                 ' without having to throw some type of error.
