@@ -105,10 +105,10 @@ Public Class TrackBallCamera
 
         ' One period is removed per call, so angles stay within 0 to 2π only while each step is
         ' smaller than 2π.
-        hRadians = CSng(IIf(hRadians > CSng(Math.PI * 2), hRadians - CSng(Math.PI * 2), hRadians))
-        hRadians = CSng(IIf(hRadians < 0, hRadians + CSng(Math.PI * 2), hRadians))
-        vRadians = CSng(IIf(vRadians > CSng(Math.PI * 2), vRadians - CSng(Math.PI * 2), vRadians))
-        vRadians = CSng(IIf(vRadians < 0, vRadians + CSng(Math.PI * 2), vRadians))
+        hRadians = CSng(IIf(hRadians > MathAide.TwoPI, hRadians - MathAide.TwoPI, hRadians))
+        hRadians = CSng(IIf(hRadians < 0, hRadians + MathAide.TwoPI, hRadians))
+        vRadians = CSng(IIf(vRadians > MathAide.TwoPI, vRadians - MathAide.TwoPI, vRadians))
+        vRadians = CSng(IIf(vRadians < 0, vRadians + MathAide.TwoPI, vRadians))
 
         'The up values needs to be flipped.
         Up1 = CType(IIf(vRadians > CSng(Math.PI / 2) AndAlso vRadians < CSng(3 * Math.PI / 2), New Vector3(0, -1, 0), New Vector3(0, 1, 0)), Vector3)
