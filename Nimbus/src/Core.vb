@@ -770,7 +770,7 @@ Partial Public NotInheritable Class Core
             ' FpuPreserve asks Direct3D to leave the FPU precision and exception settings alone.
             ' Without it, Direct3D may switch the calling thread's FPU to single precision.
             If MaintainFloatingPointPrecision Then
-                DeviceTypeInformation.SelectedDriver.SelectedDeviceType.SelectedVertexProcessingType = DeviceTypeInformation.SelectedDriver.SelectedDeviceType.SelectedVertexProcessingType Or VertexProcessing.FpuPreserve
+                DeviceTypeInformation.SelectedDriver.SelectedDeviceType.SelectedVertexProcessingType = DeviceTypeInformation.SelectedDriver.SelectedDeviceType.SelectedVertexProcessingType Or CreateFlags.FpuPreserve
             End If
             ' The handler receives the chosen driver, device type, control, vertex processing
             ' flags and presentation parameters, and must create the device into DeviceVar.
@@ -843,15 +843,15 @@ Partial Public NotInheritable Class Core
         ' Software is tested first, so a type with the software bit set is never also marked as
         ' hardware. Pure device is recorded only together with hardware processing. These flags
         ' decide how CullMode and ShadingMode touch the render states.
-        If ((CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And CInt(VertexProcessing.SoftwareVertexProcessing)) > 0) Then
+        If ((CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And CInt(CreateFlags.SoftwareVertexProcessing)) > 0) Then
             IsSoftware1 = True
 
-        ElseIf CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And VertexProcessing.MixedVertexProcessing Then
+        ElseIf CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And CreateFlags.MixedVertexProcessing Then
             IsSoftware1 = True
             IsHardware1 = True
-        ElseIf (CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And CInt(VertexProcessing.HardwareVertexProcessing)) > 0 Then
+        ElseIf (CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And CInt(CreateFlags.HardwareVertexProcessing)) > 0 Then
             IsHardware1 = True
-            If (CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And VertexProcessing.PureDevice) > 0 Then
+            If (CInt(DeviceTypeInformation.SelectedDriver.SelectedDevice.SelectedVertexProcessingType) And CreateFlags.PureDevice) > 0 Then
                 IsPureDevice1 = True
             End If
         End If
@@ -2034,7 +2034,7 @@ Partial Public NotInheritable Class Core
 
         ' This is a bit test, so any vertex processing that includes the software flag takes the
         ' unlimited path.
-        If ((CInt(CoreCaps.VertexProcessing) And CInt(VertexProcessing.SoftwareVertexProcessing)) > 0) Then
+        If ((CInt(CoreCaps.VertexProcessing) And CInt(CreateFlags.SoftwareVertexProcessing)) > 0) Then
             LightCol.Add(Light)
             Light.Index = LightCol.Count - 1
         Else
@@ -2098,7 +2098,7 @@ Partial Public NotInheritable Class Core
 
                     ' This is an exact comparison, so only plain software processing bypasses the
                     ' light-slot limit here, unlike the bit test in AddLight.
-                    If CoreCaps.VertexProcessing = VertexProcessing.SoftwareVertexProcessing Then
+                    If CoreCaps.VertexProcessing = CreateFlags.SoftwareVertexProcessing Then
 
                         DeviceVar.Lights(Index).FromLight(LightCol(Index))
                         DeviceVar.Lights(Index).Enabled = LightCol.Item(Index).EnabledVar
@@ -3413,7 +3413,7 @@ Partial Public NotInheritable Class Core
     ''' </summary>
     Public Function InitializeVertexBuffer(ByVal Type As Type, ByVal NumberOfVertices As Integer, ByVal Format As VertexFormats) As VertexBuffer
         Try
-            Return New VertexBuffer(Type, NumberOfVertices, DeviceVar, IIf(CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.HardwareVertexProcessing OrElse CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.MixedVertexProcessing, Usage.None, Usage.SoftwareProcessing), Format, Pool.Managed)
+            Return New VertexBuffer(Type, NumberOfVertices, DeviceVar, IIf(CoreCapabilities.CoreVertexProcessingUsed = CreateFlags.HardwareVertexProcessing OrElse CoreCapabilities.CoreVertexProcessingUsed = CreateFlags.MixedVertexProcessing, Usage.None, Usage.SoftwareProcessing), Format, Pool.Managed)
         Catch Except As Exception
             MsgBox(" Exception captured at InitializeVertexBuffer Method: " & vbCrLf & Except.ToString)
             Return Nothing
@@ -3421,7 +3421,7 @@ Partial Public NotInheritable Class Core
     End Function
     Public Function InitializeVertexBuffer(ByVal Type As Type, ByVal NumberOfVertices As Integer, ByVal Format As VertexFormats, ByVal Pool As Direct3D.Pool) As VertexBuffer
         Try
-            Return New VertexBuffer(Type, NumberOfVertices, DeviceVar, IIf(CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.HardwareVertexProcessing OrElse CoreCapabilities.CoreVertexProcessingUsed = VertexProcessing.MixedVertexProcessing, Usage.None, Usage.SoftwareProcessing), Format, Pool)
+            Return New VertexBuffer(Type, NumberOfVertices, DeviceVar, IIf(CoreCapabilities.CoreVertexProcessingUsed = CreateFlags.HardwareVertexProcessing OrElse CoreCapabilities.CoreVertexProcessingUsed = CreateFlags.MixedVertexProcessing, Usage.None, Usage.SoftwareProcessing), Format, Pool)
         Catch Except As Exception
 
             MsgBox(" Exception captured at InitializeVertexBuffer Method: " & vbCrLf & Except.ToString)

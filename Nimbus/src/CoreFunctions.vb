@@ -660,7 +660,7 @@ Public Structure CoreCapabilities
     Friend VideocardNamevAR As String
     Friend VieoCardIDVar As Integer
     Friend SelectedDev As DisplayResolution
-    Friend VertexProcessing As VertexProcessing
+    Friend VertexProcessing As CreateFlags
     Friend MaxNumOfRenderTargets1 As Integer
 #End Region
 
@@ -825,7 +825,7 @@ Public Structure CoreCapabilities
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property CoreVertexProcessingUsed() As VertexProcessing
+    Public ReadOnly Property CoreVertexProcessingUsed() As CreateFlags
         Get
             Return VertexProcessing
         End Get

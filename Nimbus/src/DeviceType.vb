@@ -16,15 +16,15 @@ Partial Friend Class DeviceType
     Private VertexShaderCapabilities0 As VertexShaderCapabilities
     Private VertexProcessingCapabilities0 As VertexProcessingCapabilities
     Friend SelectedDisplay0 As DisplayFormat
-    Friend SelectedVertexProcessingType0 As VertexProcessing
+    Friend SelectedVertexProcessingType0 As CreateFlags
     ''' <summary>
     ''' The vertex processing the device is created with.
     ''' </summary>
-    Friend Property SelectedVertexProcessingType() As VertexProcessing
+    Friend Property SelectedVertexProcessingType() As CreateFlags
         Get
             Return SelectedVertexProcessingType0
         End Get
-        Set(ByVal value As VertexProcessing)
+        Set(ByVal value As CreateFlags)
             SelectedVertexProcessingType0 = value
         End Set
     End Property

@@ -46,12 +46,12 @@ Friend Class DriverCollection
 
 				'Select Vertex processing
 				If SelectedDriver0.SelectedDevice.VertexProcessingCapabilities.SupportsHardwareVertexProcessing0 Then
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.HardwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.HardwareVertexProcessing
 				Else
 					' Debugger.Log output reaches only an attached debugger. Without one the
 					' fallback below happens silently.
 					Debugger.Log(10, "Not Supported by the Hardware:", "Selected Vertex Processing, Hardware Vertex Processing is not supported by the Hardware.")
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 				End If
 
 				Dim indexDisplaymode As Integer
@@ -125,12 +125,12 @@ Friend Class DriverCollection
 					' When hardware vertex processing exists, the window profile uses mixed
 					' processing and marks 32-bit indices as usable. Otherwise it falls back to
 					' software without logging.
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.MixedVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.MixedVertexProcessing
 					' This is set whenever hardware vertex processing is reported, without a
 					' separate check of index support.
 					SelectedDriver0.SelectedDevice.MiscellaneousCapabilities1.CanUse32BitIndices1 = True
 				Else
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 				End If
 
 				Dim indexDisplaymodeb As Integer
@@ -188,10 +188,10 @@ Friend Class DriverCollection
 				SelectedDriver0.SelectedDevice = SelectedDriver0.Item(DeviceCategory.Hardware)
 				'Select Vertex processing
 				If SelectedDriver0.SelectedDevice.VertexProcessingCapabilities.SupportsHardwareVertexProcessing0 Then
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.HardwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.HardwareVertexProcessing
 				Else
 					Debugger.Log(10, "Not Supported by the Hardware:", "Selected Vertex Processing, Hardware Vertex Processing is not supported by the Hardware.")
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 				End If
 
 				Dim indexDisplaymode As Integer
@@ -244,7 +244,7 @@ Friend Class DriverCollection
 				SelectedDriver0.SelectedDevice = SelectedDriver0.Item(DeviceCategory.Hardware)
 
 				'Select Vertex process
-				SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+				SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 
 				Dim indexDisplaymode As Integer
 				Dim LastSupportedScreen As SupportedScreens
@@ -318,7 +318,7 @@ Friend Class DriverCollection
 				SelectedDriver0.SelectedDevice = SelectedDriver0.Item(DeviceCategory.Hardware)
 
 				'Select Vertex process
-				SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+				SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 
 
 
@@ -375,15 +375,15 @@ Friend Class DriverCollection
 
 				'Select Vertex processing Hardware
 				If SelectedDriver0.SelectedDevice.VertexProcessingCapabilities.SupportsHardwareVertexProcessing0 Then
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.HardwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.HardwareVertexProcessing
 					If SelectedDriver0.SelectedDevice.VertexProcessingCapabilities.SupportsPureHardwareVertexProcessing Then
 						' PureDevice is OR-ed onto the hardware flag and is only tried when
 						' hardware vertex processing is supported.
-						SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 Or VertexProcessing.PureDevice
+						SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 Or CreateFlags.PureDevice
 					End If
 
 				Else
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 					Debugger.Log(10, "Not Supported by the Hardware:", "Selected Vertex Processing, Pure Device Vertex Processing is not supported by the Hardware.")
 				End If
 
@@ -438,14 +438,14 @@ Friend Class DriverCollection
 
 				'Select Vertex processing Hardware
 				If SelectedDriver0.SelectedDevice.VertexProcessingCapabilities.SupportsHardwareVertexProcessing0 Then
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.HardwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.HardwareVertexProcessing
 					If SelectedDriver0.SelectedDevice.VertexProcessingCapabilities.SupportsPureHardwareVertexProcessing Then
-						SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 Or VertexProcessing.PureDevice
+						SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 Or CreateFlags.PureDevice
 					End If
 
 				Else
 					Debugger.Log(10, "Not Supported by the Hardware:", "Selected Vertex Processing, Pure Device Vertex Processing is not supported by the Hardware.")
-					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = VertexProcessing.SoftwareVertexProcessing
+					SelectedDriver0.SelectedDevice.SelectedVertexProcessingType0 = CreateFlags.SoftwareVertexProcessing
 				End If
 
 

@@ -461,7 +461,7 @@ Partial Public Class Geometry
 
         ' Converts to RestructuredVertexFormat, adding SoftwareProcessing when the device uses
         ' software vertex processing. It then clones again with the resulting declaration.
-        If CoreReference.CoreCaps.VertexProcessing = VertexProcessing.SoftwareVertexProcessing Then
+        If CoreReference.CoreCaps.VertexProcessing = CreateFlags.SoftwareVertexProcessing Then
             Dim TempMesh As Direct3D.Mesh
             TempMesh = objMesh.Clone(Direct3D.MeshFlags.SystemMemory Or Options Or Direct3D.MeshFlags.Use32Bit, RestructuredVertexFormat, CoreReference.Direct3DDevice)
 

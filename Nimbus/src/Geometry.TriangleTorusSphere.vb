@@ -45,7 +45,7 @@ Partial Public Class Geometry : Implements IWorldObject 'A class that contains g
         Dim ProcessingFlags As Microsoft.DirectX.Direct3D.MeshFlags = Direct3D.MeshFlags.SoftwareProcessing
         ' The SoftwareProcessing flag is added only when the device reports software vertex
         ' processing.
-        If StrongInternals.CoreReference.CoreCaps.VertexProcessing = VertexProcessing.SoftwareVertexProcessing Then
+        If StrongInternals.CoreReference.CoreCaps.VertexProcessing = CreateFlags.SoftwareVertexProcessing Then
             objMesh = New Direct3D.Mesh(1, 3, Direct3D.MeshFlags.SystemMemory Or ProcessingFlags, Direct3D.VertexFormats.Position Or Direct3D.VertexFormats.Normal Or Direct3D.VertexFormats.Texture1, StrongInternals.CoreReference.Direct3DDevice)
         Else
             objMesh = New Direct3D.Mesh(1, 3, Direct3D.MeshFlags.SystemMemory, Direct3D.VertexFormats.Position Or Direct3D.VertexFormats.Normal Or Direct3D.VertexFormats.Texture1, StrongInternals.CoreReference.Direct3DDevice)
