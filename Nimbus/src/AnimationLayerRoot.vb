@@ -137,7 +137,7 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
                 AnimationMixer.SetTrackSpeed(Value, 1) 'default
                 AnimationMixer.SetTrackWeight(Value, 1)    'default influence
             End If
-            For a As Integer = 0 To CInt(AnimationMixer.NumberAnimationSets - 1)
+            For a As Integer = 0 To AnimationMixer.NumberAnimationSets - 1
                 If a <> Value Then
                     AnimationMixer.SetTrackEnable(a, False)
                 End If
@@ -155,7 +155,7 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
             If Root Is Nothing Then Exit Property
             If AnimationMixer Is Nothing Then Exit Property
 
-            For a As Integer = 0 To CInt(AnimationMixer.NumberAnimationSets - 1)
+            For a As Integer = 0 To AnimationMixer.NumberAnimationSets - 1
                 If AnimationMixer.GetAnimationSet(a).Name = Value Then
                     CurrentAnimationIndex1 = a
                     AnimationMixer.SetTrackAnimationSet(a, AnimationMixer.GetAnimationSet(a))
@@ -164,13 +164,13 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
                     AnimationMixer.SetTrackPriority(a, PriorityType.High)
                     AnimationMixer.SetTrackSpeed(a, 1) 'default
                     AnimationMixer.SetTrackWeight(a, 1)    'default influence
-                    CurrentAnimationName1 = CStr(Value)
+                    CurrentAnimationName1 = Value
                     Exit For
                 End If
             Next
             ' When no set has the name, CurrentAnimationIndex1 keeps its old value and that
             ' track stays the only enabled one.
-            For a As Integer = 0 To CInt(AnimationMixer.NumberAnimationSets - 1)
+            For a As Integer = 0 To AnimationMixer.NumberAnimationSets - 1
                 If a <> CurrentAnimationIndex1 Then
                     AnimationMixer.SetTrackEnable(a, False)
                 End If
@@ -209,7 +209,7 @@ Partial Public Class AnimationLayerRoot : Implements IDisposable
     Public ReadOnly Property NumberOfBones() As Integer
         Get
             ' One more than NumberOfChilds, counting the root itself.
-            Return CInt(Root.NumberOfChilds) + 1
+            Return Root.NumberOfChilds + 1
         End Get
     End Property
     Public Property TicksPerSecond() As Double

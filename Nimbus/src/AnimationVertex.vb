@@ -29,5 +29,5 @@ Friend Structure AnimationVertex
     Public Shared Operator =(ByVal Left As AnimationVertex, ByVal Right As AnimationVertex) As Boolean
         Return Not Left <> Right
     End Operator
-    Public Const Format As VertexFormats = CType(VertexFormats.PositionBlend4 Or VertexFormats.LastBetaUByte4 Or VertexFormats.Normal Or VertexFormats.Texture1, VertexFormats)
+    Public Const Format As VertexFormats = VertexFormats.PositionBlend4 Or VertexFormats.LastBetaUByte4 Or VertexFormats.Normal Or VertexFormats.Texture1
 End Structure

@@ -438,7 +438,7 @@ Partial Public Class Camera
         Select Case CameraType
             Case Nimbus.CameraType.BaseCamera
                 Dim RetCam As New Camera(CameraType)
-                With CType(RetCam, Camera)
+                With RetCam
                     .AR = Me.AR
                     .cust = Me.cust
                     .Enab = Me.Enab
@@ -456,7 +456,7 @@ Partial Public Class Camera
                 Return RetCam
             Case Nimbus.CameraType.Chase
                 Dim RetCam As New ChaseCamera(Nothing)
-                With CType(RetCam, ChaseCamera)
+                With RetCam
                     .AR = CType(Me, ChaseCamera).AR
                     ' The chased object is shared by reference with the clone.
                     .ChasedObject = CType(Me, ChaseCamera).ChasedObject
@@ -481,7 +481,7 @@ Partial Public Class Camera
                 ' The cast throws InvalidCastException if CameraType does not match the runtime
                 ' class. The same holds for the other typed branches.
                 Dim RetCam As New ConstrainedCamera(CType(Me, ConstrainedCamera).Restriction)
-                With CType(RetCam, ConstrainedCamera)
+                With RetCam
                     .AR = CType(Me, ConstrainedCamera).AR
                     .MyRestriction = CType(Me, ConstrainedCamera).MyRestriction
                     .cust = Me.cust
@@ -500,7 +500,7 @@ Partial Public Class Camera
                 Return RetCam
             Case Nimbus.CameraType.FirstPerson
                 Dim RetCam As New FirstPersonCamera
-                With CType(RetCam, FirstPersonCamera)
+                With RetCam
                     .AR = CType(Me, FirstPersonCamera).AR
                     .cust = CType(Me, FirstPersonCamera).cust
                     .Enab = CType(Me, FirstPersonCamera).Enab
@@ -518,7 +518,7 @@ Partial Public Class Camera
                 Return RetCam
             Case Nimbus.CameraType.TrackBall
                 Dim RetCam As New TrackBallCamera
-                With CType(RetCam, TrackBallCamera)
+                With RetCam
                     .AR = CType(Me, TrackBallCamera).AR
                     .cust = CType(Me, TrackBallCamera).cust
                     .Enab = CType(Me, TrackBallCamera).Enab

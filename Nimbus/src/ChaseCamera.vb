@@ -38,7 +38,7 @@ Partial Public Class ChaseCamera
         End Get
         Set(ByVal value As Object)
             ChasedObject = value
-            setTarget(CType(CType(value, ITransformable).Position, Vector3))
+            setTarget(CType(value, ITransformable).Position)
         End Set
     End Property
 

@@ -869,7 +869,7 @@ Public Structure CoreCapabilities
         ToString = ToString & "Multisample Type: " & MultysampleUsed.ToString
         ' MultisampleQuality1 is a Single, so its text follows the current culture's number
         ' format, and 0.5 may appear as 0,5.
-        ToString = ToString & "  Quality: " & CStr(MultisampleQuality1.ToString) & vbCrLf
+        ToString = ToString & "  Quality: " & MultisampleQuality1.ToString & vbCrLf
         ToString = ToString & "Application Res: " & SelectedDev.ToString & vbCrLf
         ToString = ToString & "Computer Res: " & UserDisplayVar.ToString & vbCrLf
     End Function

@@ -59,7 +59,7 @@ Public Class DateTime
         Native.QueryPerformanceCounter(CurTime)
         ' Both operands become Single before dividing so the fraction is kept: 166,667 ticks at
         ' 10,000,000 ticks per second give about 0.0167 seconds.
-        ElapsedTime = CType(CType(CurTime - Me.LastTime, Single) / CType(Me.TicksPerSecond, Single), Single)
+        ElapsedTime = CType(CurTime - Me.LastTime, Single) / CType(Me.TicksPerSecond, Single)
         ' Each call measures from the previous call. LastTime starts at zero, so the first result
         ' is the whole counter value in seconds.
         Me.LastTime = CurTime

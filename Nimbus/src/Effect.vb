@@ -1232,7 +1232,7 @@ Partial Public Class Effect
                         ' as upper-cased substrings in the order DIR, SPO, POS or POI, then for a
                         ' "light" prefix. "SpotLight2" binds spot light 2 and "Light3" binds
                         ' directional light 3. No camera binding is made here.
-                        If CStr(a.Name).ToLower = "frustum" Or CStr(a.Name).ToLower = "object" Then
+                        If a.Name.ToLower = "frustum" Or a.Name.ToLower = "object" Then
                             If CStr(a.Value).ToUpper.Contains("DIR") Then
                                 param.BoundObject = ParameterObjectType.DLight
                                 Dim s As String = CStr(a.Value) : Dim ee As String = ""
