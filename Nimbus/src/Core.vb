@@ -2329,7 +2329,7 @@ Partial Public NotInheritable Class Core
 
                         ' The face count comes from Indices.Length \ 3 and the vertex count from
                         ' Triangles.Length. The index and vertex data are copied in right after.
-                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position, DeviceVar)
+                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position, DeviceVar)
                     Else
                         StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position, DeviceVar)
                     End If
@@ -2346,7 +2346,7 @@ Partial Public NotInheritable Class Core
                 End If
                 If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position, DeviceVar)
+                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position, DeviceVar)
                 Else
                     StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position, DeviceVar)
                 End If
@@ -2421,7 +2421,7 @@ Partial Public NotInheritable Class Core
                     StreamedMesh.Dispose()
                     StreamedMesh = Nothing
                 End If
-                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I, MeshFlags), VertexFormats.Position, DeviceVar)
+                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly, VertexFormats.Position, DeviceVar)
                 StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                 StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
 
@@ -2490,9 +2490,9 @@ Partial Public NotInheritable Class Core
 
                     If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
+                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
                     Else
-                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(512I Or 32I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
+                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Managed Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
                     End If
                     StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                     StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
@@ -2505,9 +2505,9 @@ Partial Public NotInheritable Class Core
                 End If
                 If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
+                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
                 Else
-                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(512I Or 32I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
+                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Managed Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
                 End If
                 StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                 StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
@@ -2579,7 +2579,7 @@ Partial Public NotInheritable Class Core
                     StreamedMesh.Dispose()
                     StreamedMesh = Nothing
                 End If
-                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I, MeshFlags), VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
+                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly, VertexFormats.Position Or VertexFormats.Diffuse, DeviceVar)
                 StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                 StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
 
@@ -2646,7 +2646,7 @@ Partial Public NotInheritable Class Core
 
                     If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
+                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
                     Else
                         StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
                     End If
@@ -2662,7 +2662,7 @@ Partial Public NotInheritable Class Core
 
                 If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1, MeshFlags), VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
+                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
                 Else
                     StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
                 End If
@@ -2732,7 +2732,7 @@ Partial Public NotInheritable Class Core
                     StreamedMesh = Nothing
                 End If
 
-                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
+                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly, VertexFormats.Position Or VertexFormats.Normal, DeviceVar)
                 StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                 StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
 
@@ -2799,7 +2799,7 @@ Partial Public NotInheritable Class Core
 
                     If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
+                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
                     Else
                         StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
                     End If
@@ -2815,7 +2815,7 @@ Partial Public NotInheritable Class Core
 
                 If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
+                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
                 Else
                     StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
                 End If
@@ -2887,7 +2887,7 @@ Partial Public NotInheritable Class Core
                     StreamedMesh = Nothing
                 End If
 
-                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
+                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, DeviceVar)
                 StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                 StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
 
@@ -2954,7 +2954,7 @@ Partial Public NotInheritable Class Core
 
                     If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
+                        StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
                     Else
                         StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
                     End If
@@ -2971,7 +2971,7 @@ Partial Public NotInheritable Class Core
 
                 If (CoreCapabilities.MiscellaneousCapabilities.CanUse32BitIndices) Then
 
-                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I Or 1I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
+                    StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly Or MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
                 Else
                     StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.Use32Bit, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
                 End If
@@ -3045,7 +3045,7 @@ Partial Public NotInheritable Class Core
                     StreamedMesh = Nothing
                 End If
 
-                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, CType(1024I Or 64I, MeshFlags), VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
+                StreamedMesh = New Mesh(Indices.Length \ 3I, Triangles.Length, MeshFlags.WriteOnly, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Texture1, DeviceVar)
                 StreamedMesh.SetIndexBufferData(Indices, LockFlags.None)
                 StreamedMesh.SetVertexBufferData(Triangles, LockFlags.None)
 
