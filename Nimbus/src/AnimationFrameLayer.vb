@@ -63,7 +63,7 @@ Public Class AnimationFrameLayer
 
                 ' 21 points share 20 steps of 2*pi/20 (18 degrees), so the last point lands back
                 ' on the first and the LineStrip closes the circle.
-                Angle = (6.283185307179586 / (JointCircles1.Length - 1))
+                Angle = (2 * Math.PI / (JointCircles1.Length - 1))
                 Mtx = Matrix.Scaling(JointSize1)
 
                 For Index = 0 To (JointCircles1.Length - 1)
@@ -672,7 +672,7 @@ Public Class AnimationFrameLayer
                 'Creating the bone's joint circles..
                 Dim Index As Integer
 
-                Dim RotationAngle As Single = ((6.283185307179586 / (JointCircles1.Length - 1)) * JointSize1)
+                Dim RotationAngle As Single = ((2 * Math.PI / (JointCircles1.Length - 1)) * JointSize1)
                 Dim BoneData As Matrix = Matrix.Scaling(JointSize1)
                 Dim X As Single, Z As Single
 
