@@ -163,8 +163,7 @@ Public Structure FVFPositionNormalTextured3
     ''' </summary>
     Public Property Position() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(X, Y, Z)
-            Return aaa
+            Return New Vector3(X, Y, Z)
         End Get
         Set(ByVal Value As Vector3)
             X = Value.X
@@ -177,8 +176,7 @@ Public Structure FVFPositionNormalTextured3
     ''' </summary>
     Public Property Normal() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(Nx, Ny, Nz)
-            Return aaa
+            Return New Vector3(Nx, Ny, Nz)
         End Get
         Set(ByVal Value As Vector3)
             Nx = Value.X
@@ -403,8 +401,7 @@ Public Structure FVFPositionNormalTextured4
     ''' </summary>
     Public Property Position() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(X, Y, Z)
-            Return aaa
+            Return New Vector3(X, Y, Z)
         End Get
         Set(ByVal Value As Vector3)
             X = Value.X
@@ -414,8 +411,7 @@ Public Structure FVFPositionNormalTextured4
     End Property
     Public Property Normal() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(Nx, Ny, Nz)
-            Return aaa
+            Return New Vector3(Nx, Ny, Nz)
         End Get
         Set(ByVal Value As Vector3)
             Nx = Value.X
@@ -637,8 +633,7 @@ Public Structure FVFPositionNormalTextured5
     End Property
     Public Property Position() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(X, Y, Z)
-            Return aaa
+            Return New Vector3(X, Y, Z)
         End Get
         Set(ByVal Value As Vector3)
             X = Value.X
@@ -648,8 +643,7 @@ Public Structure FVFPositionNormalTextured5
     End Property
     Public Property Normal() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(Nx, Ny, Nz)
-            Return aaa
+            Return New Vector3(Nx, Ny, Nz)
         End Get
         Set(ByVal Value As Vector3)
             Nx = Value.X
@@ -868,8 +862,7 @@ Public Structure FVFPositionNormalTextured6
     End Property
     Public Property Position() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(X, Y, Z)
-            Return aaa
+            Return New Vector3(X, Y, Z)
         End Get
         Set(ByVal Value As Vector3)
             X = Value.X
@@ -879,8 +872,7 @@ Public Structure FVFPositionNormalTextured6
     End Property
     Public Property Normal() As Vector3
         Get
-            Dim aaa As Vector3 = New Vector3(Nx, Ny, Nz)
-            Return aaa
+            Return New Vector3(Nx, Ny, Nz)
         End Get
         Set(ByVal Value As Vector3)
             Nx = Value.X
