@@ -473,15 +473,15 @@ Public Class AnimationEditor
                 ' the vertex leave it alone, so face order affects the result.
                 For j As Integer = 0 To 2
                     'Check if the vertex already has a bone influence
-                    Dim HatesBeanSprouts As Boolean = False ' If he/she/it already has influences, don't alter
+                    Dim AlreadyInfluenced As Boolean = False ' If he/she/it already has influences, don't alter
                     For i As Integer = 0 To MeshModifications.Count - 1
                         Dim influence As BoneInfluences = MeshModifications(i)
                         If influence.Vertices.Contains(face(j)) Then
-                            HatesBeanSprouts = True
+                            AlreadyInfluenced = True
                             Exit For
                         End If
                     Next
-                    If HatesBeanSprouts Then Continue For
+                    If AlreadyInfluenced Then Continue For
                     'Calculate weights 
                     Dim Weight1 As Single = 1
                     Dim Weight2 As Single = 0
@@ -752,17 +752,17 @@ Public Class AnimationEditor
 
                 For j As Integer = 0 To 2
                     'Check if the vertex already has a bone influence
-                    Dim HatesBeanSprouts As Boolean = False ' If he/she/it already has influences, don't alter
+                    Dim AlreadyInfluenced As Boolean = False ' If he/she/it already has influences, don't alter
                     Dim secondi As Integer = 0
                     While (secondi < MeshModifications.Count)
                         Dim influence As BoneInfluences = MeshModifications(secondi)
                         If influence.Vertices.Contains(face(j)) Then
-                            HatesBeanSprouts = True
+                            AlreadyInfluenced = True
                             Exit While
                         End If
                         secondi += 1
                     End While
-                    If HatesBeanSprouts Then Continue For
+                    If AlreadyInfluenced Then Continue For
                     'Calculate weights 
                     Dim Weight1 As Single = 1
                     Dim Weight2 As Single = 0
