@@ -15,23 +15,23 @@ Public Structure FrustumPlanes
     ''' at -2.5 fails. The values are true distances only for planes built with Normalized = True.
     ''' </summary>
     Public Function IsObjectInFustrum(ByVal BoundingSphereCenter As Nimbus.Vector3, ByVal BoundingSphereRadius As Single) As Boolean
-        Dim Jeter As Single
+        Dim Distance As Single
         Dim Center As Microsoft.DirectX.Vector3 = BoundingSphereCenter
         ' The radius is negated once so each plane needs a single compare.
         Dim Radii As Single = -BoundingSphereRadius
 
-        Jeter = Left.h.Dot(Center)
-        If Jeter < Radii Then Return False
-        Jeter = Right.h.Dot(Center)
-        If Jeter < Radii Then Return False
-        Jeter = Near.h.Dot(Center)
-        If Jeter < Radii Then Return False
-        Jeter = Bottom.h.Dot(Center)
-        If Jeter < Radii Then Return False
-        Jeter = Top.h.Dot(Center)
-        If Jeter < Radii Then Return False
-        Jeter = Far.h.Dot(Center)
-        If Jeter < Radii Then Return False
+        Distance = Left.h.Dot(Center)
+        If Distance < Radii Then Return False
+        Distance = Right.h.Dot(Center)
+        If Distance < Radii Then Return False
+        Distance = Near.h.Dot(Center)
+        If Distance < Radii Then Return False
+        Distance = Bottom.h.Dot(Center)
+        If Distance < Radii Then Return False
+        Distance = Top.h.Dot(Center)
+        If Distance < Radii Then Return False
+        Distance = Far.h.Dot(Center)
+        If Distance < Radii Then Return False
 
         Return True
     End Function
@@ -45,31 +45,31 @@ Public Structure FrustumPlanes
         ' A 1 marks a corner rejected by at least one plane.
         Dim Planes(Points.Length - 1) As Integer
         Dim Radii As Single = -(Points(0) - Points(1)).Length
-        Dim Jeter As Single
+        Dim Distance As Single
         ' The nested Else chain stops checking a corner at the first plane that rejects it.
         For Count As Integer = 0 To Points.Length - 1
-            Jeter = Left.h.Dot(Points(Count))
-            If Jeter < Radii Then
+            Distance = Left.h.Dot(Points(Count))
+            If Distance < Radii Then
                 Planes(Count) = 1
             Else
-                Jeter = Right.h.Dot(Points(Count))
-                If Jeter < Radii Then
+                Distance = Right.h.Dot(Points(Count))
+                If Distance < Radii Then
                     Planes(Count) = 1
                 Else
-                    Jeter = Near.h.Dot(Points(Count))
-                    If Jeter < Radii Then
+                    Distance = Near.h.Dot(Points(Count))
+                    If Distance < Radii Then
                         Planes(Count) = 1
                     Else
-                        Jeter = Bottom.h.Dot(Points(Count))
-                        If Jeter < Radii Then
+                        Distance = Bottom.h.Dot(Points(Count))
+                        If Distance < Radii Then
                             Planes(Count) = 1
                         Else
-                            Jeter = Top.h.Dot(Points(Count))
-                            If Jeter < Radii Then
+                            Distance = Top.h.Dot(Points(Count))
+                            If Distance < Radii Then
                                 Planes(Count) = 1
                             Else
-                                Jeter = Far.h.Dot(Points(Count))
-                                If Jeter < Radii Then Planes(Count) = 1
+                                Distance = Far.h.Dot(Points(Count))
+                                If Distance < Radii Then Planes(Count) = 1
                             End If
                         End If
                     End If
