@@ -1179,9 +1179,9 @@ Partial Public NotInheritable Class Core
                                     ' Stage 0 is set to pass the quad's texture colour through
                                     ' unchanged (SelectArg1), so PostProcessScene starts from a
                                     ' plain copy.
-                                    PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.Texture
-                                    PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-                                    PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.Texture
+                                    PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.TextureColor
+                                    PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+                                    PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.TextureColor
                                     PostProcessQuad1.Texture.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
                                     ' Raised after EndScene, with no scene open.
                                     RaiseEvent PostProcessScene(PostProcessQuad1, ElapsedReached)
@@ -1281,9 +1281,9 @@ Partial Public NotInheritable Class Core
                             DeviceVar.SetRenderTarget(0, original_Back_Buffer)
 
                             DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1.0F, 0)
-                            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.Texture
-                            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-                            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.Texture
+                            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.TextureColor
+                            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+                            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.TextureColor
                             PostProcessQuad1.Texture.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
                             RaiseEvent PostProcessScene(PostProcessQuad1, Current)
 
@@ -1362,9 +1362,9 @@ Partial Public NotInheritable Class Core
             DeviceVar.SetRenderTarget(0, original_Back_Buffer)
 
             DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1.0F, 0)
-            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.Texture
+            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.TextureColor
             PostProcessQuad1.Texture.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
             RaiseEvent PostProcessScene(PostProcessQuad1, 0)
 
@@ -1483,9 +1483,9 @@ Partial Public NotInheritable Class Core
             RenderManager.AlphaBlendEnable = False
 
             DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1.0F, 0)
-            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.Texture
+            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.TextureColor
             PostProcessQuad1.Texture.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
             RaiseEvent PostProcessScene(PostProcessQuad1, ElapsedTime)
 
@@ -1761,9 +1761,9 @@ Partial Public NotInheritable Class Core
             RenderManager.ZWriteEnable = False
             RenderManager.AlphaBlendEnable = False
             DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1.0F, 0)
-            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.Texture
+            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.TextureColor
             PostProcessQuad1.Texture.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
             RaiseEvent PostProcessScene(PostProcessQuad1, time)
 
@@ -1853,9 +1853,9 @@ Partial Public NotInheritable Class Core
             RenderManager.AlphaBlendEnable = False
 
             DeviceVar.Clear(CLEARFLAG, DefaultCLSColor, 1.0F, 0)
-            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.Texture
+            PostProcessQuad1.Texture.TextureStage.ColorArgument0 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+            PostProcessQuad1.Texture.TextureStage.ColorArgument2 = Direct3D.TextureArgument.TextureColor
             PostProcessQuad1.Texture.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
             RaiseEvent PostProcessScene(PostProcessQuad1, ElapsedTime)
 
