@@ -1246,12 +1246,12 @@ Public Class AnimationEditor
                 newmeshdata.Mesh = geo.GetOriginalMesh.Clone(MeshFlags.IbSystemMem Or MeshFlags.VbManaged Or MeshFlags.Use32Bit, VertexFormats.PositionNormal Or VertexFormats.Texture1 Or VertexFormats.PositionNormal, geo.GetOriginalMesh.Device)
                 geo.SetAdjacency(newmeshdata.Mesh.ConvertPointRepsToAdjacency(New Integer() {}))
                 Try
-                    newmeshdata.Mesh.OptimizeInPlace(MeshFlags.OptimizeAttrSort, geo.GetAdjacency)
+                    newmeshdata.Mesh.OptimizeInPlace(MeshFlags.OptimizeAttributeSort, geo.GetAdjacency)
                 Catch ex As Exception
                     Dim newadjacency() As Integer = geo.GetAdjacency
                     newmeshdata.Mesh = Microsoft.DirectX.Direct3D.Mesh.Clean(CleanType.BowTies, newmeshdata.Mesh, geo.GetAdjacency, newadjacency)
                     geo.SetAdjacency(newadjacency)
-                    newmeshdata.Mesh.OptimizeInPlace(MeshFlags.OptimizeAttrSort, geo.GetAdjacency)
+                    newmeshdata.Mesh.OptimizeInPlace(MeshFlags.OptimizeAttributeSort, geo.GetAdjacency)
                 End Try
                 geo.BackUpMesh = geo.MeshData.Mesh
                 ' The live mesh stays in BackUpMesh and is swapped back by RestoreFromSave.
