@@ -31,7 +31,7 @@ Public Class RenderState
     Friend _BlendFactor As Drawing.Color
     Friend _BlendOperation As BlendOperation = BlendOperation.Add
     Friend _SourceBlend As Blend = Blend.SourceAlpha
-    Friend _DestinationBlend As Blend = Blend.InverseSourceAlpha
+    Friend _DestinationBlend As Blend = Blend.InvSourceAlpha
     Friend _TweenFactor As Single
     Friend _VertexBlend As VertexBlend = VertexBlend.Disable
     Friend _Lighting As Boolean = True

@@ -619,10 +619,10 @@ Public Class SkyDome
             ' Both colour and alpha come straight from the texture, with no lighting or vertex
             ' colour mixed in.
             Me.TextureStage = New TextureStage(0)
-            Me.TextureStage.AlphaArgument1 = Direct3D.TextureArgument.Texture
-            Me.TextureStage.AlphaOperation = Direct3D.TextureOperation.SelectArgument1
-            Me.TextureStage.ColorArgument1 = Direct3D.TextureArgument.Texture
-            Me.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArgument1
+            Me.TextureStage.AlphaArgument1 = Direct3D.TextureArgument.TextureColor
+            Me.TextureStage.AlphaOperation = Direct3D.TextureOperation.SelectArg1
+            Me.TextureStage.ColorArgument1 = Direct3D.TextureArgument.TextureColor
+            Me.TextureStage.ColorOperation = Direct3D.TextureOperation.SelectArg1
             Created1 = True
         ElseIf RenderTechnique = SkyTechnique.None AndAlso Texture1 Is Nothing AndAlso Me.Path <> "" Then
             ' A textured dome: the picture at Path, unless a texture was handed in (as a scene file

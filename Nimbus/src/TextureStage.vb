@@ -72,7 +72,7 @@ Public Class TextureStage
 
         End Set
     End Property
-    Friend _AlphaOperation As TextureOperation = TextureOperation.SelectArgument1
+    Friend _AlphaOperation As TextureOperation = TextureOperation.SelectArg1
     <Category("Material Transparency"), DisplayName("Transparency Blending Method")> _
     Public Property AlphaOperation() As TextureOperation
         Get
@@ -178,7 +178,7 @@ Public Class TextureStage
 
         End Set
     End Property
-    Friend _ColorArgument1 As TextureArgument = TextureArgument.Texture
+    Friend _ColorArgument1 As TextureArgument = TextureArgument.TextureColor
     <Category("Color Blending Properties"), DisplayName("Color Source 2")> _
     Public Property ColorArgument1() As TextureArgument
         Get
@@ -463,7 +463,7 @@ Public Class TextureStage
             Me._AlphaArgument0 = TextureArgument.Current
             Me._AlphaArgument1 = TextureArgument.Diffuse
             Me._AlphaArgument2 = TextureArgument.Current
-            Me._AlphaOperation = TextureOperation.SelectArgument1
+            Me._AlphaOperation = TextureOperation.SelectArg1
             Me._BumpEnvironmentLuminanceOffset = 0.0F
             Me._BumpEnvironmentLuminanceScale = 0.0F
             Me._BumpEnvironmentMaterial00 = 0.0F
@@ -471,7 +471,7 @@ Public Class TextureStage
             Me._BumpEnvironmentMaterial10 = 0.0F
             Me._BumpEnvironmentMaterial11 = 0.0F
             Me._ColorArgument0 = TextureArgument.Current
-            Me._ColorArgument1 = TextureArgument.Texture
+            Me._ColorArgument1 = TextureArgument.TextureColor
             Me._ColorArgument2 = TextureArgument.Current
             Me._ColorOperation = TextureOperation.Modulate
             ' Stage 0 takes the packed value of Color.Empty here, unlike the -1 used as the field
@@ -492,7 +492,7 @@ Public Class TextureStage
             Me._BumpEnvironmentMaterial10 = 0.0F
             Me._BumpEnvironmentMaterial11 = 0.0F
             Me._ColorArgument0 = TextureArgument.Current
-            Me._ColorArgument1 = TextureArgument.Texture
+            Me._ColorArgument1 = TextureArgument.TextureColor
             Me._ColorArgument2 = TextureArgument.Current
             Me._ConstantColor = -1
             Me._ResultArgument = TextureArgument.Current
@@ -691,7 +691,7 @@ Public Class TextureStage
     ''' </summary>
     Public Sub ApplyColorBlending()
         StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorOperation, CInt(TextureOperation.Add))
-        StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument0, CInt(TextureArgument.Texture))
+        StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument0, CInt(TextureArgument.TextureColor))
         StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument1, CInt(TextureArgument.Diffuse))
 
     End Sub
@@ -700,7 +700,7 @@ Public Class TextureStage
     ''' </summary>
     Public Sub ApplyTransparencyBlending()
         StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaOperation, CInt(TextureOperation.Add))
-        StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument0, CInt(TextureArgument.Texture))
+        StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument0, CInt(TextureArgument.TextureColor))
         StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument1, CInt(TextureArgument.Diffuse))
 
     End Sub
@@ -738,26 +738,26 @@ Public Class TextureStage
     ''' </summary>
     Public Sub ApplyTextureOnlyBlending()
         If StrongInternals.CoreReference.FilterStateChanges = False Or StrongInternals.CoreReference.IsPureDeviceVertexProcessing = True Then
-            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument1, CInt(TextureArgument.Texture))
-            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaOperation, CInt(TextureOperation.SelectArgument1))
-            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument1, CInt(TextureArgument.Texture))
-            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorOperation, CInt(TextureOperation.SelectArgument1))
+            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument1, CInt(TextureArgument.TextureColor))
+            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaOperation, CInt(TextureOperation.SelectArg1))
+            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument1, CInt(TextureArgument.TextureColor))
+            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorOperation, CInt(TextureOperation.SelectArg1))
         Else
             With StrongInternals.CoreReference.DeviceVar.TextureState.TextureState(Me._Stage)
-                If .AlphaArgument1 <> TextureArgument.Texture Then
-                    .AlphaArgument1 = TextureArgument.Texture
+                If .AlphaArgument1 <> TextureArgument.TextureColor Then
+                    .AlphaArgument1 = TextureArgument.TextureColor
                 End If
 
-                If .AlphaOperation <> TextureOperation.SelectArgument1 Then
-                    .AlphaOperation = TextureOperation.SelectArgument1
+                If .AlphaOperation <> TextureOperation.SelectArg1 Then
+                    .AlphaOperation = TextureOperation.SelectArg1
                 End If
 
-                If .ColorArgument1 <> TextureArgument.Texture Then
-                    .ColorArgument1 = TextureArgument.Texture
+                If .ColorArgument1 <> TextureArgument.TextureColor Then
+                    .ColorArgument1 = TextureArgument.TextureColor
                 End If
 
-                If .ColorOperation <> TextureOperation.SelectArgument1 Then
-                    .ColorOperation = TextureOperation.SelectArgument1
+                If .ColorOperation <> TextureOperation.SelectArg1 Then
+                    .ColorOperation = TextureOperation.SelectArg1
                 End If
             End With
         End If
@@ -772,11 +772,11 @@ Public Class TextureStage
     Public Sub ApplyTextureWithMaterialBlending()
         If StrongInternals.CoreReference.FilterStateChanges = False Or StrongInternals.CoreReference.IsPureDeviceVertexProcessing = True Then
             StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument0, CInt(TextureArgument.Current))
-            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument2, CInt(TextureArgument.Texture))
+            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument2, CInt(TextureArgument.TextureColor))
             StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaArgument1, CInt(TextureArgument.Diffuse))
             StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.AlphaOperation, CInt(TextureOperation.Modulate))
             StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument0, CInt(TextureArgument.Diffuse))
-            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument2, CInt(TextureArgument.Texture))
+            StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument2, CInt(TextureArgument.TextureColor))
             StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorArgument1, CInt(TextureArgument.Diffuse))
             StrongInternals.CoreReference.Direct3DDevice.SetTextureStageState(Me._Stage, TextureStageStates.ColorOperation, CInt(TextureOperation.Add))
         Else
@@ -791,8 +791,8 @@ Public Class TextureStage
                     .AlphaArgument1 = TextureArgument.Diffuse
                 End If
 
-                If .AlphaArgument2 <> TextureArgument.Texture Then
-                    .AlphaArgument2 = TextureArgument.Texture
+                If .AlphaArgument2 <> TextureArgument.TextureColor Then
+                    .AlphaArgument2 = TextureArgument.TextureColor
                 End If
 
                 If .AlphaOperation <> TextureOperation.Modulate Then
@@ -803,8 +803,8 @@ Public Class TextureStage
                     .ColorArgument0 = TextureArgument.Current
                 End If
 
-                If .ColorArgument2 <> TextureArgument.Texture Then
-                    .ColorArgument2 = TextureArgument.Texture
+                If .ColorArgument2 <> TextureArgument.TextureColor Then
+                    .ColorArgument2 = TextureArgument.TextureColor
                 End If
 
                 If .ColorArgument1 <> TextureArgument.Diffuse Then

@@ -221,7 +221,6 @@ Namespace Microsoft.DirectX.Direct3D
         InvSourceColor = 4
         SourceAlpha = 5
         InvSourceAlpha = 6
-        InverseSourceAlpha = 6 ' the name RenderState.vb calls
         DestinationAlpha = 7
         InvDestinationAlpha = 8
         DestinationColor = 9
@@ -283,7 +282,6 @@ Namespace Microsoft.DirectX.Direct3D
     Public Enum TextureOperation
         Disable = 1
         SelectArg1 = 2
-        SelectArgument1 = 2 ' the name the engine calls
         SelectArg2 = 3
         Modulate = 4
         Modulate2X = 5
@@ -314,7 +312,6 @@ Namespace Microsoft.DirectX.Direct3D
         Diffuse = 0
         Current = 1
         TextureColor = 2
-        Texture = 2 ' the name the engine calls
         TFactor = 3
         Specular = 4
         Temp = 5

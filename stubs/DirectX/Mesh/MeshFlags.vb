@@ -12,7 +12,6 @@ Namespace Microsoft.DirectX.Direct3D
         SoftwareProcessing = &H18000
         OptimizeCompact = &H1000000
         OptimizeAttributeSort = &H2000000
-        OptimizeAttrSort = &H2000000
         OptimizeVertexCache = &H4000000
         OptimizeStripeReorder = &H8000000
         SimplifyVertex = &H1
