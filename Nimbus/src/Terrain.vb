@@ -2564,7 +2564,7 @@ Partial Public Class Terrain
             objMesh.Validate(adjacency, errors)
             objMesh.Save(Path, adjacency, materials, FileFormat)
         Catch ex As InvalidMeshException
-            objMesh = Mesh.Clean(CleanType.Simulation, objMesh, adjacency, adjacency)
+            objMesh = Mesh.Clean(CleanType.Skinning, objMesh, adjacency, adjacency)
             objMesh.GenerateAdjacency(0.01F, adjacency)
             objMesh.Save(Path, adjacency, materials, FileFormat)
         End Try
@@ -2708,7 +2708,7 @@ Partial Public Class Terrain
             objMesh.Validate(adjacency, errors)
             objMesh.Save(Path, adjacency, materials, effects, FileFormat)
         Catch ex As InvalidMeshException
-            objMesh = Mesh.Clean(CleanType.Simulation, objMesh, adjacency, adjacency)
+            objMesh = Mesh.Clean(CleanType.Skinning, objMesh, adjacency, adjacency)
             objMesh.GenerateAdjacency(0.01F, adjacency)
             objMesh.Save(Path, adjacency, materials, effects, FileFormat)
         End Try

@@ -23,8 +23,7 @@ Namespace Microsoft.DirectX.Direct3D
         BowTies = 2
         Optimization = BackFacing
         Simplification = BackFacing Or BowTies
-        ' Called by the terrain code; cleans as for skinning.
-        Simulation = BackFacing
+        Skinning = BackFacing
     End Enum
 
     <Flags()> Public Enum WeldEpsilonsFlags
