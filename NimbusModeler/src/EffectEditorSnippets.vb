@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The Snippets menu items that had no handler. Each puts its declaration at the caret of
-''' EditEffect the way the handlers of EffectEditor.3.vb do: DeleteSelection, insert at
+''' EditEffect the way the handlers of EffectEditor.TextureSnippets.vb do: DeleteSelection, insert at
 ''' SelectionStart, restore the caret. The declarations use the semantics and annotations that
 ''' the engine binds (NimbusEffectSemantics): an Object annotation ties a parameter to a light,
 ''' the material or the camera, and the UI annotations choose EffectParameterEditor's widget.
