@@ -547,7 +547,7 @@ Public Class EffectParameterEditor
                 Label4.Text = CType((TrackBar1.Value / 1000.0), Single).ToString
             End If
         ElseIf param1.ParameterType = EffectParameterType.Bool Then
-            param1.ParameterValue = CType(TrackBar1.Value, Integer)
+            param1.ParameterValue = TrackBar1.Value
             Label4.Text = TrackBar1.Value.ToString
         End If
         RaiseEvent ParameterChanged(param1)

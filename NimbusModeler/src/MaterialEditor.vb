@@ -630,7 +630,7 @@ Public Class MaterialEditor
                     If Not sphere Is Nothing Then
                         ' Turns the sphere about the Y axis; the angle in degrees is converted to
                         ' radians first.
-                        sphere.Rotation = New Vector3(0.0F, MathAide.DegreeToRadian(CType(rotang, Single)), 0.0F)
+                        sphere.Rotation = New Vector3(0.0F, MathAide.DegreeToRadian(rotang), 0.0F)
                         If sphere.Transformed = True Then
                             sphere.Update()
 

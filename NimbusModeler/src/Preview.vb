@@ -58,10 +58,10 @@ Public Class Preview
             ' helptext starts as Nothing, which VB compares equal to "", so the first F1 shows the
             ' help and the next one hides it.
             If helptext = "" Then
-                helptext = CType(vbCrLf + _
+                helptext = vbCrLf + _
                                 "To rotate the camera use the arrow keys." + vbCrLf + _
                             "You can zoom in or out using the add or substract keys." + vbCrLf + _
-                            "To move forward/bacward use the mouse wheel.", String)
+                            "To move forward/bacward use the mouse wheel."
             Else
                 helptext = ""
             End If
@@ -168,8 +168,8 @@ Public Class Preview
 
         Globals.NimbusScene.Render(camera, ElapsedTime)
 
-        Globals.NimbusScene.Core.WriteLine("Preset Render Rate: " + CType(Globals.NimbusScene.Core.GetRenderingFPS, Single).ToString + _
-                            vbCrLf + "Back Buffer Weidth and Height: " + CType(Nimbus.UIRender.Core.BackBufferWidth, Integer).ToString + " X " + CType(Nimbus.UIRender.Core.BackBufferHeight, Integer).ToString + _
+        Globals.NimbusScene.Core.WriteLine("Preset Render Rate: " + Globals.NimbusScene.Core.GetRenderingFPS.ToString + _
+                            vbCrLf + "Back Buffer Weidth and Height: " + Nimbus.UIRender.Core.BackBufferWidth.ToString + " X " + Nimbus.UIRender.Core.BackBufferHeight.ToString + _
                             vbCrLf + "Press F1 For Keyboard Instruccions." + helptext, _
                             10, _
                             10, _
