@@ -373,9 +373,7 @@ Public Class ColorControl
         End Sub
 
         Private Function CalcBrightnessPoint(ByVal colorbrightness As Integer) As Point
-            Dim apoint As New Point
-            apoint = New Point(brightnessX, CInt(brightnessMax - colorbrightness / brightnessScaling))
-            Return apoint
+            Return New Point(brightnessX, CInt(brightnessMax - colorbrightness / brightnessScaling))
         End Function
         Public Sub SetAlpha(ByVal Alpha As Byte)
             AlphaValue = Alpha
@@ -569,10 +567,7 @@ Public Class ColorControl
         End Function
 
         Public Shared Function HSVtoColor(ByVal H As Integer, ByVal S As Integer, ByVal V As Integer) As Color
-            Dim apoint As HSV
-
-            apoint = New HSV(H, S, V)
-            Return HSVtoColor(apoint)
+            Return HSVtoColor(New HSV(H, S, V))
 
         End Function
 
