@@ -384,8 +384,8 @@ Public Class UVEditor
         Dim ime As Boolean = corecopy.EnableScenePostProcessing
         corecopy.EnableScenePostProcessing = False
         Dim c1, c3 As Boolean, cc1 As Boolean
-        Dim myrenditions As Boolean,
-        projection, view, world As Matrix, nk As WrapCoordinates, cctrs As Boolean, shooo As Boolean, hhh As Boolean
+        Dim oldAlphaBlend As Boolean,
+        projection, view, world As Matrix, nk As WrapCoordinates, oldClipping As Boolean, oldLighting As Boolean, oldColorVertex As Boolean
         Dim matricesSaved, wrapSaved, statesSaved As Boolean
         Try
             Try
@@ -438,10 +438,10 @@ Public Class UVEditor
 
                 ' Saves the states that the point and face passes change. All but antialiasing are
                 ' restored before the grid; antialiasing is restored after the drag outline.
-                myrenditions = myrenderstate.AlphaBlendEnable
-                hhh = myrenderstate.ColorVertex
-                shooo = myrenderstate.Lighting
-                cctrs = myrenderstate.Clipping
+                oldAlphaBlend = myrenderstate.AlphaBlendEnable
+                oldColorVertex = myrenderstate.ColorVertex
+                oldLighting = myrenderstate.Lighting
+                oldClipping = myrenderstate.Clipping
                 c1 = myrenderstate.ZWriteEnable
                 c3 = myrenderstate.ZEnable
                 cc1 = myrenderstate.AntiAliasedLineEnable
@@ -613,10 +613,10 @@ Public Class UVEditor
                         End If
                     End If
                 End If
-                myrenderstate.AlphaBlendEnable = myrenditions
-                myrenderstate.Lighting = shooo
-                myrenderstate.ColorVertex = hhh
-                myrenderstate.Clipping = cctrs
+                myrenderstate.AlphaBlendEnable = oldAlphaBlend
+                myrenderstate.Lighting = oldLighting
+                myrenderstate.ColorVertex = oldColorVertex
+                myrenderstate.Clipping = oldClipping
                 myrenderstate.ZEnable = c3
                 myrenderstate.ZWriteEnable = c1
                 rendertext()
@@ -650,10 +650,10 @@ Public Class UVEditor
                 System.Diagnostics.Debug.WriteLine(ex.ToString())
                 If wrapSaved Then myrenderstate.Wrap0 = nk
                 If statesSaved Then
-                    myrenderstate.AlphaBlendEnable = myrenditions
-                    myrenderstate.Lighting = shooo
-                    myrenderstate.ColorVertex = hhh
-                    myrenderstate.Clipping = cctrs
+                    myrenderstate.AlphaBlendEnable = oldAlphaBlend
+                    myrenderstate.Lighting = oldLighting
+                    myrenderstate.ColorVertex = oldColorVertex
+                    myrenderstate.Clipping = oldClipping
                     myrenderstate.ZEnable = c3
                     myrenderstate.ZWriteEnable = c1
                     myrenderstate.AntiAliasedLineEnable = cc1
@@ -840,7 +840,7 @@ Public Class UVEditor
         AddHandler Button4.Click, AddressOf Button4_Click
     End Sub
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
-        Dim ind___ As New List(Of Integer), ind16__ As New List(Of Short)
+        Dim comboIndices As New List(Of Integer), comboIndices16 As New List(Of Short)
         Try
             ' Entry 0 means no material, so colours are restored and the selection is dropped.
             If ComboBox1.SelectedIndex = 0 Then
@@ -894,7 +894,7 @@ Public Class UVEditor
 
                         If ind Is Nothing Then
                             Dim ix As Integer = ind16(ind1)
-                            ind16__.Add(ix)
+                            comboIndices16.Add(ix)
 
                             ' Skipping duplicates keeps each shared vertex once in Selection and
                             ' once in the table.
@@ -904,7 +904,7 @@ Public Class UVEditor
                             End If
 
                             ix = ind16(ind1 + 1)
-                            ind16__.Add(ix)
+                            comboIndices16.Add(ix)
                             If Not Selection.Contains(ix) AndAlso ix >= 0 And ix < Vertices1.Length Then
                                 Selection.Add(ix)
                                 Vertices1(Selection(Selection.Count - 1)).Color = Color.Red
@@ -912,7 +912,7 @@ Public Class UVEditor
 
 
                             ix = ind16(ind1 + 2)
-                            ind16__.Add(ix)
+                            comboIndices16.Add(ix)
                             If Not Selection.Contains(ix) Then
                                 If ix >= 0 And ix < Vertices1.Length Then
                                     Selection.Add(ix)
@@ -921,14 +921,14 @@ Public Class UVEditor
                             End If
                         Else
                             Dim ix As Integer = ind(ind1)
-                            ind___.Add(ix)
+                            comboIndices.Add(ix)
                             If Not Selection.Contains(ix) AndAlso ix >= 0 And ix < Vertices1.Length Then
                                 Selection.Add(ix)
                                 Vertices1(Selection(Selection.Count - 1)).Color = Color.Red
                             End If
 
                             ix = ind(ind1 + 1)
-                            ind___.Add(ix)
+                            comboIndices.Add(ix)
                             If Not Selection.Contains(ix) AndAlso ix >= 0 And ix < Vertices1.Length Then
                                 Selection.Add(ix)
                                 Vertices1(Selection(Selection.Count - 1)).Color = Color.Red
@@ -936,7 +936,7 @@ Public Class UVEditor
 
 
                             ix = ind(ind1 + 2)
-                            ind___.Add(ix)
+                            comboIndices.Add(ix)
                             If Not Selection.Contains(ix) AndAlso ix >= 0 And ix < Vertices1.Length Then
                                 Selection.Add(ix)
                                 Vertices1(Selection(Selection.Count - 1)).Color = Color.Red
@@ -961,7 +961,7 @@ Public Class UVEditor
 
 
                 ' Only the buffer in use is replaced; the other keeps its old contents.
-                If ind Is Nothing Then ComboIndex16 = ind16__.ToArray Else ComboIndex = ind___.ToArray
+                If ind Is Nothing Then ComboIndex16 = comboIndices16.ToArray Else ComboIndex = comboIndices.ToArray
             End If
 
         Catch ex As Exception
@@ -1093,24 +1093,24 @@ Public Class UVEditor
     End Sub
     Private Sub DataGrid1_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGrid1.CellEndEdit
 
-        Dim gg, hh As Integer
+        Dim column, row As Integer
         Try
-            hh = e.RowIndex
-            gg = e.ColumnIndex
+            row = e.RowIndex
+            column = e.ColumnIndex
             ' Ignores header cells and rows beyond the selection.
-            If hh < 0 Or gg < 0 Or selec.Count = 0 Or selec.Count <= hh Then
+            If row < 0 Or column < 0 Or selec.Count = 0 Or selec.Count <= row Then
                 Exit Sub
-            ElseIf gg = 1 Then
+            ElseIf column = 1 Then
                 ' Column 1 is Tu and column 2 is Tv; column 0 is read-only. If converting the cell
                 ' value raises InvalidCastException, it is caught below and the vertex keeps its
                 ' position.
-                selec(hh).Tu = DataGrid1.Item(gg, hh).Value
-                Vertices1(Selection(hh)).Position = New Vector3(selec(hh).Tu, selec(hh).Tv, 0)
-                Vertices2(Selection(hh)).Position = New Vector3(selec(hh).Tu, selec(hh).Tv, 0)
-            ElseIf gg = 2 Then
-                selec(hh).Tv = DataGrid1.Item(gg, hh).Value
-                Vertices1(Selection(hh)).Position = New Vector3(selec(hh).Tu, selec(hh).Tv, 0)
-                Vertices2(Selection(hh)).Position = New Vector3(selec(hh).Tu, selec(hh).Tv, 0)
+                selec(row).Tu = DataGrid1.Item(column, row).Value
+                Vertices1(Selection(row)).Position = New Vector3(selec(row).Tu, selec(row).Tv, 0)
+                Vertices2(Selection(row)).Position = New Vector3(selec(row).Tu, selec(row).Tv, 0)
+            ElseIf column = 2 Then
+                selec(row).Tv = DataGrid1.Item(column, row).Value
+                Vertices1(Selection(row)).Position = New Vector3(selec(row).Tu, selec(row).Tv, 0)
+                Vertices2(Selection(row)).Position = New Vector3(selec(row).Tu, selec(row).Tv, 0)
             End If
         Catch ex As InvalidCastException
 
