@@ -449,9 +449,9 @@ Public Class DeformGeometry
             Exit Sub
         End If
 
-        Dim argh As System.Windows.Forms.DialogResult = UIMessageBox.MessageBox("Deforming Geometry", "Would you like to apply deformation to vertices?", MessageType.Exclamation, "Yes", "No")
+        Dim result As System.Windows.Forms.DialogResult = UIMessageBox.MessageBox("Deforming Geometry", "Would you like to apply deformation to vertices?", MessageType.Exclamation, "Yes", "No")
 
-        If argh = Windows.Forms.DialogResult.OK Then
+        If result = Windows.Forms.DialogResult.OK Then
             ' Suppresses the ValueChanged that the reset to zero below would raise.
             InternallySet = True
             Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).TransformVertices(Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject).World, False)
