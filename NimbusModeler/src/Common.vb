@@ -453,11 +453,11 @@ Public Class Assistant
         If TheResult = Windows.Forms.DialogResult.OK Then
 
 
-            Dim Dir As String = IO.Path.GetExtension(TextureDialog.FileName)
+            Dim Extension As String = IO.Path.GetExtension(TextureDialog.FileName)
             If Texture.TextureHandle.GetResourceType = Nimbus.TextureType.Texture Then
                 ' a texture...
                 Dim AcutalTexture As Nimbus.Texture = CType(Texture, Nimbus.Texture)
-                Select Case Dir
+                Select Case Extension
                     Case ".bmp"
                         AcutalTexture.Save(TextureDialog.FileName, Microsoft.DirectX.Direct3D.ImageFileFormat.Bmp, False, -1)
                     Case ".dds"
