@@ -41,8 +41,8 @@ Partial Public Class MessageBoxForm
         ' restored after every frame.
         Dim ViewMatrix As Matrix = UIRender.Core.View
         Dim Projection As Matrix = UIRender.Core.Projection
-        ' This is a frame interval of 1/60 s, about 0.0167 s, not a rate.
-        Dim FramesPerSecond As Double = 1 / 60
+        ' A frame interval of 1/60 s, about 0.0167 s.
+        Dim FrameInterval As Double = 1 / 60
         Dim SizeD As Boolean
         Dim elapsedTime As Double = UIRender.Core.GetElapsedTime()
         Dim oldshading As ShadingMode = UIRender.Core.ShadingMode
@@ -60,7 +60,7 @@ Partial Public Class MessageBoxForm
             RunningTime += elapsedTime
             ' A frame is drawn only after at least 1/60 s has built up. RunningTime is then reset
             ' to 0.
-            If RunningTime >= FramesPerSecond Then
+            If RunningTime >= FrameInterval Then
                 UIRender.Core.ShadingMode = ShadingMode.Flat
                 UIRender.Core.CullMode = Microsoft.DirectX.Direct3D.Cull.CounterClockwise
                 UIRender.Core.View = Matrix.LookAtLH(New Vector3(0, 0.5, 1.5), New Vector3(0, 0, -2), New Vector3(0, 1, 0))
