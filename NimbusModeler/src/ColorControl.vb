@@ -292,10 +292,9 @@ Public Class ColorControl
             Dim vector As Point
             Dim dist As Double
 
-            ' Despite the names, these locals carry the new pointer positions. They are committed
-            ' only after ColorChanged has been raised.
-            Dim oldColorPoint As Point = colorPoint
-            Dim oldBrightnessPoint As Point = brightnessPoint
+            ' The new pointer positions, committed only after ColorChanged has been raised.
+            Dim newColorPoint As Point = colorPoint
+            Dim newBrightnessPoint As Point = brightnessPoint
             g = graph
             If currentState = MouseState.MouseUp AndAlso Not mousePoint.IsEmpty Then
                 If colorRegion.IsVisible(mousePoint) Then
@@ -318,7 +317,7 @@ Public Class ColorControl
                         pt.Y = brightnessMax
                     End If
 
-                    oldBrightnessPoint = New Point(brightnessX, pt.Y)
+                    newBrightnessPoint = New Point(brightnessX, pt.Y)
                     ' Y is inverted so the top of the bar (brightnessMin) gives the highest
                     ' brightness.
                     brightness = CInt((brightnessMax - pt.Y) * brightnessScaling)
@@ -327,7 +326,7 @@ Public Class ColorControl
                     RGB = ColorHandler.HSVtoRGB(HSV)
 
                 Case MouseState.ClickOnColor, MouseState.DragInColor
-                    oldColorPoint = mousePoint 'where to draw the next cursor
+                    newColorPoint = mousePoint 'where to draw the next cursor
 
                     vector = New Point(mousePoint.X - centerPoint.X, mousePoint.Y - centerPoint.Y)
                     degrees = CalcDegrees(vector)
@@ -338,7 +337,7 @@ Public Class ColorControl
                     ' there saturation is held at 255 and the pointer is pinned to the edge.
                     If dist > 1 Then
                         dist = 1
-                        oldColorPoint = GetPoint(degrees, radius, centerPoint)
+                        newColorPoint = GetPoint(degrees, radius, centerPoint)
                     End If
 
                     ' Maps 0 to 359 degrees onto 0 to 255. For example, 180 degrees gives
@@ -366,8 +365,8 @@ Public Class ColorControl
                 Case MouseState.ClickOutsideRegion
                     currentState = MouseState.DragOutsideRegion
             End Select
-            colorPoint = oldColorPoint
-            brightnessPoint = oldBrightnessPoint
+            colorPoint = newColorPoint
+            brightnessPoint = newBrightnessPoint
             UpdateDisplay()
 
         End Sub
