@@ -195,8 +195,8 @@ Public Class MathAide
     ''' </summary>
     Public Shared Function LerpCosine(ByVal Right As Single, ByVal Left As Single, ByVal Interpolater As Single) As Single
         Dim Theta As Single = Interpolater * CSng(Math.PI)
-        Dim Jeter As Single = (1 - CSng(Math.Cos(Theta))) * 0.5F
-        Return Right * (1 - Jeter) + Left * Jeter
+        Dim Weight As Single = (1 - CSng(Math.Cos(Theta))) * 0.5F
+        Return Right * (1 - Weight) + Left * Weight
     End Function
     ''' <summary>
     ''' X = 1 makes the ratio -Infinity, so the result is -π/2 + π/2 = 0. X = -1 gives π, and X = 0
