@@ -280,10 +280,15 @@ Public Class ViewHelpJobTests
             Assert.Single(Newer)
             Assert.StartsWith("There is a new Update available", Newer(0))
             Assert.True(Main.Visible)
+
+            ' Answered Yes, but the update can't be downloaded: nothing is launched and the modeler stays open.
+            Answering(Sub() Main.CheckForUpdatesToolStripMenuItem.PerformClick(),
+                      Sub(Box) CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso C.Text.Replace("&", "") = "Yes"), Button).PerformClick())
+            Assert.True(Main.Visible)
         Finally
             Server.Stop()
             Server.Close()
         End Try
-        Assert.Equal(New String() {"/nimbus/update/ver.info", "/nimbus/update/ver.info"}, Asked.ToArray())
+        Assert.Equal(New String() {"/nimbus/update/ver.info", "/nimbus/update/ver.info", "/nimbus/update/ver.info"}, Asked.ToArray())
     End Sub
 End Class

@@ -7,6 +7,7 @@ Imports Nimbus
 
 Public Class UpdateManager
     Private Working As Boolean
+    Private DownloadFailed As Boolean
 
     Public Event UpdateCompleted(ByVal ShutDown As Boolean)
     Public ProgressDownloaded As Integer
@@ -16,6 +17,7 @@ Public Class UpdateManager
     End Sub
 
     Public Sub downloadedEvent(ByVal sender As Object, ByVal Compleated As System.ComponentModel.AsyncCompletedEventArgs)
+        DownloadFailed = Compleated.Cancelled OrElse Compleated.Error IsNot Nothing
         Working = False
     End Sub
 
@@ -152,7 +154,7 @@ Public Class UpdateManager
                     If UpdateInfo.NeedsUpdate Then
                         StartDownloader = True
                         Dim UpdateLocation As Uri = _
-                                               New Uri("http://updates.example/nimbus/update//update.exe", UriKind.RelativeOrAbsolute)
+                                               New Uri("https://updates.example/nimbus/update//update.exe", UriKind.RelativeOrAbsolute)
                         Try
                             Dim result As Global.Microsoft.VisualBasic.MsgBoxResult = MsgBox("There is a new Update available that needs to be installed. Would you like to download, and install it now?", MsgBoxStyle.YesNo Or MsgBoxStyle.Information, "Update")
                             If result = MsgBoxResult.Yes Then
@@ -188,11 +190,13 @@ Public Class UpdateManager
                                         TempForm.Visible = True
                                     End If
                                 Loop
-                                RaiseEvent UpdateCompleted(True)
-                                Dim Process As New ProcessStartInfo(My.Computer.FileSystem.SpecialDirectories.Temp & "\update.exe")
-                                Process.UseShellExecute = True
+                                RaiseEvent UpdateCompleted(Not DownloadFailed)
+                                If Not DownloadFailed Then
+                                    Dim Process As New ProcessStartInfo(My.Computer.FileSystem.SpecialDirectories.Temp & "\update.exe")
+                                    Process.UseShellExecute = True
 
-                                Diagnostics.Process.Start(Process)
+                                    Diagnostics.Process.Start(Process)
+                                End If
                             End If
                         Catch ex As Exception
                         Finally
