@@ -67,4 +67,21 @@ Public Class SceneTests
         Scene.GetType().GetMethod("OnFrameMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Scene, New Object() {0.0})
         Assert.Equal(3.0F, Made.World.M43, 3)
     End Sub
+
+    <Fact>
+    Public Sub ADefaultPoolTextureComesBackAfterADeviceReset()
+        Dim Core As Core = StartCore()
+        Dim PicturePath As String = IO.Path.Combine(ScratchFolder(), "dot.png")
+        Using Picture As New Bitmap(4, 4)
+            Picture.SetPixel(1, 1, Color.Red)
+            Picture.Save(PicturePath, Imaging.ImageFormat.Png)
+        End Using
+        Dim Tex As Texture = Texture.CreateNewTexture(PicturePath, Pool:=Pool.Default)
+        Tex.Create()
+        ' The release and restore that bracket the device's reset in the Core's OnDeviceLost.
+        Core.ResourceManager.ReleaseVideoMemoryResources()
+        Core.ResourceManager.RestoreVideoMemoryResources()
+        Assert.NotNull(Tex.D3DTexture)
+        Assert.Equal(Color.Red.ToArgb, Tex.GetData()(1, 1))
+    End Sub
 End Class

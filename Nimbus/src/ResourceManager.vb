@@ -254,7 +254,7 @@ Public Class ResourceManager
     ''' device. Other 2D textures only have their mip levels regenerated.
     ''' </summary>
     Public Sub RestoreVideoMemoryResources()
-        'Restore Disposed Texture Resources
+        'Restore Freed Texture Resources
         Dim index As Integer
         For index = 0 To TextureLink.Count - 1
             If TextureLink(index) IsNot Nothing Then
@@ -283,7 +283,7 @@ Public Class ResourceManager
 
     End Sub
     ''' <summary>
-    ''' Only Default-pool textures are disposed, since Managed-pool textures keep a system-memory
+    ''' Only Default-pool textures are freed, since Managed-pool textures keep a system-memory
     ''' copy that Direct3D restores itself. The list slots stay in place, so handles keep their
     ''' indexes.
     ''' </summary>
@@ -293,7 +293,7 @@ Public Class ResourceManager
             If TextureLink(index) IsNot Nothing Then
                 If TextureLink(index).Disposed = False Then
                     If TextureLink(index).Pool = Microsoft.DirectX.Direct3D.Pool.Default Then
-                        TextureLink(index).Dispose()
+                        TextureLink(index).Free()
                     End If
                 End If
             End If
