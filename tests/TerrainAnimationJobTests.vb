@@ -106,6 +106,31 @@ Public Class TerrainAnimationJobTests
     End Sub
 
     <Fact>
+    Public Sub SculptToolAlongXOnFacingGeometryVerticesKeepsToTheDisplacement()
+        Dim Main As MainForm = Modeler()
+        Dim Sphere As Nimbus.Geometry = NewSphere(Main)
+        Dim Xs As Func(Of Single()) = Function()
+                                          Dim V() As FVFPositionNormalTextured = Nothing
+                                          Sphere.GetVertices(V)
+                                          Return V.Select(Function(P) P.Position.X).ToArray()
+                                      End Function
+        Dim Before() As Single = Xs()
+        Main.SculpToolToolStripMenuItem.PerformClick()
+        Main.SculptTool.ToolSize.Value = 200
+        Main.SculptTool.PullOption.Checked = True
+        Main.SculptTool.BackVertices.Checked = True
+        Main.SculptTool.x.Checked = True
+        Main.SculptTool.Tolerance.Value = 1D
+        Main.SculptTool.Displacement.Value = 0.01D
+        Drag(Main)
+        Main.SculpToolToolStripMenuItem.PerformClick()
+        ' Five moves of the brush, each step at most the displacement and along the normal's X.
+        Dim Moved() As Single = Xs().Zip(Before, Function(A, B) A - B).ToArray()
+        Assert.Contains(Moved, Function(D) D <> 0.0F)
+        Assert.InRange(Moved.Max(), 0.0F, 0.051F)
+    End Sub
+
+    <Fact>
     Public Sub SculptToolRaisesTheTerrainUnderTheDraggedBrush()
         Dim Main As MainForm = Modeler()
         Dim S As MyScene = Globals.NimbusScene

@@ -75,7 +75,7 @@ Partial Public Class MainForm
                                 For ix = 0 To IndicesOfOccult.Count - 1 Step 1
                                     Dim VertexIndex As Integer = IndicesOfOccult.Item(ix)
                                     If (Vector3.Dot(Vertices(VertexIndex).Normal, DirCam) <= 0.0F) Then
-                                        Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Tolerance, 0, 0)
+                                        Vertices(VertexIndex).Position = Vertices(VertexIndex).Position + New Nimbus.Vector3(Min(Vertices(VertexIndex).Normal.X * Tolerance, MaxDisplacement), 0, 0)
                                     End If
                                 Next
                             Else
