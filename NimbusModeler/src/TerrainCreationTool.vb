@@ -252,7 +252,7 @@ Public Class TerrainCreationTool
                 ' DeviationOptions at 0.
                 tr.Create(LevelOfDetail.Value, DeviationOptions.Value, Fractail.Value)
             Else
-                If terrainHeightMap Is Nothing And terrainTexture Is Nothing Then
+                If terrainHeightMap Is Nothing And terrainTexture(0) Is Nothing Then
                     Assistant.StopWorker()
 
                     Close()
