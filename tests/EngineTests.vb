@@ -102,4 +102,15 @@ Public Class EngineTests
         ' The sky turns fog off for itself only; the objects drawn after it are fogged again.
         Assert.True(FogOn)
     End Sub
+
+    <Fact>
+    Public Sub ADirect3DPointLightKeepsItsPosition()
+        Dim Lamp As New Microsoft.DirectX.Direct3D.Light
+        Lamp.Type = Microsoft.DirectX.Direct3D.LightType.Point
+        Lamp.Position = New Microsoft.DirectX.Vector3(1, 2, 3)
+        Dim Made As Light = CType(Lamp, Light)
+        Assert.Equal(1.0F, Made.Position.X)
+        Assert.Equal(2.0F, Made.Position.Y)
+        Assert.Equal(3.0F, Made.Position.Z)
+    End Sub
 End Class

@@ -618,6 +618,7 @@ Public Class Light
         Light.Attenuation2var = [Type].Attenuation2
         Light.Diffuse = [Type].Diffuse
         Light.DirectionVar = CType([Type].Direction, Vector3)
+        Light.PositionVar = CType([Type].Position, Vector3)
         Light.EnabledVar = [Type].Enabled
         Light.FalloffVar = [Type].Falloff
         Light.InnerConeAngleVar = [Type].InnerConeAngle
