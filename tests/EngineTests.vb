@@ -113,4 +113,15 @@ Public Class EngineTests
         Assert.Equal(2.0F, Made.Position.Y)
         Assert.Equal(3.0F, Made.Position.Z)
     End Sub
+
+    <Fact>
+    Public Sub ConstrainedCameraWithAStepLimitStaysInItsRange()
+        Dim Limits As New CameraRestriction With {.RestrictionTemplate = CameraTag.FrontCamera}
+        Limits.RestrictZ = New Range With {.Min = 5, .Max = 20}
+        Limits.MaxChangeZ = 1
+        Dim View As New ConstrainedCamera(Limits)
+        ' The camera starts at Z 10; a move down to 3 lies below the range and is refused.
+        View.Position = New Vector3(0, 0, 3)
+        Assert.Equal(10.0F, View.Position.Z)
+    End Sub
 End Class

@@ -37,9 +37,9 @@ Public Class ConstrainedCamera
         Set(ByVal value As Vector3)
             Dim NewLoc As Vector3 = value
 
-            ' With a step limit, only increases of at least MaxChangeX are checked. In range they
-            ' move exactly MaxChangeX, for example X 0, limit 1, new 5 gives 1. Smaller or
-            ' negative moves pass unchecked.
+            ' With a step limit, increases of at least MaxChangeX that end in range move exactly
+            ' MaxChangeX, for example X 0, limit 1, new 5 gives 1. Smaller or negative moves are
+            ' only range checked.
             If MyRestriction.MaxChangeX > 0.0F Then
                 If NewLoc.X - MyBase.Position.X >= MyRestriction.MaxChangeX Then
                     If NewLoc.X <= MyRestriction.RestrictX.Min OrElse NewLoc.X >= MyRestriction.RestrictX.Max Then
@@ -47,6 +47,8 @@ Public Class ConstrainedCamera
                     Else
                         NewLoc.X = MyBase.Position.X + MyRestriction.MaxChangeX
                     End If
+                ElseIf NewLoc.X <= MyRestriction.RestrictX.Min OrElse NewLoc.X >= MyRestriction.RestrictX.Max Then
+                    NewLoc.X = MyBase.Position.X
                 End If
             Else
                 If NewLoc.X <= MyRestriction.RestrictX.Min OrElse NewLoc.X >= MyRestriction.RestrictX.Max Then
@@ -61,6 +63,8 @@ Public Class ConstrainedCamera
                     Else
                         NewLoc.Y = MyBase.Position.Y + MyRestriction.MaxChangeY
                     End If
+                ElseIf NewLoc.Y <= MyRestriction.RestrictY.Min OrElse NewLoc.Y >= MyRestriction.RestrictY.Max Then
+                    NewLoc.Y = MyBase.Position.Y
                 End If
             Else
                 If NewLoc.Y <= MyRestriction.RestrictY.Min OrElse NewLoc.Y >= MyRestriction.RestrictY.Max Then
@@ -75,6 +79,8 @@ Public Class ConstrainedCamera
                     Else
                         NewLoc.Z = MyBase.Position.Z + MyRestriction.MaxChangeZ
                     End If
+                ElseIf NewLoc.Z <= MyRestriction.RestrictZ.Min OrElse NewLoc.Z >= MyRestriction.RestrictZ.Max Then
+                    NewLoc.Z = MyBase.Position.Z
                 End If
             Else
                 If NewLoc.Z <= MyRestriction.RestrictZ.Min OrElse NewLoc.Z >= MyRestriction.RestrictZ.Max Then
@@ -94,7 +100,7 @@ Public Class ConstrainedCamera
 
     ''' <summary>
     ''' Same rules as Position, except that X tests with a strict greater-than. A step of exactly
-    ''' MaxChangeTX on X therefore passes without the range check.
+    ''' MaxChangeTX on X is therefore range checked as a smaller move.
     ''' </summary>
     <System.ComponentModel.Category("Transformation")> _
     Public Overrides Property Target() As Vector3
@@ -112,6 +118,8 @@ Public Class ConstrainedCamera
                     Else
                         NewLook.X = MyBase.Target.X + MyRestriction.MaxChangeTX
                     End If
+                ElseIf NewLook.X <= MyRestriction.RestrictTX.Min OrElse NewLook.X >= MyRestriction.RestrictTX.Max Then
+                    NewLook.X = MyBase.Target.X
                 End If
             Else
                 If NewLook.X <= MyRestriction.RestrictTX.Min OrElse NewLook.X >= MyRestriction.RestrictTX.Max Then
@@ -126,6 +134,8 @@ Public Class ConstrainedCamera
                     Else
                         NewLook.Y = MyBase.Target.Y + MyRestriction.MaxChangeTY
                     End If
+                ElseIf NewLook.Y <= MyRestriction.RestrictTY.Min OrElse NewLook.Y >= MyRestriction.RestrictTY.Max Then
+                    NewLook.Y = MyBase.Target.Y
                 End If
             Else
                 If NewLook.Y <= MyRestriction.RestrictTY.Min OrElse NewLook.Y >= MyRestriction.RestrictTY.Max Then
@@ -140,6 +150,8 @@ Public Class ConstrainedCamera
                     Else
                         NewLook.Z = MyBase.Target.Z + MyRestriction.MaxChangeTZ
                     End If
+                ElseIf NewLook.Z <= MyRestriction.RestrictTZ.Min OrElse NewLook.Z >= MyRestriction.RestrictTZ.Max Then
+                    NewLook.Z = MyBase.Target.Z
                 End If
             Else
                 If NewLook.Z <= MyRestriction.RestrictTZ.Min OrElse NewLook.Z >= MyRestriction.RestrictTZ.Max Then
