@@ -115,6 +115,16 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub ClearSetStencilInAPassScriptNamesTheStencilValue()
+        StartCore()
+        Dim Made As New Effect
+        Made.Create("int S = 3;" & vbLf & "float4 PS() : COLOR { return 1; }" & vbLf &
+                    "technique T { pass P0 <string Script = ""ClearSetStencil=S;Clear=Stencil;"";> { PixelShader = compile ps_2_0 PS(); } }")
+        Dim Clear As ClearCommand = CType(Made.Techniques(0).Item(0).Script.Commands(0), ClearCommand)
+        Assert.Equal(Made.Parameters.FindIndex(Function(P) P.Name = "S"), Clear.ClearStencilParamIndex)
+    End Sub
+
+    <Fact>
     Public Sub ConstrainedCameraWithAStepLimitStaysInItsRange()
         Dim Limits As New CameraRestriction With {.RestrictionTemplate = CameraTag.FrontCamera}
         Limits.RestrictZ = New Range With {.Min = 5, .Max = 20}

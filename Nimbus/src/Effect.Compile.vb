@@ -182,7 +182,7 @@ Partial Public Class Effect
                         If Parameters(j).Name.ToLower = tosearch Then
                             If Parameters(j).Name.ToLower = tosearch Then
                                 If clear Is Nothing Then clear = New ClearCommand
-                                clear.ClearDepthParamIndex = j
+                                clear.ClearStencilParamIndex = j
                             End If
                             Exit For
                         End If
