@@ -125,6 +125,16 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub PassScriptReadsTheEntryAfterASpace()
+        StartCore()
+        Dim Made As New Effect
+        Made.Create("float4 PS() : COLOR { return 1; }" & vbLf &
+                    "technique T { pass P0 <string Script = ""Clear=Color; Draw=Buffer;"";> { PixelShader = compile ps_2_0 PS(); } }")
+        ' The clear, the draw and the end that closes every script.
+        Assert.Equal(3, Made.Techniques(0).Item(0).Script.Commands.Count)
+    End Sub
+
+    <Fact>
     Public Sub ConstrainedCameraWithAStepLimitStaysInItsRange()
         Dim Limits As New CameraRestriction With {.RestrictionTemplate = CameraTag.FrontCamera}
         Limits.RestrictZ = New Range With {.Min = 5, .Max = 20}

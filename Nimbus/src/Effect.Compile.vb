@@ -21,7 +21,7 @@ Partial Public Class Effect
         ' after the last ';' is therefore ignored.
         While (pos >= 0)
             pos = remain.IndexOf(";")
-            Dim tosearch As String = remain.Substring(0, pos + 1)
+            Dim tosearch As String = LTrim(remain.Substring(0, pos + 1))
             remain = remain.Remove(0, pos + 1)
             If tosearch.StartsWith("draw") Then
                 tosearch = tosearch.Remove(0, tosearch.IndexOf("=") + 1)
