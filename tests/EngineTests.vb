@@ -45,6 +45,24 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub RemovingTheFirstMaterialKeepsEveryFaceOnAMaterial()
+        StartCore()
+        Dim Shape As New Quad
+        Shape.Width = 2 : Shape.Height = 2 : Shape.Divisions = 2 : Shape.TextureTile = 1
+        Shape.Vertical = True : Shape.Color = Color.Green
+        Dim Geom As New Geometry
+        Geom.Create(Shape)
+        Dim Ids(Geom.NumberOfFaces - 1) As Integer
+        For i As Integer = 0 To Ids.Length - 1 : Ids(i) = i Mod 3 : Next
+        Geom.SetAttributeBuffer(Ids, True)
+        Geom.SetMaterials({New Material("A"), New Material("B"), New Material("C")})
+        Geom.RemoveMaterial(0)
+        Geom.GetAttributeBuffer(Ids)
+        Assert.All(Ids, Sub(Id) Assert.InRange(Id, 0, 1))
+        Geom.Render()
+    End Sub
+
+    <Fact>
     Public Sub GeneratedTangentsGiveTheLastVertexItsBinormal()
         Dim Core As Core = StartCore()
         Dim Plain As Microsoft.DirectX.Direct3D.Mesh = MakeQuad().D3DMesh.Clone(Microsoft.DirectX.Direct3D.MeshFlags.SystemMemory, Microsoft.DirectX.Direct3D.VertexFormats.Position Or Microsoft.DirectX.Direct3D.VertexFormats.Normal Or Microsoft.DirectX.Direct3D.VertexFormats.Texture1, Core.Direct3DDevice)

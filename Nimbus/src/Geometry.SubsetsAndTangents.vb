@@ -94,7 +94,9 @@ Partial Public Class Geometry
                 Next
             Else
                 For l = 0 To mIndices.Length - 1
-                    If mIndices(l) >= MaterialID Then
+                    ' There is no id below 0, so the faces of material 0 stay at 0 and go to the
+                    ' material that moves into its slot.
+                    If mIndices(l) > MaterialID Then
                         mIndices(l) -= 1
                     End If
                 Next
