@@ -225,6 +225,22 @@ Public Class MaterialEffectJobTests
     End Sub
 
     <Fact>
+    Public Sub MaterialEditorEditsALayerMaterialAfterAGeometryMaterial()
+        Dim Main As MainForm = StartModeler()
+        NewBoxMaterial(Main)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.SelectedNode.Parent
+        Main.AddKeyToolStripMenuItem.PerformClick()
+        Dim Layer As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        Dim G As Geometry = NewBoxMaterial(Main)
+        Dim Before As Color = G.Material(0).BaseMaterial.AmbientColor
+        Dim Bone As TreeNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Globals.NimbusScene.AnimationLayerCount - 1).Nodes(0)
+        Main.SelectedObjectTree.SelectedNode = Bone.Nodes(0).Nodes(0)
+        Answering(Sub() Main.MaterialEditor1.AmbientButton.PerformClick(), ColourAnswer(Color.Blue))
+        Assert.Equal(Color.Blue.ToArgb, Layer.Container(0).Material(0).BaseMaterial.AmbientColor.ToArgb)
+        Assert.Equal(Before.ToArgb, G.Material(0).BaseMaterial.AmbientColor.ToArgb)
+    End Sub
+
+    <Fact>
     Public Sub MaterialEditorDeletesItsTextureAndItsEffect()
         Dim Main As MainForm = StartModeler()
         Dim Fx As String = Path.Combine(ScratchFolder(), "plain.fx")

@@ -168,6 +168,7 @@ Public Class MaterialEditor
 
             matindex = Index
             Geometry1 = Mesh
+            Geometry = Nothing
             containerid1 = ContainerID
             Editingmat = Geometry1.Container(ContainerID).Material(matindex)
             MaterialReferenceID.Maximum = Geometry1.Container(ContainerID).NumberOfMaterials - 1
