@@ -201,6 +201,20 @@ Public Class MaterialEffectJobTests
                   PickFile(Red))
         Dim Face As Nimbus.Texture = Globals.NimbusScene.EnvironmentMap.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
         Assert.Equal(Color.Red.ToArgb, Face.ToBitmap.GetPixel(10, 10).ToArgb)
+        ' The red picked on the face with the transparency tool goes transparent on the face and in the picture.
+        Dim Shown As Integer = -1
+        Answering(Sub() Main.EditEnviromentMapToolStripMenuItem.PerformClick(),
+                  Later(Sub(Tool)
+                            Dim Editor As TextureTool = CType(Tool, TextureTool)
+                            Editor.MakeTransparentToolStrip.Checked = True
+                            GetType(ToolStripItem).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Editor.MakeTransparentToolStrip, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                            Raise(Editor.TextureBitmap, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0))
+                            Shown = CType(Editor.TextureBitmap.BackgroundImage, Bitmap).GetPixel(10, 10).A
+                            Tool.Close()
+                        End Sub),
+                  Sub(Box) CType(Box.AcceptButton, Button).PerformClick())
+        Face = Globals.NimbusScene.EnvironmentMap.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
+        Assert.Equal({0, 0}, {CInt(Face.ToBitmap.GetPixel(10, 10).A), Shown})
     End Sub
 
     <Fact>

@@ -411,7 +411,7 @@ Public Class TextureTool
                      ' are (254, 20, 30), (255, 21, 31) and (255, 22, 32).
                      AcceptableColor = Color.FromArgb(0, Math.Min(c.R + Similarity, 255), Math.Min(c.G + Similarity, 255), Math.Min(c.B + Similarity, 255))
                      For i As Integer = 0 To PixelArray.Length - 1 Step 4
-                        If PixelArray(i) = AcceptableColor.R And PixelArray(i + 1) = AcceptableColor.G And PixelArray(i + 2) = AcceptableColor.B Then
+                        If PixelArray(i + 2) = AcceptableColor.R And PixelArray(i + 1) = AcceptableColor.G And PixelArray(i) = AcceptableColor.B Then
                            PixelArray(i + 3) = TransparentFactor
                         End If
                      Next
@@ -423,7 +423,7 @@ Public Class TextureTool
                ' tex is used only as scratch while TexType is CubeTexture, because the Texture
                ' getter returns cub in that case. It is disposed and cleared again right after the
                ' face is written.
-               tex = Nimbus.Texture.FromBitmap(DirectCast(TextureBitmap.BackgroundImage, Bitmap), _
+               tex = Nimbus.Texture.FromBitmap(tempbitmap, _
                                         0, 0, Color.Transparent, ImageFileFormat.Png, 1, Usage.None, _
                                         cub.Description.Format, Pool.Managed, Filter.Linear)
                ' Level 0 of the scratch texture replaces the face currently chosen in the face
@@ -433,6 +433,7 @@ Public Class TextureTool
                               Filter.Linear)
                tex.Dispose()
                tex = Nothing
+               SetBitmapToUI()
             End If
          End If
          Edit = editmode.none
