@@ -255,6 +255,27 @@ Public Class MaterialEffectJobTests
     End Sub
 
     <Fact>
+    Public Sub MaterialEditorShowsTheTextureOfALayersSecondContainer()
+        Dim Main As MainForm = StartModeler()
+        NewBoxMaterial(Main)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.SelectedNode.Parent
+        Main.AddKeyToolStripMenuItem.PerformClick()
+        Dim Layer As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        Dim Second As New GeometryContainerLayer
+        Second.SetGeometry(NewBoxMaterial(Main))
+        Layer.AddGeometry(Second, "Root")
+        ' The second container's material takes its texture from its own slot 0.
+        Main.MaterialEditor1.SetMaterial(Layer, 1, 0)
+        Main.MaterialEditor1.MaterialReferenceID.Value = 0
+        Dim Png As String = NewPng(ScratchFolder(), "a.png")
+        Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(Png))
+        Assert.Equal(Png, Main.MaterialEditor1.TexturePath.Text)
+        Main.MaterialEditor1.RadioButton1.Checked = True
+        Main.MaterialEditor1.RadioButton2.Checked = True
+        Assert.Same(Layer.Container(1).Material(0).Texture.TextureStage, Main.MaterialEditor1.PropertyGrid1.SelectedObject)
+    End Sub
+
+    <Fact>
     Public Sub MaterialEditorDeletesItsTextureAndItsEffect()
         Dim Main As MainForm = StartModeler()
         Dim Fx As String = Path.Combine(ScratchFolder(), "plain.fx")

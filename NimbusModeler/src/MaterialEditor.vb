@@ -803,7 +803,7 @@ Public Class MaterialEditor
                         End If
                         Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture = Texture.CreateNewTexture(Files(0), 0, 0, 0, D3D.Usage.None, D3D.Pool.Managed, D3D.Format.Unknown, D3D.Filter.Linear, "Unknamed")
                         Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Create()
-                        TexturePath.Text = Geometry1.Material(Editingmat.TextureReference).TexturePath
+                        TexturePath.Text = Geometry1.Container(containerid1).Material(Editingmat.TextureReference).TexturePath
                         ToolTip1.SetToolTip(TexturePath, TexturePath.Text)
                     End If
                 Else
@@ -890,7 +890,7 @@ Public Class MaterialEditor
 
                                     If Not Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture Is Nothing Then
                                         If Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Created = True Then
-                                            PropertyGrid1.SelectedObject = Geometry1.Material(Editingmat.TextureReference).Texture.TextureStage
+                                            PropertyGrid1.SelectedObject = Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.TextureStage
                                             PropertyGrid1.Visible = True
                                         Else
                                             PropertyGrid1.Visible = False
@@ -939,7 +939,7 @@ Public Class MaterialEditor
 
                             If Not Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture Is Nothing Then
                                 If Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Created = True Then
-                                    PropertyGrid1.SelectedObject = Geometry1.Material(Editingmat.TextureReference).Texture.TextureStage
+                                    PropertyGrid1.SelectedObject = Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.TextureStage
                                     PropertyGrid1.Visible = True
                                 Else
                                     PropertyGrid1.Visible = False
