@@ -212,7 +212,8 @@ Partial Public Class MainForm
         Dim v2 As Integer
         Dim transcnt As Integer
 
-        ' Selects which cached index list the face corners are read from.
+        ' Read before GetIndices, which turns a 16-bit geometry to 32-bit and refills only indices,
+        ' so both branches read the face corners from indices.
         Dim cmeth As Boolean = NimbusScene.Geometry(NimbusScene.SelectedObject).Use32BitIndices
         ' The chosen material index is saved before ExitEditMode and restored afterward, so the
         ' subset shown is the one chosen when the item was clicked.
@@ -273,9 +274,9 @@ Partial Public Class MainForm
                             EditFaces.Add(v1)
                             EditFaces.Add(v2)
                         Else
-                            v0 = indices16.Item(cnt * 3)
-                            v1 = indices16.Item(cnt * 3 + 1)
-                            v2 = indices16.Item(cnt * 3 + 2)
+                            v0 = indices.Item(cnt * 3)
+                            v1 = indices.Item(cnt * 3 + 1)
+                            v2 = indices.Item(cnt * 3 + 2)
                             EditFaces.Add(v0)
                             EditFaces.Add(v1)
                             EditFaces.Add(v2)
