@@ -151,6 +151,27 @@ Public Class GeometryEditJobTests
         Click(Main.EditVerticesToolStripMenuItem)
     End Sub
 
+    ' A drag rectangle over the viewer in vertex mode picks the vertices; Scale with the free handle pressed (the
+    ' field ViewerMouseDown sets) then leaves them in place on a mouse-move step without movement.
+    <Fact>
+    Public Sub AFreeScaleStepWithoutMovementLeavesTheVerticesInPlace()
+        NewBox()
+        Click(Main.EditVerticesToolStripMenuItem)
+        If Not Main.SelectionButton.Checked Then Main.SelectionButton.PerformClick()
+        Dim Corner As New MouseEventArgs(MouseButtons.Left, 1, Main.Viewer.Width - 1, Main.Viewer.Height - 1, 0)
+        Raise(Main.Viewer, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        Raise(Main.Viewer, "OnMouseMove", Corner)
+        Raise(Main.Viewer, "OnMouseUp", Corner)
+        Assert.NotEmpty(Main.SelectedVertices)
+        Main.ScaleButton.PerformClick()
+        GetType(MainForm).GetField("TransformType", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Main, CartesianCoordinateAxis.Free)
+        Dim Before As String = String.Join(" ", Main.EditVertices.Select(Function(V) V.Position.ToString()))
+        Raise(Main.Viewer, "OnMouseMove", Corner)
+        Assert.Equal(Before, String.Join(" ", Main.EditVertices.Select(Function(V) V.Position.ToString())))
+        Main.SelectionButton.PerformClick()
+        Click(Main.EditVerticesToolStripMenuItem)
+    End Sub
+
     ' What a drag rectangle in the viewer leaves in face mode (MainForm.FacesMouseMoveAndUp.vb): three corners and the face number each.
     Private Sub SelectFaces(ByVal G As Geometry, ByVal ParamArray Picked() As Integer)
         For Each Face As Integer In Picked

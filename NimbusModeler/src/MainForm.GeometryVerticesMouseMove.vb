@@ -198,7 +198,6 @@ Partial Public Class MainForm
           Dim MovementVector As Nimbus.Vector3 = Right * (Difx * (radius * 0.01F))
           MovementVector += Up * (-Dify * (radius * 0.01F))
           ScaleValues += MovementVector
-          ScaleValues += 1.0F
           Modified = True
         End If
         Dim matScale As Microsoft.DirectX.Matrix = Microsoft.DirectX.Matrix.Scaling(ScaleValues.X, ScaleValues.Y, ScaleValues.Z)
