@@ -41,6 +41,15 @@ Public Class ViewHelpJobTests
         Assert.Equal(Before + 1, Scene.CameraCount)
         Assert.Equal(Scene.CameraCount, Main.SelectedObjectTree.Nodes("Cameras").Nodes.Count)
         Assert.Equal(Before, Scene.SelectedCamera)
+
+        ' A camera below the view's taken out, the view stays on its own camera.
+        Main.FrontCameraToolStripMenuItem.PerformClick()
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(Before + 1)
+        Main.SetAsCurrentViewToolStripMenuItem.PerformClick()
+        Dim View As Camera = Scene.Camera(Before + 1)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Cameras").Nodes(Before)
+        Answering(Sub() Main.DeleteCameraToolStripMenuItem.PerformClick(), Yes)
+        Assert.Same(View, Scene.Camera(Scene.SelectedCamera))
     End Sub
 
     <Fact>

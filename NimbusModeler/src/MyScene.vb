@@ -684,10 +684,11 @@ Public Class MyScene
             Case NimbusScene.ObjectType.Camera
                 ObjectTree.Nodes("Cameras").Nodes.RemoveAt(ObjectIndex)
 
-                ' Cameras are renumbered before the base removal. Removing a camera below the
-                ' selected one shifts the selection down by one so it keeps pointing at the
-                ' same camera. For example, with camera 3 selected, removing camera 1 moves
-                ' the selection to 2. Removing the selected camera 3 also moves it to 2.
+                ' The selected camera itself is renumbered before the base removal: removing
+                ' the selected camera 3 moves the selection to 2. A camera below the selected
+                ' one is left to the base removal, which shifts the selection down by one so it
+                ' keeps pointing at the same camera: with camera 3 selected, removing camera 1
+                ' moves the selection to 2.
                 If ObjectIndex = Me.SelectedCamera Then
                     If Me.SelectedCamera <> 0 Then
                         Me.SelectedCamera = Me.SelectedCamera - 1
@@ -701,9 +702,6 @@ Public Class MyScene
                             Me.Camera(Me.SelectedCamera).ApplyLensChanges()
                         End If
                     End If
-
-                ElseIf ObjectIndex < Me.SelectedCamera Then
-                    Me.SelectedCamera = Me.SelectedCamera - 1
                 End If
                 MyBase.RemoveObject(ObjectIndex, ObjectType, True)
 
