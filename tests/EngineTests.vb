@@ -34,6 +34,14 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub TriangleClassesTellTheSidesApart()
+        ' A right triangle with two equal sides and a 3-4-5 one share the angle class, not the side class.
+        Dim Isosceles As MathAide.TriangleType = MathAide.ClassifyTriangle(New Vector3(0, 0, 0), New Vector3(1, 0, 0), New Vector3(0, 1, 0))
+        Assert.Equal(MathAide.TriangleType.Right Or MathAide.TriangleType.Isosceles, Isosceles)
+        Assert.NotEqual(MathAide.ClassifyTriangle(New Vector3(0, 0, 0), New Vector3(3, 0, 0), New Vector3(0, 4, 0)), Isosceles)
+    End Sub
+
+    <Fact>
     Public Sub MouseOverTheQuadPicksIt()
         Dim Core As Core = StartCore()
         Dim Geom As Geometry = MakeQuad()

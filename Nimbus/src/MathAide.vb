@@ -10,15 +10,15 @@ Public Class MathAide
     Public Const FloatEpsilong As Single = 0.000004
 #Region "Enums"
     ''' <summary>
-    ''' Acute and Equilateral share the value 1, and Isosceles is 0.
+    ''' Each value is a bit of its own, so an angle class and a side class combine with Or.
     ''' </summary>
     Public Enum TriangleType
-        Isosceles = 0
+        Isosceles = 16
         Acute = 1
-        Equilateral = 1
+        Equilateral = 32
         Scalene = 2
-        Right = 3
-        Obtuse = 6
+        Right = 4
+        Obtuse = 8
     End Enum
 #End Region
 
@@ -156,12 +156,12 @@ Public Class MathAide
         ElseIf Angle1 < 90 AndAlso Angle2 < 90 AndAlso Angle3 < 90 Then
             Result = TriangleType.Acute
         End If
-        If Angle1 = Angle2 OrElse Angle2 = Angle3 OrElse Angle3 = Angle1 Then
+        If Angle1 = Angle2 AndAlso Angle2 = Angle3 Then
+            Result = Result Or TriangleType.Equilateral
+        ElseIf Angle1 = Angle2 OrElse Angle2 = Angle3 OrElse Angle3 = Angle1 Then
             Result = Result Or TriangleType.Isosceles
-        ElseIf Result <> TriangleType.Acute AndAlso Angle1 <> Angle2 AndAlso Angle2 <> Angle3 AndAlso Angle3 <> Angle1 Then
+        ElseIf Angle1 <> Angle2 AndAlso Angle2 <> Angle3 AndAlso Angle3 <> Angle1 Then
             Result = Result Or TriangleType.Scalene
-        ElseIf Angle1 = Angle2 AndAlso Angle2 = Angle3 Then
-            Result = Result Or TriangleType.Acute
         End If
         Return Result
     End Function
