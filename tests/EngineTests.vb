@@ -161,6 +161,11 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub AMixedCaseBoundingValueHasItsIndex()
+        Assert.Equal(1, NimbusEffectSemantics.GetAnnotationValueIndex(AnnotationValueType.StandardObjectsBoundingAnnotationValues, "DirectionalLight"))
+    End Sub
+
+    <Fact>
     Public Sub ConstrainedCameraWithAStepLimitStaysInItsRange()
         Dim Limits As New CameraRestriction With {.RestrictionTemplate = CameraTag.FrontCamera}
         Limits.RestrictZ = New Range With {.Min = 5, .Max = 20}

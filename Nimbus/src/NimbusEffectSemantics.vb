@@ -250,12 +250,12 @@ Public Class NimbusEffectSemantics
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function GetAnnotationValueIndex(ByVal AnnotationValueType As AnnotationValueType, ByVal Name As String) As Integer
-        ' The same lower-case rule as GetAnnotationIndex applies. Mixed-case entries are
-        ' matched only by ValidateAnnotationValue.
+        ' The same lower-case rule as GetAnnotationIndex applies, except in the bounding list,
+        ' whose mixed-case entries are searched ignoring case.
         If Name = "" Then Return -1
         If AnnotationValueType = AnnotationValueType.StandardObjectsBoundingAnnotationValues Then
 
-            Return Array.IndexOf(StandardObjectsBoundingAnnotationValues, Name.ToLower)
+            Return Array.FindIndex(StandardObjectsBoundingAnnotationValues, Function(s) String.Equals(s, Name, StringComparison.OrdinalIgnoreCase))
         ElseIf AnnotationValueType = AnnotationValueType.UINimbusStandardValues Then
             Return Array.IndexOf(UINimbusStandardValues, Name.ToLower)
         ElseIf AnnotationValueType = AnnotationValueType.UIStandardValues Then
