@@ -64,10 +64,16 @@ Public Class EngineTests
         For i As Integer = 0 To Ids.Length - 1 : Ids(i) = i Mod 3 : Next
         Geom.SetAttributeBuffer(Ids, True)
         Geom.SetMaterials({New Material("A"), New Material("B"), New Material("C")})
+        ' An animation layer's container made of it does the same.
+        Dim Container As New GeometryContainerLayer
+        Container.SetGeometry(Geom)
         Geom.RemoveMaterial(0)
         Geom.GetAttributeBuffer(Ids)
         Assert.All(Ids, Sub(Id) Assert.InRange(Id, 0, 1))
         Geom.Render()
+        Container.RemoveMaterial(0)
+        Container.GetAttributeBuffer(Ids)
+        Assert.All(Ids, Sub(Id) Assert.InRange(Id, 0, 1))
     End Sub
 
     <Fact>

@@ -1001,7 +1001,9 @@ Public Class GeometryContainerLayer
                     Next
                 Else
                     For i As Integer = 0 To IDBuffer.Length - 1
-                        If IDBuffer(i) >= MaterialID Then IDBuffer(i) -= 1
+                        ' There is no id below 0, so the faces of material 0 stay at 0 and go to
+                        ' the material that moves into its slot.
+                        If IDBuffer(i) > MaterialID Then IDBuffer(i) -= 1
                     Next
                 End If
 
