@@ -289,7 +289,7 @@ Partial Public Class Geometry
 
 
                             Mat1(i).Texture1 = New Texture
-                            Dim ResourceDirectory As String = FilePath
+                            Dim ResourceDirectory As String = ""
                             If _Materials(i).TextureFilename <> "" Then
                                 ' Forward slashes in the file's texture name become backslashes
                                 ' before any path lookup.
