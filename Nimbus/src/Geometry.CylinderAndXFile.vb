@@ -479,6 +479,7 @@ Partial Public Class Geometry
                     GraphicsStream = Nothing
                 Case Else
                     'not handle
+                    Throw New GeometryException("Unknown File Format: " & FilePath)
             End Select
 
             ' Adjacency is taken before validation and reused by OptimizeInPlace.
