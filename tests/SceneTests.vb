@@ -84,4 +84,12 @@ Public Class SceneTests
         Assert.NotNull(Tex.D3DTexture)
         Assert.Equal(Color.Red.ToArgb, Tex.GetData()(1, 1))
     End Sub
+
+    <Fact>
+    Public Sub AFloatTextureInitializedFromItsDataHoldsThatData()
+        StartCore()
+        Dim Heights() As Single = {0.25F, 0.5F, 0.75F, 1.0F}
+        Dim Made As Texture = Texture.InitializeTexture(Heights, Format.R32F, 2, 2)
+        Assert.Equal(Heights, DirectCast(CType(Made.D3DTexture, Microsoft.DirectX.Direct3D.Texture).LockRectangle(GetType(Single), 0, LockFlags.ReadOnly, 4), Single()))
+    End Sub
 End Class

@@ -98,8 +98,8 @@ Public Class ResourceManager
                     Data.CopyTo(PixelData, 0)
                     Surface.UnlockRectangle()
                 Case Microsoft.DirectX.Direct3D.Format.R32F
-                    Dim PixelData() As Int32
-                    PixelData = DirectCast(Surface.LockRectangle(GetType(Single), 0, Width * Height), Int32())
+                    Dim PixelData() As Single
+                    PixelData = DirectCast(Surface.LockRectangle(GetType(Single), 0, Width * Height), Single())
                     Data.CopyTo(PixelData, 0)
                     Surface.UnlockRectangle()
 
