@@ -273,6 +273,14 @@ Partial Public Class NimbusScene
         ' Format and TextureDataType come from the temporary copy. In compressed mode Format is
         ' therefore Dxt5, and the byte branch below handles it.
         Temp2.GetData(TextureData, TextureDataType, Format)
+        ' GetData reads none of the other formats (A4R4G4B4, luminance, A8, floating point...), so
+        ' such a texture is written from an A8R8G8B8 copy, as the byte branch below handles it.
+        If TextureData Is Nothing Then
+            Temp2.D3DTexture.Dispose()
+            Temp2.D3DTexture = New Microsoft.DirectX.Direct3D.Texture(StrongInternals.CoreReference.Direct3DDevice, Desc1.Width, Desc1.Height, 1, Microsoft.DirectX.Direct3D.Usage.None, Microsoft.DirectX.Direct3D.Format.A8R8G8B8, Microsoft.DirectX.Direct3D.Pool.Managed)
+            SurfaceLoader.FromSurface(CType(Temp2.D3DTexture, Microsoft.DirectX.Direct3D.Texture).GetSurfaceLevel(0), Tex1.GetSurfaceLevel(0), Filter.Linear, 0)
+            Temp2.GetData(TextureData, TextureDataType, Format)
+        End If
 
 
         ' This registers under FileName only when the name is Nothing and the texture is not yet
