@@ -86,6 +86,32 @@ Public Class SceneTests
     End Sub
 
     <Fact>
+    Public Sub SixteenBitTexturesSavedUncompressedComeBackWithTheirTexels()
+        Dim Core As Core = StartCore()
+        ' A4R4G4B4, as a DDS file of that format loads, and A1R5G5B5, as a colour-keyed 16-bit sprite texture.
+        For Each Kind As Format In New Format() {Format.A4R4G4B4, Format.A1R5G5B5}
+            Dim Scene As New NimbusScene(Core, False)
+            Scene.CompressTextures = False
+            Dim Shape As New Box
+            Shape.Width = 2 : Shape.Height = 2 : Shape.Depth = 2
+            Shape.Subdivisions = 1 : Shape.TextureTile = 1 : Shape.Color = Color.Green
+            Dim Made As New Geometry
+            Made.Create(Shape)
+            Dim Dots As Texture = Texture.InitializeEmptyTexture(Kind, 4, 4, ResourceName:="dots" & CInt(Kind))
+            Dim Pixels(3, 3) As Integer
+            Pixels(1, 1) = Color.Red.ToArgb
+            Dots.SetData(Pixels)
+            Made.Material(0).Texture = Dots
+            Scene.AddGeometry(Made)
+            Dim ScenePath As String = IO.Path.Combine(ScratchFolder(), "dots.ns")
+            Assert.Empty(CloseMessageBoxes(Sub() Scene.SaveScene(ScenePath)))
+            Dim Loaded As New NimbusScene(Core, False)
+            Loaded.LoadScene(ScenePath)
+            Assert.Equal(Color.Red.ToArgb, Loaded.Geometry(0).Material(0).Texture.GetData()(1, 1))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AFloatTextureInitializedFromItsDataHoldsThatData()
         StartCore()
         Dim Heights() As Single = {0.25F, 0.5F, 0.75F, 1.0F}

@@ -116,19 +116,19 @@ Public Class ResourceManager
 
                 Case Microsoft.DirectX.Direct3D.Format.X1R5G5B5
                     Dim PixelData() As Int16
-                    PixelData = DirectCast(Surface.LockRectangle(GetType(Byte), 0, Data.Length), Int16())
+                    PixelData = DirectCast(Surface.LockRectangle(GetType(Int16), 0, Data.Length), Int16())
                     Data.CopyTo(PixelData, 0)
                     Surface.UnlockRectangle()
 
                 Case Microsoft.DirectX.Direct3D.Format.A1R5G5B5
                     Dim PixelData() As Int16
-                    PixelData = DirectCast(Surface.LockRectangle(GetType(Byte), 0, Data.Length), Int16())
+                    PixelData = DirectCast(Surface.LockRectangle(GetType(Int16), 0, Data.Length), Int16())
                     Data.CopyTo(PixelData, 0)
                     Surface.UnlockRectangle()
 
                 Case Microsoft.DirectX.Direct3D.Format.A8R3G3B2
                     Dim PixelData() As Int16
-                    PixelData = DirectCast(Surface.LockRectangle(GetType(Byte), 0, Data.Length), Int16())
+                    PixelData = DirectCast(Surface.LockRectangle(GetType(Int16), 0, Data.Length), Int16())
                     Data.CopyTo(PixelData, 0)
                     Surface.UnlockRectangle()
 
