@@ -118,4 +118,23 @@ Public Class SceneTests
         Dim Made As Texture = Texture.InitializeTexture(Heights, Format.R32F, 2, 2)
         Assert.Equal(Heights, DirectCast(CType(Made.D3DTexture, Microsoft.DirectX.Direct3D.Texture).LockRectangle(GetType(Single), 0, LockFlags.ReadOnly, 4), Single()))
     End Sub
+
+    <Fact>
+    Public Sub ASpriteFreedAndGivenAnotherTextureReloadsThatTexture()
+        StartCore()
+        Dim PicturePath As String = IO.Path.Combine(ScratchFolder(), "dot.png")
+        Using Picture As New Bitmap(4, 4)
+            Picture.SetPixel(1, 1, Color.Red)
+            Picture.Save(PicturePath, Imaging.ImageFormat.Png)
+        End Using
+        Dim First As Texture = Texture.CreateNewTexture(PicturePath)
+        First.Create()
+        Dim Shown As New Nimbus2D.Sprite(First, 4, 4)
+        Shown.Create()
+        Shown.Free()
+        Shown.Texture = Texture.CreateNewTexture(PicturePath)
+        Shown.Reload()
+        Assert.True(Shown.Created)
+        Assert.Equal(Color.Red.ToArgb, Shown.Texture.GetData()(1, 1))
+    End Sub
 End Class

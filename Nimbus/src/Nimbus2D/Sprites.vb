@@ -351,14 +351,14 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
             ' A FilePath of Nothing also counts as empty here, so the bitmap branch is taken.
             If FilePath1 = "" Then 'Works only when the data is loaded from a bitmap
                 If Not LowRess Then
-                    ' With no colour key, only a sprite made from a bitmap loads a texture here.
-                    ' Otherwise the texture stays as it was.
+                    ' With or without a colour key, only a sprite made from a bitmap loads a texture
+                    ' here. Otherwise the texture stays as it was.
                     If TransparentColor1 = Color.Empty Then 'if all alpha
                         If frombitmap Then
                             _texture = Texture.FromBitmap(BitmapCopy, CInt(Width), CInt(Height), 0, Microsoft.DirectX.Direct3D.Usage.AutoGenerateMipMap, Microsoft.DirectX.Direct3D.Format.A8R8G8B8, Microsoft.DirectX.Direct3D.Pool.Managed, Microsoft.DirectX.Direct3D.Filter.Box)
                         End If
 
-                    Else 'If transparent and alpha
+                    ElseIf frombitmap Then 'If transparent and alpha
                         _texture = Texture.FromBitmap(BitmapCopy, CInt(Width), CInt(Height), 0, Microsoft.DirectX.Direct3D.Usage.AutoGenerateMipMap, Microsoft.DirectX.Direct3D.Format.A8R8G8B8, Microsoft.DirectX.Direct3D.Pool.Managed, Microsoft.DirectX.Direct3D.Filter.Box)
                     End If
                 Else 'If working on 16 bit Alpha Mode
@@ -368,7 +368,7 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
                         If frombitmap Then
                             _texture = Texture.FromBitmap(BitmapCopy, CInt(Width), CInt(Height), 1, Microsoft.DirectX.Direct3D.Usage.None, Microsoft.DirectX.Direct3D.Format.R5G6B5, Microsoft.DirectX.Direct3D.Pool.Managed, Microsoft.DirectX.Direct3D.Filter.Linear)
                         End If
-                    Else 'If transparent and alpha
+                    ElseIf frombitmap Then 'If transparent and alpha
                         _texture = Texture.FromBitmap(BitmapCopy, CInt(Width), CInt(Height), 1, Microsoft.DirectX.Direct3D.Usage.None, Microsoft.DirectX.Direct3D.Format.A1R5G5B5, Microsoft.DirectX.Direct3D.Pool.Managed, Microsoft.DirectX.Direct3D.Filter.Linear)
                     End If
                 End If
