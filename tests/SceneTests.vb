@@ -120,7 +120,7 @@ Public Class SceneTests
     End Sub
 
     <Fact>
-    Public Sub ASpriteFreedAndGivenAnotherTextureReloadsThatTexture()
+    Public Sub ASpriteTakesItsBitmapOrTheTextureGivenAfterFree()
         StartCore()
         Dim PicturePath As String = IO.Path.Combine(ScratchFolder(), "dot.png")
         Using Picture As New Bitmap(4, 4)
@@ -132,6 +132,11 @@ Public Class SceneTests
         Dim Shown As New Nimbus2D.Sprite(First, 4, 4)
         Shown.Create()
         Shown.Free()
+        Using Picture As New Bitmap(PicturePath)
+            Dim Drawn As New Nimbus2D.Sprite(Picture, 4, 4)
+            Drawn.Create()
+            Assert.Equal(Color.Red.ToArgb, Drawn.Texture.GetData()(1, 1))
+        End Using
         Shown.Texture = Texture.CreateNewTexture(PicturePath)
         Shown.Reload()
         Assert.True(Shown.Created)

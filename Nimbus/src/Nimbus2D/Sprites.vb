@@ -372,9 +372,9 @@ Public Class Sprite 'The Namespace is called: Nimbus.Nimbus2D
                         _texture = Texture.FromBitmap(BitmapCopy, CInt(Width), CInt(Height), 1, Microsoft.DirectX.Direct3D.Usage.None, Microsoft.DirectX.Direct3D.Format.A1R5G5B5, Microsoft.DirectX.Direct3D.Pool.Managed, Microsoft.DirectX.Direct3D.Filter.Linear)
                     End If
                 End If
-                'Finally creating the texture
+                'Finally creating the texture, unless FromBitmap has made it already
                 Try
-                    _texture.Create()
+                    If Not _texture.Created Then _texture.Create()
                 Catch NFE As Microsoft.DirectX.Direct3D.NotFoundException
                     MsgBox("File not Found while creating TexturedSprite at: " & FilePath1)
                 Catch OOVME As Microsoft.DirectX.Direct3D.OutOfVideoMemoryException
