@@ -147,6 +147,23 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub ALightRepresentationIsRebuiltOnceOnADeviceReset()
+        Dim Core As Core = StartCore()
+        Dim Lamp As New Light
+        Lamp.CreateLightRepresentation()
+        Dim Sphere As Microsoft.DirectX.Direct3D.Mesh = Lamp.sphereMesh
+        ' The Core's recovery from a lost device, which raises OnReset.
+        Dim Recover As Action = Sub() GetType(Core).GetMethod("OnDeviceLost", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Core, {Core.Direct3DDevice, EventArgs.Empty})
+        Recover()
+        ' The reset builds new meshes and releases the old ones.
+        Assert.True(Sphere.Disposed)
+        Lamp.Dispose()
+        Recover()
+        ' Disposed, the light is left alone by the next reset.
+        Assert.Null(Lamp.sphereMesh)
+    End Sub
+
+    <Fact>
     Public Sub ClearSetStencilInAPassScriptNamesTheStencilValue()
         StartCore()
         Dim Made As New Effect

@@ -663,12 +663,18 @@ Public Class Light
         ' draws nothing.
         If CoreReference.Direct3DDevice Is Nothing Then Return
         ' The sphere has radius 0.25 with 20 slices and 20 stacks. The cylinder has radii 0 and
-        ' 0.25, length 0.5, and 10 slices and 10 stacks, so it forms a cone along the z axis.
+        ' 0.25, length 0.5, and 10 slices and 10 stacks, so it forms a cone along the z axis. Meshes
+        ' built by an earlier call are released first.
+        If Not Me.sphereMesh Is Nothing Then Me.sphereMesh.Dispose()
+        If Not Me.coneMesh Is Nothing Then Me.coneMesh.Dispose()
         sphereMesh = Microsoft.DirectX.Direct3D.Mesh.Sphere(CoreReference.Direct3DDevice, 0.25F, 20, 20)
         coneMesh = Microsoft.DirectX.Direct3D.Mesh.Cylinder(CoreReference.Direct3DDevice, 0.0F, 0.25F, 0.5F, 10, 10)
         Me.Created1 = True
         ' On a device reset the meshes are rebuilt, and when the core is disposed this light is
-        ' disposed with it.
+        ' disposed with it. Handlers added by an earlier call are removed first, so each is added
+        ' once.
+        RemoveHandler CoreReference.OnReset, AddressOf Me.Onreset
+        RemoveHandler CoreReference.OnDispose, AddressOf Me.Dispose
         AddHandler CoreReference.OnReset, AddressOf Me.Onreset
         AddHandler CoreReference.OnDispose, AddressOf Me.Dispose
     End Sub
