@@ -161,6 +161,14 @@ Public Class EngineTests
         Recover()
         ' Disposed, the light is left alone by the next reset.
         Assert.Null(Lamp.sphereMesh)
+        ' A light is disposed without a core too.
+        Dim Saved As Core = StrongInternals.CoreReference
+        StrongInternals.CoreReference = Nothing
+        Try
+            Call New Light().Dispose()
+        Finally
+            StrongInternals.CoreReference = Saved
+        End Try
     End Sub
 
     <Fact>

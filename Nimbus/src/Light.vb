@@ -773,8 +773,10 @@ Public Class Light
         End If
         ' Detaching the handlers stops the core's reset and dispose events from calling into this
         ' instance. RemoveHandler does nothing for a handler that was never added.
-        RemoveHandler CoreReference.OnReset, AddressOf Me.Onreset
-        RemoveHandler CoreReference.OnDispose, AddressOf Me.Dispose
+        If Not CoreReference Is Nothing Then
+            RemoveHandler CoreReference.OnReset, AddressOf Me.Onreset
+            RemoveHandler CoreReference.OnDispose, AddressOf Me.Dispose
+        End If
     End Sub
 #End Region
 
