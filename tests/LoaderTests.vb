@@ -124,6 +124,13 @@ Public Class LoaderTests
         Assert.Equal(New Microsoft.DirectX.Vector3(1, 3, -2), VertexAt(Geom, 2))
         Assert.Equal(255, CInt(Geom.Material(0).BaseMaterial.DiffuseColor.R))
         Assert.EndsWith("red.bmp", Geom.Material(0).TexturePath)
+
+        ' The same colour as three floats (a COLOR_F chunk).
+        File.WriteAllBytes(FileName, Chunk(&H4D4D, Chunk(&H3D3D, Chunk(&H3D3E, 3I), Chunk(&HAFFF, Chunk(&HA000, "Red"), Chunk(&HA020, Chunk(&H10, 1F, 0F, 0F))))))
+        Dim Floats As New Nimbus3DSLoader.Nimbus3dsLoader
+        Shown = CloseMessageBoxes(Sub() Floats.Import3DS(FileName))
+        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
+        Assert.Equal(Color.Red.ToArgb, Floats.Model.Materials(0).BaseMaterial.DiffuseColor.ToArgb)
     End Sub
 
     <Fact>

@@ -525,11 +525,12 @@ Public Class Nimbus3dsLoader
             ' Create an array for the color object
             Dim colorBytes(3) As Byte
             Dim i As Integer
-            ' Read the color components
-            For i = 0 To (tempColorChunk.length - tempColorChunk.bytesRead - 1)
-                colorBytes(i) = File.ReadByte
+            Dim dataLength As Long = tempColorChunk.length - tempColorChunk.bytesRead
+            ' Read the color components, a byte each or, in twelve bytes, three floats from 0 to 1
+            For i = 0 To If(dataLength = 12, 2, dataLength - 1)
+                colorBytes(i) = If(dataLength = 12, CByte(File.ReadSingle * 255), File.ReadByte)
             Next
-            If tempColorChunk.length - tempColorChunk.bytesRead = 3 Then
+            If dataLength = 3 OrElse dataLength = 12 Then
                 colorBytes(3) = 255
             End If
             tempColorChunk.bytesRead += (tempColorChunk.length - tempColorChunk.bytesRead)
