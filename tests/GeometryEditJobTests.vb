@@ -152,9 +152,10 @@ Public Class GeometryEditJobTests
     End Sub
 
     ' A drag rectangle over the viewer in vertex mode picks the vertices; Scale with the free handle pressed (the
-    ' field ViewerMouseDown sets) then leaves them in place on a mouse-move step without movement.
+    ' field ViewerMouseDown sets) then leaves them in place on a mouse-move step without movement. A translate
+    ' step along Z or free moves only the red ones, as along X and Y.
     <Fact>
-    Public Sub AFreeScaleStepWithoutMovementLeavesTheVerticesInPlace()
+    Public Sub AFreeScaleStepWithoutMovementLeavesTheVerticesInPlaceAndATranslateStepMovesTheRedOnes()
         NewBox()
         Click(Main.EditVerticesToolStripMenuItem)
         If Not Main.SelectionButton.Checked Then Main.SelectionButton.PerformClick()
@@ -168,6 +169,18 @@ Public Class GeometryEditJobTests
         Dim Before As String = String.Join(" ", Main.EditVertices.Select(Function(V) V.Position.ToString()))
         Raise(Main.Viewer, "OnMouseMove", Corner)
         Assert.Equal(Before, String.Join(" ", Main.EditVertices.Select(Function(V) V.Position.ToString())))
+        Dim Blue As FVFPositionColored = Main.EditVertices(Main.SelectedVertices(0))
+        Blue.Color = Color.Blue
+        Main.EditVertices(Main.SelectedVertices(0)) = Blue
+        Main.TranslateButton.PerformClick()
+        For Each Axis As CartesianCoordinateAxis In {CartesianCoordinateAxis.Z, CartesianCoordinateAxis.Free}
+            GetType(MainForm).GetField("TransformType", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Main, Axis)
+            Dim Red As Vector3 = Main.EditVertices(Main.SelectedVertices(1)).Position
+            Corner = New MouseEventArgs(MouseButtons.Left, 1, Corner.X - 40, Corner.Y - 30, 0)
+            Raise(Main.Viewer, "OnMouseMove", Corner)
+            Assert.Equal(Blue.Position, Main.EditVertices(Main.SelectedVertices(0)).Position)
+            Assert.NotEqual(Red, Main.EditVertices(Main.SelectedVertices(1)).Position)
+        Next
         Main.SelectionButton.PerformClick()
         Click(Main.EditVerticesToolStripMenuItem)
     End Sub

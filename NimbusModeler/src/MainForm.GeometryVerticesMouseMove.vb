@@ -78,14 +78,15 @@ Partial Public Class MainForm
           Dim zVal As Single = MovementVector.Z
           For n As Integer = 0 To SelectedVertices.Count - 1
             Dim VertexToChange As FVFPositionColored = EditVertices(SelectedVertices(n))
-
-            Dim D As Single = Nimbus.MathAide.Distance(VertexToChange.Position, P) * 0.1F
-            VertexToChange.Z += (zVal * D)
-            haschanged = True
-            EditVertices(SelectedVertices(n)) = VertexToChange
-            DataGridView1.Item(1, n).Value = VertexToChange.X
-            DataGridView1.Item(2, n).Value = VertexToChange.Y
-            DataGridView1.Item(3, n).Value = VertexToChange.Z
+            If VertexToChange.ARGB = Color.Red.ToArgb Then
+              Dim D As Single = Nimbus.MathAide.Distance(VertexToChange.Position, P) * 0.1F
+              VertexToChange.Z += (zVal * D)
+              haschanged = True
+              EditVertices(SelectedVertices(n)) = VertexToChange
+              DataGridView1.Item(1, n).Value = VertexToChange.X
+              DataGridView1.Item(2, n).Value = VertexToChange.Y
+              DataGridView1.Item(3, n).Value = VertexToChange.Z
+            End If
           Next
           Modified = True
         ElseIf TransformType = CartesianCoordinateAxis.Free Then
@@ -93,13 +94,15 @@ Partial Public Class MainForm
           Dim xval As Single = Difx * 0.005F
           For n As Integer = 0 To SelectedVertices.Count - 1
             Dim VertexToChange As FVFPositionColored = EditVertices(SelectedVertices(n))
-            Dim D As Single = Nimbus.MathAide.Distance(VertexToChange.Position, P) * 0.1F
-            VertexToChange.Position += (Right * (xval * D))
-            VertexToChange.Position += (-Up * (yval * D))
-            DataGridView1.Item(1, n).Value = VertexToChange.X
-            DataGridView1.Item(2, n).Value = VertexToChange.Y
-            DataGridView1.Item(3, n).Value = VertexToChange.Z
-            EditVertices(SelectedVertices(n)) = VertexToChange
+            If VertexToChange.ARGB = Color.Red.ToArgb Then
+              Dim D As Single = Nimbus.MathAide.Distance(VertexToChange.Position, P) * 0.1F
+              VertexToChange.Position += (Right * (xval * D))
+              VertexToChange.Position += (-Up * (yval * D))
+              DataGridView1.Item(1, n).Value = VertexToChange.X
+              DataGridView1.Item(2, n).Value = VertexToChange.Y
+              DataGridView1.Item(3, n).Value = VertexToChange.Z
+              EditVertices(SelectedVertices(n)) = VertexToChange
+            End If
           Next
           haschanged = True
         End If
