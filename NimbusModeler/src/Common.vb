@@ -179,6 +179,7 @@ Public Class UpdateManager
                                     AddHandler MyClient.DownloadFileCompleted, AddressOf downloadedEvent
                                     MyClient.DownloadFileAsync(UpdateLocation, My.Computer.FileSystem.SpecialDirectories.Temp & "\update.exe")
                                 Catch ex As Exception
+                                    downloadedEvent(MyClient, New AsyncCompletedEventArgs(ex, False, Nothing))
                                 End Try
                                 Do While Working
                                     Application.DoEvents()
