@@ -193,6 +193,14 @@ Public Class MaterialEffectJobTests
                         End Sub),
                   PickFile(Red))
         Assert.Equal(Color.Red.ToArgb, Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Texture.ToBitmap.GetPixel(1, 1).ToArgb)
+        ' Edited again, the dome's texture is replaced by the one loaded in the tool: a dot on a clear picture.
+        Answering(Sub() Main.EditSkyTextureToolStripMenuItem.PerformClick(),
+                  Later(Sub(Tool)
+                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
+                            Tool.Close()
+                        End Sub),
+                  PickFile(NewPng(ScratchFolder(), "dot.png")))
+        Assert.Equal(0, CInt(Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Texture.ToBitmap.GetPixel(2, 2).A))
         Answering(Sub() Main.EditEnviromentMapToolStripMenuItem.PerformClick(),
                   Later(Sub(Tool)
                             CType(Tool, TextureTool).Load2.PerformClick()
