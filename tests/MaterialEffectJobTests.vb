@@ -223,6 +223,17 @@ Public Class MaterialEffectJobTests
                   Sub(Box) CType(Box.AcceptButton, Button).PerformClick())
         Face = Globals.NimbusScene.EnvironmentMap.GetCubeTextureFace(Microsoft.DirectX.Direct3D.CubeMapFace.PositiveZ)
         Assert.Equal({0, 0}, {CInt(Face.ToBitmap.GetPixel(10, 10).A), Shown})
+        ' Resized in the tool, the map is the new cube the tool built.
+        Answering(Sub() Main.EditEnviromentMapToolStripMenuItem.PerformClick(),
+                  Later(Sub(Tool)
+                            CType(Tool, TextureTool).ResizeTextureToolStripButton.PerformClick()
+                            Tool.Close()
+                        End Sub),
+                  Sub(Box)
+                      Inside(Box).OfType(Of NumericUpDown).First().Value = 128
+                      CType(Box.AcceptButton, Button).PerformClick()
+                  End Sub)
+        Assert.Equal(128, Globals.NimbusScene.EnvironmentMap.Description.Width)
     End Sub
 
     <Fact>

@@ -87,12 +87,14 @@ Partial Public Class MainForm
 
             Editor.Texture = NimbusScene.EnvironmentMap
             Editor.ShowDialog()
+            NimbusScene.EnvironmentMap = Editor.Texture
         Else
             If NimbusScene.EnvironmentMap.Created Then
                 Dim Editor As New TextureTool
 
                 Editor.Texture = NimbusScene.EnvironmentMap
                 Editor.ShowDialog()
+                NimbusScene.EnvironmentMap = Editor.Texture
 
             Else
 
@@ -101,6 +103,7 @@ Partial Public Class MainForm
 
                 Editor.Texture = NimbusScene.EnvironmentMap
                 Editor.ShowDialog()
+                NimbusScene.EnvironmentMap = Editor.Texture
 
             End If
 
