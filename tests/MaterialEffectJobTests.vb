@@ -25,6 +25,14 @@ Public Class MaterialEffectJobTests
         Return Globals.NimbusScene.Geometry(Globals.NimbusScene.SelectedObject)
     End Function
 
+    ' An animation layer made by Add Key on a new box.
+    Private Shared Function NewBoxLayer(ByVal Main As MainForm) As AnimationEditor
+        NewBoxMaterial(Main)
+        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.SelectedNode.Parent
+        Main.AddKeyToolStripMenuItem.PerformClick()
+        Return Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+    End Function
+
     ''' <summary>
     ''' Runs Work on Box once the answer that hands it over has returned, so the windows Work opens are answered too.
     ''' </summary>
@@ -260,10 +268,7 @@ Public Class MaterialEffectJobTests
     <Fact>
     Public Sub MaterialEditorEditsALayerMaterialAfterAGeometryMaterial()
         Dim Main As MainForm = StartModeler()
-        NewBoxMaterial(Main)
-        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.SelectedNode.Parent
-        Main.AddKeyToolStripMenuItem.PerformClick()
-        Dim Layer As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        Dim Layer As AnimationEditor = NewBoxLayer(Main)
         Dim G As Geometry = NewBoxMaterial(Main)
         Dim Before As Color = G.Material(0).BaseMaterial.AmbientColor
         Dim Bone As TreeNode = Main.SelectedObjectTree.Nodes("Bones").Nodes(Globals.NimbusScene.AnimationLayerCount - 1).Nodes(0)
@@ -276,10 +281,7 @@ Public Class MaterialEffectJobTests
     <Fact>
     Public Sub MaterialEditorShowsTheTextureOfALayersSecondContainer()
         Dim Main As MainForm = StartModeler()
-        NewBoxMaterial(Main)
-        Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.SelectedNode.Parent
-        Main.AddKeyToolStripMenuItem.PerformClick()
-        Dim Layer As AnimationEditor = Globals.NimbusScene.AnimationLayer(Globals.NimbusScene.AnimationLayerCount - 1)
+        Dim Layer As AnimationEditor = NewBoxLayer(Main)
         Dim Second As New GeometryContainerLayer
         Second.SetGeometry(NewBoxMaterial(Main))
         Layer.AddGeometry(Second, "Root")
