@@ -75,10 +75,10 @@ Friend Module TestHost
                                            Done.Add(Box)
                                            Seen.Add(Box.Text)
                                            Try
-                                               If Seen.Count <= Answers.Length AndAlso Answers(Seen.Count - 1) IsNot Nothing Then Answers(Seen.Count - 1)(Box) Else Box.Close()
+                                               If Seen.Count <= Answers.Length AndAlso Answers(Seen.Count - 1) IsNot Nothing Then Answers(Seen.Count - 1)(Box) Else BetweenThumbnails(Box, AddressOf Box.Close)
                                            Catch ex As Exception
                                                Seen.Add(ex.Message)
-                                               Box.Close()
+                                               BetweenThumbnails(Box, AddressOf Box.Close)
                                            Finally
                                                Busy = False
                                            End Try
@@ -96,10 +96,34 @@ Friend Module TestHost
         Return Sub(Box)
                    For Each Name As String In Names
                        Inside(Box).OfType(Of ComboBox).First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Name
-                       CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso {"Open", "Save"}.Contains(C.Text.Replace("&", ""))), Button).PerformClick()
+                       BetweenThumbnails(Box, AddressOf CType(Inside(Box).First(Function(C) TypeOf C Is Button AndAlso {"Open", "Save"}.Contains(C.Text.Replace("&", ""))), Button).PerformClick)
                    Next
                End Sub
     End Function
+
+    ''' <summary>
+    ''' Runs Work on Box once Mono's file view, if Box shows one, is between two picture thumbnails. Its thumbnail
+    ''' thread holds a lock while it waits for this thread, and Open, Save and Close take that lock to stop it:
+    ''' coming in between, they hang the dialog. A user's click comes after the thumbnails; the test's can't wait.
+    ''' </summary>
+    Private Sub BetweenThumbnails(ByVal Box As Form, ByVal Work As Action)
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim View As Control = Inside(Box).FirstOrDefault(Function(C) C.GetType().Name = "MWFFileView")
+        Dim Creator As Object = If(View Is Nothing, Nothing, View.GetType().GetField("thumbCreator", Flags).GetValue(View))
+        If Creator Is Nothing Then
+            Work()
+            Exit Sub
+        End If
+        Dim Lock As Object = Creator.GetType().GetField("lockobject", Flags).GetValue(Creator)
+        While Not Threading.Monitor.TryEnter(Lock, 10)
+            Application.DoEvents()
+        End While
+        Try
+            Work()
+        Finally
+            Threading.Monitor.Exit(Lock)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Every control within Parent, at any depth.
