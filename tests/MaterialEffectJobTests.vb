@@ -192,6 +192,16 @@ Public Class MaterialEffectJobTests
                                                                  PickFile(Red)))
         Assert.Equal(Color.Red.ToArgb, Land.DetailTexture(2).ToBitmap.GetPixel(1, 1).ToArgb)
         Assert.Null(Land.DetailTexture(3))
+        ' A file that fails to load leaves the texture that was there.
+        Dim Broken As String = Path.Combine(ScratchFolder(), "broken.png")
+        File.WriteAllText(Broken, "not a picture")
+        Answering(Sub() Main.ToolStripMenuItem10.PerformClick(),
+                  Later(Sub(Tool)
+                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
+                            Tool.Close()
+                        End Sub),
+                  PickFile(Broken))
+        Assert.Equal(Color.Red.ToArgb, Land.DetailTexture(2).ToBitmap.GetPixel(1, 1).ToArgb)
     End Sub
 
     <Fact>

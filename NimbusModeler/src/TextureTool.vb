@@ -1587,14 +1587,14 @@ Public Class TextureTool
          Dim s() As String = Assistant.LoadTexture("Load Texture", "")
          If Not s Is Nothing AndAlso s.Length > 0 Then
             Try
-               ' The old texture is released before loading. If the load fails, tex stays Nothing
-               ' and no TextureUpdated event is raised.
+               ' The old texture is released only once the new one has loaded. If the load fails,
+               ' tex keeps the old texture and no TextureUpdated event is raised.
+               Dim loaded As Nimbus.Texture = Nimbus.Texture.CreateNewTexture(s(0), 0, 0, 0, Usage.None, Pool.Managed, Format.Unknown, Filter.Linear, "Unknamed")
+               loaded.Create()
                If Not tex Is Nothing Then
                   If Not tex.Disposed Then tex.Dispose()
-                  tex = Nothing
                End If
-               tex = Nimbus.Texture.CreateNewTexture(s(0), 0, 0, 0, Usage.None, Pool.Managed, Format.Unknown, Filter.Linear, "Unknamed")
-               tex.Create()
+               tex = loaded
                SetBitmapToUI()
                RaiseEvent TextureUpdated(Me, New System.EventArgs)
             Catch ex As Exception
@@ -1606,13 +1606,13 @@ Public Class TextureTool
          Dim s() As String = Assistant.LoadTexture("Load Texture", "Direct3D Texture (*.dds)|*.dds")
          If Not s Is Nothing AndAlso s.Length > 0 Then
             Try
-               ' If the new cube fails to load, cub stays Nothing and no event is raised.
+               ' If the new cube fails to load, cub keeps the old one and no event is raised.
+               Dim loaded As New Nimbus.CubeTexture(s(0))
+               loaded.Create()
                If Not cub Is Nothing Then
                   If Not cub.Disposed Then cub.Dispose()
-                  cub = Nothing
                End If
-               cub = New Nimbus.CubeTexture(s(0))
-               cub.Create()
+               cub = loaded
                SetBitmapToUI()
                RaiseEvent TextureUpdated(Me, New System.EventArgs)
             Catch ex As Exception
@@ -1624,13 +1624,13 @@ Public Class TextureTool
          Dim s() As String = Assistant.LoadTexture("Load Texture", "Direct3D Texture (*.dds)|*.dds")
          If Not s Is Nothing AndAlso s.Length > 0 Then
             Try
-               ' If the new volume fails to load, vol stays Nothing and no event is raised.
+               ' If the new volume fails to load, vol keeps the old one and no event is raised.
+               Dim loaded As New Nimbus.VolumeTexture(s(0), "")
+               loaded.Create()
                If Not vol Is Nothing Then
                   If Not vol.Disposed Then vol.Dispose()
-                  vol = Nothing
                End If
-               vol = New Nimbus.VolumeTexture(s(0), "")
-               vol.Create()
+               vol = loaded
                SetBitmapToUI()
                RaiseEvent TextureUpdated(Me, New System.EventArgs)
             Catch ex As Exception
