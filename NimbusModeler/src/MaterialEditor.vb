@@ -779,6 +779,10 @@ Public Class MaterialEditor
             If Files Is Nothing Then Exit Sub
 
             If Files.Length > 0 AndAlso Files(0) <> "" Then
+                ' The file is loaded before the old texture is released, so one that fails to load
+                ' leaves the old texture in place.
+                Dim Loaded As Texture = Texture.CreateNewTexture(Files(0), 0, 0, 0, D3D.Usage.None, D3D.Pool.Managed, D3D.Format.Unknown, D3D.Filter.Linear, "Unknamed")
+                Loaded.Create()
                 If Editingmat.TextureReference > -1 Then
                     If Not Geometry Is Nothing Then
                         ' A placeholder is made first so the Created check below never reads
@@ -791,8 +795,7 @@ Public Class MaterialEditor
                             Geometry.Material(Editingmat.TextureReference).Texture.Dispose()
                             Geometry.Material(Editingmat.TextureReference).Texture = Nothing
                         End If
-                        Geometry.Material(Editingmat.TextureReference).Texture = Texture.CreateNewTexture(Files(0), 0, 0, 0, D3D.Usage.None, D3D.Pool.Managed, D3D.Format.Unknown, D3D.Filter.Linear, "Unknamed")
-                        Geometry.Material(Editingmat.TextureReference).Texture.Create()
+                        Geometry.Material(Editingmat.TextureReference).Texture = Loaded
                         TexturePath.Text = Geometry.Material(Editingmat.TextureReference).TexturePath
                         ToolTip1.SetToolTip(TexturePath, TexturePath.Text)
                     Else
@@ -803,8 +806,7 @@ Public Class MaterialEditor
                             Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Dispose()
                             Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture = Nothing
                         End If
-                        Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture = Texture.CreateNewTexture(Files(0), 0, 0, 0, D3D.Usage.None, D3D.Pool.Managed, D3D.Format.Unknown, D3D.Filter.Linear, "Unknamed")
-                        Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture.Create()
+                        Geometry1.Container(containerid1).Material(Editingmat.TextureReference).Texture = Loaded
                         TexturePath.Text = Geometry1.Container(containerid1).Material(Editingmat.TextureReference).TexturePath
                         ToolTip1.SetToolTip(TexturePath, TexturePath.Text)
                     End If
@@ -816,8 +818,7 @@ Public Class MaterialEditor
                         Editingmat.Texture.Dispose()
                         Editingmat.Texture = Nothing
                     End If
-                    Editingmat.Texture = Texture.CreateNewTexture(Files(0), 0, 0, 0, D3D.Usage.None, D3D.Pool.Managed, D3D.Format.Unknown, D3D.Filter.Linear, "Unknamed")
-                    Editingmat.Texture.Create()
+                    Editingmat.Texture = Loaded
                     TexturePath.Text = Editingmat.TexturePath
                     ToolTip1.SetToolTip(TexturePath, TexturePath.Text)
                 End If
