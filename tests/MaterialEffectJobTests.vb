@@ -130,10 +130,10 @@ Public Class MaterialEffectJobTests
         Main.TransparencyFromMaterialToolStripMenuItem.PerformClick()
         Assert.True(G.Material(0).RenderState.AlphaBlendEnable)
         Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(NewPng(ScratchFolder(), "a.png")))
-        ' A file that fails to load leaves the texture that was there.
+        ' A file that fails to load is reported and leaves the texture that was there.
         Dim Broken As String = Path.Combine(ScratchFolder(), "broken.png")
         File.WriteAllText(Broken, "not a picture")
-        Record.Exception(Sub() Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(Broken)))
+        Assert.Equal(2, Answering(Sub() Main.MaterialEditor1.LoadTexture.PerformClick(), PickFile(Broken)).Count)
         Assert.True(G.Material(0).Texture.Created)
         Main.TransparencyFromTextureToolStripMenuItem.PerformClick()
         Assert.Equal(Microsoft.DirectX.Direct3D.TextureArgument.TextureColor, G.Material(0).Texture.TextureStage.AlphaArgument1)

@@ -780,9 +780,14 @@ Public Class MaterialEditor
 
             If Files.Length > 0 AndAlso Files(0) <> "" Then
                 ' The file is loaded before the old texture is released, so one that fails to load
-                ' leaves the old texture in place.
+                ' is reported to the user and leaves everything as it was.
                 Dim Loaded As Texture = Texture.CreateNewTexture(Files(0), 0, 0, 0, D3D.Usage.None, D3D.Pool.Managed, D3D.Format.Unknown, D3D.Filter.Linear, "Unknamed")
-                Loaded.Create()
+                Try
+                    Loaded.Create()
+                Catch ex As Exception
+                    MsgBox(ex.Message.ToString)
+                    Exit Sub
+                End Try
                 If Editingmat.TextureReference > -1 Then
                     If Not Geometry Is Nothing Then
                         ' A placeholder is made first so the Created check below never reads
