@@ -40,6 +40,16 @@ Public Class MaterialEffectJobTests
         Return Sub(Box) Box.BeginInvoke(New MethodInvoker(Sub() Work(Box)))
     End Function
 
+    ''' <summary>
+    ''' Presses the Texture Tool's Open button, for the file dialog's answer that follows, then closes the tool.
+    ''' </summary>
+    Private Shared Function LoadInTheTextureTool() As Action(Of Form)
+        Return Later(Sub(Tool)
+                         CType(Tool, TextureTool).ToolStripButton1.PerformClick()
+                         Tool.Close()
+                     End Sub)
+    End Function
+
 
     Private Shared Function NewPng(ByVal Folder As String, ByVal Name As String) As String
         Dim FileName As String = Path.Combine(Folder, Name)
@@ -190,10 +200,7 @@ Public Class MaterialEffectJobTests
         Dim Land As Terrain = NewTerrain(Main)
         Dim Red As String = RedPng()
         Assert.Equal({"Texture Tool", "Load Texture"}, Answering(Sub() Main.ToolStripMenuItem10.PerformClick(),
-                                                                 Later(Sub(Tool)
-                                                                           CType(Tool, TextureTool).ToolStripButton1.PerformClick()
-                                                                           Tool.Close()
-                                                                       End Sub),
+                                                                 LoadInTheTextureTool(),
                                                                  PickFile(Red)))
         Assert.Equal(Color.Red.ToArgb, Land.DetailTexture(2).ToBitmap.GetPixel(1, 1).ToArgb)
         Assert.Null(Land.DetailTexture(3))
@@ -201,10 +208,7 @@ Public Class MaterialEffectJobTests
         Dim Broken As String = Path.Combine(ScratchFolder(), "broken.png")
         File.WriteAllText(Broken, "not a picture")
         Answering(Sub() Main.ToolStripMenuItem10.PerformClick(),
-                  Later(Sub(Tool)
-                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
-                            Tool.Close()
-                        End Sub),
+                  LoadInTheTextureTool(),
                   PickFile(Broken))
         Assert.Equal(Color.Red.ToArgb, Land.DetailTexture(2).ToBitmap.GetPixel(1, 1).ToArgb)
     End Sub
@@ -217,18 +221,12 @@ Public Class MaterialEffectJobTests
         Main.SelectedObjectTree.SelectedNode = Main.SelectedObjectTree.Nodes("Effects").Nodes("Sky Dome Collection").LastNode
         Dim Red As String = RedPng()
         Answering(Sub() Main.EditSkyTextureToolStripMenuItem.PerformClick(),
-                  Later(Sub(Tool)
-                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
-                            Tool.Close()
-                        End Sub),
+                  LoadInTheTextureTool(),
                   PickFile(Red))
         Assert.Equal(Color.Red.ToArgb, Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Texture.ToBitmap.GetPixel(1, 1).ToArgb)
         ' Edited again, the dome's texture is replaced by the one loaded in the tool: a dot on a clear picture.
         Answering(Sub() Main.EditSkyTextureToolStripMenuItem.PerformClick(),
-                  Later(Sub(Tool)
-                            CType(Tool, TextureTool).ToolStripButton1.PerformClick()
-                            Tool.Close()
-                        End Sub),
+                  LoadInTheTextureTool(),
                   PickFile(NewPng(ScratchFolder(), "dot.png")))
         Assert.Equal(0, CInt(Globals.NimbusScene.SkyDome(Globals.NimbusScene.SelectedObject).Texture.ToBitmap.GetPixel(2, 2).A))
         ' Red picked with the transparency tool at similarity 5 (a twentieth) goes transparent, and a red 40 off
